@@ -1,0 +1,253 @@
+Imports WelviLix.SimpleDNS
+
+''' <summary>
+''' Per-zone settings, read and written as JSON through LoadFrom or read from comment directives in
+''' zone text.
+''' </summary>
+Friend NotInheritable Class ZoneOptions
+    Inherits JsonModel
+
+    Friend _serial As Integer = 0
+    Friend _isSecondary As Boolean = False
+    Friend _transferList As RangeSpec = New RangeSpec()
+    Friend _recordMap As Dictionary(Of DomName, ZoneEntry) = Nothing
+    Friend _origin As String = String.Empty
+    Friend _hostmaster As String = String.Empty
+    Friend _masterAddress As SdnsIP = Nothing
+    Friend _soaRecord As ZoneEntry = Nothing
+    Friend _allowNotify As Boolean = True
+    Friend _notifyAddresses As List(Of SdnsIP) = New List(Of SdnsIP)
+    Friend _defaultTtl As Integer = 3600
+    Friend _updateList As RangeSpec = New RangeSpec()
+    Private m_Soa As AddressSpec = Nothing
+    Private ReadOnly builtIn As Boolean
+    Friend _hasNsec3 As Boolean
+    Friend _nsec3Iterations As Integer = 15
+    Friend _nsec3Salt As Integer = 45
+    Friend _hasKeyRollover As Boolean
+    Friend _rolloverDays As Integer = 30
+    Friend _signingAlgorithm As DnsKeyTools.DnsAlgorithm = DnsKeyTools.DnsAlgorithm.RSASHA256
+    Friend _keyBits As Integer = 1024
+    Friend _zskBits As Integer = 15
+    Friend _hasSigningExtras As Boolean
+    Friend _signatureValidity As Integer = 8
+    Friend _signatureSkew As Integer = 0
+    Friend _includeText As String = Nothing
+    Friend _refreshSeconds As Integer = 180
+    Friend _retrySeconds As Integer = 45
+
+    ''' <summary>
+    ''' When the domain has a built-in spec, that spec is fixed for the zone's lifetime and SetSoa
+    ''' ignores later values.
+    ''' </summary>
+    Friend Sub New(ByVal domain As DomName)
+        m_Soa = ValueParser.LookupSpec(domain)
+        builtIn = m_Soa IsNot Nothing
+    End Sub
+
+    Friend Function GetSoa() As AddressSpec
+        Return m_Soa
+    End Function
+
+    Friend Sub SetSoa(ByVal soa As AddressSpec)
+        If Not builtIn Then
+            m_Soa = soa
+        End If
+    End Sub
+
+    Public Function HasNoMaster() As Boolean
+        Return (_masterAddress Is Nothing)
+    End Function
+
+    Public Function HasMaster() As Boolean
+        Return (_masterAddress IsNot Nothing)
+    End Function
+
+    Public Function HasSoa() As Boolean
+        Return GetSoa() IsNot Nothing
+    End Function
+
+    Friend Shared Function FromJson(ByVal domain As DomName, ByVal obj As Json.Object) As ZoneOptions
+        Dim options As New ZoneOptions(domain)
+        options.LoadFrom(New JsonMapper.MappingContext() With {.Read = True, .JsonObject = obj})
+        Return options
+    End Function
+
+    Friend Shared Function FromText(ByVal domain As DomName, ByVal text As String) As ZoneOptions
+        Return FromJson(domain, DirectCast(Json.Parse(text, 0), Json.Object))
+    End Function
+
+    ''' <summary>
+    ''' The role decides which keys are synced. A secondary zone syncs only the master address and
+    ''' SOA record. A primary zone syncs TTL, update list, notify settings and DNSSEC timers. The
+    ''' keys after the If are synced for both roles.
+    ''' </summary>
+    Public Overrides Sub LoadFrom(ByVal jp As JsonMapper.MappingContext)
+        ' When writing, the role comes from whether a master address is set. The isDefault lambda
+        ' always returns False, so the role key is always written.
+        Dim secondary As Boolean = HasMaster()
+        jp.SyncMappedStringOrDefault(Of Boolean)(StringTable.Get(-1683176628), secondary,
+            Function(value) If(value, StringTable.Get(-1683168323), StringTable.Get(-1683168341)),
+            Function(text As String) As Boolean
+                text = text.ToLower()
+                If text = StringTable.Get(-1683168307) Then
+                    Return True
+                ElseIf text = StringTable.Get(-1683168291) Then
+                    Return False
+                Else
+                    ' Role text other than the two accepted values, compared in lower case, fails
+                    ' the whole load.
+                    Throw New Exception(StringTable.Get(-1683168273))
+                End If
+            End Function,
+            Function(value) False,
+            Function() jp.JsonObject.Members.ContainsKey(StringTable.Get(-1683176870)))
+        If secondary Then
+            jp.SyncIP(StringTable.Get(-1683176870), _masterAddress)
+            jp.SyncModelNonNull(Of ZoneEntry)(StringTable.Get(-1683168268), _soaRecord)
+        Else
+            jp.SyncIntExceptConstant(StringTable.Get(-1683168358), _defaultTtl, 3600)
+            jp.SyncValue(Of RangeSpec)(StringTable.Get(-1683168504), _updateList,
+                Function(spec) spec.IsEmpty(),
+                Function() New RangeSpec())
+            jp.SyncBoolExceptConstant(StringTable.Get(-1683170182), _allowNotify, True)
+            jp.SyncMappedStringArrayOrDefault(Of List(Of SdnsIP))(StringTable.Get(-1683168371), _notifyAddresses,
+                Function(list) list,
+                Function(texts) New List(Of SdnsIP)(texts.Select(Of SdnsIP)(AddressOf SdnsIP.Parse)),
+                Function(list) list.Count = 0,
+                Function() New List(Of SdnsIP))
+            Dim soa As AddressSpec = GetSoa()
+            jp.SyncMappedNonNullString(Of AddressSpec)(StringTable.Get(-1683168490), soa,
+                Function(spec) spec.ToString(),
+                Function(text) AddressSpec.Parse(text))
+            ' This writes back through SetSoa, so a built-in SOA spec survives a load that carries
+            ' a different value.
+            SetSoa(soa)
+            jp.SyncBoolExceptConstant(StringTable.Get(-1683168474), _hasNsec3, False)
+            ' The NSEC3 values, and inside them the rollover values, are synced only when their
+            ' flag is set. With the flag off, loading leaves these fields at their current values.
+            If _hasNsec3 Then
+                jp.SyncInt(StringTable.Get(-1683168455), _nsec3Iterations)
+                jp.SyncInt(StringTable.Get(-1683168418), _nsec3Salt)
+                jp.SyncBoolExceptConstant(StringTable.Get(-1683168410), _hasKeyRollover, False)
+                If _hasKeyRollover Then
+                    jp.SyncInt(StringTable.Get(-1683168389), _rolloverDays)
+                    jp.SyncMappedString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.ToText, AddressOf DnsKeyTools.ParseAlgorithm)
+                    jp.SyncInt(StringTable.Get(-1683168615), _keyBits)
+                    jp.SyncInt(StringTable.Get(-1683168603), _zskBits)
+                End If
+            End If
+            jp.SyncBoolExceptConstant(StringTable.Get(-1683173542), _hasSigningExtras, False)
+            If _hasSigningExtras Then
+                jp.SyncInt(StringTable.Get(-1683173522), _signatureValidity)
+                jp.SyncInt(StringTable.Get(-1683173512), _signatureSkew)
+            End If
+            jp.SyncStringOrDefault(StringTable.Get(-1683168564), _includeText,
+                Function(text) String.IsNullOrEmpty(text),
+                Function() Nothing)
+            jp.SyncIntExceptConstant(StringTable.Get(-1683168552), _refreshSeconds, 180)
+            jp.SyncIntExceptConstant(StringTable.Get(-1683168539), _retrySeconds, 45)
+        End If
+        jp.SyncIntExceptConstant(StringTable.Get(-1683168754), _serial, 0)
+        ' This flag is synced separately from the role chosen above. Nothing here keeps the two in
+        ' step.
+        jp.SyncBoolExceptConstant(StringTable.Get(-1683168766), _isSecondary, False)
+        jp.SyncValue(Of RangeSpec)(StringTable.Get(-1683170200), _transferList,
+            Function(spec) spec.IsEmpty(),
+            Function() New RangeSpec())
+        jp.SyncDictionaryByKeyOrDefault(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _recordMap,
+            Function(entry) entry.Name,
+            Function(map) map Is Nothing OrElse map.Count = 0,
+            Function() Nothing)
+        jp.SyncStringExceptConstant(StringTable.Get(-1683168736), _origin, String.Empty)
+        jp.SyncStringExceptConstant(StringTable.Get(-1683168717), _hostmaster, String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Resets the directive-driven fields first, so a directive absent from the text does not keep
+    ''' an older value. Serial, master address, hostmaster and the DNSSEC fields are left as they
+    ''' were.
+    ''' </summary>
+    Friend Sub ParseZoneText(ByVal text As String)
+        Dim entry As ZoneEntry
+        Dim ttl As Integer
+        _soaRecord = Nothing
+        _allowNotify = True
+        _notifyAddresses = New List(Of SdnsIP)
+        _includeText = Nothing
+        _updateList = New RangeSpec()
+        _transferList = New RangeSpec()
+        _recordMap = Nothing
+        _origin = String.Empty
+        _defaultTtl = 3600
+        Dim line As String, value As String
+        Dim pos As Integer
+        Dim keyword As String
+        Dim spec As RangeSpec
+        Dim reader As New System.IO.StringReader(text)
+        Do
+            line = reader.ReadLine()
+            If line Is Nothing Then Exit Do
+            line = line.Trim()
+            If line.StartsWith(StringTable.Get(-1683171169), StringComparison.InvariantCultureIgnoreCase) Then
+                line = line.Substring(5).Trim()
+                pos = line.IndexOf(StringTable.Get(-1683171043))
+                ' A trailing comment is cut off before the TTL is parsed. A value that fails to
+                ' parse leaves the default of 3600.
+                If pos >= 0 Then line = line.Substring(0, pos).Trim()
+                If ValueParser.TryParseTtl(line, ttl) Then _defaultTtl = ttl
+            ElseIf line.Length >= 2 Then
+                If line.StartsWith(StringTable.Get(-1683171043)) Then
+                    line = line.Substring(1).Trim()
+                    ' This index is always valid. The line was trimmed and has at least two
+                    ' characters, so after removing the marker a non-blank character remains.
+                    If line(0) = "$"c Then
+                        pos = line.IndexOf(" "c)
+                        If pos < 0 Then pos = line.Length
+                        If pos < line.Length Then
+                            value = line.Substring(pos + 1).Trim()
+                        Else
+                            value = String.Empty
+                        End If
+                        ' Text up to the first space, without the leading "$", forms the keyword.
+                        ' A bare "$" gives an empty keyword that matches no case.
+                        keyword = line.Substring(1, pos - 1).ToUpperInvariant()
+                        Select Case keyword
+                            Case StringTable.Get(-1683168699)
+                                If value.Length > 0 Then _transferList = RangeSpec.Parse(value)
+                            Case StringTable.Get(-1683168681)
+                                If ZoneEntry.TryParse(value, entry) Then
+                                    If _recordMap Is Nothing Then _recordMap = New Dictionary(Of DomName, ZoneEntry)
+                                    ' Dictionary.Add throws on a second entry with the same name,
+                                    ' which aborts the whole parse.
+                                    _recordMap.Add(entry.Name, entry)
+                                End If
+                            Case StringTable.Get(-1683168668)
+                                _allowNotify = False
+                            Case StringTable.Get(-1683168649)
+                                If value.Length > 0 Then
+                                    spec = RangeSpec.Parse(value)
+                                    ' Notify targets are taken only from a Multi spec. Each entry
+                                    ' contributes its address, and its prefix length is dropped.
+                                    If spec.Mode = RangeSpec.RangeSpecState.Multi Then
+                                        Messages.ForEach(Of AddressSpec)(spec.RV, Sub(item) _notifyAddresses.Add(item.IPAddr))
+                                    End If
+                                End If
+                            Case StringTable.Get(-1683168892)
+                                If value.Length > 0 Then _updateList = RangeSpec.Parse(value)
+                            Case StringTable.Get(-1683168878)
+                                If value.Length > 0 Then _includeText = value
+                            Case StringTable.Get(-1683168834)
+                                ZoneEntry.TryParse(value, _soaRecord)
+                        End Select
+                    Else
+                        ' Comment lines that are not directives build up the origin text, joined
+                        ' by a separator.
+                        _origin &= If(_origin.Length > 0, StringTable.Get(-1683175371), String.Empty) & line
+                    End If
+                End If
+            End If
+        Loop
+    End Sub
+
+End Class

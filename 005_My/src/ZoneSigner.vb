@@ -1,0 +1,428 @@
+Imports WelviLix.SimpleDNS
+
+Public NotInheritable Class ZoneSigner
+
+    ''' <summary>
+    ''' Any record of this type makes TryPrepare reject the zone.
+    ''' </summary>
+    Private Const PrivateKeyRecType As DNSRecType = CType(65357, DNSRecType)
+
+    Friend ZoneName As DomName
+    Friend SigningKeys As List(Of DnsKeyTools.DnsKeyPair)
+    Friend UseNsec3 As Boolean    'enable nsec3
+    Friend Nsec3Iterations As Integer    'nsec3 iterations
+    Friend Nsec3SaltLength As Integer    'nsec3 salt len
+    Friend AutoUpdateSoa As Boolean = True    'update apex soa
+    Friend KskLifetimeDays As Integer    'rrsig validity (days)
+    Friend ZskLifetimeDays As Integer    'rrsig validity for keys being removed (days)
+    'private
+    Private groups As New Dictionary(Of DomName, NameGroup)
+    Private sortedGroups As List(Of NameGroup)
+    Private apexSoa As SoaRecord
+    Private isPrepared As Boolean = False
+    Private keepApexKeys As Boolean = True
+    Private output As New List(Of DnsRecord)
+    Private keptKeySigs As New List(Of RrsigRecord)
+
+    ''' <summary>
+    ''' Must return True before BuildSignedRecords runs. On False, errorMessage says why, and groups
+    ''' may already hold part of the records. Records accumulate across calls, so one instance
+    ''' serves one zone.
+    ''' </summary>
+    Friend Function TryPrepare(ByVal records As IEnumerable(Of DnsRecord), ByRef errorMessage As String) As Boolean
+        'find entries we want to keep
+        Dim rec As DnsRecord
+        Dim key As DnsKeyTools.DnsKeyPair
+        Dim recType As DNSRecType
+        Dim hasActiveKey As Boolean = False
+        ' A non-revoked Protect or Both key re-signs the key set, so the existing apex DNSKEYs and
+        ' their signatures are then discarded.
+        keepApexKeys = True
+        For Each key In SigningKeys
+            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Both Then
+                If key.IsRevoked = False Then
+                    hasActiveKey = True
+                End If
+            End If
+            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Protect OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Both Then
+                If key.IsRevoked = False Then
+                    keepApexKeys = False
+                End If
+            End If
+            ' Keys with an NSEC3 algorithm are refused unless UseNsec3 is set.
+            If key.Algorithm = DnsKeyTools.DnsAlgorithm.DSA_NSEC3 Or key.Algorithm = DnsKeyTools.DnsAlgorithm.RSA_NSEC3 Then
+                If Me.UseNsec3 = False Then
+                    errorMessage = "Zone is using NSEC3 records"
+                    Return False
+                End If
+            End If
+        Next
+        ' At least one non-revoked Remove or Both key is required, since only those keys sign sets
+        ' other than DNSKEY.
+        If hasActiveKey = False Then
+            errorMessage = "No keys selected to remove (and protect others)"
+            Return False
+        End If
+        Dim hasApexKey As Boolean = False
+        For Each rec In records
+            recType = rec.ayy
+            Select Case recType
+                Case DNSRecType.DNSKEY
+                    If keepApexKeys Then
+                        If DirectCast(rec, DnskeyRecord).ccn() AndAlso rec.ayz = Me.ZoneName Then
+                            hasApexKey = True
+                        End If
+                        AddRecord(rec)
+                    End If
+                ' Only signatures over the kept apex DNSKEY set survive. Every other signature is
+                ' dropped and made again.
+                Case DNSRecType.RRSIG
+                    If keepApexKeys Then
+                        Dim sig As RrsigRecord = DirectCast(rec, RrsigRecord)
+                        If sig.ayi = DNSRecType.DNSKEY AndAlso rec.ayz = Me.ZoneName Then
+                            ' Kept signatures are reused unchanged and nothing re-signs them, so
+                            ' an expired one stops preparation.
+                            If sig.ayq() < DateTime.UtcNow Then
+                                errorMessage = "At least one NSEC domain has expired sigs"
+                                Return False
+                            End If
+                            Me.keptKeySigs.Add(sig)
+                        End If
+                    End If
+                Case DNSRecType.SOA
+                    Me.apexSoa = rec.Clone
+                    If Me.AutoUpdateSoa Then Me.apexSoa.dcg(Me.apexSoa.dcf.sa)
+                    AddRecord(Me.apexSoa)
+                Case PrivateKeyRecType
+                    errorMessage = "Zone contains private keys"
+                    Return False
+                Case Else
+                    If recType <> DNSRecType.NSEC Then
+                        If recType <> DNSRecType.NSEC3PARAM Then
+                            If recType <> DNSRecType.NSEC3 Then
+                                AddRecord(rec) 'drop the old NSEC/NSEC3 chain
+                            End If
+                        End If
+                    End If
+            End Select
+        Next
+        If Me.apexSoa Is Nothing Then
+            errorMessage = "There is no SOA record for apex!"
+            Return False
+        End If
+        ' Keeping apex keys needs at least one DNSKEY at the apex for which ccn is true.
+        If keepApexKeys AndAlso Not hasApexKey Then
+            errorMessage = "Can't protect selected keys because there is no apex NSEC record"
+            Return False
+        End If
+        isPrepared = True
+        Return True
+    End Function
+
+    Friend Function BuildSignedRecords() As List(Of DnsRecord)
+        If isPrepared = False Then Throw New Exception("first call FilterAndCollect()")
+        ' Keyed by reversed name. The delegation scan below assumes every name under a cut
+        ' directly follows the cut in this order.
+        Dim atres As New SortedDictionary(Of DomName, NameGroup)
+        For Each value In Me.groups.Values
+            atres.Add(value.Name.ReverseSegments, value)
+        Next
+        Me.sortedGroups = New List(Of NameGroup)(atres.Values)
+        ' Index 0 is skipped so the first name in sorted order, the apex, is never treated as a
+        ' delegation.
+        Dim pos As Integer = 1
+        While pos < sortedGroups.Count
+            Dim group As NameGroup = sortedGroups(pos)
+            ' A name below the apex with an NS set is a zone cut. Only its NS and DS sets stay to
+            ' be chained and signed.
+            If group.RecordSets.ContainsKey(DNSRecType.NS) Then
+                ' Walks backwards because RemoveAt shifts the later entries.
+                For j As Integer = group.RecordSets.Count - 1 To 0 Step -1
+                    Select Case group.RecordSets.Keys(j)
+                        Case DNSRecType.NS, DNSRecType.DS 'leave NS and DS alone
+                        Case Else
+                            'output everything else unsigned
+                            Me.output.AddRange(group.RecordSets.Values(j).Records)
+                            group.RecordSets.RemoveAt(j)
+                    End Select
+                Next
+                ' Names under the cut leave both groups and the chain. Their records go out
+                ' unsigned.
+                While pos + 1 < sortedGroups.Count AndAlso sortedGroups(pos + 1).Name.EndsWith(group.Name)
+                    For Each rrset As RecordSet In sortedGroups(pos + 1).RecordSets.Values
+                        Me.output.AddRange(rrset.Records)
+                    Next
+                    Me.groups.Remove(sortedGroups(pos + 1).Name)
+                    sortedGroups.RemoveAt(pos + 1)
+                End While
+            End If
+            group = Nothing
+            pos += 1
+        End While
+
+        ' When the existing apex keys are dropped, a DNSKEY is made for every signing key, revoked
+        ' or not.
+        If keepApexKeys = False Then
+            For i As Integer = 0 To SigningKeys.Count - 1
+                Dim key As DnsKeyTools.DnsKeyPair = SigningKeys(i)
+                Dim keyRecord As DnskeyRecord = DnsRecord.azf(Me.ZoneName, DNSRecType.DNSKEY)
+                keyRecord.aza = Me.apexSoa.dcn
+                keyRecord.bwz = key.ToRdata()
+                keyRecord.azb = "Key tag " & key.Label & "/" & CStr(key.KeyTag)
+                AddRecord(keyRecord)
+            Next
+        End If
+
+        ' Runs after the DNSKEY records are added, so their type reaches the apex bitmap, and
+        ' before signing, so the chain itself gets signed.
+        If Me.UseNsec3 Then
+            BuildNsec3Chain()
+        Else
+            BuildNsecChain()
+        End If
+
+        Dim entry As NameGroup
+        Dim sig As RrsigRecord
+        Dim signTime As Date = Date.UtcNow
+        For Each entry In Me.groups.Values
+            For Each rrset As RecordSet In entry.RecordSets.Values
+                'output rrset
+                Me.output.AddRange(rrset.Records)
+                'sigs
+                If rrset.RecordType <> DNSRecType.NS OrElse entry.Name.Length <= Me.ZoneName.Length Then
+                    Dim signData As RecordWriter = Nothing
+                    For i As Integer = 0 To Me.SigningKeys.Count - 1
+                        Dim key As DnsKeyTools.DnsKeyPair = SigningKeys(i)
+                        If key.IsRevoked = False Then
+                            ' Protect keys sign only DNSKEY sets and Remove keys sign every other
+                            ' set. Both keys sign all sets, and revoked keys sign nothing.
+                            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Protect Then
+                                If rrset.RecordType <> DNSRecType.DNSKEY Then Continue For
+                            ElseIf key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove Then
+                                If rrset.RecordType = DNSRecType.DNSKEY Then
+                                    Continue For
+                                End If
+                            End If
+                            ' Built once per set and shared by every key that signs it.
+                            If signData Is Nothing Then
+                                signData = rrset.ToSignableData()
+                            End If
+                            sig = DnsRecord.azf(rrset.Name, DNSRecType.RRSIG)
+                            sig.aza = rrset.Records(0).aza
+                            sig.ayj(rrset.RecordType) 'type
+                            sig.ayl(key.Algorithm) 'alg
+                            sig.ayn(CByte(If(rrset.Name.IsWildcard, rrset.Name.SegmentCount - 1, rrset.Name.SegmentCount))) 'labels
+                            sig.ayp(rrset.Records(0).aza) 'orig ttl
+                            ' Remove keys get ZskLifetimeDays of validity and all other keys get
+                            ' KskLifetimeDays.
+                            sig.ayr(signTime.AddDays(If(key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove, Me.ZskLifetimeDays, Me.KskLifetimeDays))) 'sigexp
+                            ' Setting inception one hour back lets validators whose clocks run up
+                            ' to an hour slow accept the signature.
+                            sig.ayt(signTime.AddHours(-1)) 'siginc
+                            sig.ayv(key.KeyTag) 'key tag
+                            sig.ayg = Me.ZoneName 'signername
+                            sig.azb = "Key tag " & key.Label
+                            ' The signature covers the bytes of ayx followed by the set's signable
+                            ' data, so every field above must be set before ayx is read.
+                            Dim b1() As Byte = sig.ayx
+                            Dim b2(b1.Length + signData.amk - 1) As Byte
+                            b1.CopyTo(b2, 0)
+                            signData.aml(b2, b1.Length)
+                            sig.ayh = key.Sign(b2) 'sig
+                            Me.output.Add(sig)
+                        End If
+                    Next
+                End If
+            Next
+        Next
+        If Me.keepApexKeys Then
+            For Each sig In Me.keptKeySigs
+                Me.output.Add(sig)
+            Next
+        End If
+        ' Returns the instance's own output list, not a copy.
+        Return Me.output
+    End Function
+
+    ''' <summary>
+    ''' Links each name to the next in sortedGroups order and the last name back to the first. Names
+    ''' below cuts get no NSEC.
+    ''' </summary>
+    Sub BuildNsecChain()
+        'make nsec chain
+        Dim i As Integer
+        Dim soa As Integer = Me.apexSoa.dcn
+        For i = 0 To Me.sortedGroups.Count - 1
+            Dim group As NameGroup = Me.sortedGroups(i)
+            Dim n As NsecRecord = DnsRecord.azf(group.Name, DNSRecType.NSEC)
+            n.aza = soa
+            n.cbw = Me.sortedGroups(If(i < Me.sortedGroups.Count - 1, i + 1, 0)).Name
+            n.cbx = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC, group.RecordSets.Keys})
+            AddRecord(n)
+            group = Nothing
+        Next
+    End Sub
+    ''' <summary>
+    ''' Draws a random salt and starts over with a new one whenever two names hash to the same
+    ''' owner.
+    ''' </summary>
+    Sub BuildNsec3Chain()
+        'make nsec3 chain
+        Const ver As Byte = 1
+
+        Dim rnd As New Random
+        ' A salt length of 0 gives an empty salt.
+        Dim salt(Me.Nsec3SaltLength - 1) As Byte
+        Dim soa As Integer = Me.apexSoa.dcn
+        Dim apexlabels As Integer = Me.ZoneName.SegmentCount
+RetryHash:
+        rnd.NextBytes(salt)
+        Dim mydics As New Dictionary(Of DomName, Nsec3Record)
+        Dim sorted As New SortedDictionary(Of DomName, Nsec3Record)
+        For Each group As NameGroup In Me.groups.Values
+            Dim n As Nsec3Record = _
+            Me.CreateNsec3Record(group.Name, soa, salt, group.RecordSets.Keys)
+            If sorted.ContainsKey(n.ayz) Then GoTo RetryHash
+            sorted.Add(n.ayz, n)
+            mydics.Add(group.Name, n)
+        Next
+        For Each group As NameGroup In Me.groups.Values
+            Dim dom As DomName = group.Name
+            ' Adds empty non-terminals. For a four-label name under a two-label apex, its one
+            ' ancestor gets a typeless record if it has none yet.
+            For i = 1 To group.Name.SegmentCount - apexlabels - 1
+                dom = dom.Parent
+                If mydics.ContainsKey(dom) = False Then
+                    Dim n As Nsec3Record = _
+                    Me.CreateNsec3Record(dom, soa, salt, Nothing)
+                    If sorted.ContainsKey(n.ayz) Then GoTo RetryHash
+                    sorted.Add(n.ayz, n)
+                    mydics.Add(dom, n)
+                End If
+            Next
+        Next
+
+        ' Sorted by hashed owner. This is never empty, because the apex SOA always has a group.
+        Dim result As New List(Of Nsec3Record)(sorted.Values)
+        ' Saved before the loop overwrites it, to close the ring from the last record back to the
+        ' first.
+        Dim firstHash() As Byte = result(0).cmx
+        For i As Integer = 0 To result.Count - 2
+            result(i).cmx = result(i + 1).cmx
+            AddRecord(result(i))
+        Next
+        result(result.Count - 1).cmx = firstHash
+        AddRecord(result(result.Count - 1))
+
+        'nsec3param
+        Dim paramRecord As Nsec3ParamRecord = DnsRecord.azf(Me.ZoneName, DNSRecType.NSEC3PARAM)
+        paramRecord.dlw = 0
+        paramRecord.dlv = ver 'hash algo
+        ' Nsec3Iterations must fit a byte (0 to 255), or CByte throws.
+        paramRecord.dlx = CByte(Me.Nsec3Iterations) 'iterations
+        paramRecord.dly = salt 'salt
+        paramRecord.aza = soa
+        AddRecord(paramRecord)
+    End Sub
+
+    Private Function CreateNsec3Record(ByVal name As DomName, ByVal ttl As Integer, ByVal salt() As Byte, ByVal types As IEnumerable(Of DNSRecType)) As Nsec3Record
+        Dim hash() As Byte = ComputeNsec3Hash(name, salt)
+        Dim rec As Nsec3Record = DnsRecord.azf(DomName.Parse(Nsec3Record.cna(hash), True) & ZoneName, DNSRecType.NSEC3)
+        rec.aza = ttl
+        rec.cmt = 1 'hash ver
+        rec.cmv = CByte(Me.Nsec3Iterations) 'hash iterations
+        rec.cmu = 0 'hash flags
+        rec.cmw = salt 'salt
+        ' Only the apex record lists NSEC3PARAM, which BuildNsec3Chain adds there afterwards.
+        If name = Me.ZoneName Then
+            rec.cmy = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC3PARAM, types})
+        Else
+            rec.cmy = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, types})
+        End If
+        rec.cmx = hash
+        rec.azb = "For: " & name.ToString(False)
+        Return rec
+    End Function
+
+    Friend Function ComputeNsec3Hash(ByVal name As DomName, ByVal salt() As Byte) As Byte()
+        ' Static, so one hasher is shared by all calls on all instances.
+        Static sha1 As New Security.Cryptography.SHA1CryptoServiceProvider
+        Dim hash() As Byte = name.GetBytes
+        Dim buffer As Byte() = Nothing
+        ' Runs Nsec3Iterations + 1 hashes, so 10 iterations means 11 SHA-1 passes.
+        For i As Integer = 0 To Me.Nsec3Iterations
+            ' The first input is the name bytes plus salt, and later inputs are the 20-byte digest
+            ' plus salt.
+            If i < 2 Then 'buffer size changes after the first hash
+                ReDim buffer(hash.Length + salt.Length - 1)
+            End If
+            hash.CopyTo(buffer, 0)
+            salt.CopyTo(buffer, hash.Length)
+            hash = sha1.ComputeHash(buffer)
+        Next
+        Return hash
+    End Function
+
+    ''' <summary>
+    ''' Groups records by name, then by type, creating each group and set on first use.
+    ''' </summary>
+    Friend Sub AddRecord(ByVal record As DnsRecord)
+
+        Dim group As NameGroup = Nothing
+        If Me.groups.TryGetValue(record.ayz, group) = False Then
+            group = New NameGroup With {.Name = record.ayz}
+            Me.groups.Add(record.ayz, group)
+        End If
+        group.Add(record)
+
+    End Sub
+
+    Friend NotInheritable Class RecordSet
+        Friend Name As DomName
+        Friend RecordType As DNSRecType
+        Friend Records As New List(Of DnsRecord)
+
+        ''' <summary>
+        ''' Records are sorted canonically by their bytes. Each is written with class 1 and the
+        ''' first record's TTL.
+        ''' </summary>
+        Friend Function ToSignableData() As RecordWriter
+            Dim list As New List(Of Byte())(Records.Count)
+            For Each r In Records
+                list.Add(r.__nc57dbd131aeb346523cec441())
+            Next
+            list.Sort(New ByteArrayComparer)
+            Dim ttl As Integer = Records(0).aza
+            Dim res As New RecordWriter
+            For Each b In list
+                res.amd(Name)
+                res.amf(RecordType)
+                res.amf(1US)
+                res.amf(ttl)
+                res.amf(CUShort(b.Length))
+                res.amc(b)
+            Next
+            Return res
+        End Function
+        Public NotInheritable Class ByteArrayComparer : Implements IComparer(Of Byte())
+            Public Function Compare(ByVal x() As Byte, ByVal y() As Byte) As Integer Implements IComparer(Of Byte()).Compare
+                Return CanonicalOrder.cck(x, y)
+            End Function
+        End Class
+    End Class
+    Friend NotInheritable Class NameGroup
+        Friend Name As DomName
+        'record sets by type
+        Friend RecordSets As New SortedList(Of DNSRecType, RecordSet)
+
+        Friend Sub Add(ByVal record As DnsRecord)
+            Dim recSet As RecordSet = Nothing
+            If Me.RecordSets.TryGetValue(record.ayy, recSet) = False Then
+                recSet = New RecordSet With {.Name = record.ayz, .RecordType = record.ayy}
+                Me.RecordSets.Add(record.ayy, recSet)
+            End If
+            recSet.Records.Add(record)
+        End Sub
+
+    End Class
+End Class

@@ -1,0 +1,78 @@
+Partial Public NotInheritable Class DnsForwarderPanel
+    Inherits OptionsPanelBase
+
+    ''' <summary>
+    ''' Holds the exclusions dialog's choices between LoadSettings and SaveSettings. It changes only
+    ''' when the dialog returns OK, so a cancelled dialog keeps the earlier values.
+    ''' </summary>
+    Private exclusionState As ExclusionsDialog.DialogState
+
+    Public Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        'Add code below....
+        Caption = StringTable.kn(-1842920177)
+        Identifier = StringTable.kn(-1842920078)
+    End Sub
+
+    Friend Overrides Sub LoadSettings(ByVal src As ServerSettings)
+        EnableCheckBox.Checked = src.UseAltRoot
+        Ipv4Input.Value = src.BackupIPv4
+        Ipv6Input.Value = src.BackupIPv6
+        DomainTextBox.Text = src.BackupTrustAnchor.ToString()
+        exclusionState.FirstOption = src.UseBackupRoot
+        exclusionState.SecondOption = src.SkipValidation
+        exclusionState.ThirdOption = src.AllowUnsigned
+        exclusionState.Excluded = src.BlockedNames
+        exclusionState.SelectedKind = src.BlockTimeout.bsp()
+    End Sub
+
+    Friend Overrides Sub ValidateInput(ByRef errMsg As String, ByRef focusCtl As Control)
+        If EnableCheckBox.Checked Then
+            ' Addresses are checked only while the feature is on. A blank field is accepted, a
+            ' filled but invalid one is not, and at least one of the two must be filled.
+            If Not Ipv4Input.IsBlank And Not Ipv4Input.IsValid Then
+                errMsg = StringTable.kn(-1842918446)
+                focusCtl = Ipv4Input : Exit Sub
+            ElseIf Not Ipv6Input.IsBlank And Not Ipv6Input.IsValid Then
+                errMsg = StringTable.kn(-1842918607)
+                focusCtl = Ipv6Input : Exit Sub
+            ElseIf Ipv4Input.IsBlank And Ipv6Input.IsBlank Then
+                errMsg = StringTable.kn(-1842918647)
+                focusCtl = Ipv4Input
+            End If
+        End If
+    End Sub
+
+    Friend Overrides Sub SaveSettings(ByVal dest As ServerSettings)
+        ' With both addresses blank the feature is saved as off, so an enabled setting never has
+        ' no address. This also unticks the box, which disables DetailsPanel.
+        If Ipv4Input.IsBlank And Ipv6Input.IsBlank Then EnableCheckBox.Checked = False
+        dest.UseAltRoot = EnableCheckBox.Checked
+        dest.BackupIPv4 = Ipv4Input.Value
+        dest.BackupIPv6 = Ipv6Input.Value
+        dest.BackupTrustAnchor = DomainParser.cca(DomainTextBox.Text.Trim())
+        dest.UseBackupRoot = exclusionState.FirstOption
+        dest.SkipValidation = exclusionState.SecondOption
+        dest.AllowUnsigned = exclusionState.ThirdOption
+        dest.BlockedNames = exclusionState.Excluded
+        dest.BlockTimeout = exclusionState.SelectedKind.bsa
+    End Sub
+
+    Private Sub EnableCheckBox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles EnableCheckBox.CheckedChanged
+        ' DetailsPanel starts disabled, so this keeps the fields in step with the box.
+        DetailsPanel.Enabled = EnableCheckBox.Checked
+    End Sub
+
+    Private Sub AdvancedButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+        Handles AdvancedButton.Click
+        Dim dlg As New ExclusionsDialog()
+        dlg.LoadState(exclusionState)
+        If dlg.ShowDialog() = DialogResult.OK Then
+            exclusionState = dlg.SaveState()
+        End If
+    End Sub
+End Class

@@ -1,0 +1,71 @@
+Imports System.Text
+Imports WelviLix.SimpleDNS
+Imports WelviLix.SimpleDNS.Json
+
+
+Public NotInheritable Class DomainActionForm
+    Dim DomName As DomName
+    Dim HKID As Integer
+
+    Sub New()
+
+        ' This call is required by the Windows Form Designer.
+        InitializeComponent()
+
+        ' Add any initialization after the InitializeComponent() call.
+        For Each i As AppState.ServerEntry In AppState.HostCo
+            ServerCombo.Items.Add(i)
+        Next
+
+    End Sub
+
+    Friend Sub SetDomain(ByVal DN As DomName)
+        Me.DomName = DN
+        DomainBox.Text = DN.ToString(True)
+    End Sub
+
+    Friend Sub SetCount(ByVal id As Integer)
+        Me.HKID = id
+        CountBox.Text = id.ToString
+    End Sub
+
+    Private Sub InsertDom(sender As Object, e As EventArgs) Handles btnOK.Click
+        If ServerCombo.SelectedIndex < 0 Then
+            AppState.ShowErrMsg("Please select a Hosting Company")
+            Return
+        End If
+        Enabled = False
+
+        Dim JObj As New Json.Object
+        ' The numeric ID follows the domain after a colon, so name "a.com" with ID 7 is sent as
+        ' "a.com:7".
+        JObj.Add("Domain", DomName.ToString(False) & ":" & HKID)
+        ' DirectCast holds because New only adds ServerEntry items to the list.
+        JObj.Add("HostingCompany", DirectCast(ServerCombo.SelectedItem, AppState.ServerEntry).Value)
+
+        Dim res = AppInfo.ExecCommand(Commands.CommandId.AddAutoHKSchedule, JObj.EncodeJson(False, 0))
+        Dim jres = Encoding.UTF8.GetString(res)
+        Dim msg As String
+        Dim ofs = 0
+        JObj = CType(Json.Parse(jres, ofs), Json.Object)
+        Dim ok = JObj.GetBool("OK")
+        msg = JObj.GetString("Msg")
+        Enabled = True
+        ' The dialog closes only on success, so after an error the user can pick another company
+        ' and retry.
+        If ok Then
+            AppState.ShowOkMsg("Add Schedule OK: " & msg)
+            Close()
+            Return
+        End If
+        AppState.ShowErrMsg("Error: " & msg)
+
+    End Sub
+
+End Class
+
+Friend Module ComparableSequences
+    Public Function CreateSortedSequence(Of T As IComparable(Of T))(ByVal source As IEnumerable(Of T)) As AddressList(Of T)
+        Return New AddressList(Of T)(source)
+    End Function
+End Module

@@ -1,0 +1,39 @@
+Public NotInheritable Class IpAddressDialog
+    Friend Overrides Sub LoadSettings(ByVal wnd As DnsRecords.ConfigBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
+        ' wnd must be an IpConfig, or the cast throws. The Mode stored here later decides what
+        ' CreateSettings builds.
+        Dim litem As DnsRecords.IpConfig = CType(CObj(wnd), DnsRecords.IpConfig)
+        Mode = litem.Kind
+        IpAddressInput.Value = litem.Address
+        UseDefaultCheck.Checked = litem.UseDefault
+        ' Any other kind leaves the prompt at its designer text.
+        Select Case Mode
+            Case ItemKind.IPAddress
+                PromptLabel.Text = "IP address or range:"
+            Case ItemKind.IPSubnet
+                PromptLabel.Text = "IP subnet:"
+            Case ItemKind.IPRange
+                PromptLabel.Text = StringTable.GetString(-1842907412)
+        End Select
+    End Sub
+    ''' <summary>
+    ''' Builds a new object rather than editing the loaded one. LoadSettings must run first to set
+    ''' Mode.
+    ''' </summary>
+    Friend Overrides Function CreateSettings() As DnsRecords.ConfigBase
+        Dim litem As DnsRecords.IpConfig = CType(CObj(DnsRecords.CreateConfig(Mode)), DnsRecords.IpConfig)
+        litem.Address = IpAddressInput.Value
+        litem.UseDefault = UseDefaultCheck.Checked
+        Return litem
+    End Function
+    Friend Overrides Function IsValid2() As Boolean
+        ' A blank entry is refused without a message. Only a filled-in invalid entry shows the
+        ' error.
+        If IpAddressInput.IsBlank Then Return False
+        If Not IpAddressInput.IsValid() Then
+            MessageBox.Show("Specified IP range is invalid!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End If
+        Return True
+    End Function
+End Class

@@ -1,0 +1,129 @@
+Partial Public NotInheritable Class ScheduleEditor
+    Inherits OptionsDialogBase
+
+
+    Private daysChecks As CheckBox()
+    Public Sub New()
+        InitializeComponent()
+
+        ' Index 0 is the "Mon." box and 6 is "Sun."; ApplyScheduleData and ReadScheduleData map
+        ' daySelection by this order.
+        daysChecks = New CheckBox() {Me.DayCheckBox1, Me.DayCheckBox2, Me.DayCheckBox3, Me.DayCheckBox4, Me.DayCheckBox5, Me.DayCheckBox6, Me.DayCheckBox7}
+
+    End Sub
+    Friend Overrides Sub SetControl(ByVal obj As DnsRecords.ConfigBase, ByVal proot As PluginListForm, ByVal readOnly_Renamed As Boolean)
+
+        If obj IsNot Nothing Then
+            ' Any obj that is not a ScheduleItem throws here; a null obj leaves the designer
+            ' defaults in place.
+            ApplyScheduleData(CType(obj, DnsRecords.ScheduleItem).StateInfo)
+            GetUseDefaultCheck.Checked = obj.Enabled
+        End If
+    End Sub
+
+    Friend Overrides Function IsValid2() As Boolean
+
+        If Not Me.AllDayRadio.Checked Then
+            For i As Integer = 0 To 6
+                If Me.daysChecks(i).Checked = False Then
+                    Exit For
+                End If
+                If i = 6 Then
+                    If Me.DateRangeRadio.Checked = False Then
+                        MessageBox.Show("You must specify at least one day to clean.", "Exchange clean limit error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Return False
+                    End If
+
+                End If
+            Next
+        End If
+        ' ElseIf reports only the first failing check. Equal start and end values pass.
+        If Me.AllDayRadio.Checked AndAlso Me.StartTimePicker.Value > Me.EndTimePicker.Value Then
+            MessageBox.Show("The Beginning of clean Time is later than the end of clean Time.", "Exchange clean limit error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        ElseIf Me.DateRangeRadio.Checked AndAlso Me.StartDatePicker.Value > Me.EndDatePicker.Value Then
+            MessageBox.Show("The Beginning of clean Date is later than the end of clean Date.", "Exchange clean limit error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End If
+        Return True
+
+    End Function
+    Friend Overrides Function CreateSettings() As DnsRecords.ConfigBase
+        Dim ps As DnsRecords.ScheduleItem = CType(DnsRecords.CreateInstance(ItemKind.Schedule), DnsRecords.ScheduleItem)
+
+        ps.StateInfo = Me.ReadScheduleData
+        ps.Enabled = Me.GetUseDefaultCheck.Checked
+
+        Return ps
+    End Function
+
+    Private Sub timeLimting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllTimesRadio.CheckedChanged, AllDayRadio.CheckedChanged
+        Me.StartTimePicker.Enabled = Me.AllDayRadio.Checked
+        Me.EndTimePicker.Enabled = Me.AllDayRadio.Checked
+    End Sub
+
+    ''' <summary>
+    ''' One handler is enough, since the two radios share a panel and unchecking one raises this
+    ''' event too.
+    ''' </summary>
+    Private Sub dateLimting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllDatesRadio.CheckedChanged
+        Me.StartDatePicker.Enabled = Me.DateRangeRadio.Checked
+        Me.EndDatePicker.Enabled = Me.DateRangeRadio.Checked
+    End Sub
+
+    Friend Sub ApplyScheduleData(ByVal timeInfo As DnsRecords.ScheduleData)
+
+        ' A True dayTimeRange means all times, so it selects AllTimesRadio, not the time window.
+        If timeInfo.dayTimeRange Then
+            Me.AllTimesRadio.Checked = True
+        Else
+            Me.AllDayRadio.Checked = True
+        End If
+
+        ' Only the time of day is read back, so the base date does not matter; 30600 seconds shows
+        ' as 8:30.
+        Me.StartTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.beginSeconds)
+        Me.EndTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.endSeconds)
+
+
+        For i As Integer = 0 To 6
+            Me.daysChecks(i).Checked = timeInfo.daySelection(i)
+        Next
+
+        If timeInfo.totalDayRange Then
+            Me.AllDatesRadio.Checked = True
+        Else
+            Me.DateRangeRadio.Checked = True
+        End If
+
+        ' Dates are loaded even when all dates is chosen, so switching to a range shows the saved
+        ' values.
+        Me.StartDatePicker.Value = timeInfo.beginDate
+        Me.EndDatePicker.Value = timeInfo.endDate
+
+
+    End Sub
+
+
+    Friend Function ReadScheduleData() As DnsRecords.ScheduleData
+
+        Dim ps As New DnsRecords.ScheduleData
+        ps.dayTimeRange = Me.AllTimesRadio.Checked
+
+        ' Stays within 0..86399; 17:00 gives 61200.
+        ps.beginSeconds = CInt(Me.StartTimePicker.Value.TimeOfDay.TotalSeconds)
+        ps.endSeconds = CInt(Me.EndTimePicker.Value.TimeOfDay.TotalSeconds)
+
+
+        For i As Integer = 0 To 6
+            ps.daySelection(i) = Me.daysChecks(i).Checked
+        Next
+
+
+        ps.totalDayRange = Me.AllDatesRadio.Checked
+        ps.beginDate = Me.StartDatePicker.Value.Date
+        ps.endDate = Me.EndDatePicker.Value.Date
+        Return ps
+
+    End Function
+End Class

@@ -1,0 +1,559 @@
+Imports WelviLix.SimpleDNS
+
+Friend Module XmlAttributeHelper
+  ''' <summary>
+  ''' Only "true", in any case and with spaces trimmed, gives True. Any other present value gives
+  ''' False rather than the default.
+  ''' </summary>
+  Public Function GetBoolAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal defaultValue As Boolean) As Boolean
+    Dim value As String
+    If Not element.HasAttribute(name) Then Return defaultValue
+    value = element.GetAttribute(name).ToLowerInvariant().Trim()
+    Return value = "true"
+  End Function
+
+  ''' <summary>
+  ''' Returns True whenever the attribute exists, even if its value is not "true" or "false".
+  ''' </summary>
+  Public Function TryGetBoolAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByRef result As Boolean) As Boolean
+    Dim value As String
+    If Not element.HasAttribute(name) Then Return False
+    value = element.GetAttribute(name).ToLowerInvariant().Trim()
+    result = value = "true"
+    Return True
+  End Function
+
+  Public Sub SetBoolAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal value As Boolean)
+    element.SetAttribute(name, If(value, "true", "false"))
+  End Sub
+
+  ''' <summary>
+  ''' A present but unparseable value also falls back to the default.
+  ''' </summary>
+  Public Function GetIntAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal defaultValue As Integer) As Integer
+    Dim parsed As Integer
+    If Not element.HasAttribute(name) Then Return defaultValue
+    If Not Integer.TryParse(element.GetAttribute(name), parsed) Then Return defaultValue
+    Return parsed
+  End Function
+
+  Public Function TryGetIntAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByRef result As Integer) As Boolean
+    If Not element.HasAttribute(name) Then Return False
+    ' When the value does not parse, result is set to 0 and False is returned.
+    Return Integer.TryParse(element.GetAttribute(name), result)
+  End Function
+
+  Public Sub SetIntAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal value As Integer)
+    element.SetAttribute(name, value.ToString)
+  End Sub
+
+  ''' <summary>
+  ''' A present but empty attribute returns "", not the default.
+  ''' </summary>
+  Public Function GetStringAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal defaultValue As String) As String
+    If Not element.HasAttribute(name) Then Return defaultValue
+    Return element.GetAttribute(name)
+  End Function
+  Public Function TryGetStringAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByRef result As String) As Boolean
+    If Not element.HasAttribute(name) Then Return False
+    result = element.GetAttribute(name)
+    Return True
+  End Function
+
+  Public Sub SetDateTimeAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal value As Date)
+    ' Unspecified mode writes and reads the time without any zone conversion, so the value
+    ' round-trips with GetDateTimeAttribute.
+    element.SetAttribute(name, Xml.XmlConvert.ToString(value, Xml.XmlDateTimeSerializationMode.Unspecified))
+  End Sub
+
+  Public Function GetDateTimeAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByVal defaultValue As Date) As Date
+    Try
+      ' A missing attribute reads as "", which XmlConvert rejects, so the default is returned.
+      Return Xml.XmlConvert.ToDateTime(element.GetAttribute(name), Xml.XmlDateTimeSerializationMode.Unspecified)
+    Catch ex As Exception
+      Return defaultValue
+    End Try
+  End Function
+  Public Function TryGetDateTimeAttribute(ByVal element As Xml.XmlElement, ByVal name As String, ByRef result As Date) As Boolean
+    Try
+      ' On failure, result is left unchanged.
+      result = Xml.XmlConvert.ToDateTime(element.GetAttribute(name), Xml.XmlDateTimeSerializationMode.Unspecified)
+      Return True
+    Catch ex As Exception
+      Return False
+    End Try
+  End Function
+
+  Public Function AppendChildElement(ByVal element As Xml.XmlElement, ByVal name As String) As Xml.XmlElement
+    Dim child As Xml.XmlElement
+    child = element.OwnerDocument.CreateElement(name)
+    element.AppendChild(child)
+    Return child
+  End Function
+
+  ''' <summary>
+  ''' Looks only at direct children, not deeper descendants. Name includes any prefix.
+  ''' </summary>
+  Friend Function GetChildElementsByName(ByVal parent As Xml.XmlNode, ByVal name As String) As List(Of Xml.XmlElement)
+    Dim result As New List(Of Xml.XmlElement)
+    For Each node As Object In parent.ChildNodes
+      If TypeOf node Is Xml.XmlElement AndAlso CType(node, Xml.XmlElement).Name = name Then
+        result.Add(CType(node, Xml.XmlElement))
+      End If
+    Next
+    Return result
+  End Function
+
+  Friend Function HasChildElement(ByVal element As Xml.XmlElement, ByVal name As String) As Boolean
+    For Each node As Object In element.ChildNodes
+      If TypeOf node Is Xml.XmlElement AndAlso CType(node, Xml.XmlElement).Name = name Then
+        Return True
+      End If
+    Next
+    Return False
+  End Function
+
+  Friend Function CreateConfigDocument(ByVal doc As Xml.XmlDocument) As Xml.XmlElement
+    Dim root As Xml.XmlElement
+    ' The document must be empty, because an XmlDocument accepts only one declaration and one root
+    ' element.
+    doc.AppendChild(doc.CreateXmlDeclaration("1.0", Nothing, Nothing))
+    root = doc.CreateElement("config")
+    doc.AppendChild(root)
+    Return root
+  End Function
+
+  Friend Function CreateDocumentWithRoot(ByVal doc As Xml.XmlDocument, ByVal rootName As String) As Xml.XmlElement
+    Dim root As Xml.XmlElement
+    doc.AppendChild(doc.CreateXmlDeclaration("1.0", Nothing, Nothing))
+    root = doc.CreateElement(rootName)
+    doc.AppendChild(root)
+    Return root
+  End Function
+
+End Module
+
+Friend NotInheritable Class PluginSettings
+  Inherits JsonSerializableBase
+  Friend Info As DnsNameKey
+  Friend Id As Guid = Guid.NewGuid
+  Friend DisplayName As String = ""
+  Friend Config As String
+  Friend IPListAllowRecursion As Boolean
+  Friend DNSBLWhiteList As Boolean
+  Friend AskDNS As TriState
+  Friend AskDNSWhen As DnsRules.CompositeRule
+  Private Shared AskDNSNames As Serialization.NameTable(Of TriState)
+
+  Shared Sub New()
+    ' These names match the AskDNS strings accepted by LoadFromXml.
+    Dim names As New Serialization.NameTable(Of TriState)
+    names.dse(TriState.True, "Always")
+    names.dse(TriState.False, "Never")
+    names.dse(TriState.UseDefault, "When")
+    AskDNSNames = names
+  End Sub
+
+  Public Overrides Sub SerializeState(ByVal options As Serialization.OptionSet)
+    options.dsp(Of Guid)("ID", Id, Function(value) value.ToString, Function(text) New Guid(text))
+    options.dsk("DisplayName", DisplayName)
+    ' When options.dsi holds and the stored Interface is "Base", Info.Domain is set directly and
+    ' the name table is not used.
+    If options.dsi AndAlso options.dsj.GetString("Interface") = "Base" Then
+      Info.Domain = DomainName.Base
+    Else
+      options.dsx(Of DomainName)("Interface", Info.Domain, LookupKinds.KindNames)
+    End If
+    options.dsk("DLL", Info.Name)
+    options.dsk("TypeName", Info.Suffix)
+    options.dsm("IPListAllowRecursion", IPListAllowRecursion, False)
+    options.dsm("IPListDNSBLWhiteList", DNSBLWhiteList, False)
+    options.dsk("Config", Config)
+    ' AskDNS and AskDNSWhen exist only for non-Base plug-ins.
+    If Info.Domain <> DomainName.Base Then
+      options.dsx(Of TriState)("AskDNS", AskDNS, AskDNSNames)
+      ' A Nothing rule or one without sub-rules counts as empty, and the empty value is Nothing.
+      options.dsr(Of DnsRules.CompositeRule)("AskDNSWhen", AskDNSWhen, Function(rule) rule.ToJson(), Function(json) DirectCast(DnsRules.RuleBase.FromJson(json), DnsRules.CompositeRule), Function(rule) rule Is Nothing OrElse rule.SubRules.Count = 0, Function() Nothing)
+    End If
+  End Sub
+
+  Friend Sub LoadFromXml(ByVal element As Xml.XmlElement, ByVal fileVersion As Version)
+    Dim pluginType As String
+
+    DisplayName = GetStringAttribute(element, "DisplayName", "")
+
+    pluginType = GetStringAttribute(element, "PIType", "")
+    Select Case pluginType
+      ' A missing PIType means GetHost. An unrecognised value leaves Info.Domain unchanged.
+      Case "GetHost", ""
+        Info.Domain = DomainName.GetHost
+      Case "GetRecord"
+        Info.Domain = DomainName.GetRecord
+      Case "GetAnswer"
+        Info.Domain = DomainName.GetAnswer
+      Case "Skip"
+        Info.Domain = DomainName.Skip
+      Case "Ignore"
+        Info.Domain = DomainName.Ignore
+      Case "CloneAnswer"
+        Info.Domain = DomainName.CloneAnswer
+      Case "Base"
+        Info.Domain = DomainName.Base
+    End Select
+
+    ' The ID is required, because New Guid throws on a missing or empty value. It is read before
+    ' the ConfigFile branch, which names the file by Id.
+    Id = New Guid(GetStringAttribute(element, "ID", ""))
+
+    Info.Name = GetStringAttribute(element, "DLL", "")
+    Info.Suffix = GetStringAttribute(element, "TypeName", "")
+    IPListAllowRecursion = GetBoolAttribute(element, "IPListAllowRecursion", False)
+    DNSBLWhiteList = GetBoolAttribute(element, "IPListDNSBLWhiteList", False)
+    If HasChildElement(element, "Config") Then
+      ' Files older than 5.1.111 stored the config as raw markup, and later files store it as
+      ' escaped text.
+      If fileVersion < New Version(5, 1, 111) Then
+        Config = element("Config").InnerXml
+      Else
+        Config = element("Config").InnerText
+      End If
+    ElseIf GetBoolAttribute(element, "ConfigFile", False) Then
+      Me.LoadConfigFile()
+    Else
+      Config = ""
+    End If
+
+    ' Base plug-ins carry no AskDNS rules, which matches SerializeState.
+    If Info.Domain <> DomainName.Base Then
+      If fileVersion < New Version(5, 2) Then
+        Me.ConvertLegacyAskDNS(element)
+      Else
+        Select Case GetStringAttribute(element, "AskDNS", "")
+          Case "Always" : AskDNS = TriState.True
+          Case "Never" : AskDNS = TriState.False
+          Case "When" : AskDNS = TriState.UseDefault
+        End Select
+        If HasChildElement(element, "AskDNSWhen") Then
+          AskDNSWhen = DirectCast(DnsRules.RuleBase.FromXml(element("AskDNSWhen")), DnsRules.CompositeRule)
+        End If
+      End If
+    End If
+
+    ' This must run after the AskDNS conversion above, because the retired plug-ins below merge
+    ' their own conditions with AskDNSWhen.
+    If Not fileVersion >= New Version(5, 2) Then
+      Dim fields() As String
+      Dim configElement As Xml.XmlElement
+
+      ' Moves the Recursion and DNSBLWhitelist flags out of the plug-in's own XML config into
+      ' these settings. Config must parse as XML here.
+      If Info.Name = "DynDnsPlugIn.dll" AndAlso Info.Suffix = "DynDNSPlugIn" Then
+        Dim doc As New Xml.XmlDocument
+        doc.LoadXml(Config)
+        configElement = DirectCast(doc.GetElementsByTagName("config").Item(0), Xml.XmlElement)
+        IPListAllowRecursion = GetBoolAttribute(configElement, "Recursion", False)
+        DNSBLWhiteList = GetBoolAttribute(configElement, "DNSBLWhitelist", False)
+      End If
+      If Info.Name = "SchedulerPlugIn.dll" AndAlso Info.Suffix = "SchedulerPlugIn.Scheduler" Then
+        Info.Name = "SkipPlugIn.dll" : Info.Suffix = "SkipPlugIn"
+        ' The value is pipe-separated. Field 1 becomes the Skip plug-in's Config, field 2 equal to
+        ' "A" negates the group, and fields 3 onward are schedules, any one of which matches.
+        ' "x|cfg|A|s1|s2" gives Config "cfg" and a negated group of two schedules. Fewer than
+        ' three fields throws.
+        Dim arr() As String = Config.Split("|"c)
+        Config = arr(1)
+        Dim schedules As New DnsRules.CompositeRule With {.MatchAll = False}
+        schedules.Negated = arr(2) = "A"
+        Dim scheduleRule As DnsRules.ScheduleRule
+        For i As Integer = 3 To arr.Length - 1
+          scheduleRule = New DnsRules.ScheduleRule
+          scheduleRule.Schedule = DnsRules.WeekSchedule.ParseSchedule(arr(i))
+          schedules.SubRules.Add(scheduleRule)
+        Next
+        ' With an existing When condition, both the schedule and the old rule must match.
+        ' Otherwise the schedule alone becomes the condition and the earlier Always or Never is
+        ' dropped.
+        If AskDNS = TriState.UseDefault Then 'special case
+          Dim previous As DnsRules.CompositeRule = AskDNSWhen
+          AskDNSWhen = New DnsRules.CompositeRule With {.MatchAll = True}
+          AskDNSWhen.SubRules.Add(schedules)
+          AskDNSWhen.SubRules.Add(previous)
+        Else
+          AskDNS = TriState.UseDefault
+          AskDNSWhen = schedules
+        End If
+        AskDNSWhen.Flatten()
+      End If
+      If Info.Name = "DWListPlugIn.dll" AndAlso Info.Suffix = "DWListPlugIn.WhiteList" Then
+        Info.Name = "SkipPlugIn.dll" : Info.Suffix = "SkipPlugIn"
+        ' Field 1 becomes Config, and fields 2 onward are domains. The earlier rule is ANDed in
+        ' only when AskDNS was already When.
+        fields = PipeEscaping.SplitEscapedFields(Config)
+        Config = fields(1)
+        Dim domains As New DnsRules.DomainSetRule
+        For i As Integer = 2 To fields.Length - 1
+          domains.AddDomain(DomName.Parse(fields(i), True))
+        Next
+        Dim previous As DnsRules.CompositeRule = AskDNSWhen
+        AskDNSWhen = New DnsRules.CompositeRule With {.MatchAll = True}
+        AskDNSWhen.SubRules.Add(domains)
+        If AskDNS = TriState.UseDefault Then
+          AskDNSWhen.SubRules.Add(previous)
+        End If
+        AskDNS = TriState.UseDefault
+        AskDNSWhen.Flatten()
+      End If
+    End If
+  End Sub
+
+  Private Sub ConvertLegacyAskDNS(ByVal element As Xml.XmlElement)
+    Dim rule As DnsRules.RuleBase
+    Dim ruleGroup As DnsRules.CompositeRule
+    Dim i As Integer
+
+    AskDNSWhen = New DnsRules.CompositeRule
+    AskDNSWhen.MatchAll = True
+
+    ' The root ".", which is also the default, means no domain restriction.
+    Dim domain As DomName = DomName.Parse(GetStringAttribute(element, "Domain", "."), True)
+    If domain <> DomName.Root Then
+      ' Matches the domain itself or any name below it. For GetHost, a PTR query also matches this
+      ' group.
+      ruleGroup = New DnsRules.CompositeRule
+      ruleGroup.MatchAll = False
+      rule = DnsRules.CreateRule(RecordKind.DomainOnly)
+      DirectCast(rule, DnsRules.DomainRule).Domain = domain
+      ruleGroup.SubRules.Add(rule)
+      rule = DnsRules.CreateRule(RecordKind.DomainOnly)
+      DirectCast(rule, DnsRules.DomainRule).Domain = DomName.Parse("*", True) & domain
+      ruleGroup.SubRules.Add(rule)
+      If Info.Domain = DomainName.GetHost Then
+        'add a PTR condition
+        rule = DnsRules.CreateRule(RecordKind.RRType)
+        DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR
+        ruleGroup.SubRules.Add(rule)
+      End If
+      AskDNSWhen.SubRules.Add(ruleGroup)
+    End If
+
+    If HasChildElement(element, "ReverseIPs") Then
+      Dim reverseIPs As AccessList
+      reverseIPs = AccessList.csr(element("ReverseIPs"))
+      ' When csk() holds, PTR queries are excluded outright. Otherwise, unless csj() holds, a
+      ' query matches if it is not PTR or it falls in the csg ranges.
+      If reverseIPs.csk() Then
+        rule = DnsRules.CreateRule(RecordKind.RRType)
+        DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR
+        rule.Negated = True
+        AskDNSWhen.SubRules.Add(rule)
+      ElseIf Not reverseIPs.csj() Then
+        ruleGroup = New DnsRules.CompositeRule
+        ruleGroup.MatchAll = False
+        rule = DnsRules.CreateRule(RecordKind.RRType)
+        DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR
+        rule.Negated = True
+        ruleGroup.SubRules.Add(rule)
+        rule = DnsRules.CreateRule(RecordKind.ReverseRanges)
+        DirectCast(rule, DnsRules.IPSetRule).IPSet = reverseIPs.csg
+        ruleGroup.SubRules.Add(rule)
+        AskDNSWhen.SubRules.Add(ruleGroup)
+      End If
+    End If
+
+    If element.HasAttribute("RRTypes") Then
+      ' Any one of the comma-separated record types matches.
+      Dim typeNames() As String = GetStringAttribute(element, "RRTypes", "").Split(","c)
+      Dim recType As DNSRecType
+      ruleGroup = New DnsRules.CompositeRule
+      ruleGroup.MatchAll = False
+      For i = 0 To typeNames.Length - 1
+        ModuleDNSRecTypes.TryParseDNSRecType(typeNames(i), recType)
+        rule = DnsRules.CreateRule(RecordKind.RRType)
+        DirectCast(rule, DnsRules.RecordTypeRule).RecordType = recType
+        ruleGroup.SubRules.Add(rule)
+      Next
+      AskDNSWhen.SubRules.Add(ruleGroup)
+    End If
+    If HasChildElement(element, "ACL") Then
+      Dim acl As AccessList
+      acl = AccessList.csr(element("ACL"))
+      If Not acl.csj() Then
+        ruleGroup = New DnsRules.CompositeRule
+        ruleGroup.MatchAll = False
+        If acl.csh <> 0 Then
+          rule = DnsRules.CreateRule(RecordKind.IPRanges)
+          DirectCast(rule, DnsRules.IPSetRule).IPSet = acl.csg
+          ruleGroup.SubRules.Add(rule)
+        End If
+        ' The IP ranges and the Recur flag are alternatives within one group.
+        If GetBoolAttribute(element("ACL"), "Recur", False) Then
+          ruleGroup.SubRules.Add(DnsRules.CreateRule(RecordKind.RecursiveQuery))
+        End If
+        If ruleGroup.SubRules.Count > 0 Then
+          AskDNSWhen.SubRules.Add(ruleGroup)
+        Else
+          AskDNS = TriState.False
+        End If
+      End If
+    End If
+
+    AskDNSWhen.Flatten()
+
+    ' No conditions means Always, and any condition means When. A plug-in with only Domain "."
+    ' loads as Always.
+    AskDNS = If(AskDNSWhen.SubRules.Count = 0, TriState.True, TriState.UseDefault)
+  End Sub
+
+  Friend Sub LoadConfigFile()
+    Try
+      ' Any read failure leaves Config empty instead of failing the load. Id must already be set.
+      Config = My.Computer.FileSystem.ReadAllText(ServerHost.DataDirectory & "\plugin_" & Id.ToString & ".config")
+    Catch ex As Exception
+      Config = ""
+    End Try
+  End Sub
+
+End Class
+
+Friend NotInheritable Class SortedItemList(Of T As IComparable(Of T))
+  Implements IList(Of T)
+  Implements IComparable(Of SortedItemList(Of T))
+  Private items As List(Of T)
+
+  Friend Sub New()
+    items = New List(Of T)
+  End Sub
+  ''' <summary>
+  ''' List.Sort is not stable, so equal items from the source may change order, unlike items added
+  ''' through Add.
+  ''' </summary>
+  Friend Sub New(ByVal source As IEnumerable(Of T))
+    items = New List(Of T)(source)
+    items.Sort()
+  End Sub
+
+  Friend Function SequenceEquals(ByVal other As SortedItemList(Of T)) As Boolean
+    If items.Count <> other.items.Count Then Return False
+    For i As Integer = 0 To Me.items.Count - 1
+      If Me.items(i).CompareTo(other.items(i)) <> 0 Then Return False
+    Next
+    Return True
+  End Function
+
+  ''' <summary>
+  ''' Finds the first position whose item sorts after the new one, so equal items keep the order
+  ''' they were added in. With [1,3,3,5], adding 3 goes in at index 3, after both existing 3s.
+  ''' </summary>
+  Public Sub Add(ByVal item As T) Implements ICollection(Of T).Add
+    Dim left As Integer = 0
+    If Me.items.Count > 0 Then
+      Dim right As Integer = Me.items.Count - 1
+      Do While left < right
+        Dim p As Integer = left + ((right - left) >> 1)
+        If item.CompareTo(Me.items(p)) < 0 Then
+          right = p
+        Else
+          left = p + 1
+        End If
+      Loop
+      ' The search stops on the last candidate without checking it. An item that is not less than
+      ' that element goes after it, which is how an item is appended at the end.
+      If item.CompareTo(Me.items(left)) >= 0 Then left += 1
+    End If
+    Me.items.Insert(left, item)
+  End Sub
+
+  Public Sub Clear() Implements ICollection(Of T).Clear
+    Me.items.Clear()
+  End Sub
+
+  Public Sub CopyTo(ByVal array() As T, ByVal arrayIndex As Integer) Implements ICollection(Of T).CopyTo
+    Me.items.CopyTo(array, arrayIndex)
+  End Sub
+
+  Public ReadOnly Property Count() As Integer Implements ICollection(Of T).Count
+    Get
+      Return Me.items.Count
+    End Get
+  End Property
+
+  Public ReadOnly Property IsReadOnly() As Boolean Implements ICollection(Of T).IsReadOnly
+    Get
+      Return False
+    End Get
+  End Property
+
+  Public Function Remove(ByVal item As T) As Boolean Implements ICollection(Of T).Remove
+    Dim idx As Integer = Me.IndexOf(item)
+    If idx < 0 Then Return False
+    Me.RemoveAt(idx)
+    Return True
+  End Function
+
+  Public Sub RemoveAt(ByVal index As Integer) Implements IList(Of T).RemoveAt
+    Me.items.RemoveAt(index)
+  End Sub
+
+  Public Function Contains(ByVal item As T) As Boolean Implements ICollection(Of T).Contains
+    Return Me.IndexOf(item) >= 0
+  End Function
+
+  ''' <summary>
+  ''' Finds the first of any run of equal items, so Remove takes out the earliest one. Equality
+  ''' means CompareTo returns 0, not Equals.
+  ''' </summary>
+  Public Function IndexOf(ByVal item As T) As Integer Implements IList(Of T).IndexOf
+    If Me.items.Count = 0 Then Return -1
+    Dim left As Integer = 0
+    Dim right As Integer = Me.items.Count - 1
+    Do While left < right
+      Dim p As Integer = left + ((right - left) >> 1)
+      If item.CompareTo(Me.items(p)) <= 0 Then
+        right = p
+      Else
+        left = p + 1
+      End If
+    Loop
+    If item.CompareTo(Me.items(left)) = 0 Then
+      Return left
+    End If
+    Return -1
+  End Function
+
+  ''' <summary>
+  ''' Placing an item by position would break the sort order, so only Add decides where items go.
+  ''' </summary>
+  Public Sub Insert(ByVal index As Integer, ByVal item As T) Implements IList(Of T).Insert
+    Throw New NotImplementedException
+  End Sub
+
+  Default Public Property Item(ByVal index As Integer) As T Implements IList(Of T).Item
+    Get
+      Return Me.items(index)
+    End Get
+    Set(ByVal value As T)
+      Throw New NotImplementedException
+    End Set
+  End Property
+
+  Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+    Return Me.items.GetEnumerator
+  End Function
+
+  Private Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+    Return Me.items.GetEnumerator
+  End Function
+
+  ''' <summary>
+  ''' Compares element by element, and the first difference decides. When one list is a prefix of
+  ''' the other, the shorter list sorts first, so [1,2] comes before [1,2,3].
+  ''' </summary>
+  Public Function CompareTo(ByVal other As SortedItemList(Of T)) As Integer Implements IComparable(Of SortedItemList(Of T)).CompareTo
+    Dim cmp As Integer
+    For i As Integer = 0 To Math.Min(Me.Count, other.Count) - 1
+      cmp = Me(i).CompareTo(other(i))
+      If cmp <> 0 Then Return cmp
+    Next
+    Return Me.Count.CompareTo(other.Count)
+  End Function
+End Class

@@ -1,0 +1,149 @@
+Option Strict Off
+Option Explicit On
+
+Imports WelviLix.SimpleDNS
+
+Friend NotInheritable Class MasterZoneSync
+    Inherits QueryItem
+
+    Friend _master As ServerConfig.MasterServer
+
+    Sub New()
+        MyBase.New(DomName.master_zonelist)
+    End Sub
+
+    Overrides Sub HandleReply(
+                                            ByVal rslt As DnsMessage)
+        ' Replies that arrive while not waiting, such as late or duplicate ones, are ignored.
+        If State = ZoneState.fzoneinfo_wait_resp Then
+            State = ZoneState.fzoneinfo_idle
+            Soa = rslt.GetSoa()
+            LastRefresh = DateTime.UtcNow
+            ' The refresh is floored at MinSoaRefresh; e.g. Refresh 60 with a minimum of 300 waits
+            ' 300 seconds.
+            NextRefresh = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
+            ZoneManager.ApplyServerRecords(_master.Address, rslt)
+        End If
+    End Sub
+
+    Overrides Sub ApplyRecords(
+                                                    ByVal rslt As List(Of DnsRecord))
+        Dim fin As Boolean = True
+
+        ' Skips the first and last records; the first is read as the SOA after the loop, so an
+        ' empty list fails there.
+        For ctr = 1 To rslt.Count - 2
+            Dim cto = rslt(ctr)
+            If cto.RecType = DNSRecType.end Then
+                ' Records start in add mode; each end record flips between adding and removing the
+                ' zones that follow.
+                fin = Not fin
+            ElseIf cto.RecType = DNSRecType.master_zone_header Or
+                cto.RecType = DNSRecType.master_zone_section Then
+
+                Dim zn As DomName
+                If cto.RecType = DNSRecType.master_zone_header Then
+                    zn = cto.Name
+                Else
+                    zn = CType(cto, DomainRecord).Target
+                End If
+
+                If fin Then
+                    If Not ZoneManager.Zones.ContainsKey(zn) Then
+                        ' A limit of 0 means unlimited; zones past the limit are skipped without
+                        ' notice.
+                        If LicenseManager.GetEditionLimit() = 0 OrElse ZoneManager.Zones.Count < LicenseManager.GetEditionLimit() Then
+                            Dim zn_t As New ManagedZone(
+                                zn, _master.Address, 0)
+                            ' Bit 1 of Flags marks the zone as disabled on the primary.
+                            zn_t.Options.Disabled = (cto.Flags And 1) = 1
+                            ZoneManager.AddZone(zn_t, True, Nothing)
+                            ZoneManager.DispatchTransfer(zn_t)
+                        End If
+                    ElseIf cto.RecType = DNSRecType.master_zone_header Then
+                        With CType(cto, NsDelegationRecord)
+                            ' The serial is read from the first 4 bytes of RData, so shorter data
+                            ' is skipped.
+                            If .RData.Length() >= 4 Then
+                                With ZoneManager.Zones(zn)
+                                    SerialNumber.FromPosition(CType(cto, NsDelegationRecord).RData, 0)
+                                    .SetDisabled((cto.Flags And 1) = 1)
+                                End With
+                            End If
+                        End With
+                    End If
+                Else
+                    Dim zn_t As ManagedZone
+                    If ZoneManager.Zones.TryGetValue(zn, zn_t) Then
+                        ' Only zones taken from this primary are removed, so zones with another or
+                        ' no master stay.
+                        If (Not zn_t.Options.MasterAddress Is Nothing) AndAlso
+                                zn_t.Options.MasterAddress = _master.Address Then
+                            ZoneManager.RemoveZone(zn_t)
+                        End If
+                    End If
+                End If
+            End If
+        Next
+        Soa = CType(rslt(0), SoaRecord)
+        LastRefresh = DateTime.UtcNow
+        NextRefresh = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
+    End Sub
+
+    Overrides Sub Tick()
+        'ignore
+    End Sub
+
+    Overrides Sub OnTransferComplete(
+                                            ByVal addr As SdnsIP,
+                                            ByVal reason As String,
+                                            ByVal isfinal As Boolean)
+
+        If State = ZoneState.fzoneinfo_wait_resp Then
+            State = ZoneState.fzoneinfo_idle
+            If _master.Address = addr Then
+                If isfinal Then
+                    ServerHost.LogEvent(EventLogEntryType.Warning, 503, "Failed To zone transfer " & ZoneName.ToString(ServerHost.Settings.LogIdnNative) & " from " & _master.Address.ToString &
+                        " (" & reason & ")", "")
+                End If
+                ' A retry is scheduled after every failure, final or not.
+                NextRefresh = DateTime.UtcNow.AddSeconds(ServerHost.Settings.ExpiredRetry)
+                ' Frees this primary's zones left waiting in got_resp so they can be scheduled
+                ' again.
+                For Each zn_t In ZoneManager.Zones.Values
+                    With zn_t
+                        If Not .Options.MasterAddress Is Nothing AndAlso
+                                .Options.MasterAddress = _master.Address AndAlso
+                                .State = ZoneState.fzoneinfo_got_resp Then
+                            .State = ZoneState.fzoneinfo_idle
+                        End If
+                    End With
+                Next
+            End If
+        End If
+
+    End Sub
+
+    Overrides Function IsExpired() As Boolean
+        ' A catalog never loaded counts as expired.
+        If Soa Is Nothing Then
+            IsExpired = True
+        Else
+            IsExpired = DateTime.Compare(LastRefresh.AddSeconds(
+                Math.Max(Soa.Expire(), ServerHost.Settings.MinSoaExpire)),
+               DateTime.UtcNow) <= 0
+        End If
+    End Function
+
+    Overrides Function GetMasterAddress() As SdnsIP
+        GetMasterAddress = _master.Address
+    End Function
+
+    Overrides Function GetMasterKey() As MasterKeyInfo
+        GetMasterKey = _master.TSigKey
+    End Function
+
+    Overrides Function IsManagedZone() As Boolean
+        IsManagedZone = False
+    End Function
+End Class

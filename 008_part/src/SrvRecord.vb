@@ -1,0 +1,77 @@
+Imports WelviLix.SimpleDNS
+
+NotInheritable Class SrvRecord
+    Inherits DnsRecord
+
+    Friend ReadOnly Priority, Weight, Port As UShort
+    Friend ReadOnly Target As DomName
+    Friend Sub New(ByVal owner As DomName, ByVal ttlx As Integer, ByVal pri As UShort, ByVal we As UShort, ByVal po As UShort, ByVal ta As DomName, Optional ByVal comm As String = "")
+        MyBase.New(owner, DNSRecType.SRV, ttlx, comm)
+        Priority = pri
+        Weight = we
+        Port = po
+        Target = ta
+    End Sub
+
+    Friend Overrides Function CloneWith(ByVal owner As DomName, ByVal ttlx As Integer, ByVal comm As String) As DnsRecord
+        Return New SrvRecord(owner, ttlx, Priority, Weight, Port, Target, comm)
+    End Function
+
+    Friend Overrides Function ToDisplayString(ByVal Formatt As Boolean) As String
+        Return "[" & Priority & ", " & Weight & ", " & Port & "] " & Target.ToString(Formatt)
+    End Function
+
+    Friend Overrides Function GetDataLength() As Integer
+        Return Target.Length + 6
+    End Function
+
+    Friend Overrides Function ToWireBytes() As Byte()
+        Dim d(Target.Length + 5) As Byte
+        ArrayUtility.gem(d, 0, Priority)
+        ArrayUtility.gem(d, 2, Weight)
+        ArrayUtility.gem(d, 4, Port)
+        Target.CopyBytesTo(d, 6)
+        Return d
+    End Function
+
+    Protected Overrides Function IsEqualTo(ByVal other As DnsRecord) As Boolean
+        Dim x As SrvRecord = other
+        If Priority <> x.Priority Then Return False
+        If Weight <> x.Weight Then Return False
+        If Port <> x.Port Then Return False
+        Return Target = x.Target
+    End Function
+
+    Friend Shared Function ReadFrom(ByVal owner As DomName, ByVal ttlx As Integer, ByVal buf As RecordReader, ByVal comm As String) As SrvRecord
+        If buf.gro() < 7 Then Return Nothing
+        Dim pri(2) As UShort
+        For i = 0 To 2
+            pri(i) = buf.gru()
+        Next
+        Dim ta As DomName = Nothing
+        If Not buf.gsd(ta, False) Then Return Nothing
+        Return New SrvRecord(owner, ttlx, pri(0), pri(1), pri(2), ta, comm)
+    End Function
+
+    Friend Overrides Function TryWrite(ByVal b As MessageBase) As Boolean
+        Return b.__ne694b0a096e912c52322633d(Priority) AndAlso _
+        b.__ne694b0a096e912c52322633d(Weight) AndAlso _
+        b.__ne694b0a096e912c52322633d(Port) AndAlso _
+        b.__n2e624f817358743b4f5702d9(Target, False)
+    End Function
+
+    Friend Shared Function ParseFromText(ByVal owner As DomName, ByVal ttlx As Integer, ByVal args As RecordTools.LookupResult2, ByVal root As DomName) As SrvRecord
+        Dim targ As DomName = Nothing
+        Dim nn(2) As Integer
+        For i = 0 To 2
+            If Not args.dli(nn(i)) Then Return Nothing
+            If nn(i) < 0 OrElse nn(i) > 65535 Then Return Nothing
+        Next
+        If Not args.dlf(root, targ) Then Return Nothing
+        Return New SrvRecord(owner, ttlx, nn(0), nn(1), nn(2), targ, args.dla())
+    End Function
+
+    Friend Overrides Function ToMasterFileData() As String
+        Return Priority & " " & Weight & " " & Port & " " & Target.ToMFRecData()
+    End Function
+End Class
