@@ -407,22 +407,22 @@ Friend Class IPACL
 
     Friend Sub SaveToXML(ByVal elem As Xml.XmlElement)
         Select Case State
-            Case StateEnum.All : JHXML.SetAttrBool(elem, "all", True)
-            Case StateEnum.None : JHXML.SetAttrBool(elem, "none", True)
+            Case StateEnum.All : XmlAttributeHelper.SetBoolAttribute(elem, "all", True)
+            Case StateEnum.None : XmlAttributeHelper.SetBoolAttribute(elem, "none", True)
             Case StateEnum.Some
-                If Items.Count = 0 Then JHXML.SetAttrBool(elem, "none", True)
+                If Items.Count = 0 Then XmlAttributeHelper.SetBoolAttribute(elem, "none", True)
         End Select
         For Each item In Items
             If item.IsSingleIP Then
-                JHXML.CreateChildElement(elem, "ip").InnerText = item.FirstIP.ToString
+                XmlAttributeHelper.AppendChildElement(elem, "ip").InnerText = item.FirstIP.ToString
             ElseIf item.IsRange Then
-                Dim e As Xml.XmlElement = JHXML.CreateChildElement(elem, "range")
+                Dim e As Xml.XmlElement = XmlAttributeHelper.AppendChildElement(elem, "range")
                 e.SetAttribute("from", item.FirstIP.ToString)
                 e.SetAttribute("to", item.LastIP.ToString)
             Else
-                Dim e As Xml.XmlElement = JHXML.CreateChildElement(elem, "subnet")
+                Dim e As Xml.XmlElement = XmlAttributeHelper.AppendChildElement(elem, "subnet")
                 e.SetAttribute("ip", item.FirstIP.ToString)
-                JHXML.SetAttrInt(e, "masksize", item.MaskSize)
+                XmlAttributeHelper.SetIntAttribute(e, "masksize", item.MaskSize)
             End If
         Next
     End Sub
@@ -442,12 +442,12 @@ Friend Class IPACL
                                                 WelviLix.SimpleDNS.SdnsIP.Parse(childElem.GetAttribute("to"))))
                         Case "subnet"
                             acl.Add(New IPRange(WelviLix.SimpleDNS.SdnsIP.Parse(childElem.GetAttribute("ip")),
-                                                CByte(JHXML.GetAttrInt(childElem, "masksize", 0))))
+                                                CByte(XmlAttributeHelper.GetIntAttribute(childElem, "masksize", 0))))
                     End Select
                 End If
             Next
-            If JHXML.GetAttrBool(elem, "all", False) Then acl.State = StateEnum.All
-            If JHXML.GetAttrBool(elem, "none", False) Then acl.State = StateEnum.None
+            If XmlAttributeHelper.GetBoolAttribute(elem, "all", False) Then acl.State = StateEnum.All
+            If XmlAttributeHelper.GetBoolAttribute(elem, "none", False) Then acl.State = StateEnum.None
         Catch
         End Try
         Return acl

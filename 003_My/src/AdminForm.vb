@@ -324,27 +324,27 @@ Friend Class IPACL
         ' Mirrors ToString: an empty Some is saved as none.
         Select Case State
             Case StateEnum.All
-                IXROZO.SetAttrBool(elem, "all", True)
+                XmlAttributeHelper.SetBoolAttribute(elem, "all", True)
             Case StateEnum.None
-                IXROZO.SetAttrBool(elem, "none", True)
+                XmlAttributeHelper.SetBoolAttribute(elem, "none", True)
             Case StateEnum.Some
-                If Items.Count = 0 Then IXROZO.SetAttrBool(elem, "none", True)
+                If Items.Count = 0 Then XmlAttributeHelper.SetBoolAttribute(elem, "none", True)
         End Select
         For Each item In Items
             ' Order matters here. Any entry whose ends match is written as ip, even if it came
             ' from a from-to range. MaskSize 255 marks a from-to range, and anything else is a
             ' subnet.
             If item.IsSingleIP Then
-                IXROZO.CreateChildElement(elem, "ip").InnerText = item.FirstIP.ToString
+                XmlAttributeHelper.AppendChildElement(elem, "ip").InnerText = item.FirstIP.ToString
             Else
                 If item.IsRange Then
-                    Dim child As Xml.XmlElement = IXROZO.CreateChildElement(elem, "range")
+                    Dim child As Xml.XmlElement = XmlAttributeHelper.AppendChildElement(elem, "range")
                     child.SetAttribute("from", item.FirstIP.ToString)
                     child.SetAttribute("to", item.LastIP.ToString)
                 Else
-                    Dim child As Xml.XmlElement = IXROZO.CreateChildElement(elem, "subnet")
+                    Dim child As Xml.XmlElement = XmlAttributeHelper.AppendChildElement(elem, "subnet")
                     child.SetAttribute("ip", item.FirstIP.ToString)
-                    IXROZO.SetAttrInt(child, "masksize", item.MaskSize)
+                    XmlAttributeHelper.SetIntAttribute(child, "masksize", item.MaskSize)
                 End If
             End If
         Next
@@ -368,15 +368,15 @@ Friend Class IPACL
                             Case "range"
                                 rv.Add(New IPRange(SdnsIP.Parse(ce.GetAttribute("from")), SdnsIP.Parse(ce.GetAttribute("to"))))
                             Case "subnet"
-                                rv.Add(New IPRange(SdnsIP.Parse(ce.GetAttribute("ip")), CByte(IXROZO.GetAttrInt(ce, "masksize", 0))))
+                                rv.Add(New IPRange(SdnsIP.Parse(ce.GetAttribute("ip")), CByte(XmlAttributeHelper.GetIntAttribute(ce, "masksize", 0))))
                         End Select
                     End If
                 Next
 
                 ' Flags are read after the entries. If both are present, none wins because it is
                 ' applied last.
-                If IXROZO.GetAttrBool(elem, "all", False) Then rv.State = StateEnum.All
-                If IXROZO.GetAttrBool(elem, "none", False) Then rv.State = StateEnum.None
+                If XmlAttributeHelper.GetBoolAttribute(elem, "all", False) Then rv.State = StateEnum.All
+                If XmlAttributeHelper.GetBoolAttribute(elem, "none", False) Then rv.State = StateEnum.None
             Catch
             End Try
         End If

@@ -19,13 +19,13 @@ Public Class frmMain
 
     Private Sub SaveLayout()
         Dim xmldoc As New XmlDocument
-        Dim config As XmlElement = JHXML.PrepConfig(xmldoc)
-        JHXML.SetAttrBool(config, "IDNNative", mnuIDN.Checked)
-        JHXML.SetAttrBool(config, "Negatives", mnuNegative.Checked)
-        Dim elem As XmlElement = JHXML.CreateChildElement(config, "MainWindow")
+        Dim config As XmlElement = XmlAttributeHelper.CreateConfigDocument(xmldoc)
+        XmlAttributeHelper.SetBoolAttribute(config, "IDNNative", mnuIDN.Checked)
+        XmlAttributeHelper.SetBoolAttribute(config, "Negatives", mnuNegative.Checked)
+        Dim elem As XmlElement = XmlAttributeHelper.AppendChildElement(config, "MainWindow")
         SaveFormStateToXML(Me, elem)
-        JHXML.SetAttrBool(elem, "StatusBar", mnuStatusbar.Checked)
-        JHXML.SetAttrInt(elem, "Splitter", SplitContainer1.SplitterDistance)
+        XmlAttributeHelper.SetBoolAttribute(elem, "StatusBar", mnuStatusbar.Checked)
+        XmlAttributeHelper.SetIntAttribute(elem, "Splitter", SplitContainer1.SplitterDistance)
         ' Stored as "65,85,300" with the default widths; LoadLayout reads it back by position.
         elem.SetAttribute("Columns", RecordList.Columns(0).Width & "," & _
         RecordList.Columns(1).Width & "," & RecordList.Columns(2).Width)
@@ -42,18 +42,18 @@ Public Class frmMain
             ' A missing or unreadable layout file leaves all designer defaults in place.
             Exit Sub
         End Try
-        mnuIDN.Checked = JHXML.GetAttrBool(config, "IDNNative", False)
+        mnuIDN.Checked = XmlAttributeHelper.GetBoolAttribute(config, "IDNNative", False)
         ' These defaults match the designer's initial check states. Setting Checked here does not
         ' raise Click, so mnuNegative_Click does not reload anything during Load.
-        mnuNegative.Checked = JHXML.GetAttrBool(config, "Negatives", True)
+        mnuNegative.Checked = XmlAttributeHelper.GetBoolAttribute(config, "Negatives", True)
         Dim elem As XmlElement = config("MainWindow")
         If elem IsNot Nothing Then
             LoadFormStateFromXML(Me, elem)
-            mnuStatusbar.Checked = JHXML.GetAttrBool(elem, "StatusBar", True)
+            mnuStatusbar.Checked = XmlAttributeHelper.GetBoolAttribute(elem, "StatusBar", True)
             ' The status bar is synced by hand because its Click handler does not run when Checked
             ' is set in code.
             StatusStrip1.Visible = mnuStatusbar.Checked
-            SplitContainer1.SplitterDistance = JHXML.GetAttrInt(elem, _
+            SplitContainer1.SplitterDistance = XmlAttributeHelper.GetIntAttribute(elem, _
             "Splitter", SplitContainer1.SplitterDistance)
             If elem.HasAttribute("Columns") Then
                 Dim cols() As String = elem.GetAttribute("Columns").Split(","c)
@@ -302,7 +302,7 @@ Public Class frmMain
             form.RestoreBounds.Top & "," & form.RestoreBounds.Width & "," & _
                 form.RestoreBounds.Height)
         End If
-        JHXML.SetAttrBool(elem, "maximized", form.WindowState = FormWindowState.Maximized)
+        XmlAttributeHelper.SetBoolAttribute(elem, "maximized", form.WindowState = FormWindowState.Maximized)
     End Sub
 
     Friend Sub LoadFormStateFromXML(ByVal form As Form, ByVal elem As XmlElement)
@@ -313,7 +313,7 @@ Public Class frmMain
                 Integer.Parse(parts(1)), Integer.Parse(parts(2)), _
                 Integer.Parse(parts(3)))
         End If
-        If JHXML.GetAttrBool(elem, "maximized", False) Then
+        If XmlAttributeHelper.GetBoolAttribute(elem, "maximized", False) Then
             form.WindowState = FormWindowState.Maximized
         End If
     End Sub

@@ -98,20 +98,20 @@ Partial Friend Class frmMain
         End Try
 
         'load IDNNative
-        mnuIDN.Checked = JHXML.GetAttrBool(cfg, "IDNNative", True)
+        mnuIDN.Checked = XmlAttributeHelper.GetBoolAttribute(cfg, "IDNNative", True)
         Dim elem As XmlElement = cfg.Item("MainWindow")
         If elem IsNot Nothing Then
             LoadFormStateFromXML(Me, elem)
 
-            If JHXML.GetAttrBool(elem, "ShowServer", False) Then
+            If XmlAttributeHelper.GetBoolAttribute(elem, "ShowServer", False) Then
                 mnuOptions.Checked = True
             Else
-                mnuOptions.Checked = JHXML.GetAttrBool(elem, "Options", False)
+                mnuOptions.Checked = XmlAttributeHelper.GetBoolAttribute(elem, "Options", False)
             End If
 
-            mnuViewToolbar.Checked = JHXML.GetAttrBool(elem, "ToolBar", True)
+            mnuViewToolbar.Checked = XmlAttributeHelper.GetBoolAttribute(elem, "ToolBar", True)
             Toolbar.Visible = mnuViewToolbar.Checked
-            mnuViewStatusbar.Checked = JHXML.GetAttrBool(elem, "StatusBar", True)
+            mnuViewStatusbar.Checked = XmlAttributeHelper.GetBoolAttribute(elem, "StatusBar", True)
             StatusBar.Visible = mnuViewStatusbar.Checked
         End If
         LoadHistory_XML(ddDomain, cfg.Item("LookupHistory"))
@@ -124,7 +124,7 @@ Partial Friend Class frmMain
 
     Private Sub LoadHistory_XML(ByVal dd As ComboBox, ByVal elem As XmlElement)
         If elem IsNot Nothing Then
-            For Each cElem As XmlElement In JHXML.GetChildElementsByName(elem, "domain")
+            For Each cElem As XmlElement In XmlAttributeHelper.GetChildElementsByName(elem, "domain")
                 dd.Items.Add(cElem.InnerText)
             Next
         End If
@@ -1192,7 +1192,7 @@ IncompleteResp:
         Else
             elem.SetAttribute("bounds", form.RestoreBounds.Left & "," & form.RestoreBounds.Top & "," & form.RestoreBounds.Width & "," & form.RestoreBounds.Height)
         End If
-        JHXML.SetAttrBool(elem, "maximized", (form.WindowState = FormWindowState.Maximized))
+        XmlAttributeHelper.SetBoolAttribute(elem, "maximized", (form.WindowState = FormWindowState.Maximized))
     End Sub
 
     Friend Sub LoadFormStateFromXML(form As Form, elem As XmlElement)
@@ -1201,7 +1201,7 @@ IncompleteResp:
             form.Bounds = New Drawing.Rectangle(Integer.Parse(bnd(0)), Integer.Parse(bnd(1)), Integer.Parse(bnd(2)), Integer.Parse(bnd(3)))
             MoveInsideScreenWorkingArea(form)
         End If
-        If JHXML.GetAttrBool(elem, "maximized", False) Then
+        If XmlAttributeHelper.GetBoolAttribute(elem, "maximized", False) Then
             form.WindowState = FormWindowState.Maximized
         End If
     End Sub

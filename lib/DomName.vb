@@ -10,7 +10,7 @@ Imports System.Security.Cryptography
 ''' If there is no terminating 0x00 then the name is in memory and hasn't been validated <br/>
 ''' </remarks>
 <DebuggerDisplay("{DebuggerValue}")> _
-Friend Structure DomName
+Partial Public Structure DomName
     Implements IEquatable(Of DomName)
     Implements IComparable(Of DomName)
 
@@ -41,6 +41,8 @@ Friend Structure DomName
     ''' </summary>
     Private OBytes() As Byte
     Private OffSet As Integer
+    ' Set by the segment iterators; SegmentCount() always counts.
+    Private _SegmentCount As Byte
 
     Friend Function SegmentCount() As Integer
         Dim pos As Integer
@@ -61,6 +63,10 @@ Friend Structure DomName
             Return (OBytes.Length - OffSet)
         End Get
     End Property
+
+    Friend Function DebugOutput() As String
+        Return DebuggerValue
+    End Function
 
     Public ReadOnly Property DebuggerValue() As String
         Get
@@ -1400,7 +1406,7 @@ Friend Structure DomName
                 pos += 1
             Next
             Dim rIP6 As New ReversedIPResult
-            rIP6.ReversedIP = IPAddress.FromBytes(ipBytes)
+            rIP6.ReversedIP = SdnsIP.FromBytes(ipBytes)
             ' Flagged as arpa only when exactly ip6.arpa follows the 32 nibbles. Otherwise the
             ' remaining labels are returned.
             If SegmentCount() = 34 AndAlso EndsWith(IP6Arpa) Then
@@ -1435,7 +1441,7 @@ nv6:
             ip(i) = n
         Next
         Dim rIP As New ReversedIPResult
-        rIP.ReversedIP = IPAddress.FromBytes(ip)
+        rIP.ReversedIP = SdnsIP.FromBytes(ip)
         If SegmentCount() = 6 AndAlso EndsWith(InAddrArpa) Then
             rIP.RemainderOfNameIsArpa = True
             rIP.RemainderOfName = InAddrArpa 'reuse this for the return name, so we don't reallocate it
@@ -1447,7 +1453,7 @@ nv6:
     End Function
 
     Public NotInheritable Class ReversedIPResult
-        Friend ReversedIP As IPAddress
+        Friend ReversedIP As SdnsIP
         Friend RemainderOfNameIsArpa As Boolean
         Friend RemainderOfName As DomName
 
@@ -1463,9 +1469,9 @@ nv6:
     ''' </summary>
     ''' <param name="BAB"></param>
     ''' <remarks></remarks>
-    Friend Sub AppendToBABuilder(ByVal BAB As ByteArrayBuilder)
-        BAB.AppendBytes(OBytes, OffSet, OBytes.Length - OffSet)
-        BAB.AppendByte(0)
+    Friend Sub AppendToBABuilder(ByVal BAB As BABuilder)
+        BAB.Append(OBytes, OffSet, OBytes.Length - OffSet)
+        BAB.Append(CByte(0))
     End Sub
 
     ''' <summary>

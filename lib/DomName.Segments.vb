@@ -5,7 +5,7 @@ Imports System.Diagnostics
 ''' </summary>
 ''' <remarks></remarks>
 <DebuggerDisplay("{DebuggerValue}")>
-Partial Structure DomName : Implements IEquatable(Of DomName), IComparable(Of DomName)
+Partial Public Structure DomName : Implements IEquatable(Of DomName), IComparable(Of DomName)
 
     Public Iterator Function SegmentEnumerator() As IEnumerable(Of DomName)
         ' 全部段数

@@ -1,5 +1,5 @@
 <DebuggerDisplay("{DebuggerValue}")>
-Partial Friend Structure DomName
+Partial Public Structure DomName
     Implements IEquatable(Of DomName)
     Implements IComparable(Of DomName)
 
