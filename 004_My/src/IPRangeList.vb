@@ -32,18 +32,6 @@ Class IPRangeList
             Return False
         End Get
     End Property
-    Public Function Serialize() As Json.Array
-        Return (From itm In Items
-            Select New Json.String(itm.ToString)).ToJsonArray
-    End Function
-    Public Shared Function DeSerialize(ByVal v As Json.Array) As IPRangeList
-        Dim l As New IPRangeList
-        ' Every element must be a Json.String, or DirectCast throws. A parse error from
-        ' IPRange.Parse propagates. Entries loaded here skip the mask size check in Add.
-        l.Items = (From x In v
-                   Select IPRange.Parse(DirectCast(x, Json.String).Value)).ToList
-        Return l
-    End Function
     Public Sub Clear() Implements System.Collections.Generic.ICollection(Of IPRange).Clear
         IPv4Ranges = Nothing
         IPv6Ranges = Nothing
