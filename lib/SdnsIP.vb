@@ -250,8 +250,8 @@ Public NotInheritable Class SdnsIPv6
     Public Overrides Function GetBytes() As Byte()
         Dim ba(15) As Byte
         For i = 0 To 7
-            ba(i) = CByte((Data.High >> (56 - 8 * i)) And 255)
-            ba(i + 8) = CByte((Data.Low >> (56 - 8 * i)) And 255)
+            ba(i) = CByte((Data.High >> (56 - 8 * i)) And 255UL)
+            ba(i + 8) = CByte((Data.Low >> (56 - 8 * i)) And 255UL)
         Next
         Return ba
     End Function

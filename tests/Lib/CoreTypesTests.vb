@@ -1,0 +1,97 @@
+Imports WelviLix.SimpleDNS
+Imports Xunit
+
+Public Class SdnsIPTests
+
+    <Theory>
+    <InlineData("192.0.2.1", True)>
+    <InlineData("2001:db8::1", True)>
+    <InlineData("1.2.3", False)>
+    <InlineData("256.1.1.1", False)>
+    <InlineData("1.2.3.4.5", False)>
+    <InlineData("2001:db8::1%2", False)>
+    <InlineData("", False)>
+    Public Sub ParseAcceptsOnlyFullAddresses(text As String, valid As Boolean)
+        Dim ip As SdnsIP = Nothing
+        Assert.Equal(valid, SdnsIP.TryParse(text, ip))
+        If valid Then Assert.Equal(text, ip.ToString())
+    End Sub
+
+    <Fact>
+    Public Sub BytesMasksAndOrder()
+        Dim v4 = SdnsIP.Parse("10.1.2.3")
+        Assert.Equal(New Byte() {10, 1, 2, 3}, v4.GetBytes())
+        Assert.Equal("10.1.0.0", v4.MaskFirst(16).ToString())
+        Assert.Equal("10.1.255.255", v4.MaskLast(16).ToString())
+        Dim v6 = SdnsIP.Parse("2001:db8::1")
+        Assert.Equal("2001:db8::", v6.MaskFirst(64).ToString())
+        Assert.Equal("2001:db8::ffff:ffff:ffff:ffff", v6.MaskLast(64).ToString())
+        Assert.Equal(v6, SdnsIP.FromBytes(v6.GetBytes()))
+        Assert.True(v4.CompareTo(v6) < 0)
+        Assert.True(SdnsIP.Parse("10.1.2.4").CompareTo(v4) > 0)
+        Assert.True(SdnsIPv6.Loopback.IsLoopback() AndAlso SdnsIPv4.Parse("127.0.0.9").IsLoopback())
+    End Sub
+
+End Class
+
+Public Class DomNameTests
+
+    <Fact>
+    Public Sub ParseGivesWireFormAndText()
+        Dim d = DomName.Parse("WWW.Example.com.", False)
+        Assert.Equal("www.example.com", d.ToString(False))
+        Assert.Equal(New Byte() {3, 119, 119, 119, 7, 101, 120, 97, 109, 112, 108, 101, 3, 99, 111, 109, 0}, d.GetBytes())
+        Assert.Equal(3, d.SegmentCount())
+        Assert.Equal("example.com", d.Parent().ToString(False))
+        Assert.True(d.EndsWith(DomName.Parse("example.com", False)))
+    End Sub
+
+    <Fact>
+    Public Sub InvalidNamesAreRefused()
+        Dim d As DomName
+        Assert.False(DomName.TryParse(New String("a"c, 64) & ".com", d, False))
+        Assert.False(DomName.TryParse(String.Join(".", Enumerable.Repeat(New String("a"c, 60), 5)), d, False))
+    End Sub
+
+    <Fact>
+    Public Sub IdnRoundTripsThroughPunycode()
+        Dim d = DomName.Parse("bücher.example", True)
+        Assert.Equal("xn--bcher-kva.example", d.ToString(False))
+        Assert.Equal("bücher.example", d.ToString(True))
+    End Sub
+
+    <Fact>
+    Public Sub ReversedIPNamesGiveTheAddress()
+        Dim r = DomName.Parse("4.3.2.1.in-addr.arpa", False).TryParseAsReversedIP()
+        Assert.Equal("1.2.3.4", r.ReversedIP.ToString())
+        Assert.True(r.RemainderOfNameIsArpa)
+    End Sub
+
+End Class
+
+Public Class RecordTypeTests
+
+    <Fact>
+    Public Sub NamesRoundTrip()
+        Dim t As DNSRecType
+        Assert.Equal("MX", ModuleDNSRecTypes.Name(DNSRecType.MX))
+        Assert.True(ModuleDNSRecTypes.TryParseDNSRecType("aaaa", t) AndAlso t = DNSRecType.AAAA)
+        Assert.Equal("TYPE999", ModuleDNSRecTypes.Name(CType(999, DNSRecType)))
+        Assert.True(ModuleDNSRecTypes.TryParseDNSRecType("TYPE999", t) AndAlso CInt(t) = 999)
+        Assert.Equal("DNAME", ModuleDNSRecTypes.Name(DNSRecType.DNAME))
+        Assert.False(ModuleDNSRecTypes.TryParseDNSRecType("NOSUCH", t))
+    End Sub
+
+    <Theory>
+    <InlineData("3600", 3600)>
+    <InlineData("1h30m", 5400)>
+    <InlineData("2d", 172800)>
+    <InlineData("h", -1)>
+    <InlineData("5x", -1)>
+    Public Sub TTLTextsParse(text As String, seconds As Integer)
+        Dim ttl As Integer
+        Assert.Equal(seconds >= 0, DNSUtil.TryParseTTL(text, ttl))
+        If seconds >= 0 Then Assert.Equal(seconds, ttl)
+    End Sub
+
+End Class
