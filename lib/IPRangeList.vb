@@ -177,8 +177,14 @@ Friend Class IPRangeList
 End Class
 
 Friend Class IPACL
+    Inherits JhJsonMappable
     Friend Items As New IPRangeList
     Friend State As StateEnum = StateEnum.Some
+
+    Public Overrides Sub JsonMap(ByVal m As JsonMapX.Mapper)
+        m.MapString("State", State, Function(v) v.ToString(), Function(s) CType([Enum].Parse(GetType(StateEnum), s), StateEnum))
+        m.Map("IPs", Items)
+    End Sub
 
     Friend Enum StateEnum As Integer
         None = 0

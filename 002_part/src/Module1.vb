@@ -38,7 +38,7 @@ Module Module1
             ' "sdnsplus_2".
             If InstanceID.Length > 0 Then AppDataDir &= "\" & InstanceID
 
-            GUIPort = GUIConnection.GetPortFromRegistry()
+            GUIPort = GUIConnection.GetPortFromRegistry(InstanceID)
 
             Dim zoneFileDir = AppDataDir & "\ZoneFiles"
             ' File names without a path are appended directly, so the trailing backslash is

@@ -14,7 +14,7 @@ Partial Friend NotInheritable Class Connection
     Public Flag3 As Boolean
     Public Flag4 As Boolean
     Public Tags As New Dictionary(Of Guid, Object)
-    Friend Cipher As StreamCipher
+    Friend Cipher As GUIConnection.JHScrambler
     Private readMT As InMsgType
     Private readSize As Integer
     Private readFull As Boolean = False
@@ -51,7 +51,7 @@ Partial Friend NotInheritable Class Connection
     End Sub
 
     Friend Sub Disconnect()
-        Metrics.fbo.Remove(Me)
+        Metrics.Connections.Remove(Me)
         Try
             Socket.Close()
         Catch
@@ -84,7 +84,7 @@ Partial Friend NotInheritable Class Connection
             End If
             Dim y As Integer
             Try
-                y = Await NotifyIterator.fnv(Socket, Buf, SRd, Buf.Length - SRd)
+                y = Await NotifyIterator.ReceiveAsync(Socket, Buf, SRd, Buf.Length - SRd)
             Catch
                 Disconnect()
                 Exit Sub
@@ -98,9 +98,9 @@ Partial Friend NotInheritable Class Connection
             Do
                 If Not readFull Then
                     If SRd < 5 Then Exit Do
-                    If UseCipher Then Cipher.Decrypt(Buf, 0, 5)
+                    If UseCipher Then Cipher.DeScramble(Buf, 0, 5)
                     readMT = CType(Buf(0), InMsgType)
-                    readSize = ArrayUtility.gek(Buf, 1)
+                    readSize = ArrayUtility.GetInt32(Buf, 1)
                     If readSize < 0 Then
                         Disconnect()
                         Exit Sub
@@ -112,7 +112,7 @@ Partial Friend NotInheritable Class Connection
 
                 If SRd < readSize Then Exit Do
 
-                If UseCipher Then Cipher.Decrypt(Buf, 0, readSize)
+                If UseCipher Then Cipher.DeScramble(Buf, 0, readSize)
                 Await FWReadMsgData()
                 SRd -= readSize
                 If SRd > 0 Then
@@ -126,18 +126,18 @@ Partial Friend NotInheritable Class Connection
     Friend Sub SendTextWithKind(ByVal Data As String, ByVal mt As TxtMsgFmt)
         Dim s = Encoding.UTF8.GetBytes(Data)
         Dim msg(s.Length + 5) As Byte
-        msg(0) = CByte(MsgType.TextMessage)
-        ArrayUtility.gem(msg, 1, s.Length + 1)
+        msg(0) = CByte(MsgType.MsgBox)
+        ArrayUtility.SetInt(msg, 1, s.Length + 1)
         msg(5) = CByte(mt)
         Array.Copy(s, 0, msg, 6, s.Length)
         SendBytes(msg)
     End Sub
 
     Friend Sub SendText(ByVal s As String)
-        SendMessage(MsgType.FileData, System.Text.Encoding.UTF8.GetBytes(s))
+        SendMessage(MsgType.Response, System.Text.Encoding.UTF8.GetBytes(s))
     End Sub
     Friend Sub SendText(ByVal s() As Byte)
-        SendMessage(MsgType.FileData, s)
+        SendMessage(MsgType.Response, s)
     End Sub
     Friend Sub SendMessage(ByVal typ As MsgType, ByVal s As String)
         SendMessage(typ, System.Text.Encoding.UTF8.GetBytes(s))
@@ -160,7 +160,7 @@ Partial Friend NotInheritable Class Connection
         Dim data(0 To s.Length + 4) As Byte
 
         data(0) = CByte(typ)
-        ArrayUtility.gem(data, 1, s.Length)
+        ArrayUtility.SetInt(data, 1, s.Length)
         Array.Copy(s, 0, data, 5, s.Length)
 
         SendBytes(data)
@@ -169,14 +169,14 @@ Partial Friend NotInheritable Class Connection
         Dim data(0 To Len + 4) As Byte
 
         data(0) = CByte(typ)
-        ArrayUtility.gem(data, 1, Len)
+        ArrayUtility.SetInt(data, 1, Len)
         If Len > 0 Then Array.Copy(s, ofs, data, 5, Len)
 
         SendBytes(data)
     End Sub
 
     Friend Sub SendBytes(ByVal msg() As Byte)
-        If UseCipher Then Cipher.Encrypt(msg, 0, msg.Length)
+        If UseCipher Then Cipher.Scramble(msg, 0, msg.Length)
         Try
             Socket.BeginSend(msg, 0, msg.Length, SocketFlags.None, Nothing, Socket)
         Catch
@@ -188,7 +188,7 @@ Partial Friend NotInheritable Class Connection
         'make sure every time this function is called it checks if anything has been changed
         Dim ud As Integer = If(ServerHost.IsServing, DnsStatistics.GetUptimeSeconds() \ 60, 0)
         Dim ut = DnsStatistics.TotalRequests()
-        Dim cq = CacheManager.cjn()
+        Dim cq = CacheManager.RecordsCachedCount()
 
         If ServerHost.IsServing = SLastComp AndAlso ud = SLastUD AndAlso ut = SLastUT AndAlso cq = SLastCQ Then Exit Sub
         SLastUD = ud
@@ -198,15 +198,15 @@ Partial Friend NotInheritable Class Connection
 
         Dim sn() As Byte = New Byte(0 To -1) {}
         If Not ServerHost.IsServing Then
-            sn = Encoding.UTF8.GetBytes(Metrics.fbn)
+            sn = Encoding.UTF8.GetBytes(Metrics.StopReason)
         End If
 
         Dim msg(0 To 20 + sn.Length) As Byte
-        msg(0) = CByte(MsgType.StatusUpdate)
-        ArrayUtility.gem(msg, 1, 16 + sn.Length)
-        ArrayUtility.gem(msg, 5, ud)
-        ArrayUtility.gem(msg, 9, ut)
-        ArrayUtility.gem(msg, 17, cq)
+        msg(0) = CByte(MsgType.StatusData)
+        ArrayUtility.SetInt(msg, 1, 16 + sn.Length)
+        ArrayUtility.SetInt(msg, 5, ud)
+        ArrayUtility.SetInt(msg, 9, ut)
+        ArrayUtility.SetInt(msg, 17, cq)
         If sn.Length > 0 Then
             Array.Copy(sn, 0, msg, 21, sn.Length)
         End If
@@ -243,10 +243,10 @@ Partial Friend NotInheritable Class Connection
         End Try
         Try
             Dim x As New Json.Object
-            x.Add("LocalZones", ServerHost.Plugins.dkl)
+            x.Add("LocalZones", ServerHost.Plugins.LocalZoneCount)
             Dim y As New Json.Array
             x.Add("Instances", y)
-            For Each i In ServerHost.Plugins.dkk
+            For Each i In ServerHost.Plugins.Instances
                 y.Add(i.ToJson())
             Next
             sb.AppendLine()
@@ -260,44 +260,13 @@ Partial Friend NotInheritable Class Connection
         sb.AppendLine()
         Dim st As New DnsStatistics.JsonStatusWriter
         sb.AppendLine("Status:" & vbCrLf & "-------" & vbCrLf & st.GetOutput())
-        If ServerHost.Settings.ActiveLogBuffer AndAlso DiagnosticLog.gvo.Count > 0 Then
+        If ServerHost.Settings.ActiveLogBuffer AndAlso DiagnosticLog.LogBuffer.Count > 0 Then
             sb.AppendLine(vbCrLf & "Latest log entries:" & vbCrLf & "-------------------")
-            For Each x In DiagnosticLog.gvo
+            For Each x In DiagnosticLog.LogBuffer
                 sb.AppendLine(System.Text.Encoding.UTF8.GetString(x))
             Next
         End If
         Return sb.ToString
     End Function
-
-    Public NotInheritable Class StreamCipher
-        Private Pass() As Byte
-        Private SPos As Integer = 0
-        Private SWPos As Integer = 0
-        Private BufB As Integer = 17
-        Private BufA As Integer = 17
-
-        Public Sub New(ByVal Pass() As Byte)
-            Me.Pass = Pass
-        End Sub
-
-        Public Sub Encrypt(ByVal buf() As Byte, ByVal ofs As Integer, ByVal len As Integer)
-            For i = ofs To ofs + len - 1
-                BufB = (BufB + buf(i)) And 255
-                buf(i) = CByte(BufB) Xor Pass(SPos)
-                SPos += 1
-                If SPos >= Pass.Length Then SPos = 0
-            Next
-        End Sub
-
-        Public Sub Decrypt(ByVal buf() As Byte, ByVal ofs As Integer, ByVal len As Integer)
-            For i = ofs To ofs + len - 1
-                Dim b As Integer = buf(i) Xor Pass(SWPos)
-                buf(i) = CByte((&H100 + b - BufA) And &HFF)
-                BufA = b
-                SWPos += 1
-                If SWPos >= Pass.Length Then SWPos = 0
-            Next
-        End Sub
-    End Class
 
 End Class

@@ -11,37 +11,37 @@ Friend NotInheritable Class PluginSettings
   Friend DNSBLWhiteList As Boolean
   Friend AskDNS As TriState
   Friend AskDNSWhen As DnsRules.CompositeRule
-  Private Shared AskDNSNames As Serialization.NameTable(Of TriState)
+  Private Shared AskDNSNames As JsonMapX.EnumMap(Of TriState)
 
   Shared Sub New()
     ' These names match the AskDNS strings accepted by LoadFromXml.
-    Dim names As New Serialization.NameTable(Of TriState)
-    names.dse(TriState.True, "Always")
-    names.dse(TriState.False, "Never")
-    names.dse(TriState.UseDefault, "When")
+    Dim names As New JsonMapX.EnumMap(Of TriState)
+    names.Add(TriState.True, "Always")
+    names.Add(TriState.False, "Never")
+    names.Add(TriState.UseDefault, "When")
     AskDNSNames = names
   End Sub
 
-  Public Overrides Sub SerializeState(ByVal options As Serialization.OptionSet)
-    options.dsp(Of Guid)("ID", Id, Function(value) value.ToString, Function(text) New Guid(text))
-    options.dsk("DisplayName", DisplayName)
-    ' When options.dsi holds and the stored Interface is "Base", Info.Domain is set directly and
+  Public Overrides Sub SerializeState(ByVal options As JsonMapX.Mapper)
+    options.MapString(Of Guid)("ID", Id, Function(value) value.ToString, Function(text) New Guid(text))
+    options.Map("DisplayName", DisplayName)
+    ' When options.DeSerialize holds and the stored Interface is "Base", Info.Domain is set directly and
     ' the name table is not used.
-    If options.dsi AndAlso options.dsj.GetString("Interface") = "Base" Then
+    If options.DeSerialize AndAlso options.obj.GetString("Interface") = "Base" Then
       Info.Domain = DomainName.Base
     Else
-      options.dsx(Of DomainName)("Interface", Info.Domain, LookupKinds.KindNames)
+      options.MapEnum(Of DomainName)("Interface", Info.Domain, LookupKinds.KindNames)
     End If
-    options.dsk("DLL", Info.Name)
-    options.dsk("TypeName", Info.Suffix)
-    options.dsm("IPListAllowRecursion", IPListAllowRecursion, False)
-    options.dsm("IPListDNSBLWhiteList", DNSBLWhiteList, False)
-    options.dsk("Config", Config)
+    options.Map("DLL", Info.Name)
+    options.Map("TypeName", Info.Suffix)
+    options.MapDef("IPListAllowRecursion", IPListAllowRecursion, False)
+    options.MapDef("IPListDNSBLWhiteList", DNSBLWhiteList, False)
+    options.Map("Config", Config)
     ' AskDNS and AskDNSWhen exist only for non-Base plug-ins.
     If Info.Domain <> DomainName.Base Then
-      options.dsx(Of TriState)("AskDNS", AskDNS, AskDNSNames)
+      options.MapEnum(Of TriState)("AskDNS", AskDNS, AskDNSNames)
       ' A Nothing rule or one without sub-rules counts as empty, and the empty value is Nothing.
-      options.dsr(Of DnsRules.CompositeRule)("AskDNSWhen", AskDNSWhen, Function(rule) rule.ToJson(), Function(json) DirectCast(DnsRules.RuleBase.FromJson(json), DnsRules.CompositeRule), Function(rule) rule Is Nothing OrElse rule.SubRules.Count = 0, Function() Nothing)
+      options.MapObject(Of DnsRules.CompositeRule)("AskDNSWhen", AskDNSWhen, Function(rule) rule.ToJson(), Function(json) DirectCast(DnsRules.RuleBase.FromJson(json), DnsRules.CompositeRule), Function(rule) rule Is Nothing OrElse rule.SubRules.Count = 0, Function() Nothing)
     End If
   End Sub
 
@@ -206,15 +206,15 @@ Friend NotInheritable Class PluginSettings
 
     If HasChildElement(element, "ReverseIPs") Then
       Dim reverseIPs As AccessList
-      reverseIPs = AccessList.csr(element("ReverseIPs"))
+      reverseIPs = AccessList.FromXML(element("ReverseIPs"))
       ' When csk() holds, PTR queries are excluded outright. Otherwise, unless csj() holds, a
       ' query matches if it is not PTR or it falls in the csg ranges.
-      If reverseIPs.csk() Then
+      If reverseIPs.None Then
         rule = DnsRules.CreateRule(RecordKind.RRType)
         DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR
         rule.Negated = True
         AskDNSWhen.SubRules.Add(rule)
-      ElseIf Not reverseIPs.csj() Then
+      ElseIf Not reverseIPs.AllIn Then
         ruleGroup = New DnsRules.CompositeRule
         ruleGroup.MatchAll = False
         rule = DnsRules.CreateRule(RecordKind.RRType)
@@ -222,7 +222,7 @@ Friend NotInheritable Class PluginSettings
         rule.Negated = True
         ruleGroup.SubRules.Add(rule)
         rule = DnsRules.CreateRule(RecordKind.ReverseRanges)
-        DirectCast(rule, DnsRules.IPSetRule).IPSet = reverseIPs.csg
+        DirectCast(rule, DnsRules.IPSetRule).IPSet = reverseIPs.Items
         ruleGroup.SubRules.Add(rule)
         AskDNSWhen.SubRules.Add(ruleGroup)
       End If
@@ -244,13 +244,13 @@ Friend NotInheritable Class PluginSettings
     End If
     If HasChildElement(element, "ACL") Then
       Dim acl As AccessList
-      acl = AccessList.csr(element("ACL"))
-      If Not acl.csj() Then
+      acl = AccessList.FromXML(element("ACL"))
+      If Not acl.AllIn Then
         ruleGroup = New DnsRules.CompositeRule
         ruleGroup.MatchAll = False
-        If acl.csh <> 0 Then
+        If acl.State <> 0 Then
           rule = DnsRules.CreateRule(RecordKind.IPRanges)
-          DirectCast(rule, DnsRules.IPSetRule).IPSet = acl.csg
+          DirectCast(rule, DnsRules.IPSetRule).IPSet = acl.Items
           ruleGroup.SubRules.Add(rule)
         End If
         ' The IP ranges and the Recur flag are alternatives within one group.

@@ -52,7 +52,7 @@ Partial Friend NotInheritable Class DnsMessage2
 
     Friend Function FindMarkerRecord() As RecordEntry
         For Each rs In _sections(1)
-            If rs.dgt().csw = CType(65357, DNSRecType) Then Return CType(rs.dgz(), RecordEntry)
+            If rs.Key().RecType = CType(65357, DNSRecType) Then Return CType(rs.First(), RecordEntry)
         Next
         Return Nothing
     End Function
@@ -63,14 +63,14 @@ Partial Friend NotInheritable Class DnsMessage2
         Dim sec = _sections(1)
         For i = 0 To sec.GetCount() - 1
             Dim rs = sec.GetRecordSet(i)
-            If rs.dgt().csw = CType(65357, DNSRecType) Then
+            If rs.Key().RecType = CType(65357, DNSRecType) Then
                 ' Removing the whole set clears HasPendingChange. Otherwise only dgv(0) is
                 ' applied, and the flag stays set.
-                If rs.dgy() = 1 Then
+                If rs.Count() = 1 Then
                     sec.RemoveSetAt(i)
                     HasPendingChange = False
                 Else
-                    rs.dgv(0)
+                    rs.RemoveAt(0)
                 End If
                 Exit For
             End If
@@ -82,7 +82,7 @@ Partial Friend NotInheritable Class DnsMessage2
     ''' </summary>
     ''' <returns>True if successful; otherwise False.</returns>
     Public Function AddRecordToSection(sect As Integer, rec As DnsRecord, notify As Boolean, lookupCache As Boolean, zone As ManagedZone) As Boolean
-        Dim key As RecordKey = rec.ebz()
+        Dim key As RecordKey = rec.GetKey()
         ' A set already in a more important section is not added again. A set already in this same
         ' section is merged instead.
         For i = 1 To sect - 1
@@ -90,7 +90,7 @@ Partial Friend NotInheritable Class DnsMessage2
         Next
         ' A record of type 65357 may only go into the Answer section, and adding it sets
         ' HasPendingChange.
-        If rec.ebl = CType(65357, DNSRecType) Then
+        If rec.RecType = CType(65357, DNSRecType) Then
             If sect <> 1 Then Return False
             HasPendingChange = True
         End If
@@ -98,7 +98,7 @@ Partial Friend NotInheritable Class DnsMessage2
             Dim existing As RecordSet = Nothing
             If .TryGetSet(key, existing) Then
                 'already a record set here
-                existing.dhb(rec)
+                existing.Add(rec)
             Else
                 'new record set
                 .AddRecord(rec)
@@ -112,7 +112,7 @@ Partial Friend NotInheritable Class DnsMessage2
                     Dim cname As RecordSet = Nothing
                     ' When edk yields a further set for this name and type, that set is added to
                     ' the same section. lookupZones False in that call limits this to one step.
-                    If zone.eqf().edk(rec.ebk, rec.ebl, cname) Then
+                    If zone.ZoneData.TryGetSignatures(rec.Name, rec.RecType, cname) Then
                         AddRecordSet(sect, cname, False, True, False, Nothing)
                     End If
                 End If
@@ -126,15 +126,15 @@ Partial Friend NotInheritable Class DnsMessage2
         ' Unlike AddRecordToSection, a set already in this same section also makes this return
         ' False, so sets are never merged here.
         For i = 1 To sect
-            If _sections(i).ContainsSet(rs.dgt()) Then Return False
+            If _sections(i).ContainsSet(rs.Key()) Then Return False
         Next
         For i = sect + 1 To 3
-            _sections(i).RemoveSet(rs.dgt())
+            _sections(i).RemoveSet(rs.Key())
         Next
         _sections(sect).AddRecordSet(rs)
         If lookupZones And Not zone Is Nothing Then
             Dim cname As RecordSet = Nothing
-            If zone.eqf().edk(rs.dgt().csx, rs.dgt().csw, cname) Then
+            If zone.ZoneData.TryGetSignatures(rs.Key().Name, rs.Key().RecType, cname) Then
                 AddRecordSet(sect, cname, False, True, False, Nothing)
             End If
         End If
@@ -153,13 +153,13 @@ Partial Friend NotInheritable Class DnsMessage2
     ''' </summary>
     Friend Sub NotifyNameRecord(rec As DnsRecord, lookupCache As Boolean, lookupZones As Boolean)
         Dim target As DomName
-        Select Case rec.ebl
+        Select Case rec.RecType
             Case DNSRecType.NS, DNSRecType.MD, DNSRecType.MF, DNSRecType.MB
                 target = CType(rec, DomainRecord).Target
             Case DNSRecType.SOA
-                target = CType(rec, SoaRecord).cce
+                target = CType(rec, SoaRecord).PrimaryServer
             Case DNSRecType.MX, DNSRecType.AFSDB, DNSRecType.RT
-                target = CType(rec, NameRecord).csd
+                target = CType(rec, NameRecord).HostName
             Case DNSRecType.SRV
                 target = CType(rec, SrvRecord).Target
             Case Else
@@ -170,14 +170,14 @@ Partial Friend NotInheritable Class DnsMessage2
             Dim zone As ManagedZone = Nothing
             Do
                 If ZoneManager.Zones.TryGetValue(parent, zone) Then
-                    zone.eqp(Me, target, lookupZones)
+                    zone.AddAddressRecords(Me, target, lookupZones)
                     Exit Sub
                 End If
                 If parent.IsRoot() Then Exit Do
                 parent = parent.Parent()
             Loop
         End If
-        If lookupCache Then CacheManager.cjt(Me, target)
+        If lookupCache Then CacheManager.AddCachedAddresses(Me, target)
     End Sub
 
     ''' <summary>
@@ -192,23 +192,23 @@ Partial Friend NotInheritable Class DnsMessage2
         Dim qname As DomName = Nothing
         Dim msg As New DnsMessage2
         msg.PacketReader = reader
-        msg.MessageId = reader.gsh()
-        msg.IsAuthoritative = reader.gso()
-        msg.IsRecursive = reader.gsp()
-        msg.IsRecursionAvailable = reader.gsq()
-        msg.ResponseCode = reader.gss()
+        msg.MessageId = reader.ID()
+        msg.IsAuthoritative = reader.AA()
+        msg.IsRecursive = reader.TC()
+        msg.IsRecursionAvailable = reader.RA()
+        msg.ResponseCode = reader.RCode()
 
-        If reader.gsn(0) > 0 Then
-            If Not reader.gsd(qname, True) Then Return False
+        If reader.SecCt(0) > 0 Then
+            If Not reader.TryReadDomain(qname, True) Then Return False
             msg.SetQueryName(qname)
             ' The first question needs 4 more bytes for its type and class. The class is skipped
             ' without a check.
-            If reader.gro() < 4 Then Return False
-            msg.QuestionType = CType(reader.gru(), DNSRecType)
-            reader.grp(2)
-            For i = 2 To reader.gsn(0)
-                If Not reader.gse() Then Return False
-                If Not reader.grq(4) Then Return False
+            If reader.Remaining() < 4 Then Return False
+            msg.QuestionType = CType(reader.ReadUInt16(), DNSRecType)
+            reader.Skip(2)
+            For i = 2 To reader.SecCt(0)
+                If Not reader.TrySkipDomain() Then Return False
+                If Not reader.TrySkip(4) Then Return False
             Next
         End If
 
@@ -233,13 +233,13 @@ Partial Friend NotInheritable Class DnsMessage2
         Dim section As Integer = 1
         Do
             Dim rtype As DNSRecType
-            For idx = 1 To PacketReader.gsn(section)
+            For idx = 1 To PacketReader.SecCt(section)
                 ' Each record needs its name plus 10 fixed bytes: type, class, TTL and data
                 ' length. The data length sits at offset 8 of those bytes.
-                If Not PacketReader.gsd(rname, False) OrElse PacketReader.gro() < 10 Then GoTo Invalid
-                Dim dataLength = PacketReader.gsa(8)
-                If PacketReader.gro() < 10 + dataLength Then GoTo Invalid
-                rtype = CType(PacketReader.gsa(0), DNSRecType)
+                If Not PacketReader.TryReadDomain(rname, False) OrElse PacketReader.Remaining() < 10 Then GoTo Invalid
+                Dim dataLength = PacketReader.PeekUInt16(8)
+                If PacketReader.Remaining() < 10 + dataLength Then GoTo Invalid
+                rtype = CType(PacketReader.PeekUInt16(0), DNSRecType)
                 ' Type 0 and types 251 to 255 are query-only types and fail the parse in a record
                 ' section.
                 If rtype = 0 Or (rtype > 250 And rtype < 256) Then GoTo Invalid
@@ -247,21 +247,21 @@ Partial Friend NotInheritable Class DnsMessage2
                     ' OPT is valid only in Additional with the root as owner. Byte 5 of the fixed
                     ' part is the EDNS version, which must be 0. The class field carries the UDP
                     ' payload size, and the record is skipped rather than stored.
-                    If section <> 3 OrElse Not rname.IsRoot() OrElse PacketReader.grz(5) <> 0 Then GoTo Invalid
-                    Dim udpSize As Integer = PacketReader.gsa(2)
-                    If doServerLimits AndAlso ServerHost.Settings.fgw Then
-                        DiagnosticLog.gvw(2, "-> EDNS0: UDP payload size = " & udpSize & " bytes", True)
+                    If section <> 3 OrElse Not rname.IsRoot() OrElse PacketReader.PeekByte(5) <> 0 Then GoTo Invalid
+                    Dim udpSize As Integer = PacketReader.PeekUInt16(2)
+                    If doServerLimits AndAlso ServerHost.Settings.LogEdns0 Then
+                        DiagnosticLog.Write(2, "-> EDNS0: UDP payload size = " & udpSize & " bytes", True)
                     End If
-                    PacketReader.grp(10 + dataLength)
+                    PacketReader.Skip(10 + dataLength)
                 Else
                     ' Only class 1 (IN) is accepted; any other class fails the whole parse.
-                    If PacketReader.gsa(2) <> 1 Then GoTo Invalid
-                    Dim ttl = PacketReader.gsb(4)
+                    If PacketReader.PeekUInt16(2) <> 1 Then GoTo Invalid
+                    Dim ttl = PacketReader.PeekInt32(4)
                     If Not ttlAdj Is Nothing Then ttl = ttlAdj(ttl)
-                    PacketReader.grp(10)
-                    Dim rec = DnsRecord.ebr(rname, rtype, ttl, PacketReader.grr(dataLength), "")
+                    PacketReader.Skip(10)
+                    Dim rec = DnsRecord.Create(rname, rtype, ttl, PacketReader.ReadReader(dataLength), "")
                     If rec Is Nothing Then GoTo Invalid
-                    If doServerLimits AndAlso ServerHost.Settings.fgv Then DiagnosticLog.gvw(3, "-> " & SectionNames(section) & ": " & rec.ebq(ServerHost.Settings.fha), True)
+                    If doServerLimits AndAlso ServerHost.Settings.LogRecords Then DiagnosticLog.Write(3, "-> " & SectionNames(section) & ": " & rec.ToString(ServerHost.Settings.LogIdnNative), True)
 
                     ' idx is the 1-based position of the record in its section on the wire, and it
                     ' counts records the filter dropped. So num = 1 in a filter means the first
@@ -274,13 +274,13 @@ Partial Friend NotInheritable Class DnsMessage2
             section += 1
         Loop While section <= 3
 
-        DiagnosticLog.gvx()
+        DiagnosticLog.EndEntry()
         Return True
 
 Invalid:
-        If doServerLimits Then DiagnosticLog.gvw(3, "-> *** Invalid record data ***", True)
+        If doServerLimits Then DiagnosticLog.Write(3, "-> *** Invalid record data ***", True)
 
-        DiagnosticLog.gvx()
+        DiagnosticLog.EndEntry()
         Return False
     End Function
 
@@ -291,9 +291,9 @@ Invalid:
     ''' passed to the cache.
     ''' </summary>
     Friend Function ResolveAnswer(clientAddress As SdnsIP, queryName As DomName, queryType As DNSRecType, zoneName As DomName) As pk
-        Dim logEnabled As Boolean = DiagnosticLog.gvq And ServerHost.Settings.fgx
+        Dim logEnabled As Boolean = DiagnosticLog.Enabled And ServerHost.Settings.LogOutgoing
         Dim zoneLabelCount As Integer = zoneName.SegmentCount()
-        Dim baseTtl As Integer = -CInt(Timestamp.dgh().dgr(DnsRecord.ebj).TotalSeconds)
+        Dim baseTtl As Integer = -CInt(Timestamp.Now().Subtract(DnsRecord.Epoch).TotalSeconds)
         Dim hasAnswer As Boolean = False
         Dim hasSoa As Boolean = False
         Dim referralNames As HashSet(Of DomName)
@@ -302,27 +302,27 @@ Invalid:
         Dim acceptRecord As RecordVisitor =
             Function(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
                 ' Records outside zoneName are dropped in every section.
-                If Not rec.ebk.EndsWith(zoneName) Then Return False
+                If Not rec.Name.EndsWith(zoneName) Then Return False
 
                 Select Case sect
                     Case 1
-                        If rec.ebl = DNSRecType.DNAME AndAlso queryType <> DNSRecType.DNAME Then
+                        If rec.RecType = DNSRecType.DNAME AndAlso queryType <> DNSRecType.DNAME Then
                             If hasAnswer Then Return False
                             ' The DNAME owner must be a proper parent of queryName. Example: a
                             ' query for a.b.example.com with a DNAME at example.com pointing to
                             ' example.net keeps the 2 leading labels, giving a.b.example.net.
-                            If rec.ebk.Length() >= queryName.Length() Then Return False
-                            If Not queryName.EndsWith(rec.ebk) Then Return False
+                            If rec.Name.Length() >= queryName.Length() Then Return False
+                            If Not queryName.EndsWith(rec.Name) Then Return False
                             Dim dname = CType(rec, DomainRecord)
-                            Dim newName As DomName = queryName.GetSegments(0, queryName.SegmentCount() - rec.ebk.SegmentCount()) & dname.Target
+                            Dim newName As DomName = queryName.GetSegments(0, queryName.SegmentCount() - rec.Name.SegmentCount()) & dname.Target
                             If newName.Length() > 255 Then Return False
                             _sections(1).AddOrMerge(rec)
-                            rec = New DomainRecord(queryName, DNSRecType.CNAME, DnsRecord.ebv(0), newName, "")
+                            rec = New DomainRecord(queryName, DNSRecType.CNAME, DnsRecord.ExpiryTtl(0), newName, "")
                             queryName = newName
-                        ElseIf rec.ebk = queryName Then
-                            If queryType = DNSRecType.ANY Or queryType = rec.ebl Then
+                        ElseIf rec.Name = queryName Then
+                            If queryType = DNSRecType.ANY Or queryType = rec.RecType Then
                                 hasAnswer = True
-                            ElseIf rec.ebl = DNSRecType.CNAME Then
+                            ElseIf rec.RecType = DNSRecType.CNAME Then
                                 ' A CNAME after a matching answer is dropped, so the chain cannot
                                 ' branch once data was found.
                                 If hasAnswer Then Return False
@@ -335,22 +335,22 @@ Invalid:
                             Return False
                         End If
                     Case 2
-                        If rec.ebl = DNSRecType.NS Then
+                        If rec.RecType = DNSRecType.NS Then
                             If referralNames Is Nothing Then
                                 ' A referral starts only when the first Authority record is an NS
                                 ' for a name with more labels than zoneName. Later NS records must
                                 ' share that owner, and duplicate targets are dropped.
                                 If num > 1 Then Return False
-                                If rec.ebk.SegmentCount() <= zoneLabelCount Then Return False
-                                referralZoneName = rec.ebk
+                                If rec.Name.SegmentCount() <= zoneLabelCount Then Return False
+                                referralZoneName = rec.Name
                                 referralNames = New HashSet(Of DomName)
                                 referralNames.Add(CType(rec, DomainRecord).Target)
-                            ElseIf referralZoneName = rec.ebk Then
+                            ElseIf referralZoneName = rec.Name Then
                                 If Not referralNames.Add(CType(rec, DomainRecord).Target) Then Return False
                             Else
                                 Return False
                             End If
-                        ElseIf rec.ebl = DNSRecType.SOA Then
+                        ElseIf rec.RecType = DNSRecType.SOA Then
                             ' An SOA counts only as the first Authority record, with no answer,
                             ' and only while the chased name still lies in zoneName.
                             If num > 1 Then Return False
@@ -361,15 +361,15 @@ Invalid:
                             Return False
                         End If
                     Case 3
-                        If rec.ebl <> DNSRecType.A AndAlso rec.ebl <> DNSRecType.AAAA Then Return False
+                        If rec.RecType <> DNSRecType.A AndAlso rec.RecType <> DNSRecType.AAAA Then Return False
                 End Select
 
                 ' Unless feb matches the client, A and AAAA records whose address matches fea are
                 ' dropped from every section.
-                If ServerHost.Settings.fdz AndAlso (rec.ebl = DNSRecType.A Or rec.ebl = DNSRecType.AAAA) AndAlso Not ServerHost.Settings.feb.eem(clientAddress) Then
-                    If (rec.ebl = DNSRecType.A AndAlso ServerHost.Settings.fea.eem(CType(rec, ARecord).eda())) OrElse
-                       (rec.ebl = DNSRecType.AAAA AndAlso ServerHost.Settings.fea.eem(CType(rec, AaaaRecord).fws())) Then
-                        If logEnabled AndAlso ServerHost.Settings.fgv Then DiagnosticLog.gvw(3, "[Removed by response filtering]", True)
+                If ServerHost.Settings.ResponseFilterEnabled AndAlso (rec.RecType = DNSRecType.A Or rec.RecType = DNSRecType.AAAA) AndAlso Not ServerHost.Settings.TrustedFilter.Contains(clientAddress) Then
+                    If (rec.RecType = DNSRecType.A AndAlso ServerHost.Settings.RemoveFilter.Contains(CType(rec, ARecord).Address)) OrElse
+                       (rec.RecType = DNSRecType.AAAA AndAlso ServerHost.Settings.RemoveFilter.Contains(CType(rec, AaaaRecord).Address)) Then
+                        If logEnabled AndAlso ServerHost.Settings.LogRecords Then DiagnosticLog.Write(3, "[Removed by response filtering]", True)
                         Return False
                     End If
                 End If
@@ -382,8 +382,8 @@ Invalid:
                 ' Each TTL is clamped to the range fef to fed before baseTtl is applied. Example:
                 ' with fef 60 and fed 86400, a TTL of 30 becomes 60 and a TTL of 100000 becomes
                 ' 86400. baseTtl is taken once, so all records of one reply share it.
-                If ttl < ServerHost.Settings.fef Then ttl = ServerHost.Settings.fef
-                If ttl > ServerHost.Settings.fed Then ttl = ServerHost.Settings.fed
+                If ttl < ServerHost.Settings.CacheMinTtl Then ttl = ServerHost.Settings.CacheMinTtl
+                If ttl > ServerHost.Settings.CacheMaxTtl Then ttl = ServerHost.Settings.CacheMaxTtl
                 Return baseTtl - ttl
             End Function
 
@@ -400,8 +400,8 @@ Invalid:
             End If
         End If
 
-        If ServerHost.Settings.fec Then
-            CacheManager.cjq(Me, queryName, queryType)
+        If ServerHost.Settings.CacheEnabled Then
+            CacheManager.CacheReply(Me, queryName, queryType)
         End If
 
         ' The order decides the class. Any Answer set wins, even a lone CNAME. Next come NXDOMAIN
@@ -422,13 +422,13 @@ Invalid:
                 ' The filter never keeps a record, so the message is unchanged. Only the first
                 ' Answer record, an SOA with exactly this name, is found. The parse result is not
                 ' checked, so an SOA read before a malformed record is still returned.
-                If sect = 1 AndAlso num = 1 AndAlso rec.ebl = DNSRecType.SOA AndAlso rec.ebk = name Then
+                If sect = 1 AndAlso num = 1 AndAlso rec.RecType = DNSRecType.SOA AndAlso rec.Name = name Then
                     found = CType(rec, SoaRecord)
                 End If
                 Return False
             End Function
 
-        ParseRecords(DiagnosticLog.gvq And ServerHost.Settings.fgx, matchSoa, Nothing)
+        ParseRecords(DiagnosticLog.Enabled And ServerHost.Settings.LogOutgoing, matchSoa, Nothing)
 
         Return found
     End Function
@@ -448,34 +448,34 @@ Invalid:
         ' The Answer records are collected in wire order without being stored. Nothing is returned
         ' when the reply cannot be parsed.
         If Not ParseRecords(False, collectRecord, Nothing) Then Return Nothing
-        If DiagnosticLog.gvq And ServerHost.Settings.fgx And ServerHost.Settings.fgv Then
+        If DiagnosticLog.Enabled And ServerHost.Settings.LogOutgoing And ServerHost.Settings.LogRecords Then
             'show the transfer in logs
-            If records.Count >= 2 AndAlso records(1).ebl = DNSRecType.SOA Then
+            If records.Count >= 2 AndAlso records(1).RecType = DNSRecType.SOA Then
                 Dim add As Boolean = True
                 Dim serial As SerialNumber = Nothing
                 For i = 1 To records.Count - 2
                     Dim rec = records(i)
                     If Not isZoneList Then
-                        If rec.ebl = DNSRecType.SOA Then add = Not add
-                        DiagnosticLog.gvw(3, If(add, "-> Add: ", "-> Delete: ") & rec.ebq(ServerHost.Settings.fha), True)
-                    ElseIf rec.ebl = DNSRecType.SOA Then
+                        If rec.RecType = DNSRecType.SOA Then add = Not add
+                        DiagnosticLog.Write(3, If(add, "-> Add: ", "-> Delete: ") & rec.ToString(ServerHost.Settings.LogIdnNative), True)
+                    ElseIf rec.RecType = DNSRecType.SOA Then
                         add = Not add
                     Else
                         Dim name As DomName
                         Dim show, suspended As Boolean
-                        If rec.ebl = DNSRecType.NULL Then
-                            name = rec.ebk
+                        If rec.RecType = DNSRecType.NULL Then
+                            name = rec.Name
                             ' A NULL record carries a serial only when it has at least 4 data
                             ' bytes, read from position 0. Bit 0 of ebm marks a suspended zone.
-                            If CType(rec, NsDelegationRecord).gec.ech() >= 4 Then
-                                serial = SerialNumber.FromPosition(CType(rec, NsDelegationRecord).gec, 0)
-                                suspended = (rec.ebm And 1) = 1
+                            If CType(rec, NullRecord).Data.Length >= 4 Then
+                                serial = SerialNumber.FromPosition(CType(rec, NullRecord).Data, 0)
+                                suspended = (rec.TTL And 1) = 1
                                 show = True
                             Else
                                 show = False
                                 suspended = False
                             End If
-                        ElseIf rec.ebl = DNSRecType.PTR Then
+                        ElseIf rec.RecType = DNSRecType.PTR Then
                             ' For PTR entries the zone name is the record's target, not its owner.
                             name = CType(rec, DomainRecord).Target
                             show = False
@@ -484,19 +484,19 @@ Invalid:
                             Continue For
                         End If
                         If add Then
-                            DiagnosticLog.gvw(3, "-> Add zone: " & name.ToString(ServerHost.Settings.fha) & If(show, " [" & serial & "]", "") & If(suspended, " (suspended)", ""), True)
+                            DiagnosticLog.Write(3, "-> Add zone: " & name.ToString(ServerHost.Settings.LogIdnNative) & If(show, " [" & serial & "]", "") & If(suspended, " (suspended)", ""), True)
                         Else
-                            DiagnosticLog.gvw(3, "-> Delete zone: " & name.ToString(ServerHost.Settings.fha), True)
+                            DiagnosticLog.Write(3, "-> Delete zone: " & name.ToString(ServerHost.Settings.LogIdnNative), True)
                         End If
                     End If
                 Next
             Else
                 For Each rec In records
-                    DiagnosticLog.gvw(3, "-> " & SectionNames(1) & ": " & rec.ebq(ServerHost.Settings.fha), True)
+                    DiagnosticLog.Write(3, "-> " & SectionNames(1) & ": " & rec.ToString(ServerHost.Settings.LogIdnNative), True)
                 Next
             End If
         End If
-        DiagnosticLog.gvx()
+        DiagnosticLog.EndEntry()
         Return records
     End Function
 
@@ -509,25 +509,25 @@ Invalid:
 
         Dim collectZoneAndGlue As RecordVisitor =
             Function(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
-                If sect = 1 AndAlso rec.ebl = DNSRecType.NS Then
-                    If rec.ebk.IsRoot() Then
+                If sect = 1 AndAlso rec.RecType = DNSRecType.NS Then
+                    If rec.Name.IsRoot() Then
                         If seenNames.Add(CType(rec, DomainRecord).Target) Then zones.Add(CType(rec, DomainRecord))
                     End If
                 ElseIf sect = 3 Then
-                    If rec.ebl = DNSRecType.A OrElse rec.ebl = DNSRecType.AAAA Then
+                    If rec.RecType = DNSRecType.A OrElse rec.RecType = DNSRecType.AAAA Then
                         ' Glue counts only for names already seen as root NS targets. The Answer
                         ' section is parsed before Additional, so every target is known by this
                         ' point.
-                        If seenNames.Contains(rec.ebk) Then
+                        If seenNames.Contains(rec.Name) Then
                             glue.Add(rec)
-                            glueNames.Add(rec.ebk)
+                            glueNames.Add(rec.Name)
                         End If
                     End If
                 End If
                 Return False
             End Function
 
-        If Not ParseRecords(DiagnosticLog.gvq And ServerHost.Settings.fgx, collectZoneAndGlue, Nothing) Then Return (Nothing, Nothing)
+        If Not ParseRecords(DiagnosticLog.Enabled And ServerHost.Settings.LogOutgoing, collectZoneAndGlue, Nothing) Then Return (Nothing, Nothing)
 
         'keep only the name servers that have address records
         Dim i = 0
@@ -556,8 +556,8 @@ Invalid:
         ' appear in chain order. Only the first record of each set is used, and a loop cannot hang
         ' since each set is seen once.
         For Each rs In _sections(1)
-            If rs.dgt().csw = DNSRecType.CNAME AndAlso rs.dgt().csx = name Then
-                name = CType(rs.dgz(), DomainRecord).Target
+            If rs.Key().RecType = DNSRecType.CNAME AndAlso rs.Key().Name = name Then
+                name = CType(rs.First(), DomainRecord).Target
             End If
         Next
         Return name
@@ -571,27 +571,27 @@ Invalid:
         ' NXDOMAIN redirection applies only to class IN queries of type A or AAAA. The reply is
         ' replaced by a TTL 0 address for the queried name, with an optional TXT record in
         ' Additional.
-        If ResponseCode = DnsConstants.DnsResponseCode.nx_domain AndAlso ServerHost.Settings.ffo AndAlso req.IsTcpRecursionAllowed() AndAlso req.QueryClass = DnsConstants.QueryClass.[IN] Then
+        If ResponseCode = DnsConstants.DnsResponseCode.nx_domain AndAlso ServerHost.Settings.NxDomainEnabled AndAlso req.IsTcpRecursionAllowed() AndAlso req.QueryClass = DnsConstants.QueryClass.[IN] Then
             Dim useRedirect As Boolean
             Select Case req.QueryType
                 Case DNSRecType.A
                     ' With ffv set, a name whose first four labels form an IP address and that has
                     ' more labels after them is not redirected, for example 10.0.0.1.example.com.
-                    useRedirect = ServerHost.Settings.ffp IsNot Nothing AndAlso
-                        Not (ServerHost.Settings.ffv AndAlso req.QueryName.SegmentCount() > 4 AndAlso req.QueryName.GetSegments(0, 4).IsIPAddress())
+                    useRedirect = ServerHost.Settings.NxDomainIPv4 IsNot Nothing AndAlso
+                        Not (ServerHost.Settings.NxDomainExceptDnsbl AndAlso req.QueryName.SegmentCount() > 4 AndAlso req.QueryName.GetSegments(0, 4).IsIPAddress())
                 Case DNSRecType.AAAA
-                    useRedirect = ServerHost.Settings.ffq IsNot Nothing
+                    useRedirect = ServerHost.Settings.NxDomainIPv6 IsNot Nothing
                 Case Else
                     useRedirect = False
             End Select
-            If useRedirect AndAlso Not (ServerHost.Settings.ffu And IsAuthoritative) AndAlso
-               (Not ServerHost.Settings.fft OrElse req.QueryName.StartsWithWWW()) AndAlso
-               Not ServerHost.Settings.ffx.eem(req.ClientIp) Then
-                If ServerHost.Settings.ffw.Count > 0 Then
+            If useRedirect AndAlso Not (ServerHost.Settings.NxDomainExceptAa And IsAuthoritative) AndAlso
+               (Not ServerHost.Settings.NxDomainOnlyWww OrElse req.QueryName.StartsWithWWW()) AndAlso
+               Not ServerHost.Settings.NxDomainExceptIPs.Contains(req.ClientIp) Then
+                If ServerHost.Settings.NxDomainExceptDomains.Count > 0 Then
                     ' Any parent name of the query, down to level 1, found in ffw turns
                     ' redirection off.
                     For Each parentName In req.QueryName.UpToLevel(1)
-                        If ServerHost.Settings.ffw.ContainsKey(parentName) Then
+                        If ServerHost.Settings.NxDomainExceptDomains.ContainsKey(parentName) Then
                             useRedirect = False
                             Exit For
                         End If
@@ -601,37 +601,37 @@ Invalid:
                     Dim redirect As New DnsMessage2
                     redirect.IsAuthoritative = IsAuthoritative
                     If req.QueryType = DNSRecType.A Then
-                        redirect.AddRecordToSection(1, New ARecord(req.QueryName, 0, ServerHost.Settings.ffp, ""), False, True, Nothing)
+                        redirect.AddRecordToSection(1, New ARecord(req.QueryName, 0, ServerHost.Settings.NxDomainIPv4, ""), False, True, Nothing)
                     Else
-                        redirect.AddRecordToSection(1, New AaaaRecord(req.QueryName, 0, ServerHost.Settings.ffq, ""), False, True, Nothing)
+                        redirect.AddRecordToSection(1, New AaaaRecord(req.QueryName, 0, ServerHost.Settings.NxDomainIPv6, ""), False, True, Nothing)
                     End If
-                    If ServerHost.Settings.ffr.gjd() > 0 Then
-                        redirect.AddRecordToSection(3, New ResponseRecord(req.QueryName, DNSRecType.TXT, 0, ServerHost.Settings.ffr, ""), False, True, Nothing)
+                    If ServerHost.Settings.NxDomainTxt.Length() > 0 Then
+                        redirect.AddRecordToSection(3, New ResponseRecord(req.QueryName, DNSRecType.TXT, 0, ServerHost.Settings.NxDomainTxt, ""), False, True, Nothing)
                     End If
                     Return redirect.GetReplyBytes(req)
                 End If
             End If
         End If
 
-        If DiagnosticLog.gvq Then
+        If DiagnosticLog.Enabled Then
             If req.QueryType = DNSRecType.AXFR Then
-                DiagnosticLog.gvw(0, "Sending reply to " & req.ClientIp.ToString() & " about zone transfer for " & req.RawQueryName.ToString(ServerHost.Settings.fha) & ":", True)
+                DiagnosticLog.Write(0, "Sending reply to " & req.ClientIp.ToString() & " about zone transfer for " & req.RawQueryName.ToString(ServerHost.Settings.LogIdnNative) & ":", True)
             ElseIf req.QueryType = DNSRecType.IXFR Then
-                DiagnosticLog.gvw(0, "Sending reply to " & req.ClientIp.ToString() & " about incremental zone transfer for " & req.RawQueryName.ToString(ServerHost.Settings.fha) & ":", True)
+                DiagnosticLog.Write(0, "Sending reply to " & req.ClientIp.ToString() & " about incremental zone transfer for " & req.RawQueryName.ToString(ServerHost.Settings.LogIdnNative) & ":", True)
             Else
-                DiagnosticLog.gvw(0, "Sending reply to " & req.ClientIp.ToString() & " about " & ModuleDNSRecTypes.Name(req.QueryType) & "-record for " & req.RawQueryName.ToString(ServerHost.Settings.fha) & ":", True)
+                DiagnosticLog.Write(0, "Sending reply to " & req.ClientIp.ToString() & " about " & ModuleDNSRecTypes.Name(req.QueryType) & "-record for " & req.RawQueryName.ToString(ServerHost.Settings.LogIdnNative) & ":", True)
             End If
-            If ResponseCode <> DnsConstants.DnsResponseCode.no_errors Then DiagnosticLog.gvw(0, "-> Header: " & DnsConstants.gik(ResponseCode), True)
+            If ResponseCode <> DnsConstants.DnsResponseCode.no_errors Then DiagnosticLog.Write(0, "-> Header: " & DnsConstants.gik(ResponseCode), True)
         End If
 
         ' 11 bytes are reserved for the OPT record added after the sections: a 1-byte root name
         ' plus 10 fixed bytes.
         Using builder As New DnsMessageBuilder(req, If(req.EdnsPayloadSize > 0, 11, 0))
             Dim truncated As Boolean = IsRecursive
-            Dim sizeLimit As Integer = If(req.IsTcpRecursionAllowed() AndAlso ServerHost.Settings.fgg, ServerHost.Settings.fgh, -1)
+            Dim sizeLimit As Integer = If(req.IsTcpRecursionAllowed() AndAlso ServerHost.Settings.LccEnabled, ServerHost.Settings.LccMax, -1)
 
             Dim logLines As Generic.List(Of String) = Nothing
-            If DiagnosticLog.gvq AndAlso ServerHost.Settings.fgv Then logLines = New Generic.List(Of String)
+            If DiagnosticLog.Enabled AndAlso ServerHost.Settings.LogRecords Then logLines = New Generic.List(Of String)
 
             ' The Answer section is required. When it is empty, Authority is required too, since a
             ' negative reply or a referral carries its data there.
@@ -648,19 +648,19 @@ Invalid:
                     ' them a state is saved per record, so only the failing record is removed and
                     ' the reply is marked truncated.
                     If sect > lastRequired Then builder.SaveState()
-                    For Each rec In rs.dhd(sect = 1 And ServerHost.Settings.ffz)
+                    For Each rec In rs.GetRecords(sect = 1 And ServerHost.Settings.RoundRobin)
                         If sect <= lastRequired Then builder.SaveState()
                         Dim outRec As DnsRecord
                         'is address mapping on?
-                        If clientAllowed AndAlso rec.ebl = DNSRecType.A AndAlso ServerHost.Settings.fey.TryGetValue(CType(CType(rec, ARecord).eda(), SdnsIP), mapped) Then
-                            outRec = New ARecord(rec.ebk, rec.ebm, CType(mapped, SdnsIPv4), "")
-                        ElseIf clientAllowed AndAlso rec.ebl = DNSRecType.AAAA AndAlso ServerHost.Settings.fey.TryGetValue(CType(CType(rec, AaaaRecord).fws(), SdnsIP), mapped) Then
-                            outRec = New AaaaRecord(rec.ebk, rec.ebm, CType(mapped, SdnsIPv6), "")
+                        If clientAllowed AndAlso rec.RecType = DNSRecType.A AndAlso ServerHost.Settings.NatAliases.TryGetValue(CType(CType(rec, ARecord).Address, SdnsIP), mapped) Then
+                            outRec = New ARecord(rec.Name, rec.TTL, CType(mapped, SdnsIPv4), "")
+                        ElseIf clientAllowed AndAlso rec.RecType = DNSRecType.AAAA AndAlso ServerHost.Settings.NatAliases.TryGetValue(CType(CType(rec, AaaaRecord).Address, SdnsIP), mapped) Then
+                            outRec = New AaaaRecord(rec.Name, rec.TTL, CType(mapped, SdnsIPv6), "")
                         Else
                             outRec = rec
                         End If
 
-                        If Not logLines Is Nothing Then logLines.Add("-> " & SectionNames(sect) & ": " & outRec.ebq(ServerHost.Settings.fha))
+                        If Not logLines Is Nothing Then logLines.Add("-> " & SectionNames(sect) & ": " & outRec.ToString(ServerHost.Settings.LogIdnNative))
 
                         If Not builder.TryAddRecord(sect, outRec, sizeLimit) Then
                             builder.RestoreState()
@@ -679,13 +679,13 @@ Finished:
                 ' are tried.
                 Dim lastLine As Integer = builder.GetCountAt(1) + builder.GetCountAt(2) + builder.GetCountAt(3) - 1
                 For i = 0 To lastLine
-                    DiagnosticLog.gvw(1, logLines(i), True)
+                    DiagnosticLog.Write(1, logLines(i), True)
                 Next
             End If
 
             If req.EdnsPayloadSize > 0 Then
                 builder.AddOptRecord(req.DnssecOk)
-                If ServerHost.Settings.fgw Then DiagnosticLog.gvw(0, "-> EDNS0: UDP payload size = " & ServerHost.Settings.fgd & " bytes" & If(req.DnssecOk, ", DNSSEC OK", ""), True)
+                If ServerHost.Settings.LogEdns0 Then DiagnosticLog.Write(0, "-> EDNS0: UDP payload size = " & ServerHost.Settings.EdnsPayload & " bytes" & If(req.DnssecOk, ", DNSSEC OK", ""), True)
             End If
 
             Dim flags As DnsMessageBuilder.DnsFlags = DnsMessageBuilder.DnsFlags.Response
@@ -694,7 +694,7 @@ Finished:
             If req.IsTcp Then flags = flags Or DnsMessageBuilder.DnsFlags.RecursionDesired
             If req.IsRecursionAllowed Then flags = flags Or DnsMessageBuilder.DnsFlags.RecursionAvailable
 
-            DiagnosticLog.gvx()
+            DiagnosticLog.EndEntry()
 
             GetReplyBytes = builder.BuildReply(req, flags, DnsConstants.DnsOpCode.Query, ResponseCode)
         End Using
@@ -713,22 +713,22 @@ Finished:
 
         For Each rec In nsSet
             Dim target = CType(rec, DomainRecord).Target
-            If ServerHost.Settings.fdm Then
+            If ServerHost.Settings.OutboundViaIPv6 Then
                 Dim found As RecordSet = Nothing
                 If _sections(3).TryGetSetByName(target, DNSRecType.AAAA, found) Then
                     For Each addr In found
-                        result.Add(New AddressEntry(target, CType(CType(addr, AaaaRecord).fws(), SdnsIP)))
+                        result.Add(New AddressEntry(target, CType(CType(addr, AaaaRecord).Address, SdnsIP)))
                     Next
                 Else
                     'no address found
                     result.Add(New AddressEntry(target, True))
                 End If
             End If
-            If ServerHost.Settings.fdl Then
+            If ServerHost.Settings.OutboundViaIPv4 Then
                 Dim found As RecordSet = Nothing
                 If _sections(3).TryGetSetByName(target, DNSRecType.A, found) Then
                     For Each addr In found
-                        result.Add(New AddressEntry(target, CType(CType(addr, ARecord).eda(), SdnsIP)))
+                        result.Add(New AddressEntry(target, CType(CType(addr, ARecord).Address, SdnsIP)))
                     Next
                 Else
                     'no address found
@@ -750,16 +750,16 @@ Finished:
         If other.ResponseCode = DnsConstants.DnsResponseCode.nx_domain Then Me.ResponseCode = DnsConstants.DnsResponseCode.nx_domain
 
         For Each rs In other._sections(1)
-            If Not Me._sections(1).ContainsSet(rs.dgt()) Then Me._sections(1).AddRecordSet(rs)
+            If Not Me._sections(1).ContainsSet(rs.Key()) Then Me._sections(1).AddRecordSet(rs)
         Next
 
         With Me._sections(2)
             ' Authority keeps only NSEC, NSEC3 and the RRSIG sets whose csy is NSEC or NSEC3. All
             ' other sets are dropped, and the other message's sets are added where absent.
-            .RemoveWhere(Function(key As RecordKey) key.csw <> DNSRecType.NSEC AndAlso key.csw <> DNSRecType.NSEC3 AndAlso (key.csw <> DNSRecType.RRSIG OrElse (key.csy <> DNSRecType.NSEC AndAlso Not key.csy = DNSRecType.NSEC3)))
+            .RemoveWhere(Function(key As RecordKey) key.RecType <> DNSRecType.NSEC AndAlso key.RecType <> DNSRecType.NSEC3 AndAlso (key.RecType <> DNSRecType.RRSIG OrElse (key.Covers <> DNSRecType.NSEC AndAlso Not key.Covers = DNSRecType.NSEC3)))
         End With
         For Each rs In other._sections(2)
-            If Not Me._sections(2).ContainsSet(rs.dgt()) Then Me._sections(2).AddRecordSet(rs)
+            If Not Me._sections(2).ContainsSet(rs.Key()) Then Me._sections(2).AddRecordSet(rs)
         Next
         ' Additional is replaced entirely. Unlike AddRecordSet, no set is checked against the
         ' other sections.
@@ -959,7 +959,7 @@ Finished:
             For i = Start To GetLastIndex()
                 ' A set is identified by the key of its first record. The result is relative to
                 ' the section start, or -1 when the set is absent.
-                If Owner._records(Owner._sectionBounds(i)).ebz() = key Then Return i - Start
+                If Owner._records(Owner._sectionBounds(i)).GetKey() = key Then Return i - Start
             Next
             Return -1
         End Function
@@ -1000,7 +1000,7 @@ Finished:
             Dim i = 0
             While i < GetCount()
                 ' i is not advanced after a removal, because the next set moves into position i.
-                If predicate(Owner._records(Owner._sectionBounds(Start + i)).ebz()) Then
+                If predicate(Owner._records(Owner._sectionBounds(Start + i)).GetKey()) Then
                     RemoveSetAt(i)
                 Else
                     i += 1
@@ -1018,8 +1018,8 @@ Finished:
         ''' <summary>Adds a record to the matching record set in the section, or as a new record set.</summary>
         Friend Function AddOrMerge(rec As DnsRecord) As Boolean
             Dim rs As RecordSet = Nothing
-            If TryGetSet(rec.ebz(), rs) Then
-                Return rs.dhb(rec)
+            If TryGetSet(rec.GetKey(), rs) Then
+                Return rs.Add(rec)
             Else
                 AddRecord(rec)
                 Return True

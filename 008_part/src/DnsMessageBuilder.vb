@@ -172,7 +172,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         Dim ttl As Integer
         Dim startPos = position
         With record
-            If Not TryWriteName(.ebk, True) Then
+            If Not TryWriteName(.Name, True) Then
                 position = startPos
                 Return False
             End If
@@ -181,19 +181,19 @@ Partial Friend NotInheritable Class DnsMessageBuilder
                 position = startPos
                 Return False
             End If
-            buffer(position) = CByte(CInt(.ebl) >> 8)
-            buffer(position + 1) = CByte(CInt(.ebl))
+            buffer(position) = CByte(CInt(.RecType) >> 8)
+            buffer(position + 1) = CByte(CInt(.RecType))
             buffer(position + 2) = 0
             buffer(position + 3) = 1
             ' A negative maxTtl means no cap.
-            ttl = If(maxTtl < 0, .ebu(), Math.Min(maxTtl, .ebu()))
+            ttl = If(maxTtl < 0, .CurrentTtl(), Math.Min(maxTtl, .CurrentTtl()))
             buffer(position + 4) = CByte(ttl >> 24)
             buffer(position + 5) = CByte(ttl >> 16)
             buffer(position + 6) = CByte(ttl >> 8)
             buffer(position + 7) = CByte(ttl)
             position += 10
             Dim dataStart = position
-            If Not .__n964c5cfb1972c6e373b0c48a(Me) Then
+            If Not .WriteTo(Me) Then
                 position = startPos
                 Return False
             End If
@@ -221,8 +221,8 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         ' zero extended RCODE and version, and RDLENGTH 0.
         Array.Clear(buffer, position, 11)
         buffer(position + 2) = 41
-        buffer(position + 3) = CByte(ServerHost.Settings.fgd >> 8)
-        buffer(position + 4) = CByte(ServerHost.Settings.fgd)
+        buffer(position + 3) = CByte(ServerHost.Settings.EdnsPayload >> 8)
+        buffer(position + 4) = CByte(ServerHost.Settings.EdnsPayload)
         If dnssecOk Then
             ' The high bit of the TTL flags word is the DO bit.
             buffer(position + 7) = 128
@@ -231,18 +231,18 @@ Partial Friend NotInheritable Class DnsMessageBuilder
     End Sub
 
     Friend Function ToArray() As Byte()
-        Return ArrayUtility.ger(buffer, 0, position)
+        Return ArrayUtility.SubBuf(buffer, 0, position)
     End Function
 
     Friend Function ToSegment() As ArraySegment(Of Byte)
-        Return New ArraySegment(Of Byte)(ArrayUtility.ger(buffer, 0, position))
+        Return New ArraySegment(Of Byte)(ArrayUtility.SubBuf(buffer, 0, position))
     End Function
 
     Friend Function SignWithTsig(ByVal keyInfo As MasterKeyInfo, ByRef mac As Byte()) As Byte()
         Dim writer As New TsigResponseWriter
-        writer.cwp = keyInfo
-        Dim result = writer.cwu(ToArray())
-        mac = writer.cwr
+        writer.Key = keyInfo
+        Dim result = writer.SignRequest(ToArray())
+        mac = writer.Mac
         Return result
     End Function
 
@@ -251,7 +251,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
     End Sub
 
     Friend Sub WriteTo(ByVal sink As IPacketSink)
-        sink.egl(buffer, 0, position)
+        sink.Append(buffer, 0, position)
     End Sub
 
     Friend Function BuildReply(ByVal request As DnsRequest, ByVal flags As DnsFlags, ByVal opCode As DnsConstants.DnsOpCode, ByVal rCode As DnsConstants.DnsResponseCode) As Byte()
@@ -260,7 +260,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         ' Overwrites the question name in place. The raw name must have the same wire length as
         ' the name written by the constructor.
         request.RawQueryName.CopyBytesTo(buffer, 12)
-        Return ArrayUtility.ger(buffer, 0, position)
+        Return ArrayUtility.SubBuf(buffer, 0, position)
     End Function
 
     Friend Function BuildSignedReply(ByVal request As DnsRequest, ByVal flags As DnsFlags, ByVal opCode As DnsConstants.DnsOpCode, ByVal rCode As DnsConstants.DnsResponseCode, ByVal context As TsigContext, ByVal keyInfo As MasterKeyInfo) As Byte()
@@ -275,8 +275,8 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         buffer(2) = CByte(128 Or (CUShort(flags) >> 8) Or (CInt(opCode) << 3))
         buffer(3) = CByte((CUShort(flags) And 255) Or CByte(headerCode))
         request.RawQueryName.CopyBytesTo(buffer, 12)
-        Dim writer As New TsigResponseWriter With {.cwq = context, .cwp = keyInfo}
-        Return writer.cwt(ToArray(), rCode)
+        Dim writer As New TsigResponseWriter With {.Context = context, .Key = keyInfo}
+        Return writer.Sign(ToArray(), rCode)
     End Function
 
     Friend Sub SaveState()
@@ -298,28 +298,28 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         compressionTable = Nothing
     End Sub
 
-    Public Function TryWriteBytes(ByVal data As Byte()) As Boolean
+    Public Overrides Function TryWriteBytes(ByVal data As Byte()) As Boolean
         If position + data.Length > SizeLimit Then Return False
         Array.Copy(data, 0, buffer, position, data.Length)
         position += data.Length
         Return True
     End Function
 
-    Public Function TryWriteWritable(ByVal item As IWireWritable) As Boolean
-        If position + item.ech() > SizeLimit Then Return False
-        item.ecf(buffer, position)
-        position += item.ech()
+    Public Overrides Function TryWriteWritable(ByVal item As IWireWritable) As Boolean
+        If position + item.Length > SizeLimit Then Return False
+        item.WriteTo(buffer, position)
+        position += item.Length
         Return True
     End Function
 
-    Public Function TryWriteByte(ByVal value As Byte) As Boolean
+    Public Overrides Function TryWriteByte(ByVal value As Byte) As Boolean
         If position + 1 > SizeLimit Then Return False
         buffer(position) = value
         position += 1
         Return True
     End Function
 
-    Public Function TryWriteName(ByVal name As DomName, ByVal compress As Boolean) As Boolean
+    Public Overrides Function TryWriteName(ByVal name As DomName, ByVal compress As Boolean) As Boolean
         Dim offset As Integer = 0
         Dim fullLength = name.Length()
         ' Position 12 or less means the question name, which is never compressed.
@@ -379,7 +379,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         Throw New Exception("Should never be reached - FullLen=" & fullLength & ",curPos=" & position & ",i=" & offset & ",Dom=" & name.DebugOutput() & ",Zip=" & compress)
     End Function
 
-    Public Function TryWriteUInt16(ByVal value As UShort) As Boolean
+    Public Overrides Function TryWriteUInt16(ByVal value As UShort) As Boolean
         If position + 2 > SizeLimit Then Return False
         buffer(position) = CByte(value >> 8)
         buffer(position + 1) = CByte(value)

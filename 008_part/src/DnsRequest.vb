@@ -25,9 +25,9 @@ Friend NotInheritable Partial Class DnsRequest
         Transport = source
         ClientIp = ip
         Reader = requestReader
-        QueryId = requestReader.GetId()
-        IsTcp = requestReader.GetRecursionDesired()
-        Opcode = requestReader.GetOpcode()
+        QueryId = requestReader.ID()
+        IsTcp = requestReader.RD()
+        Opcode = requestReader.OpCode()
     End Sub
 
     Friend Shared Function GetTransportLabel(source As Transport2) As String
@@ -70,7 +70,7 @@ Friend NotInheritable Partial Class DnsRequest
     Private Async Function HandleAsync(cancel As Threading.CancellationToken) As Task(Of Byte()())
         Dim tsig As TsigContext = Nothing
 
-        Metrics.Increment(1)
+        Metrics.RecordActivity(1)
         DnsStatistics.CountRequest()
         If DnsStatistics.CountersEnabled Then
             DnsStatistics.TotalRequestsCounter.RawValue = DnsStatistics.TotalRequests()
@@ -108,11 +108,11 @@ Friend NotInheritable Partial Class DnsRequest
             Return BuildErrorResponse(DnsConstants.DnsResponseCode.NotImplemented, ErrorReason.UnsupportedOpcode)
         End If
 
-        If Reader.SectionCount(0) = 0 Then
+        If Reader.SecCt(0) = 0 Then
             Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.NoQuestion)
         End If
 
-        If Not Reader.ReadName(RawQueryName, True) Then
+        If Not Reader.TryReadDomain(RawQueryName, True) Then
             RawQueryName = DomName.Root
             Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.QuestionBadName)
         End If
@@ -125,7 +125,7 @@ Friend NotInheritable Partial Class DnsRequest
         QueryClass = CType(Reader.ReadUInt16(), DnsConstants.QueryClass)
 
         If ServerHost.Settings.LogFilesRaw Then
-            DiagnosticLog.WriteRaw(Reader.GetFlagByte(), Reader.GetBytes(), QueryType, QueryClass, QueryName, ClientIp)
+            DiagnosticLog.WriteRaw(Reader.Flags1(), Reader.CloneData(), QueryType, QueryClass, QueryName, ClientIp)
         End If
 
         If QueryType >= 1 And QueryType <= 255 Then
@@ -155,8 +155,8 @@ Friend NotInheritable Partial Class DnsRequest
             Return HandleAnyUdp()
         End If
 
-        For n As Integer = 2 To Reader.SectionCount(0)
-            If Not Reader.SkipName() Then
+        For n As Integer = 2 To Reader.SecCt(0)
+            If Not Reader.TrySkipDomain() Then
                 Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.Malformed)
             End If
             If Not Reader.TrySkip(4) Then
@@ -164,12 +164,12 @@ Friend NotInheritable Partial Class DnsRequest
             End If
         Next
 
-        If Reader.SectionCount(3) > 0 Then
-            Dim savedPos As Integer = Reader.Position
-            If Not Reader.SkipRecords(Reader.SectionCount(1) + Reader.SectionCount(2)) Then
+        If Reader.SecCt(3) > 0 Then
+            Dim savedPos As Integer = Reader.CurPos
+            If Not Reader.TrySkipRecs(Reader.SecCt(1) + Reader.SecCt(2)) Then
                 Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.Malformed)
             End If
-            For n As Integer = 1 To Reader.SectionCount(3)
+            For n As Integer = 1 To Reader.SecCt(3)
                 If Reader.Remaining() < 11 Then
                     Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.Incomplete)
                 End If
@@ -179,12 +179,12 @@ Friend NotInheritable Partial Class DnsRequest
                     DnssecOk = (Reader.PeekByte(7) And 128) = 128
                     If Reader.PeekByte(6) > 0 Then Return BuildBadVersionResponse()
                 End If
-                If n = Reader.SectionCount(3) Then tsig = Reader.ReadTsig(True)
-                If Not Reader.SkipRecords(1) Then
+                If n = Reader.SecCt(3) Then tsig = Reader.ReadTsig(True)
+                If Not Reader.TrySkipRecs(1) Then
                     Return BuildErrorResponse(DnsConstants.DnsResponseCode.FormatError, ErrorReason.Malformed)
                 End If
             Next
-            Reader.Position = savedPos
+            Reader.CurPos = savedPos
         End If
 
         If QueryClass = DnsConstants.QueryClass.CHAOS AndAlso QueryType = DNSRecType.TXT AndAlso QueryName = DomName.VersionBind Then
@@ -284,7 +284,7 @@ Friend NotInheritable Partial Class DnsRequest
             DiagnosticLog.Write(0, "Sending reply to " & ClientIp.ToString() & " about " & Description, False)
             DiagnosticLog.Write(0, "-> Header: " & DnsConstants.ResponseCodeName(code), False)
         End If
-        Dim rep() As Byte = Reader.CopyBytes()
+        Dim rep() As Byte = Reader.CloneData()
         rep(2) = rep(2) Or 128
         If IsRecursionAllowed Then
             rep(3) = 128 + code
@@ -302,22 +302,22 @@ Friend NotInheritable Partial Class DnsRequest
             DiagnosticLog.Write(0, "Sending reply to " & ClientIp.ToString() & " about " & details, False)
             DiagnosticLog.Write(0, "-> EDNS: Unknown EDNS version (BADVERS)", False)
         End If
-        Dim rep() As Byte = Reader.CopyBytes()
+        Dim rep() As Byte = Reader.CloneData()
         rep(2) = rep(2) Or 128
         If IsRecursionAllowed Then
             rep(3) = 128
         Else
             rep(3) = 0
         End If
-        rep(Reader.Position + 3) = ServerHost.Settings.EdnsPayload >> 8
-        rep(Reader.Position + 4) = CByte(ServerHost.Settings.EdnsPayload And &HFF)
-        rep(Reader.Position + 5) = 1
-        rep(Reader.Position + 6) = 0
-        rep(Reader.Position + 7) = 0
-        rep(Reader.Position + 8) = 0
-        rep(Reader.Position + 9) = 0
-        rep(Reader.Position + 10) = 0
-        Return New Byte()() {ArrayUtility.SubArray(rep, 0, Reader.Position + 11)}
+        rep(Reader.CurPos + 3) = ServerHost.Settings.EdnsPayload >> 8
+        rep(Reader.CurPos + 4) = CByte(ServerHost.Settings.EdnsPayload And &HFF)
+        rep(Reader.CurPos + 5) = 1
+        rep(Reader.CurPos + 6) = 0
+        rep(Reader.CurPos + 7) = 0
+        rep(Reader.CurPos + 8) = 0
+        rep(Reader.CurPos + 9) = 0
+        rep(Reader.CurPos + 10) = 0
+        Return New Byte()() {ArrayUtility.SubBuf(rep, 0, Reader.CurPos + 11)}
     End Function
 
     Private Function IsLameSuppressed(code As DnsConstants.DnsResponseCode, badVersion As Boolean) As Boolean
@@ -422,7 +422,7 @@ Friend NotInheritable Partial Class DnsRequest
                 DiagnosticLog.Write(0, "Sending reply to " & ClientIp.ToString() & " about BIND version:", True)
                 DiagnosticLog.Write(0, "-> Answer: """ & ServerHost.Settings.BindVersionText.ToString() & """", False)
             End If
-            Dim size As Integer = ServerHost.Settings.BindVersionText.RawLength() + 1
+            Dim size As Integer = ServerHost.Settings.BindVersionText.Length() + 1
             Dim r(41 + size) As Byte
             Reader.CopyTo(r, 30)
             r(2) = r(2) Or 128
@@ -436,7 +436,7 @@ Friend NotInheritable Partial Class DnsRequest
             r(35) = 3
             r(40) = CByte((size >> 8) And &HFF)
             r(41) = CByte(size And &HFF)
-            ServerHost.Settings.BindVersionText.WriteTo(r, 42)
+            ServerHost.Settings.BindVersionText.WritePrefixedTo(r, 42)
             Return New Byte()() {r}
         Else
             Description = "BIND version"
@@ -457,7 +457,7 @@ Friend NotInheritable Partial Class DnsRequest
             Return BuildErrorResponse(DnsConstants.DnsResponseCode.NotImplemented, ErrorReason.None)
         End If
 
-        If Reader.SectionCount(1) > 0 AndAlso Reader.ReadRecord(rec, False) AndAlso
+        If Reader.SecCt(1) > 0 AndAlso Reader.ReadRecord(rec, False) AndAlso
                 rec.RecType = DNSRecType.SOA AndAlso rec.Name = QueryName Then
             If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "Notify request from " & ClientIp.ToString() &
                 " for " & QueryNameText() & " [" & DirectCast(rec, SoaRecord).GetSerial().ToString() & "]" & TransportLabel(), False)
@@ -489,24 +489,24 @@ Friend NotInheritable Partial Class DnsRequest
             End If
 
             If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "Sending Notify Acknowledgement to " & ClientIp.ToString() & " for " & QueryNameText(), False)
-            Dim rep() As Byte = Reader.CopyBytes()
+            Dim rep() As Byte = Reader.CloneData()
             rep(2) = rep(2) Or 128
             Return New Byte()() {rep}
         Else
-            If Not ZoneManager.Zones.TryGetValue(QueryName, zone) OrElse zone.Info.PrimaryIp Is Nothing Then
+            If Not ZoneManager.Zones.TryGetValue(QueryName, zone) OrElse zone.ZoneSettings.PrimaryIP Is Nothing Then
                 If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Ignored - " & QueryNameText() & " is not a secondary zone on this server", False)
                 DnsStatistics.UnmatchedNotifyRequests += 1
                 Return New Byte(-1)() {}
             End If
 
-            If ServerHost.Settings.OnlyPrimaryNotify AndAlso zone.Info.PrimaryIp <> ClientIp Then
+            If ServerHost.Settings.OnlyPrimaryNotify AndAlso zone.ZoneSettings.PrimaryIP <> ClientIp Then
                 If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Ignored - sender IP " & ClientIp.ToString() &
-                    " does not match primary IP for " & QueryNameText() & " (" & zone.Info.PrimaryIp.ToString() & ")", False)
+                    " does not match primary IP for " & QueryNameText() & " (" & zone.ZoneSettings.PrimaryIP.ToString() & ")", False)
                 DnsStatistics.UnmatchedNotifyRequests += 1
                 Return New Byte(-1)() {}
             End If
 
-            If zone.Info.Suspended Then
+            If zone.ZoneSettings.Suspended Then
                 If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Ignored - " & QueryNameText() & " is suspended", False)
                 DnsStatistics.UnmatchedNotifyRequests += 1
                 Return New Byte(-1)() {}
@@ -515,7 +515,7 @@ Friend NotInheritable Partial Class DnsRequest
             zone.HandleNotify(DirectCast(rec, SoaRecord))
 
             If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "Sending Notify Acknowledgement to " & ClientIp.ToString() & " for " & QueryNameText(), False)
-            Dim rep() As Byte = Reader.CopyBytes()
+            Dim rep() As Byte = Reader.CloneData()
             rep(2) = rep(2) Or 128
             Return New Byte()() {rep}
         End If
@@ -525,7 +525,7 @@ Friend NotInheritable Partial Class DnsRequest
         If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Signature: TSIG key = " & tsig.KeyName.ToString(ServerHost.Settings.LogIdnNative), False)
         Dim zone As ManagedZone = Nothing
 
-        If QueryType = DNSRecType.SOA AndAlso ZoneManager.Zones.TryGetValue(QueryName, zone) AndAlso Not zone.Info.Suspended Then
+        If QueryType = DNSRecType.SOA AndAlso ZoneManager.Zones.TryGetValue(QueryName, zone) AndAlso Not zone.ZoneSettings.Suspended Then
             If zone.IsExpired() OrElse zone.ZoneData Is Nothing Then
                 Return BuildErrorResponse(DnsConstants.DnsResponseCode.ServerFailure, ErrorReason.None)
             End If
@@ -585,7 +585,7 @@ Friend NotInheritable Partial Class DnsRequest
                         code = tsig.Verify(keyResult.TsigKey)
                         If code = DnsConstants.DnsResponseCode.NoError Then
                             isSignatureValid = True
-                            code = Await keyResult.KeyPlugin.HandleUpdateAsync(ClientIp, Reader, keyResult.TsigKey)
+                            code = Await keyResult.KeyPlugin.ProcessUpdateAsync(ClientIp, Reader, keyResult.TsigKey)
                         End If
                     End If
                 End If
@@ -618,9 +618,9 @@ Friend NotInheritable Partial Class DnsRequest
         End If
 
         Dim rep(11) As Byte
-        rep(0) = Reader.GetId() >> 8
-        rep(1) = CByte(Reader.GetId() And &HFF)
-        rep(2) = Reader.GetFlagByte() Or 128
+        rep(0) = Reader.ID() >> 8
+        rep(1) = CByte(Reader.ID() And &HFF)
+        rep(2) = Reader.Flags1() Or 128
         If code < 16 Then
             rep(3) = code
         Else
@@ -639,7 +639,7 @@ Friend NotInheritable Partial Class DnsRequest
     Private Function CheckUpdateRequest() As DnsConstants.DnsResponseCode
         Dim name As DomName = Nothing
         'zone section must have exactly one SOA record
-        If Reader.SectionCount(0) <> 1 Then Return DnsConstants.DnsResponseCode.FormatError
+        If Reader.SecCt(0) <> 1 Then Return DnsConstants.DnsResponseCode.FormatError
         If QueryType <> DNSRecType.SOA Then Return DnsConstants.DnsResponseCode.FormatError
         If QueryClass <> DnsConstants.QueryClass.INET Then Return DnsConstants.DnsResponseCode.NotAuth
 
@@ -649,19 +649,19 @@ Friend NotInheritable Partial Class DnsRequest
         Dim rec As DnsRecord
         Dim endPos As Integer
         Dim trace As Boolean = DiagnosticLog.Enabled And ServerHost.Settings.LogRecords
-        Reader.Position = 12
-        Reader.SkipName()
+        Reader.CurPos = 12
+        Reader.TrySkipDomain()
         Reader.Skip(4)
 
         'to check the prerequisite section
-        For n As Integer = 1 To Reader.SectionCount(1)
-            If Not Reader.ReadName(name, False) Then Return DnsConstants.DnsResponseCode.FormatError
+        For n As Integer = 1 To Reader.SecCt(1)
+            If Not Reader.TryReadDomain(name, False) Then Return DnsConstants.DnsResponseCode.FormatError
             If Reader.Remaining() < 10 Then Return DnsConstants.DnsResponseCode.FormatError
             recType = CType(Reader.ReadUInt16(), DNSRecType)
             recClass = Reader.ReadUInt16()
             ttl = Reader.ReadInt32()
             dataLength = Reader.ReadUInt16()
-            endPos = Reader.Position + dataLength
+            endPos = Reader.CurPos + dataLength
             If Reader.Remaining() < dataLength Then Return DnsConstants.DnsResponseCode.FormatError
             If recClass = 255 Then ' ANY
                 If ttl > 0 Or dataLength > 0 Then Return DnsConstants.DnsResponseCode.FormatError
@@ -687,18 +687,18 @@ Friend NotInheritable Partial Class DnsRequest
                 If trace Then DiagnosticLog.Write(1, "-> Prerequisite: " & DnsConstants.ClassName(recClass) & " record for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
                 Return DnsConstants.DnsResponseCode.FormatError
             End If
-            Reader.Position = endPos
+            Reader.CurPos = endPos
         Next
 
         'check the Update Section
-        For n As Integer = 1 To Reader.SectionCount(2)
-            If Not Reader.ReadName(name, False) Then Return DnsConstants.DnsResponseCode.FormatError
+        For n As Integer = 1 To Reader.SecCt(2)
+            If Not Reader.TryReadDomain(name, False) Then Return DnsConstants.DnsResponseCode.FormatError
             If Reader.Remaining() < 10 Then Return DnsConstants.DnsResponseCode.FormatError
             recType = CType(Reader.ReadUInt16(), DNSRecType)
             recClass = Reader.ReadUInt16()
             ttl = Reader.ReadInt32()
             dataLength = Reader.ReadUInt16()
-            endPos = Reader.Position + dataLength
+            endPos = Reader.CurPos + dataLength
             If Reader.Remaining() < dataLength Then Return DnsConstants.DnsResponseCode.FormatError
             If recClass <> 1 And recClass <> 254 And recClass <> 255 Then
                 If trace Then DiagnosticLog.Write(1, "-> Update: *Format Error* Class different than zone", False)
@@ -745,7 +745,7 @@ Friend NotInheritable Partial Class DnsRequest
                     DiagnosticLog.Write(1, "-> Update: Delete " & rec.ToDisplayString(ServerHost.Settings.LogIdnNative), False)
                 End If
             End If
-            Reader.Position = endPos
+            Reader.CurPos = endPos
         Next
 
         Return DnsConstants.DnsResponseCode.NoError

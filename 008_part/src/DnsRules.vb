@@ -96,17 +96,17 @@ Friend NotInheritable Class DnsRules
 
         Friend Overrides Function Matches(i As Query) As Boolean
             Dim qn As DomName
-            If ExactDomains.ContainsKey(i.QueryName) Then Return True
+            If ExactDomains.ContainsKey(i.QName) Then Return True
             ' With no wildcards the level bounds still hold their 0 and 999 start values, so
             ' return before they are used.
             If WildcardParents.Count = 0 Then Return False
-            qn = i.QueryName
+            qn = i.QName
             ' Wildcard parents are stored by level (their segment count), so only levels from
             ' wcMinLev up to wcMaxLev can hit. The cap at SegmentCount - 1 keeps the query name
             ' itself out of the search, in line with DomainRule, where a wildcard never matches
             ' its own parent. Example: parents at levels 2 and 4 and a query of 4 segments start
             ' the walk at level 3.
-            qn = qn.Level(Math.Min(wcMaxLev, i.QueryName.SegmentCount - 1))
+            qn = qn.Level(Math.Min(wcMaxLev, i.QName.SegmentCount - 1))
             ' Max(1, ...) keeps the walk from going below one level.
             For Each n In qn.UpToLevel(Math.Max(1, wcMinLev))
                 If WildcardParents.ContainsKey(n) Then Return True
@@ -146,13 +146,13 @@ Friend NotInheritable Class DnsRules
         Friend Overrides Function Matches(i As Query) As Boolean
             Select Case Kind
                 Case RecordKind.sourceIP
-                    Return i.SourceIP = Address
+                    Return i.FromIP = Address
                 Case RecordKind.sourceIP_answer
                     ' Answer kinds apply only to PTR queries that carry an answer value, and
                     ' additional kinds only to A queries; otherwise there is no match.
-                    Return i.RecType = DNSRecType.PTR AndAlso i.AnswerValue IsNot Nothing AndAlso i.AnswerValue = Address
+                    Return i.QType = DNSRecType.PTR AndAlso i.AnswerValue IsNot Nothing AndAlso i.AnswerValue = Address
                 Case RecordKind.sourceIP_additional
-                    Return i.RecType = DNSRecType.A AndAlso i.AnswerValue IsNot Nothing AndAlso i.AnswerValue = Address
+                    Return i.QType = DNSRecType.A AndAlso i.AnswerValue IsNot Nothing AndAlso i.AnswerValue = Address
                 Case Else
                     ' Kinds this class doesn't handle always match.
                     Return True
@@ -516,14 +516,14 @@ Friend NotInheritable Class DnsRules
         Friend Overrides Function Matches(i As Query) As Boolean
             Select Case Kind
                 Case RecordKind.sourceIPv4
-                    Return i.SourceIP.IsIPv4
+                    Return i.FromIP.IsIPv4
                 Case RecordKind.sourceIPv6
-                    Return i.SourceIP.IsIPv6
+                    Return i.FromIP.IsIPv6
                 Case RecordKind.answerIPv4
-                    If i.RecType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
                     Return i.AnswerValue.IsIPv4
                 Case RecordKind.answerIPv6
-                    If i.RecType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
                     Return i.AnswerValue.IsIPv6
                 Case RecordKind.IsTCP_answer
                     Return i.IsTCP()
@@ -532,7 +532,7 @@ Friend NotInheritable Class DnsRules
                 Case RecordKind.IsEDNS
                     Return i.IsEDNS
                 Case RecordKind.additionalHasIP
-                    Return i.RecType = DNSRecType.A AndAlso i.AnswerValue IsNot Nothing
+                    Return i.QType = DNSRecType.A AndAlso i.AnswerValue IsNot Nothing
                 Case Else
                     Return True
             End Select
@@ -566,7 +566,7 @@ Friend NotInheritable Class DnsRules
 
         Friend Function ToJson() As Json.Object
             Dim res As New Json.Object
-            res.Add("Type", RuleTypeTable.RuleTypeNames.Name(Kind))
+            res.Add("Type", RuleTypeTable.RuleTypeNames.GetString(Kind))
             ' "Not" is written only when true. FromJson defaults it to False, so leaving it out
             ' round-trips.
             If Negated Then res.Add("Not", Negated)
@@ -636,12 +636,12 @@ Friend NotInheritable Class DnsRules
                 Case RecordKind.plugIn_answer
                     ' These checks run before the plug-in lookup, so queries of the wrong type
                     ' never reach the plug-in.
-                    If i.RecType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
                 Case RecordKind.plugIn_additional
-                    If i.RecType <> DNSRecType.A OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.A OrElse i.AnswerValue Is Nothing Then Return False
             End Select
 
-            py = PluginManager.Plugins.Find(PluginId)
+            py = PluginManager.Plugins.FindPluginById(PluginId)
             ' A plug-in that can't be found counts as no match rather than an error.
             If py Is Nothing Then Return False
 
@@ -650,13 +650,13 @@ Friend NotInheritable Class DnsRules
             Try
                 Select Case Kind
                     Case RecordKind.plugIn
-                        Return Await DirectCast(py.GetPlugIn(), IListsIPAddress).ListsIPAddress(i.SourceIP)
+                        Return Await DirectCast(py.GetPlugIn(), IListsIPAddress).ListsIPAddress(i.FromIP)
                     Case RecordKind.plugIn_answer
                         Return Await DirectCast(py.GetPlugIn(), IListsIPAddress).ListsIPAddress(i.AnswerValue)
                     Case RecordKind.plugIn_additional
                         Return Await DirectCast(py.GetPlugIn(), IListsIPAddress).ListsIPAddress(i.AnswerValue)
                     Case RecordKind.plugIn_domain
-                        Return Await DirectCast(py.GetPlugIn(), IListsDomainName).ListsDomainName(i.QueryName)
+                        Return Await DirectCast(py.GetPlugIn(), IListsDomainName).ListsDomainName(i.QName)
                     Case Else
                         Return False
                 End Select
@@ -698,7 +698,7 @@ Friend NotInheritable Class DnsRules
             Dim py As PlugInHost
             Dim inst As IQuestions
 
-            py = PluginManager.Plugins.Find(PluginId)
+            py = PluginManager.Plugins.FindPluginById(PluginId)
             If py Is Nothing Then Return False
             inst = DirectCast(py.GetPlugIn(), IQuestions)
             Try
@@ -742,7 +742,7 @@ Friend NotInheritable Class DnsRules
         End Sub
 
         Friend Overrides Function Matches(i As Query) As Boolean
-            If domFWlc Then Return (i.QueryName.SegmentCount > fwcLevs AndAlso i.QueryName.EndsWith(fwc)) Else Return i.QueryName = Domain
+            If domFWlc Then Return (i.QName.SegmentCount > fwcLevs AndAlso i.QName.EndsWith(fwc)) Else Return i.QName = Domain
         End Function
 
     End Class
@@ -766,7 +766,7 @@ Friend NotInheritable Class DnsRules
         End Sub
 
         Friend Overrides Function Matches(i As Query) As Boolean
-            Return i.RecType = RecordType
+            Return i.QType = RecordType
         End Function
     End Class
 
@@ -778,25 +778,25 @@ Friend NotInheritable Class DnsRules
         End Sub
 
         Protected Overrides Sub WriteJson(json As Json.Object)
-            json.Add("IPs", IPSet.ToJson())
+            json.Add("IPs", IPSet.Serialize())
         End Sub
         Protected Overrides Sub ReadJson(json As Json.Object)
-            IPSet = NameList.FromJson(json.GetArray("IPs"))
+            IPSet = NameList.DeSerialize(json.GetArray("IPs"))
         End Sub
         Protected Overrides Sub ReadXml(elm As Xml.XmlElement)
-            IPSet = AccessList.FromXml(elm).IPs
+            IPSet = AccessList.FromXML(elm).Items
         End Sub
 
 
         Friend Overrides Function Matches(i As Query) As Boolean
             Select Case Kind
                 Case RecordKind.destIP
-                    Return IPSet.Contains(i.SourceIP)
+                    Return IPSet.Contains(i.FromIP)
                 Case RecordKind.destIP_answer
-                    If i.RecType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
                     Return IPSet.Contains(i.AnswerValue)
                 Case RecordKind.destIP_additional
-                    If i.RecType <> DNSRecType.A OrElse i.AnswerValue Is Nothing Then Return False
+                    If i.QType <> DNSRecType.A OrElse i.AnswerValue Is Nothing Then Return False
                     Return IPSet.Contains(i.AnswerValue)
                 Case Else
                     ' Kinds other than the three IP-set kinds never match.

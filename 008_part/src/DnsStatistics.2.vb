@@ -75,9 +75,9 @@ Partial Public NotInheritable Class DnsStatistics
             CountersEnabled = False
             Try
                 RecreateCounters()
-                DiagnosticLog.Log(-1, "Error connecting to a Windows Performance Counter. Counters re-created. Restart to connect.", False)
+                DiagnosticLog.Write(-1, "Error connecting to a Windows Performance Counter. Counters re-created. Restart to connect.", False)
             Catch
-                DiagnosticLog.Log(-1, "Error connecting to / re-creating Windows Performance Counters. Restart to retry.", False)
+                DiagnosticLog.Write(-1, "Error connecting to / re-creating Windows Performance Counters. Restart to retry.", False)
             End Try
         End Try
     End Sub
@@ -319,7 +319,7 @@ Partial Class DnsStatistics
             End If
         End Sub
         Public Overrides Function GetOutput() As String
-            sb.AppendLine("Simple DNS Plus (" & ServerHost.Settings.Version.ToString(False) & ") - Status")
+            sb.AppendLine("Simple DNS Plus (" & ServerHost.Settings.ServerName.ToString(False) & ") - Status")
             sb.AppendLine()
             WriteGeneralStatus()
             Return sb.ToString

@@ -115,7 +115,7 @@ Public NotInheritable Class DnsStatistics
         ' Layout is a type byte 3, an Int32 length 120, then 60 UShort counts, 125 bytes in all.
         Dim buf(124) As Byte
         buf(0) = 3
-        ArrayUtility.WriteInt32(buf, 1, 120)
+        ArrayUtility.SetInt(buf, 1, 120)
         ' BlockCopy counts bytes, so the slot index is doubled, and the copy puts the oldest slot
         ' first. E.g. index 10 gives offset 20: bytes 20-119 go to buf 5-104 and bytes 0-19 go to
         ' buf 105-124.

@@ -62,7 +62,7 @@ Friend NotInheritable Class DnssecUtil
     End Function
 
     Friend NotInheritable Class DnsKey
-        Friend Shared KeyRoleNames As Serialization.NameTable(Of KeyRole)
+        Friend Shared KeyRoleNames As JsonMapX.EnumMap(Of KeyRole)
 
         Enum KeyRole
             KSK = 2
@@ -75,10 +75,10 @@ Friend NotInheritable Class DnssecUtil
         ''' stops saved keys from loading.
         ''' </summary>
         Shared Sub New()
-            Dim names As New Serialization.NameTable(Of KeyRole)
-            names.dse(KeyRole.KSK, "KSK")
-            names.dse(KeyRole.ZSK, "ZSK")
-            names.dse(KeyRole.Simple, "Simple")
+            Dim names As New JsonMapX.EnumMap(Of KeyRole)
+            names.Add(KeyRole.KSK, "KSK")
+            names.Add(KeyRole.ZSK, "ZSK")
+            names.Add(KeyRole.Simple, "Simple")
             KeyRoleNames = names
         End Sub
 
@@ -94,14 +94,14 @@ Friend NotInheritable Class DnssecUtil
             KeyTag = GetKeyTag()
         End Sub
         ''' <summary>
-        ''' Generates a new key pair of size bits: DSA where AlgorithmHelper.fcj is true, otherwise
+        ''' Generates a new key pair of size bits: DSA where AlgorithmHelper.IsDsa is true, otherwise
         ''' RSA.
         ''' </summary>
         Public Sub New(ByVal iRole As KeyRole, ByVal iAlgorithm As DnssecAlgorithm, ByVal size As Integer)
             Role = iRole
             Algorithm = iAlgorithm
             KeySize = size
-            If AlgorithmHelper.fcj(iAlgorithm) Then
+            If AlgorithmHelper.IsDsa(iAlgorithm) Then
                 pv = New DSACryptoServiceProvider(size)
             Else
                 pv = New RSACryptoServiceProvider(size)
@@ -115,9 +115,9 @@ Friend NotInheritable Class DnssecUtil
         Friend Function ToJson(ByVal forConfig As Boolean) As Json.[Object]
             Dim jo As New Json.[Object]
             jo.Add("ID", Id)
-            jo.Add("Type", KeyRoleNames.dsh(Role))
+            jo.Add("Type", KeyRoleNames.GetString(Role))
             jo.Add("Created", Created)
-            jo.Add("Algorithm", AlgorithmHelper.fcl(Algorithm))
+            jo.Add("Algorithm", AlgorithmHelper.GetName(Algorithm))
             jo.Add("KeySize", CLng(KeySize))
             jo.Add("KeyTag", CLng(KeyTag))
             If NoSign Then jo.Add("NoSign", NoSign)
@@ -133,7 +133,7 @@ Friend NotInheritable Class DnssecUtil
         ''' </summary>
         Friend Shared Function FromJson(ByVal jo As Json.[Object]) As DnsKey
             Dim role As KeyRole
-            If Not KeyRoleNames.dsg(jo.GetString("Type"), role) Then Throw New Exception("Could not parse key type")
+            If Not KeyRoleNames.TryParse(jo.GetString("Type"), role) Then Throw New Exception("Could not parse key type")
             Dim alg As DnssecAlgorithm
             If Not TryParseAlgorithm(jo.GetString("Algorithm"), alg) Then Throw New Exception("Could not parse algorithm")
             Return New DnsKey(role, alg, jo.GetBinary("KeyData")) With {
@@ -174,7 +174,7 @@ Friend NotInheritable Class DnssecUtil
         ''' </summary>
         Friend Function ExportPublicKey() As Byte()
             Dim pk As Byte()
-            If AlgorithmHelper.fcj(Algorithm) Then
+            If AlgorithmHelper.IsDsa(Algorithm) Then
                 Dim d As DSAParameters = CType(pv, DSACryptoServiceProvider).ExportParameters(True)
                 ' Layout is T, Q (20 bytes), P, G, Y with T = (P.Length - 64) / 8, so a 128-byte P
                 ' gives T = 8.
@@ -208,7 +208,7 @@ Friend NotInheritable Class DnssecUtil
         ''' The blob includes the private key.
         ''' </summary>
         Friend Function ExportKeyBlob() As Byte()
-            If AlgorithmHelper.fcj(Algorithm) Then
+            If AlgorithmHelper.IsDsa(Algorithm) Then
                 Return CType(pv, DSACryptoServiceProvider).ExportCspBlob(True)
             Else
                 Return CType(pv, RSACryptoServiceProvider).ExportCspBlob(True)
@@ -219,7 +219,7 @@ Friend NotInheritable Class DnssecUtil
         ''' Replaces the provider; a blob of the other key type fails to import.
         ''' </summary>
         Friend Sub ImportKeyBlob(ByVal keyBlob As Byte())
-            If AlgorithmHelper.fcj(Algorithm) Then
+            If AlgorithmHelper.IsDsa(Algorithm) Then
                 Dim dsa As New DSACryptoServiceProvider
                 dsa.ImportCspBlob(keyBlob)
                 pv = dsa
@@ -275,7 +275,7 @@ Friend NotInheritable Class DnssecUtil
     ''' </summary>
     Public Shared Function ComputeKeyTag(ByVal key As IWireWritable) As UShort
         Dim a As UInteger = 0
-        For i As Integer = 0 To key.ech() - 1
+        For i As Integer = 0 To key.Length - 1
             a += CUInt(If((i And 1) = 1, key(i), key(i) << 8))
         Next
         ' Carries above 16 bits are added back once into the low half.

@@ -36,7 +36,7 @@ Public NotInheritable Class DohListener
                 ' Stop sets _stopped before stopping the listener, so the exception this causes
                 ' ends the loop without logging.
                 If _stopped Then Exit Sub
-                DiagnosticLog.gvw(0, "DoH listener - error getting HTTP request context: " + ex.Message, False)
+                DiagnosticLog.Write(0, "DoH listener - error getting HTTP request context: " + ex.Message, False)
                 Exit Sub
             End Try
             ' HandleRequest is not awaited, so the next request is accepted while this one is
@@ -129,7 +129,7 @@ Public NotInheritable Class DohListener
         End If
 
         DnsStatistics.DohRequests += 1
-        Dim tok = ServerHost.dpi.Token
+        Dim tok = ServerHost.StopSource.Token
 
         Dim res As Byte()() = Await DnsRequest.HandleRequestAsync(DnsRequest.Transport2.doh, ipa, New RecordReader(qdns), tok)
 
@@ -142,7 +142,7 @@ Public NotInheritable Class DohListener
                 Throw New Exception("Can only send single response packet via DoH")
             Else
                 DnsStatistics.RecordPacket(New ArraySegment(Of Byte)(res(0)))
-                Metrics.fbt(1)
+                Metrics.RecordActivity(1)
                 Try
                     ctx.Response.ContentType = "application/dns-message"
                     ctx.Response.ContentLength64 = res(0).Length

@@ -13,16 +13,16 @@ Friend NotInheritable Class DomainRecord
         Target = targetName
     End Sub
 
-    Friend Overrides Function GetNameLength() As Integer
+    Friend Overrides Function GetDataLength() As Integer
         Return Target.Length()
     End Function
 
     ''' <summary>
     ''' MG and MR targets are shown in mailbox form.
     ''' </summary>
-    Friend Overrides Function ToText(ByVal absolute As Boolean) As String
+    Friend Overrides Function ToDisplayString(ByVal absolute As Boolean) As String
         Dim s As String
-        Select Case ebl
+        Select Case RecType
             Case DNSRecType.MG, DNSRecType.MR
                 s = Target.ToEmail(absolute)
             Case Else
@@ -45,12 +45,12 @@ Friend NotInheritable Class DomainRecord
         Return Target.GetHashCode()
     End Function
 
-    Friend Overrides Function GetBytes() As Byte()
+    Friend Overrides Function GetDataBytes() As Byte()
         Return Target.GetBytes()
     End Function
 
     Friend Overrides Function CloneWith(ByVal name As DomName, ByVal ttl As Integer, ByVal info As String) As DnsRecord
-        Return New DomainRecord(name, ebl, ttl, Target, info)
+        Return New DomainRecord(name, RecType, ttl, Target, info)
     End Function
 
     ''' <summary>
@@ -58,9 +58,9 @@ Friend NotInheritable Class DomainRecord
     ''' </summary>
     Friend Shared Function FromReader(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal reader As RecordReader, ByVal info As String) As DomainRecord
         Dim dn As DomName = Nothing
-        If reader.gro() <= 0 Then
+        If reader.Remaining() <= 0 Then
             Return Nothing
-        ElseIf Not reader.gsd(dn, False) Then
+        ElseIf Not reader.TryReadDomain(dn, False) Then
             Return Nothing
         Else
             Return New DomainRecord(name, recType, ttl, dn, info)
@@ -70,10 +70,10 @@ Friend NotInheritable Class DomainRecord
     Friend Overrides Function WriteTo(ByVal msg As MessageBase) As Boolean
         ' The flag depends on where the type falls relative to RP in DNSRecType, so reordering
         ' that enum changes what is written.
-        Return msg.__n2e624f817358743b4f5702d9(Target, ebl < DNSRecType.RP)
+        Return msg.TryWriteName(Target, RecType < DNSRecType.RP)
     End Function
 
-    Friend Overrides Function ToMfRecData() As String
+    Friend Overrides Function ToMasterFileData() As String
         Return Target.ToMFRecData()
     End Function
 

@@ -10,22 +10,22 @@ Partial Class LicenseManager
         Friend SysKey As String
         Friend Signature As String
 
-        Public Overrides Sub SerializeState(ByVal opts As Serialization.OptionSet)
-            If opts.dsi Then
-                IsTrial = opts.dsj.Members.ContainsKey("TrialData")
+        Public Overrides Sub SerializeState(ByVal opts As JsonMapX.Mapper)
+            If opts.DeSerialize Then
+                IsTrial = opts.obj.Members.ContainsKey("TrialData")
             End If
             If IsTrial Then
-                opts.dsp(Of Byte())("TrialData", TrialDataBytes, Function(b) Convert.ToBase64String(b), Function(s) Convert.FromBase64String(s))
+                opts.MapString(Of Byte())("TrialData", TrialDataBytes, Function(b) Convert.ToBase64String(b), Function(s) Convert.FromBase64String(s))
             Else
-                opts.dsp(Of String)("License", LicenseText, Function(s) EncryptValue(s), Function(s) DecryptValue(s))
+                opts.MapString(Of String)("License", LicenseText, Function(s) EncryptValue(s), Function(s) DecryptValue(s))
             End If
-            opts.dsk("SysData", SysData)
-            opts.dsk("SysKey", SysKey)
-            opts.dsk("Signature", Signature)
+            opts.Map("SysData", SysData)
+            opts.Map("SysKey", SysKey)
+            opts.Map("Signature", Signature)
         End Sub
 
         Public Sub SaveLicenseFile()
-            My.Computer.FileSystem.WriteAllText(ServerHost.DataDirectory & "\license.json", Serialization.dsb(Of LicenseData)(Me).EncodeJson(True, 0), False, System.Text.Encoding.UTF8)
+            My.Computer.FileSystem.WriteAllText(ServerHost.DataDirectory & "\license.json", JsonMapX.Serialize(Of LicenseData)(Me).EncodeJson(True, 0), False, System.Text.Encoding.UTF8)
         End Sub
     End Class
 

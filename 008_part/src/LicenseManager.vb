@@ -242,8 +242,8 @@ NotInheritable Class LicenseManager
                         Dim r As New RSACryptoServiceProvider
                         r.ImportCspBlob(Convert.FromBase64String("BgIAAACkAABSU0ExAAIAAAEAAQCn1qsYha9BWPQW/Fzkcje1Xdxfn3mUdzer4UfwGEDUj8uUZ1eEY8rfgVk6WuUYpGKLAw7BkSvKJI1cSF2eFF/P"))
                         If r.VerifyData(t, "MD5", dec2) Then
-                            Dim trialStart As DateTime = New DateTime(621355968000000000L).AddSeconds(ArrayUtility.gek(trialdata, 1))
-                            _expiryDate = trialStart.AddHours(ArrayUtility.geh(trialdata, 9))
+                            Dim trialStart As DateTime = New DateTime(621355968000000000L).AddSeconds(ArrayUtility.GetInt32(trialdata, 1))
+                            _expiryDate = trialStart.AddHours(ArrayUtility.GetUInt16(trialdata, 9))
                             If DateTime.UtcNow < trialStart Or DateTime.UtcNow > _expiryDate Then
                                 _licenseState = LicenseState.Invalid
                                 Return
@@ -269,10 +269,10 @@ NotInheritable Class LicenseManager
         _licenseState = LicenseState.Invalid
         If ServerHost.IsServing Then ServerHost.StopServer("Paused", False)
 
-        For idx = Metrics.fbo.Count - 1 To 0 Step -1
-            With Metrics.fbo(idx)
-                If .cya Or .cyd Or .cyc Or .cyb Then
-                    .SendByteMessage(Connection.kd.Stopped_because_license_revoked, CByte(_licenseState))
+        For idx = Metrics.Connections.Count - 1 To 0 Step -1
+            With Metrics.Connections(idx)
+                If .Flag1 Or .Flag4 Or .Flag3 Or .Flag2 Then
+                    .SendByteMessage(MsgType.LicenseChanged, CByte(_licenseState))
                 End If
             End With
         Next
@@ -301,6 +301,6 @@ no:
     Friend Shared Sub SaveSlaveSerial()
         If _slaveSerialTime < DateTime.UtcNow Then _slaveSerialTime = DateTime.UtcNow
         Dim mincode As Integer = CInt(_slaveSerialTime.Subtract(New DateTime(621355968000000000L)).TotalMinutes)
-        Database.gbo("UPDATE settings SET data='" & mincode & "' WHERE id='slaveserial'")
+        Database.Modify("UPDATE settings SET data='" & mincode & "' WHERE id='slaveserial'")
     End Sub
 End Class

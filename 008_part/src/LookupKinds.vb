@@ -1,19 +1,19 @@
 Friend Module LookupKinds
 
-    Friend KindNames As Serialization.NameTable(Of DomainName)
+    Friend KindNames As JsonMapX.EnumMap(Of DomainName)
     ''' <summary>
     ''' Module constructor that runs once before first use. KindNames is published only after every
     ''' name is added.
     ''' </summary>
     Sub New()
-        Dim names As New Serialization.NameTable(Of DomainName)
-        names.dse(DomainName.GetHost, "GetHost")
-        names.dse(DomainName.GetRecord, "GetRecord")
-        names.dse(DomainName.GetAnswer, "GetAnswer")
-        names.dse(DomainName.Skip, "Skip")
-        names.dse(DomainName.Ignore, "Ignore")
-        names.dse(DomainName.CloneAnswer, "CloneAnswer")
-        names.dse(DomainName.NoDNS, "NoDNS")
+        Dim names As New JsonMapX.EnumMap(Of DomainName)
+        names.Add(DomainName.GetHost, "GetHost")
+        names.Add(DomainName.GetRecord, "GetRecord")
+        names.Add(DomainName.GetAnswer, "GetAnswer")
+        names.Add(DomainName.Skip, "Skip")
+        names.Add(DomainName.Ignore, "Ignore")
+        names.Add(DomainName.CloneAnswer, "CloneAnswer")
+        names.Add(DomainName.NoDNS, "NoDNS")
         KindNames = names
     End Sub
 

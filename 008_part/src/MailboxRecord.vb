@@ -16,15 +16,15 @@ Friend NotInheritable Class MailboxRecord
         Return MailboxName.Length() + TargetName.Length()
     End Function
 
-    Friend Overrides Function GetRecordText(ByVal escape As Boolean) As String
-        If ebl = DNSRecType.RP Then
+    Friend Overrides Function ToDisplayString(ByVal escape As Boolean) As String
+        If RecType = DNSRecType.RP Then
             Return MailboxName.ToEmail(escape) & If(TargetName.IsRoot(), "", " " & TargetName.ToString(escape))
         Else
             Return MailboxName.ToEmail(escape) & If(TargetName.IsRoot(), "", " " & TargetName.ToEmail(escape))
         End If
     End Function
 
-    Protected Overrides Function IsSameData(ByVal other As DnsRecord) As Boolean
+    Protected Overrides Function ContentEquals(ByVal other As DnsRecord) As Boolean
         Dim o = DirectCast(other, MailboxRecord)
         If Not (MailboxName = o.MailboxName) Then Return False
         Return TargetName = o.TargetName
@@ -38,19 +38,19 @@ Friend NotInheritable Class MailboxRecord
     End Function
 
     Friend Overrides Function CloneWith(ByVal name As DomName, ByVal ttl As Integer, ByVal comment As String) As DnsRecord
-        Return New MailboxRecord(name, ebl, ttl, MailboxName, TargetName, comment)
+        Return New MailboxRecord(name, RecType, ttl, MailboxName, TargetName, comment)
     End Function
 
     Friend Shared Function Parse(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal reader As RecordReader, ByVal comment As String) As MailboxRecord
         Dim mbox, target As DomName
-        If Not reader.gsd(mbox, False) Then Return Nothing
-        If Not reader.gsd(target, False) Then Return Nothing
+        If Not reader.TryReadDomain(mbox, False) Then Return Nothing
+        If Not reader.TryReadDomain(target, False) Then Return Nothing
         Return New MailboxRecord(name, recType, ttl, mbox, target, comment)
     End Function
 
-    Friend Overrides Function CanCompressNames(ByVal msg As MessageBase) As Boolean
-        If Not msg.__n2e624f817358743b4f5702d9(MailboxName, ebl < DNSRecType.RP) Then Return False
-        Return msg.__n2e624f817358743b4f5702d9(TargetName, ebl < DNSRecType.RP)
+    Friend Overrides Function WriteTo(ByVal msg As MessageBase) As Boolean
+        If Not msg.TryWriteName(MailboxName, RecType < DNSRecType.RP) Then Return False
+        Return msg.TryWriteName(TargetName, RecType < DNSRecType.RP)
     End Function
 
     Friend Shared Function Parse(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal lookup As RecordTools.LookupResult2, ByVal origin As DomName) As MailboxRecord

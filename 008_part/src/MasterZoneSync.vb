@@ -21,7 +21,7 @@ Friend NotInheritable Class MasterZoneSync
             LastRefresh = DateTime.UtcNow
             ' The refresh is floored at MinSoaRefresh; e.g. Refresh 60 with a minimum of 300 waits
             ' 300 seconds.
-            NextRefresh = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
+            NextCheck = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
             ZoneManager.ApplyServerRecords(_master.Address, rslt)
         End If
     End Sub
@@ -56,18 +56,18 @@ Friend NotInheritable Class MasterZoneSync
                             Dim zn_t As New ManagedZone(
                                 zn, _master.Address, 0)
                             ' Bit 1 of Flags marks the zone as disabled on the primary.
-                            zn_t.Options.Disabled = (cto.Flags And 1) = 1
+                            zn_t.ZoneSettings.Suspended = (cto.TTL And 1) = 1
                             ZoneManager.AddZone(zn_t, True, Nothing)
                             ZoneManager.DispatchTransfer(zn_t)
                         End If
                     ElseIf cto.RecType = DNSRecType.master_zone_header Then
-                        With CType(cto, NsDelegationRecord)
+                        With CType(cto, NullRecord)
                             ' The serial is read from the first 4 bytes of RData, so shorter data
                             ' is skipped.
-                            If .RData.Length() >= 4 Then
+                            If .Data.Length() >= 4 Then
                                 With ZoneManager.Zones(zn)
-                                    SerialNumber.FromPosition(CType(cto, NsDelegationRecord).RData, 0)
-                                    .SetDisabled((cto.Flags And 1) = 1)
+                                    SerialNumber.FromPosition(CType(cto, NullRecord).Data, 0)
+                                    .SetSuspended((cto.TTL And 1) = 1)
                                 End With
                             End If
                         End With
@@ -77,8 +77,8 @@ Friend NotInheritable Class MasterZoneSync
                     If ZoneManager.Zones.TryGetValue(zn, zn_t) Then
                         ' Only zones taken from this primary are removed, so zones with another or
                         ' no master stay.
-                        If (Not zn_t.Options.MasterAddress Is Nothing) AndAlso
-                                zn_t.Options.MasterAddress = _master.Address Then
+                        If (Not zn_t.ZoneSettings.PrimaryIP Is Nothing) AndAlso
+                                zn_t.ZoneSettings.PrimaryIP = _master.Address Then
                             ZoneManager.RemoveZone(zn_t)
                         End If
                     End If
@@ -87,7 +87,7 @@ Friend NotInheritable Class MasterZoneSync
         Next
         Soa = CType(rslt(0), SoaRecord)
         LastRefresh = DateTime.UtcNow
-        NextRefresh = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
+        NextCheck = LastRefresh.AddSeconds(Math.Max(Soa.Refresh(), ServerHost.Settings.MinSoaRefresh))
     End Sub
 
     Overrides Sub Tick()
@@ -107,13 +107,13 @@ Friend NotInheritable Class MasterZoneSync
                         " (" & reason & ")", "")
                 End If
                 ' A retry is scheduled after every failure, final or not.
-                NextRefresh = DateTime.UtcNow.AddSeconds(ServerHost.Settings.ExpiredRetry)
+                NextCheck = DateTime.UtcNow.AddSeconds(ServerHost.Settings.ExpiredRetry)
                 ' Frees this primary's zones left waiting in got_resp so they can be scheduled
                 ' again.
                 For Each zn_t In ZoneManager.Zones.Values
                     With zn_t
-                        If Not .Options.MasterAddress Is Nothing AndAlso
-                                .Options.MasterAddress = _master.Address AndAlso
+                        If Not .ZoneSettings.PrimaryIP Is Nothing AndAlso
+                                .ZoneSettings.PrimaryIP = _master.Address AndAlso
                                 .State = ZoneState.fzoneinfo_got_resp Then
                             .State = ZoneState.fzoneinfo_idle
                         End If

@@ -19,7 +19,7 @@ Friend Structure PascalString
         Dim result As PascalString
 
         ReDim result.bytes(count - 1)
-        source.ece(offset, result.bytes, 0, count)
+        source.CopyTo(offset, result.bytes, 0, count)
 
         Return result
     End Function
@@ -27,8 +27,8 @@ Friend Structure PascalString
     Friend Shared Function ReadFrom(ByVal source As IWireWritable) As PascalString
         Dim result As PascalString
 
-        ReDim result.bytes(source.ech - 1)
-        source.ecf(result.bytes, 0)
+        ReDim result.bytes(source.Length - 1)
+        source.WriteTo(result.bytes, 0)
 
         Return result
     End Function
@@ -205,7 +205,7 @@ Friend Structure PascalString
 
     Friend Sub WriteTo(ByVal sink As IPacketSink)
         If bytes Is Nothing OrElse bytes.Length = 0 Then
-            sink.egl(CByte(0))
+            sink.Append(CByte(0))
             Return
         End If
 
@@ -216,11 +216,11 @@ Friend Structure PascalString
         ' chunk too, but remaining then drops to zero or below and the loop ends.
         Do While remaining > 0
             If remaining > 255 Then
-                sink.egl(CByte(255))
-                sink.egl(bytes, offset, 255)
+                sink.Append(CByte(255))
+                sink.Append(bytes, offset, 255)
             Else
-                sink.egl(CByte(remaining))
-                sink.egl(bytes, offset, remaining)
+                sink.Append(CByte(remaining))
+                sink.Append(bytes, offset, remaining)
             End If
             offset += 255
             remaining -= 255

@@ -5,8 +5,13 @@ Imports WelviLix.SimpleDNS
 ''' both directions.
 ''' </summary>
 Public MustInherit Class JsonSerializableBase
+    Inherits JhJsonMappable
 
-    Public MustOverride Sub SerializeState(ByVal s As Serialization.OptionSet)
+    Public MustOverride Sub SerializeState(ByVal s As JsonMapX.Mapper)
+
+    Public Overrides Sub JsonMap(ByVal m As JsonMapX.Mapper)
+        SerializeState(m)
+    End Sub
 
     Protected Sub New()
 
@@ -14,9 +19,9 @@ Public MustInherit Class JsonSerializableBase
 
     Public Function ToJson() As Json.[Object]
         Dim o As New Json.[Object]
-        ' Serializing = False is the mode in which PlugInCollection does not look for the legacy
+        ' DeSerialize = False is the mode in which PlugInCollection does not look for the legacy
         ' First member.
-        SerializeState(New Serialization.OptionSet With {.Serializing = False, .Json = o})
+        SerializeState(New JsonMapX.Mapper With {.DeSerialize = False, .obj = o})
         Return o
     End Function
 
@@ -24,7 +29,7 @@ End Class
 
 Friend Module RuleTypeTable
 
-    Public RuleTypeNames As New Serialization.NameTable(Of RuleKind) From
+    Public RuleTypeNames As New JsonMapX.EnumMap(Of RuleKind) From
     {
         {RuleKind.None, "None"},
         {RuleKind.RuleList, "RuleList"},
@@ -62,18 +67,18 @@ Friend NotInheritable Class PlugInCollection
     Friend Instances As New List(Of PluginSettings)
     Friend LocalZoneCount As Integer
 
-    Public Overrides Sub SerializeState(ByVal s As Serialization.OptionSet)
+    Public Overrides Sub SerializeState(ByVal s As JsonMapX.Mapper)
         s.map("Instances", Instances)
         ' Legacy JSON holds a First flag instead of LocalZones; True counts every instance.
         ' Instances is mapped first, so its Count is already loaded here.
-        If s.Serializing AndAlso s.Json.HasMember("First") Then
-            LocalZoneCount = If(s.Json.GetBool("First"), Instances.Count, 0)
+        If s.DeSerialize AndAlso s.obj.HasMember("First") Then
+            LocalZoneCount = If(s.obj.GetBool("First"), Instances.Count, 0)
         Else
             s.map("LocalZones", LocalZoneCount)
         End If
     End Sub
     Friend Sub RegisterConfig()
-        Database.SetJson("plugins", Serialization.JsonSerialize(Of PlugInCollection)(Me))
+        Database.SetJson("plugins", JsonMapX.Serialize(Of PlugInCollection)(Me))
     End Sub
 
     Friend Function TryLoadFromXml(ByVal doc As Xml.XmlDocument) As Boolean

@@ -61,8 +61,8 @@ Partial Friend NotInheritable Class PlugInHost
 
 	Friend Function LoadPlugIn() As Boolean
 		Try
-			Dim asm As [Assembly] = [Assembly].LoadFrom(_pluginDirectory + "\" + _pluginConfig.Info.AssemblyFile)
-			SetPlugIn(CType(asm.CreateInstance(_pluginConfig.Info.TypeName), IPlugInBase))
+			Dim asm As [Assembly] = [Assembly].LoadFrom(_pluginDirectory + "\" + _pluginConfig.Info.Name)
+			SetPlugIn(CType(asm.CreateInstance(_pluginConfig.Info.Suffix), IPlugInBase))
 		Catch ex As Exception
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: Error creating instance: " + ex.Message, ServerHost.BuildExceptionReport(ex))
 			Return False
@@ -78,7 +78,7 @@ Partial Friend NotInheritable Class PlugInHost
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: No plug-in interface", "")
 			Return False
 		End If
-		_pluginConfig.Info.Kind = intfc
+		_pluginConfig.Info.Domain = intfc
 		' LookupAnswer and CloneAnswer plug-ins load only under an Unlimited or Trial license.
 		If (intfc = DomainName.LookupAnswer Or intfc = DomainName.CloneAnswer) AndAlso LicenseManager._licenseState <> LicenseState.Unlimited AndAlso LicenseManager._licenseState <> LicenseState.Trial Then
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: Requires ""Unlimited zones"" license.", "")
@@ -114,7 +114,7 @@ Partial Friend NotInheritable Class PlugInHost
 					' A negative clientID sends to every connection tagged with this plug-in's Id.
 					If client.Tags.ContainsKey(_pluginConfig.Id) AndAlso
 					   (clientID < 0 OrElse clientID = client.ConnectionId) Then
-						client.SendMessage(Connection.MessageType.PlugInViewUI, bs)
+						client.SendMessage(MsgType.PlugInViewMsg, bs)
 					End If
 				Next
 			End Sub, Nothing)
@@ -176,7 +176,7 @@ Partial Friend NotInheritable Class PlugInHost
 			End If
 
 			' Nothing means no answer, as opposed to an empty message.
-			Return If(answer._sections(1).RecordCount > 0, answer, Nothing)
+			Return If(answer._sections(1).GetCount() > 0, answer, Nothing)
 		Catch ex As Exception
 			ReportError("LookupHost/LookupTXT/LookupReverse", ex)
 			Throw ex
@@ -203,7 +203,7 @@ Partial Friend NotInheritable Class PlugInHost
 		End Select
 		' Sections 1, 2 and 3 are answer, authority and additional.
 		For section As Integer = 1 To 3
-			Dim records As List(Of DNSRecord)
+			Dim records As List(Of WelviLix.SimpleDNS.Plugin.DNSRecord)
 			Select Case section
 				Case 1
 					records = ans.Answer
@@ -212,7 +212,7 @@ Partial Friend NotInheritable Class PlugInHost
 				Case Else
 					records = ans.Additional
 			End Select
-			For Each dr As DNSRecord In records
+			For Each dr As WelviLix.SimpleDNS.Plugin.DNSRecord In records
 				' One invalid record rejects the whole answer.
 				If String.IsNullOrEmpty(dr.Data) Then
 					Dim ex1 As New Exception("Returned invalid data")
@@ -308,16 +308,16 @@ Partial Friend NotInheritable Class PlugInHost
 		' Skip the 12-byte DNS header and the zone section's single question (name plus 4 bytes of
 		' type and class), then the records counted in section 1. Reading then starts at the
 		' update records counted in section 2.
-		message.Position = 12
-		message.SkipName()
+		message.CurPos = 12
+		message.TrySkipDomain()
 		message.Skip(4)
-		message.SkipRecords(message.SectionCount(1))
+		message.TrySkipRecs(message.SecCt(1))
 		Dim hasDeletes As Boolean = False
 		Dim ownerName As DomName = Nothing
 		Dim firstOwnerName As DomName = Nothing
 		Dim record As DnsRecord = Nothing
-		For i As Integer = 1 To message.SectionCount(2)
-			If Not message.ReadName(ownerName, False) Then Return DnsConstants.DnsResponseCode.FormatError
+		For i As Integer = 1 To message.SecCt(2)
+			If Not message.TryReadDomain(ownerName, False) Then Return DnsConstants.DnsResponseCode.FormatError
 			' Each record needs 10 fixed bytes after its name: type (2), class (2), TTL (4) and
 			' RDATA length (2).
 			If message.Remaining < 10 Then Return DnsConstants.DnsResponseCode.FormatError
@@ -327,7 +327,7 @@ Partial Friend NotInheritable Class PlugInHost
 			Dim rdLen As UShort = message.ReadUInt16
 			' This is taken before any RDATA is read, so the position can be reset to the next
 			' record whether or not the bytes were consumed.
-			Dim endRData As Integer = message.Position + rdLen
+			Dim endRData As Integer = message.CurPos + rdLen
 			' Only ANY, A and AAAA updates are passed on. Any other type rejects the whole message
 			' as NotAuth.
 			If typ <> DNSRecType.ANY And typ <> DNSRecType.A And typ <> DNSRecType.AAAA Then Return DnsConstants.DnsResponseCode.NotAuth
@@ -342,20 +342,20 @@ Partial Friend NotInheritable Class PlugInHost
 			' counts as a delete.
 			If class1 = 1 Then
 				If record IsNot Nothing Then Return DnsConstants.DnsResponseCode.Refused
-				record = DnsRecord.CreateRecord(ownerName, typ, ttl, message.ReadBytes(rdLen), "")
+				record = DnsRecord.Create(ownerName, typ, ttl, message.ReadBytes(rdLen), "")
 				If record Is Nothing Then Return DnsConstants.DnsResponseCode.FormatError
 			Else
 				hasDeletes = True
 			End If
 
-			message.Position = endRData
+			message.CurPos = endRData
 		Next
 		' Deletes alone are answered NotAuth, and a message with no updates gets NoError. Neither
 		' reaches the plug-in.
 		If record Is Nothing Then Return If(hasDeletes, DnsConstants.DnsResponseCode.NotAuth, DnsConstants.DnsResponseCode.NoError)
 		Try
-			Dim tsigResult As Boolean = Await CType(GetPlugIn(), ITSIGUpdateHost).TSIGUpdateHost(sourceIp, updateContext.KeyName, MasterKeyInfo.AlgorithmName(updateContext.Algorithm), record.Name,
-				If(record.RecordType <> DNSRecType.A, CType(DirectCast(record, AaaaRecord).Address, SdnsIP), CType(DirectCast(record, ARecord).Address, SdnsIP)), record.Ttl)
+			Dim tsigResult As Boolean = Await CType(GetPlugIn(), ITSIGUpdateHost).TSIGUpdateHost(sourceIp, updateContext.KeyName, MasterKeyInfo.GetAlgorithmName(updateContext.Algorithm), record.Name,
+				If(record.RecType <> DNSRecType.A, CType(DirectCast(record, AaaaRecord).Address, SdnsIP), CType(DirectCast(record, ARecord).Address, SdnsIP)), record.Ttl)
 			' A false result from the plug-in means Refused. An exception is logged and answered
 			' ServerFailure.
 			If tsigResult Then Return DnsConstants.DnsResponseCode.NoError
@@ -387,12 +387,12 @@ Partial Friend NotInheritable Class PlugInHost
 		' Only primary zones (no master server) whose reverse range has the same address family
 		' and contains the IP qualify.
 		For Each z In ZoneManager.Zones.Values
-			If z.Options.MasterServer Is Nothing Then
-				If z.Options.ReverseRange IsNot Nothing AndAlso
-				 z.Options.ReverseRange.First.IsIPv4 = ip.IsIPv4 AndAlso
-				 z.Options.ReverseRange.Contains(ip) Then
+			If z.ZoneSettings.PrimaryIP Is Nothing Then
+				If z.ZoneSettings.GetReverseSn() IsNot Nothing AndAlso
+				 z.ZoneSettings.GetReverseSn().First.IsIPv4 = ip.IsIPv4 AndAlso
+				 z.ZoneSettings.GetReverseSn().Contains(ip) Then
 					If revZone Is Nothing OrElse
-					z.Options.ReverseRange.PrefixLength > revZone.Options.ReverseRange.PrefixLength Then
+					z.ZoneSettings.GetReverseSn().PrefixLength > revZone.ZoneSettings.GetReverseSn().PrefixLength Then
 						revZone = z
 					End If
 				End If
@@ -407,7 +407,7 @@ Partial Friend NotInheritable Class PlugInHost
 		Else
 			' The 32 hex nibbles are written in reverse order, each followed by a dot, and placed
 			' under ip6.arpa rather than the zone name.
-			Dim l = ArrayUtility.ToHexString(ip.GetBytes).ToLower
+			Dim l = ArrayUtility.ToHex(ip.GetBytes).ToLower
 			Dim str(2 * 32 - 1) As Char, i0 As Integer
 			For i As Integer = 0 To 32 - 1
 				i0 = i * 2
@@ -423,13 +423,13 @@ Partial Friend NotInheritable Class PlugInHost
 		If Not zoneName.IsRoot Then
 			' A negative TTL falls back to the zone default. CR and LF are stripped so the note
 			' stays on one line.
-			Dim rr As New DomainRecord(lookFor, DNSRecType.PTR, If(ttl < 0, revZone.Options.DefaultTtl, ttl),
+			Dim rr As New DomainRecord(lookFor, DNSRecType.PTR, If(ttl < 0, revZone.ZoneSettings.DefaultTTL, ttl),
 							 zoneName, "Updated by plug-in '" + _pluginConfig.DisplayName + "' at " + Now.ToString +
 							 If(String.IsNullOrEmpty(comment), "", ": " + comment.Trim.Replace(vbCr, "").Replace(vbLf, "")))
 			mr = Await revZone.AddRecordAsync(rr, "plug-in instance '" + _pluginConfig.DisplayName + "'")
 		Else
 			mr = Await revZone.RemoveRecordsAsync(Function(r As DnsRecord) As Boolean
-													  Return r.RecordType = DNSRecType.PTR AndAlso
+													  Return r.RecType = DNSRecType.PTR AndAlso
 															 r.Name = lookFor
 												  End Function, "plug-in instance '" + _pluginConfig.DisplayName + "'")
 		End If
@@ -438,7 +438,7 @@ Partial Friend NotInheritable Class PlugInHost
 		If mr.IsNull Then
 			completion.SetResult(Nothing)
 		Else
-			completion.SetException(New Exception(mr.Text))
+			completion.SetException(New Exception(mr.Id))
 		End If
 	End Function
 
@@ -450,7 +450,7 @@ Partial Friend NotInheritable Class PlugInHost
 		' zone found.
 		While True
 			If ZoneManager.Zones.TryGetValue(zoneName, z) AndAlso
-			   z.Options.MasterServer Is Nothing Then Exit While
+			   z.ZoneSettings.PrimaryIP Is Nothing Then Exit While
 			If zoneName.IsRoot Then
 				completion.SetException(New Exception("Host name not in any primary zone here"))
 				Exit Function
@@ -460,7 +460,7 @@ Partial Friend NotInheritable Class PlugInHost
 		' With no IP, every A and AAAA record at the host name is removed.
 		If ip IsNot Nothing Then
 			Dim rr As DnsRecord
-			Dim updateTTL = If(ttl < 0, z.Options.DefaultTtl, ttl)
+			Dim updateTTL = If(ttl < 0, z.ZoneSettings.DefaultTTL, ttl)
 			Dim info = "Updated by plug-in '" + _pluginConfig.DisplayName + "' at " + Now.ToString +
 					   If(String.IsNullOrEmpty(comment), "", ": " + comment.Trim.Replace(vbCr, "").Replace(vbLf, ""))
 			If ip.IsIPv4 Then
@@ -472,16 +472,16 @@ Partial Friend NotInheritable Class PlugInHost
 			If mr.IsNull Then
 				completion.SetResult(Nothing)
 			Else
-				completion.SetException(New Exception(mr.Text))
+				completion.SetException(New Exception(mr.Id))
 			End If
 		Else
 			Dim removeType As Func(Of DnsRecord, Boolean) =
-				Function(r As DnsRecord) (r.RecordType = DNSRecType.A OrElse r.RecordType = DNSRecType.AAAA) AndAlso r.Name = hostName
+				Function(r As DnsRecord) (r.RecType = DNSRecType.A OrElse r.RecType = DNSRecType.AAAA) AndAlso r.Name = hostName
 			Dim mr As TextValue = Await z.RemoveRecordsAsync(removeType, "plug-in instance '" + _pluginConfig.DisplayName + "'")
 			If mr.IsNull Then
 				completion.SetResult(Nothing)
 			Else
-				completion.SetException(New Exception(mr.Text))
+				completion.SetException(New Exception(mr.Id))
 			End If
 		End If
 	End Function

@@ -45,7 +45,7 @@ Friend NotInheritable Class PluginManager
 		Dim currentPlugin As PlugInHost
 
 		Plugins = New PluginCollection()
-		For Each pc In ServerHost.Plugins.cfgPlugins
+		For Each pc In ServerHost.Plugins.Instances
 			currentPlugin = New PlugInHost() With {._pluginConfig = pc}
 			If currentPlugin.LoadPlugIn() Then
 				Plugins.AddPlugin(currentPlugin)
@@ -54,7 +54,7 @@ Friend NotInheritable Class PluginManager
 
 		' State is restored only after all plug-ins are loaded. Rows whose id matches no loaded
 		' plug-in are ignored.
-		Database.SQL("SELECT id,state FROM pluginstate", New Object() {}, Sub(r)
+		Database.Read("SELECT id,state FROM pluginstate", New Object() {}, Sub(r)
 								currentPlugin = Plugins.FindPluginById(New Guid(CStr(r("id"))))
 								If currentPlugin IsNot Nothing Then
 									currentPlugin.RestoreState(CStr(r("state")))
@@ -84,7 +84,7 @@ Friend NotInheritable Class PluginManager
 	Friend Shared Sub SavePluginStates()
 		' The table is cleared first, so plug-ins that are gone, return an empty state, or fail in
 		' SaveState keep no row.
-		Database.NQ("DELETE FROM pluginstate")
+		Database.Modify("DELETE FROM pluginstate")
 		For Each p In Plugins
 			If TypeOf p.GetPlugIn() Is WelviLix.SimpleDNS.Plugin.IState Then
 				Dim state = ""
@@ -93,7 +93,7 @@ Friend NotInheritable Class PluginManager
 				Catch ex As Exception
 					p.ReportError("SaveState", ex)
 				End Try
-				If Not String.IsNullOrEmpty(state) Then Database.NQ("INSERT INTO pluginstate (id,state) VALUES(@p1,@p2)", p._pluginConfig.Id.ToString, state)
+				If Not String.IsNullOrEmpty(state) Then Database.Modify("INSERT INTO pluginstate (id,state) VALUES(@p1,@p2)", p._pluginConfig.Id.ToString, state)
 			End If
 		Next
 	End Sub
@@ -183,7 +183,7 @@ whitelisted:
 						currentPlugin.ReportError("GetTSIGKeySecret", ex2)
 						Throw ex2
 					End If
-					Return New TsigKeyResult() With {.TsigKey = New MasterKeyInfo() With {.KeyName = keyName, .KeyType = keyType, .Secret = secret}, .KeyPlugin = currentPlugin}
+					Return New TsigKeyResult() With {.TsigKey = New MasterKeyInfo() With {.KeyName = keyName, .Algorithm = keyType, .Secret = secret}, .KeyPlugin = currentPlugin}
 				End If
 			End If
 		Next
@@ -193,10 +193,10 @@ whitelisted:
 	Public Shared Async Function ProcessRequestAsync(request As Query, isInitialPass As Boolean, cancellationToken As CancellationToken) As Task(Of DnsMessage2)
 		' The exemption check runs only on the initial pass, for A queries that carry a blocklist
 		' address.
-		If isInitialPass AndAlso request.qkind = DNSRecType.A AndAlso request.qDNSBLIP IsNot Nothing Then
+		If isInitialPass AndAlso request.QType = DNSRecType.A AndAlso request.qDNSBLIP IsNot Nothing Then
 			Dim wl As DnsMessage2
 			Try
-				wl = Await CheckDnsblWhitelistAsync(request.qDNSBLIP, request.qst.Parent)
+				wl = Await CheckDnsblWhitelistAsync(request.qDNSBLIP, request.QName.Parent)
 			Catch
 				GoTo err
 			End Try
@@ -211,15 +211,15 @@ whitelisted:
 
 		' The initial pass covers plug-ins 0 to cfgInitialPassCount - 1, and the later pass covers
 		' the rest, so each plug-in is asked in only one of the two passes.
-		Dim pluginIndex As Integer = If(isInitialPass, 0, ServerHost.Plugins.cfgInitialPassCount)
-		While pluginIndex < If(isInitialPass, ServerHost.Plugins.cfgInitialPassCount, Plugins.GetPluginCount())
+		Dim pluginIndex As Integer = If(isInitialPass, 0, ServerHost.Plugins.LocalZoneCount)
+		While pluginIndex < If(isInitialPass, ServerHost.Plugins.LocalZoneCount, Plugins.GetPluginCount())
 			Dim currentPlugin = Plugins.GetPluginAt(pluginIndex)
 			' With AskDNS False the plug-in is skipped, with UseDefault its AskDNSWhen rule
 			' decides, and otherwise it is always asked.
 			If currentPlugin._pluginConfig.AskDNS = TriState.False Then GoTo nextPlugin
 			If currentPlugin._pluginConfig.AskDNS = TriState.UseDefault Then
 				Try
-					If Not Await currentPlugin._pluginConfig.AskDNSWhen.Result(request) Then GoTo nextPlugin
+					If Not Await currentPlugin._pluginConfig.AskDNSWhen.EvaluateAsync(request) Then GoTo nextPlugin
 				Catch
 					GoTo err
 				End Try
@@ -227,13 +227,13 @@ whitelisted:
 			' A plug-in that would be asked but isn't Ready fails the whole request instead of
 			' being skipped.
 			If currentPlugin._state <> PlugInHost.PlugInState.Ready Then
-				DiagnosticLog.evt(0, "*** Plug-in """ & currentPlugin._pluginConfig.DisplayName & """ not ready", False)
+				DiagnosticLog.Write(0, "*** Plug-in """ & currentPlugin._pluginConfig.DisplayName & """ not ready", False)
 				GoTo err
 			End If
 
-			If DiagnosticLog.dReq Then logPrefix = "Plug-in """ & Plugins.GetPluginAt(pluginIndex)._pluginConfig.DisplayName & """ matched "
+			If DiagnosticLog.Enabled Then logPrefix = "Plug-in """ & Plugins.GetPluginAt(pluginIndex)._pluginConfig.DisplayName & """ matched "
 
-			Select Case currentPlugin._pluginConfig.Info.Kind
+			Select Case currentPlugin._pluginConfig.Info.Domain
 				Case DomainName.LookupSkip
 					Dim x As Integer
 					Try
@@ -244,8 +244,8 @@ whitelisted:
 					End Try
 					If x <> 0 Then
 						If x < 0 Or x > 65535 Then x = 65535
-						If DiagnosticLog.dReq Then
-							DiagnosticLog.evt(0, logPrefix & ModuleDNSRecTypes.Name(request.qkind) & "-record for " & request.qst.ToString(ServerHost.Settings.dispPrefs) _
+						If DiagnosticLog.Enabled Then
+							DiagnosticLog.Write(0, logPrefix & ModuleDNSRecTypes.Name(request.QType) & "-record for " & request.QName.ToString(ServerHost.Settings.LogIdnNative) _
 								  & " - Skipped " & If(x = 65535, "remaining", x.ToString) & " plug-in instance" & If(x <> 1, "s", ""), False)
 						End If
 						' The loop's own increment still runs after this, so x skips the next x
@@ -267,8 +267,8 @@ whitelisted:
 							GoTo err
 						End Try
 						If b Then
-							If DiagnosticLog.dReq Then
-								DiagnosticLog.evt(0, logPrefix & "request from " & request.qip.ToString & " for " & ModuleDNSRecTypes.Name(request.qkind) & "-record for " & request.qst.ToString(ServerHost.Settings.dispPrefs) _
+							If DiagnosticLog.Enabled Then
+								DiagnosticLog.Write(0, logPrefix & "request from " & request.FromIP.ToString & " for " & ModuleDNSRecTypes.Name(request.QType) & "-record for " & request.QName.ToString(ServerHost.Settings.LogIdnNative) _
 									  & " - Request ignored", False)
 							End If
 							Return IgnoredResult
@@ -283,13 +283,13 @@ whitelisted:
 					End Try
 
 					If cloneResult IsNot Nothing Then
-						requestName = If(cloneResult.PrefixLabels = 0, request.qst, request.qst.GetSegments(cloneResult.PrefixLabels, request.qst.SegmentCount - cloneResult.PrefixLabels))
-						Dim zcloneFrom As DomName = If(cloneResult.PrefixLabels = 0, cloneResult.CloneFromZone, request.qst.GetSegments(0, cloneResult.PrefixLabels) & cloneResult.CloneFromZone)
-						If DiagnosticLog.dReq Then
-							DiagnosticLog.evt(0, logPrefix & "request for " & request.qst.ToString(ServerHost.Settings.dispPrefs) & " - cloning from: " & zcloneFrom.ToString(ServerHost.Settings.dispPrefs), True)
+						requestName = If(cloneResult.PrefixLabels = 0, request.QName, request.QName.GetSegments(cloneResult.PrefixLabels, request.QName.SegmentCount - cloneResult.PrefixLabels))
+						Dim zcloneFrom As DomName = If(cloneResult.PrefixLabels = 0, cloneResult.CloneFromZone, request.QName.GetSegments(0, cloneResult.PrefixLabels) & cloneResult.CloneFromZone)
+						If DiagnosticLog.Enabled Then
+							DiagnosticLog.Write(0, logPrefix & "request for " & request.QName.ToString(ServerHost.Settings.LogIdnNative) & " - cloning from: " & zcloneFrom.ToString(ServerHost.Settings.LogIdnNative), True)
 						End If
 
-						Dim pk = Await Query.GetBestFromCache(Query.ResolutionKind.Internal, ServerHost.LocalhostIP, zcloneFrom, request.qkind, True, True, False, False, Nothing, cancellationToken)
+						Dim pk = Await Query.GetBestFromCache(Query.ResolutionKind.Internal, ServerHost.LocalhostIP, zcloneFrom, request.QType, True, True, False, False, Nothing, cancellationToken)
 						' Failing to get the clone source from the cache answers with
 						' ServerFailure.
 						If pk Is Nothing Then GoTo err
@@ -299,10 +299,10 @@ whitelisted:
 				Case DomainName.LookupHost, DomainName.LookupAnswer, DomainName.LookupRecord
 					Dim pk As DnsMessage2
 					Try
-						If currentPlugin._pluginConfig.Info.Kind = DomainName.LookupAnswer Then
+						If currentPlugin._pluginConfig.Info.Domain = DomainName.LookupAnswer Then
 							pk = Await currentPlugin.LookupAnswerAsync(request)
 
-						ElseIf currentPlugin._pluginConfig.Info.Kind = DomainName.LookupRecord Then
+						ElseIf currentPlugin._pluginConfig.Info.Domain = DomainName.LookupRecord Then
 							pk = Await currentPlugin.LookupRecordAsync(request)
 
 						Else
@@ -313,25 +313,25 @@ whitelisted:
 						GoTo err
 					End Try
 					If pk IsNot Nothing Then
-						If DiagnosticLog.dReq Then
-							DiagnosticLog.evt(0, logPrefix & ModuleDNSRecTypes.Name(request.qkind) & "-record for " & request.qst.ToString(ServerHost.Settings.dispPrefs), True)
+						If DiagnosticLog.Enabled Then
+							DiagnosticLog.Write(0, logPrefix & ModuleDNSRecTypes.Name(request.QType) & "-record for " & request.QName.ToString(ServerHost.Settings.LogIdnNative), True)
 							If pk.ResponseCode = DnsConstants.DnsResponseCode.NotifReply Then
-								If CByte(pk.ResponseCode) > 0 Then DiagnosticLog.evt(0, "-> Ignore request", False)
+								If CByte(pk.ResponseCode) > 0 Then DiagnosticLog.Write(0, "-> Ignore request", False)
 
 							Else
 								If CByte(pk.ResponseCode) > 0 Then
-									DiagnosticLog.evt(0, "-> Header: " & DnsConstants.Header_FlagsBitsStr(CByte(pk.ResponseCode)), True)
+									DiagnosticLog.Write(0, "-> Header: " & DnsConstants.Header_FlagsBitsStr(CByte(pk.ResponseCode)), True)
 								End If
-								If ServerHost.Settings.fLogRR Then
+								If ServerHost.Settings.LogRecords Then
 									For s2 = 1 To 3
 										For Each rs As RecordSet In pk._sections(s2)
 											For Each t As DnsRecord In rs
-												DiagnosticLog.evt(1, "-> " & DnsMessage2.SectionNames(s2) & ": " & t.ToString(ServerHost.Settings.dispPrefs), True)
+												DiagnosticLog.Write(1, "-> " & DnsMessage2.SectionNames(s2) & ": " & t.ToString(ServerHost.Settings.LogIdnNative), True)
 											Next
 										Next
 									Next
 								End If
-								DiagnosticLog.evt_pt()
+								DiagnosticLog.EndEntry()
 							End If
 						End If
 						' A plug-in returns NotifReply to mean "drop this request", and it is

@@ -20,17 +20,17 @@ Friend NotInheritable Class QueryQueue
             ' Idle workers are reused first, and new ones are created only while the session count
             ' is below fet.
             For Each w In ZoneManager.TransferSessions
-                If w.gtw = WelviLix.SimpleDNS.YQState.LowRes Then
+                If w.State = QueryWorker.WorkerState.Idle Then
                     BatchByHost(w)
-                    w.gud()
+                    w.QueueDoWork()
                     If first Is Nothing Then Exit Sub
                 End If
             Next
-            While ZoneManager.TransferSessions.Count < ServerHost.Settings.fet
+            While ZoneManager.TransferSessions.Count < ServerHost.Settings.SecondaryMaxParallel
                 w = New QueryWorker
                 ZoneManager.TransferSessions.Add(w)
                 BatchByHost(w)
-                w.gud()
+                w.QueueDoWork()
                 If first Is Nothing Then Exit Sub
             End While
         End If
@@ -38,21 +38,21 @@ Friend NotInheritable Class QueryQueue
 
     Friend Shared Sub BatchByHost(ByVal c As QueryWorker)
         If first IsNot Nothing Then
-            Dim h As WelviLix.SimpleDNS.SdnsIP = first.Query.__n12c2782dbf937400cd1db7c0()
-            c.gtv.Enqueue(first.Query)
+            Dim h As WelviLix.SimpleDNS.SdnsIP = first.Query.GetMasterAddress()
+            c.Queue.Enqueue(first.Query)
             Do
                 first = first.Next
                 If first Is Nothing Then Exit Sub
                 ' Leading nodes from the same host are taken by advancing first.
-                If first.Query.__n12c2782dbf937400cd1db7c0() <> h Then Exit Do
-                c.gtv.Enqueue(first.Query)
+                If first.Query.GetMasterAddress() <> h Then Exit Do
+                c.Queue.Enqueue(first.Query)
             Loop
             ' pr starts on a node from another host, so later matches are always unlinked from its
             ' successor.
             Dim pr As QueueNode = first
             Do While pr.Next IsNot Nothing
-                If pr.Next.Query.__n12c2782dbf937400cd1db7c0() = h Then
-                    c.gtv.Enqueue(pr.Next.Query)
+                If pr.Next.Query.GetMasterAddress() = h Then
+                    c.Queue.Enqueue(pr.Next.Query)
                     pr.Next = pr.Next.Next
                     ' Removing the tail moves last back so Enqueue appends to the live list.
                     If pr.Next Is Nothing Then last = pr

@@ -16,6 +16,6 @@ Friend NotInheritable Class RecordEqualityComparer
     End Function
 
     Public Overloads Function Equals(ByVal other As RecordEqualityComparer) As Boolean Implements IEquatable(Of RecordEqualityComparer).Equals
-        Return Record.ebp(other.Record)
+        Return Record.DataEquals(other.Record)
     End Function
 End Class

@@ -14,7 +14,7 @@ Friend Structure SerialNumber
     End Sub
 
     Public Shared Function FromPosition(ByVal oa As IWireWritable, ByVal at As Integer) As SerialNumber
-        Return New SerialNumber(oa.ecj(at))
+        Return New SerialNumber(oa.GetUInt32(at))
     End Function
 
     ''' <summary>
@@ -87,6 +87,6 @@ Friend Structure SerialNumber
         Return {CByte(Value >> 24), CByte((Value >> 16) And &HFFUI), CByte((Value >> 8) And &HFFUI), CByte(Value And &HFFUI)}
     End Function
     Public Shared Function ReadFrom(ByVal ab() As Byte, ByVal at As Integer) As SerialNumber
-        Return New SerialNumber(ArrayUtility.gej(ab, at))
+        Return New SerialNumber(ArrayUtility.GetUInt32(ab, at))
     End Function
 End Structure

@@ -188,28 +188,28 @@ Partial Friend NotInheritable Class ServerConfig
     Friend RemoteManPassword As Byte()
 #End Region
 
-    Friend Shared SuspendedActionNames As Serialization.NameTable(Of SuspendedAction2)
-    Friend Shared LameActionNames As Serialization.NameTable(Of LameAction2)
-    Friend Shared LogRotationNames As Serialization.NameTable(Of LogRotation)
+    Friend Shared SuspendedActionNames As JsonMapX.EnumMap(Of SuspendedAction2)
+    Friend Shared LameActionNames As JsonMapX.EnumMap(Of LameAction2)
+    Friend Shared LogRotationNames As JsonMapX.EnumMap(Of LogRotation)
 
     Shared Sub New()
-        Dim suspNames As New Serialization.NameTable(Of SuspendedAction2)
-        suspNames.dse(SuspendedAction2.Refuse, "Refuse")
-        suspNames.dse(SuspendedAction2.Synth, "Synth")
-        suspNames.dse(SuspendedAction2.NotHere, "NotHere")
+        Dim suspNames As New JsonMapX.EnumMap(Of SuspendedAction2)
+        suspNames.Add(SuspendedAction2.Refuse, "Refuse")
+        suspNames.Add(SuspendedAction2.Synth, "Synth")
+        suspNames.Add(SuspendedAction2.NotHere, "NotHere")
         SuspendedActionNames = suspNames
-        Dim lameNames As New Serialization.NameTable(Of LameAction2)
-        lameNames.dse(LameAction2.ReferRoot, "ReferRoot")
-        lameNames.dse(LameAction2.Stealth, "Stealth")
-        lameNames.dse(LameAction2.Refuse, "Refuse")
-        lameNames.dse(LameAction2.Synth, "Synth")
+        Dim lameNames As New JsonMapX.EnumMap(Of LameAction2)
+        lameNames.Add(LameAction2.ReferRoot, "ReferRoot")
+        lameNames.Add(LameAction2.Stealth, "Stealth")
+        lameNames.Add(LameAction2.Refuse, "Refuse")
+        lameNames.Add(LameAction2.Synth, "Synth")
         LameActionNames = lameNames
-        Dim rotationNames As New Serialization.NameTable(Of LogRotation)
-        rotationNames.dse(LogRotation.None, "None")
-        rotationNames.dse(LogRotation.Hourly, "Hourly")
-        rotationNames.dse(LogRotation.Daily, "Daily")
-        rotationNames.dse(LogRotation.Monthly, "Monthly")
-        rotationNames.dse(LogRotation.Yearly, "Yearly")
+        Dim rotationNames As New JsonMapX.EnumMap(Of LogRotation)
+        rotationNames.Add(LogRotation.None, "None")
+        rotationNames.Add(LogRotation.Hourly, "Hourly")
+        rotationNames.Add(LogRotation.Daily, "Daily")
+        rotationNames.Add(LogRotation.Monthly, "Monthly")
+        rotationNames.Add(LogRotation.Yearly, "Yearly")
         LogRotationNames = rotationNames
     End Sub
 
@@ -217,100 +217,100 @@ Partial Friend NotInheritable Class ServerConfig
         Return RemoteManIP Is Nothing
     End Function
 
-    Public Overrides Sub SerializeState(ByVal opts As Serialization.OptionSet)
-        opts.dsk("General_Name", ServerName)
-        opts.dsk("General_TrayBar", TrayBarEnabled)
-        If opts.dsi AndAlso opts.dsj.HasMember("DNS_In_Port") Then
+    Public Overrides Sub SerializeState(ByVal opts As JsonMapX.Mapper)
+        opts.Map("General_Name", ServerName)
+        opts.Map("General_TrayBar", TrayBarEnabled)
+        If opts.DeSerialize AndAlso opts.obj.HasMember("DNS_In_Port") Then
             ListenEndpoints = New SortedItemList(Of DnsEndpoint)
-            Dim port = CUShort(opts.dsj.GetInt("DNS_In_Port", 53))
-            If opts.dsj.GetBool("DNS_In_ListenAll", True) Then
+            Dim port = CUShort(opts.obj.GetInt("DNS_In_Port", 53))
+            If opts.obj.GetBool("DNS_In_ListenAll", True) Then
                 ListenEndpoints.Add(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.IP, .IsAnyAddress = True, .Port = port})
             Else
-                For Each ipValue As Json.String In opts.dsj.GetArray("DNS_In_IPs")
+                For Each ipValue As Json.String In opts.obj.GetArray("DNS_In_IPs")
                     ListenEndpoints.Add(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.IP, .Address = SdnsIP.Parse(ipValue.Value), .Port = port})
                 Next
             End If
         Else
-            opts.dsw(Of SortedItemList(Of DnsEndpoint))("DNS_In_EndPoints", ListenEndpoints,
+            opts.MapObjectArray(Of SortedItemList(Of DnsEndpoint))("DNS_In_EndPoints", ListenEndpoints,
                 Function(lst) lst.Select(Function(ep) ep.ToJson()),
                 AddressOf JsonToEndpoints,
                 Function(lst) False,
                 Function() New SortedItemList(Of DnsEndpoint) From {New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.IP, .IsAnyAddress = True, .Port = 53}})
         End If
-        opts.dsk("DNS_In_MaxTCP", MaxTcpConnections)
-        opts.dsk("DNS_Out_ViaIPv4", OutboundViaIPv4)
-        opts.dsk("DNS_Out_ViaIPv6", OutboundViaIPv6)
-        opts.dsk("DNS_Out_FromIPv4", OutboundIPv4)
-        opts.dsk("DNS_Out_FromIPv6", OutboundIPv6)
-        opts.dsk("DNS_Out_PortUDPRandom", RandomUdpPort)
-        opts.dsk("DNS_Out_PortUDP", UdpPort)
-        opts.dsk("DNS_Out_EDNS", EdnsEnabled, Function(v) False, Function() True)
-        opts.dsk(Of AccessList)("DNS_Recursion_Allow", RecursionAcl)
-        opts.dsk("DNS_Recursion_MaxParallel", RecursionMaxParallel)
-        opts.dsk("DNS_Recursion_MatchRespIP", RecursionMatchRespIP)
-        opts.dsk("DNS_Recursion_DNS0x20", RecursionDns0x20)
-        opts.dsk("DNS_RespFilter_Enable", ResponseFilterEnabled)
-        opts.dsk("DNS_RespFilter_Remove", RemoveFilter)
-        opts.dsk("DNS_RespFilter_Trust", TrustedFilter)
-        opts.dsk("DNS_Cache_Enable", CacheEnabled)
-        opts.dsk("DNS_Cache_MaxTTL", CacheMaxTtl)
-        opts.dsk("DNS_Cache_MaxNegativeTTL", CacheMaxNegativeTtl)
-        opts.dsk("DNS_Cache_MaxRecords", CacheMaxRecords)
-        opts.dsk("DNS_Cache_Reload", CacheReload)
-        opts.dsk("DNS_Cache_MinTTL", CacheMinTtl)
-        opts.dsk(Of DomName, MasterKeyInfo)("DNS_ZoneTransfer_Keys", ZoneTransferKeys, Function(k) k.gwh)
-        opts.dsk(Of AccessList)("DNS_ZoneTransfer_IPs", ZoneTransferAcl)
-        opts.dsk("DNS_ZoneTransfer_OneRec", OneRecordPerMessage)
-        opts.dsu(Of SortedItemList(Of SdnsIP))("DNS_MasterSlave_Slaves", SlaveAddresses, Function(lst) lst, AddressOf ParseMasterAddresses)
-        opts.dsk("DNS_MasterSlave_Unsigned", UnsignedZoneTransfer)
-        opts.dsk(Of SdnsIP, MasterServer)("DNS_MasterSlave_Masters", MasterServers, Function(m) m.Address)
-        opts.dsk("DNS_MasterSlave_VerifyIV", SlaveVerifyInterval)
-        opts.dsk("DNS_Secondary_RefreshPerSec", RefreshPerSec)
-        opts.dsk("DNS_Secondary_MaxParallel", SecondaryMaxParallel)
-        opts.dsk("DNS_Secondary_ExpiredRetry", ExpiredRetry)
-        opts.dsk("DNS_Secondary_UseIXFR", SecondaryUseIxfr)
-        opts.dsk("DNS_Secondary_OnlyPrimIPNotify", OnlyPrimaryNotify)
-        opts.dsk("DNS_Secondary_MinSOARefresh", MinSoaRefresh)
-        opts.dsk("DNS_Secondary_MinSOARetry", MinSoaRetry)
-        opts.dsk("DNS_Secondary_MinSOAExpire", MinSoaExpire)
-        opts.dsx(Of SuspendedAction2)("DNS_SuspZone_Action", SuspendedAction, SuspendedActionNames)
-        opts.dsl("DNS_SuspZone_SynthA", SuspendedSynthA)
-        opts.dsl("DNS_SuspZone_SynthAAAA", SuspendedSynthAaaa)
-        opts.dsk("DNS_SuspZone_SynthMX", SuspendedSynthMx)
-        opts.dsm("DNS_SuspZone_SynthTXT", SuspendedSynthTxt, SuspendedSynthTxtDefault)
-        opts.dsk(Of DomName, TSigUpdateKey)("DNS_TSIGUpdate_Keys", TSigUpdateKeys, Function(k) k.gwh)
-        opts.dsk("DNS_ZoneVersions", ZoneVersionsRetain)
-        opts.dsk(Of DomName, ForwardZone)("DNS_Forward", ForwardZones, Function(f) f.DomainName)
-        If opts.dsi Then
+        opts.Map("DNS_In_MaxTCP", MaxTcpConnections)
+        opts.Map("DNS_Out_ViaIPv4", OutboundViaIPv4)
+        opts.Map("DNS_Out_ViaIPv6", OutboundViaIPv6)
+        opts.Map("DNS_Out_FromIPv4", OutboundIPv4)
+        opts.Map("DNS_Out_FromIPv6", OutboundIPv6)
+        opts.Map("DNS_Out_PortUDPRandom", RandomUdpPort)
+        opts.Map("DNS_Out_PortUDP", UdpPort)
+        opts.Map("DNS_Out_EDNS", EdnsEnabled, Function(v) False, Function() True)
+        opts.Map(Of AccessList)("DNS_Recursion_Allow", RecursionAcl)
+        opts.Map("DNS_Recursion_MaxParallel", RecursionMaxParallel)
+        opts.Map("DNS_Recursion_MatchRespIP", RecursionMatchRespIP)
+        opts.Map("DNS_Recursion_DNS0x20", RecursionDns0x20)
+        opts.Map("DNS_RespFilter_Enable", ResponseFilterEnabled)
+        opts.Map("DNS_RespFilter_Remove", RemoveFilter)
+        opts.Map("DNS_RespFilter_Trust", TrustedFilter)
+        opts.Map("DNS_Cache_Enable", CacheEnabled)
+        opts.Map("DNS_Cache_MaxTTL", CacheMaxTtl)
+        opts.Map("DNS_Cache_MaxNegativeTTL", CacheMaxNegativeTtl)
+        opts.Map("DNS_Cache_MaxRecords", CacheMaxRecords)
+        opts.Map("DNS_Cache_Reload", CacheReload)
+        opts.Map("DNS_Cache_MinTTL", CacheMinTtl)
+        opts.Map(Of DomName, MasterKeyInfo)("DNS_ZoneTransfer_Keys", ZoneTransferKeys, Function(k) k.KeyName)
+        opts.Map(Of AccessList)("DNS_ZoneTransfer_IPs", ZoneTransferAcl)
+        opts.Map("DNS_ZoneTransfer_OneRec", OneRecordPerMessage)
+        opts.MapStringArray(Of SortedItemList(Of SdnsIP))("DNS_MasterSlave_Slaves", SlaveAddresses, Function(lst) lst, AddressOf ParseMasterAddresses)
+        opts.Map("DNS_MasterSlave_Unsigned", UnsignedZoneTransfer)
+        opts.Map(Of SdnsIP, MasterServer)("DNS_MasterSlave_Masters", MasterServers, Function(m) m.Address)
+        opts.Map("DNS_MasterSlave_VerifyIV", SlaveVerifyInterval)
+        opts.Map("DNS_Secondary_RefreshPerSec", RefreshPerSec)
+        opts.Map("DNS_Secondary_MaxParallel", SecondaryMaxParallel)
+        opts.Map("DNS_Secondary_ExpiredRetry", ExpiredRetry)
+        opts.Map("DNS_Secondary_UseIXFR", SecondaryUseIxfr)
+        opts.Map("DNS_Secondary_OnlyPrimIPNotify", OnlyPrimaryNotify)
+        opts.Map("DNS_Secondary_MinSOARefresh", MinSoaRefresh)
+        opts.Map("DNS_Secondary_MinSOARetry", MinSoaRetry)
+        opts.Map("DNS_Secondary_MinSOAExpire", MinSoaExpire)
+        opts.MapEnum(Of SuspendedAction2)("DNS_SuspZone_Action", SuspendedAction, SuspendedActionNames)
+        opts.MapDefNull("DNS_SuspZone_SynthA", SuspendedSynthA)
+        opts.MapDefNull("DNS_SuspZone_SynthAAAA", SuspendedSynthAaaa)
+        opts.Map("DNS_SuspZone_SynthMX", SuspendedSynthMx)
+        opts.MapDef("DNS_SuspZone_SynthTXT", SuspendedSynthTxt, SuspendedSynthTxtDefault)
+        opts.Map(Of DomName, TSigUpdateKey)("DNS_TSIGUpdate_Keys", TSigUpdateKeys, Function(k) k.KeyName)
+        opts.Map("DNS_ZoneVersions", ZoneVersionsRetain)
+        opts.Map(Of DomName, ForwardZone)("DNS_Forward", ForwardZones, Function(f) f.DomainName)
+        If opts.DeSerialize Then
             For Each fwd In ForwardZones.Values
                 If fwd.Extended Then HasExtendedForward = True
                 If fwd.Shadow Then HasShadowForward = True
             Next
         End If
-        opts.dsx(Of LameAction2)("DNS_Lame_Action", LameAction, LameActionNames)
-        opts.dsl("DNS_Lame_SynthA", LameSynthA)
-        opts.dsl("DNS_Lame_SynthAAAA", LameSynthAaaa)
-        opts.dsk("DNS_Lame_SynthMX", LameSynthMx)
-        opts.dsm("DNS_Lame_SynthTXT", LameSynthTxt, LameSynthTxtDefault)
-        opts.dsk("DNS_NXDomain_Enable", NxDomainEnabled)
-        opts.dsl("DNS_NXDomain_IPv4", NxDomainIPv4)
-        opts.dsl("DNS_NXDomain_IPv6", NxDomainIPv6)
-        opts.dsm("DNS_NXDomain_TXT", NxDomainTxt, NxDomainTxtDefault)
-        opts.dsk("DNS_NXDomain_OnlyWWW", NxDomainOnlyWww)
-        opts.dsk("DNS_NXDomain_ExceptAA", NxDomainExceptAa)
-        opts.dsk("DNS_NXDomain_ExceptDNSBL", NxDomainExceptDnsbl)
-        opts.dsu(Of Dictionary(Of DomName, Object))("DNS_NXDomain_ExceptDomains", NxDomainExceptDomains,
+        opts.MapEnum(Of LameAction2)("DNS_Lame_Action", LameAction, LameActionNames)
+        opts.MapDefNull("DNS_Lame_SynthA", LameSynthA)
+        opts.MapDefNull("DNS_Lame_SynthAAAA", LameSynthAaaa)
+        opts.Map("DNS_Lame_SynthMX", LameSynthMx)
+        opts.MapDef("DNS_Lame_SynthTXT", LameSynthTxt, LameSynthTxtDefault)
+        opts.Map("DNS_NXDomain_Enable", NxDomainEnabled)
+        opts.MapDefNull("DNS_NXDomain_IPv4", NxDomainIPv4)
+        opts.MapDefNull("DNS_NXDomain_IPv6", NxDomainIPv6)
+        opts.MapDef("DNS_NXDomain_TXT", NxDomainTxt, NxDomainTxtDefault)
+        opts.Map("DNS_NXDomain_OnlyWWW", NxDomainOnlyWww)
+        opts.Map("DNS_NXDomain_ExceptAA", NxDomainExceptAa)
+        opts.Map("DNS_NXDomain_ExceptDNSBL", NxDomainExceptDnsbl)
+        opts.MapStringArray(Of Dictionary(Of DomName, Object))("DNS_NXDomain_ExceptDomains", NxDomainExceptDomains,
             Function(dict) dict.Keys,
             Function(names)
                 Dim result As New Dictionary(Of DomName, Object)
-                For Each name In names
+                For Each name As String In names
                     result.Add(DomName.Parse(name, True), Nothing)
                 Next
                 Return result
             End Function)
-        opts.dsk("DNS_NXDomain_ExceptIPs", NxDomainExceptIPs)
-        opts.dsk("DNS_NATIPAlias_Enable", NatAliasEnabled)
-        opts.dsw(Of SortedList(Of SdnsIP, SdnsIP))("DNS_NATIPAlias_Aliases", NatAliases,
+        opts.Map("DNS_NXDomain_ExceptIPs", NxDomainExceptIPs)
+        opts.Map("DNS_NATIPAlias_Enable", NatAliasEnabled)
+        opts.MapObjectArray(Of SortedList(Of SdnsIP, SdnsIP))("DNS_NATIPAlias_Aliases", NatAliases,
             Function(aliases) aliases.Select(Function(kv)
                                                  Dim o As New Json.Object
                                                  o.Add("Ext", kv.Key.ToString())
@@ -324,63 +324,63 @@ Partial Friend NotInheritable Class ServerConfig
                 Next
                 Return result
             End Function)
-        opts.dsk("DNS_NATIPAlias_LANIPs", NatLanIPs)
-        opts.dsk("DNS_NATIPAlias_SelfOnLAN", NatSelfOnLan)
-        opts.dsk("DNS_Misc_RoundRobin", RoundRobin)
-        opts.dsk("DNS_Misc_SendNotify", SendNotify)
-        opts.dsk("DNS_Misc_AutoUpdateRoot", AutoUpdateRoot)
-        opts.dsk("DNS_Misc_StandardEmptyZones", StandardEmptyZones)
-        opts.dsk(Of UShort)("DNS_Misc_EDNSPayLoad", EdnsPayload,
+        opts.Map("DNS_NATIPAlias_LANIPs", NatLanIPs)
+        opts.Map("DNS_NATIPAlias_SelfOnLAN", NatSelfOnLan)
+        opts.Map("DNS_Misc_RoundRobin", RoundRobin)
+        opts.Map("DNS_Misc_SendNotify", SendNotify)
+        opts.Map("DNS_Misc_AutoUpdateRoot", AutoUpdateRoot)
+        opts.Map("DNS_Misc_StandardEmptyZones", StandardEmptyZones)
+        opts.Map(Of UShort)("DNS_Misc_EDNSPayLoad", EdnsPayload,
             Function(v) New Json.Integer(CLng(v)),
             Function(v) CUShort(DirectCast(v, Json.Integer).Value))
-        If opts.dsi AndAlso EdnsPayload <= 0 Then
+        If opts.DeSerialize AndAlso EdnsPayload <= 0 Then
             EdnsEnabled = False
             EdnsPayload = 1280
         End If
-        opts.dsk("DNS_Misc_BINDVer", BindVersionEnabled)
-        opts.dsk("DNS_Misc_BINDVerTXT", BindVersionText)
-        opts.dsk("DNS_Misc_LCC", LccEnabled)
-        opts.dsk("DNS_Misc_LCCMax", LccMax)
-        opts.dsk("DNS_Misc_UdpRootProc", UdpRootProc)
-        opts.dsk("DNS_Misc_UdpRootLog", UdpRootLog)
-        opts.dsk("DNS_Misc_UdpAnyProc", UdpAnyProc)
-        opts.dsk("DNS_Misc_UdpAnyLog", UdpAnyLog)
-        opts.dsk("HTTPAPI_Enable", HttpApiEnabled)
-        opts.dsk("HTTPAPI_Prefix", HttpApiPrefix)
-        If opts.dsi AndAlso Not HttpApiPrefix.EndsWith("/") Then
+        opts.Map("DNS_Misc_BINDVer", BindVersionEnabled)
+        opts.MapText("DNS_Misc_BINDVerTXT", BindVersionText)
+        opts.Map("DNS_Misc_LCC", LccEnabled)
+        opts.Map("DNS_Misc_LCCMax", LccMax)
+        opts.Map("DNS_Misc_UdpRootProc", UdpRootProc)
+        opts.Map("DNS_Misc_UdpRootLog", UdpRootLog)
+        opts.Map("DNS_Misc_UdpAnyProc", UdpAnyProc)
+        opts.Map("DNS_Misc_UdpAnyLog", UdpAnyLog)
+        opts.Map("HTTPAPI_Enable", HttpApiEnabled)
+        opts.Map("HTTPAPI_Prefix", HttpApiPrefix)
+        If opts.DeSerialize AndAlso Not HttpApiPrefix.EndsWith("/") Then
             HttpApiPrefix &= "/"
         End If
-        opts.dsk("HTTPAPI_Auth", HttpApiAuth)
-        opts.dsk("HTTPAPI_WinUser", HttpApiWinUser)
-        opts.dsk("HTTPAPI_UserID", HttpApiUserId)
-        opts.dsp(Of String)("HTTPAPI_Password", HttpApiPassword,
+        opts.Map("HTTPAPI_Auth", HttpApiAuth)
+        opts.Map("HTTPAPI_WinUser", HttpApiWinUser)
+        opts.Map("HTTPAPI_UserID", HttpApiUserId)
+        opts.MapString(Of String)("HTTPAPI_Password", HttpApiPassword,
             Function(s) SillyXOREncode(Text.Encoding.UTF8.GetBytes(s)),
             Function(s) If(s.StartsWith("#"), s.Substring(1), Text.Encoding.UTF8.GetString(SillyXORDecode(s))))
-        opts.dsk("HTTPAPI_CorsEnable", CorsEnabled)
-        opts.dsu(Of List(Of String))("HTTPAPI_CorsOrigins", CorsOrigins, Function(lst) lst, Function(lst) New List(Of String)(lst))
-        opts.dsk("HTTPAPI_EnableV1", HttpApiEnableV1, Function(v) False, Function() HttpApiEnabled)
-        opts.dsk("Log_Details_Records", LogRecords)
-        opts.dsk("Log_Details_EDNS0", LogEdns0)
-        opts.dsk("Log_Details_Outgoing", LogOutgoing)
-        opts.dsk("Log_Details_Blocked", LogBlocked)
-        opts.dsk("Log_Details_OnlyErrors", LogOnlyErrors)
-        opts.dsk("Log_Details_IDNNative", LogIdnNative)
-        opts.dsx(Of LogRotation)("Log_Files_Begin", LogFilesBegin, LogRotationNames)
-        opts.dsx(Of LogRotation)("Log_Files_Recycle", LogFilesRecycle, LogRotationNames)
-        opts.dsk("Log_Files_Raw", LogFilesRaw)
-        opts.dsk("Log_Files_HttpFullReq", LogFilesHttpFullReq)
-        opts.dsk("Log_Files_Path", LogFilesPath)
-        opts.dsk("Log_Syslog_Enable", SyslogEnabled)
-        opts.dsl("Log_Syslog_IP", SyslogIP)
-        opts.dsk("Log_Syslog_Port", SyslogPort)
-        opts.dsk("Log_ActiveLog_Lines", ActiveLogLines)
-        opts.dsk("Log_ActiveLog_Buffer", ActiveLogBuffer)
-        opts.dsk("Log_WinEvents_Enable", WinEventsEnabled)
-        opts.dsv(Of List(Of Integer))("Log_WinEvents_Exclude", WinEventsExclude, Function(lst) lst, Function(lst) New List(Of Integer)(lst))
-        opts.dsk("Remote_Enable", RemoteManEnabled)
-        opts.dsl("Remote_IP", RemoteManIP)
-        opts.dsk("Remote_Port", RemoteManPort)
-        opts.dsq(Of Byte())("Remote_Password", RemoteManPassword,
+        opts.Map("HTTPAPI_CorsEnable", CorsEnabled)
+        opts.MapStringArray(Of List(Of String))("HTTPAPI_CorsOrigins", CorsOrigins, Function(lst) lst, Function(lst) New List(Of String)(lst))
+        opts.Map("HTTPAPI_EnableV1", HttpApiEnableV1, Function(v) False, Function() HttpApiEnabled)
+        opts.Map("Log_Details_Records", LogRecords)
+        opts.Map("Log_Details_EDNS0", LogEdns0)
+        opts.Map("Log_Details_Outgoing", LogOutgoing)
+        opts.Map("Log_Details_Blocked", LogBlocked)
+        opts.Map("Log_Details_OnlyErrors", LogOnlyErrors)
+        opts.Map("Log_Details_IDNNative", LogIdnNative)
+        opts.MapEnum(Of LogRotation)("Log_Files_Begin", LogFilesBegin, LogRotationNames)
+        opts.MapEnum(Of LogRotation)("Log_Files_Recycle", LogFilesRecycle, LogRotationNames)
+        opts.Map("Log_Files_Raw", LogFilesRaw)
+        opts.Map("Log_Files_HttpFullReq", LogFilesHttpFullReq)
+        opts.Map("Log_Files_Path", LogFilesPath)
+        opts.Map("Log_Syslog_Enable", SyslogEnabled)
+        opts.MapDefNull("Log_Syslog_IP", SyslogIP)
+        opts.Map("Log_Syslog_Port", SyslogPort)
+        opts.Map("Log_ActiveLog_Lines", ActiveLogLines)
+        opts.Map("Log_ActiveLog_Buffer", ActiveLogBuffer)
+        opts.Map("Log_WinEvents_Enable", WinEventsEnabled)
+        opts.MapIntArray(Of List(Of Integer))("Log_WinEvents_Exclude", WinEventsExclude, Function(lst) lst, Function(lst) New List(Of Integer)(lst))
+        opts.Map("Remote_Enable", RemoteManEnabled)
+        opts.MapDefNull("Remote_IP", RemoteManIP)
+        opts.Map("Remote_Port", RemoteManPort)
+        opts.MapStringDefNull(Of Byte())("Remote_Password", RemoteManPassword,
             Function(b) Convert.ToBase64String(b),
             Function(s) If(s.StartsWith("#"), HashPassword(s.Substring(1)), Convert.FromBase64String(s)))
     End Sub
@@ -408,7 +408,7 @@ Partial Friend NotInheritable Class ServerConfig
 
         '- Recursion -
         RecursionAcl = New AccessList
-        RecursionAcl.csh = AccessList.ja.No
+        RecursionAcl.State = AccessList.StateEnum.None
         RecursionMaxParallel = 500
 
         '- Forwarding -
@@ -418,8 +418,8 @@ Partial Friend NotInheritable Class ServerConfig
 
         '- Response filtering -
         ResponseFilterEnabled = True
-        RemoveFilter = NameList.eep("")
-        TrustedFilter = NameList.eep("")
+        RemoveFilter = NameList.FromString("")
+        TrustedFilter = NameList.FromString("")
 
         '- Caching -
         CacheEnabled = True
@@ -597,7 +597,7 @@ Partial Friend NotInheritable Class ServerConfig
     End Function
 
     Friend Sub Save()
-        Database.gbg("options", Serialization.dsb(Of ServerConfig)(Me))
+        Database.SetJson("options", JsonMapX.Serialize(Of ServerConfig)(Me))
     End Sub
 
     Friend Shared Function GetLocalAddresses(ByVal onlyUp As Boolean) As List(Of LocalAddress)
@@ -635,7 +635,7 @@ Partial Friend NotInheritable Class ServerConfig
     Friend Shared Function Load() As ServerConfig
         Load = New ServerConfig
         Dim x = New XmlDocument
-        x.LoadXml(Database.gbh("options"))
+        x.LoadXml(Database.GetText("options"))
         Load.LoadFromXml(x, False)
     End Function
 
@@ -693,7 +693,7 @@ Partial Friend NotInheritable Class ServerConfig
             End If
             x1 = xDns("Recursion")
             If Not x1 Is Nothing Then
-                RecursionAcl = AccessList.csr(x1)
+                RecursionAcl = AccessList.FromXML(x1)
                 RecursionMaxParallel = XmlAttributeHelper.GetIntAttribute(x1, "MaxParallel", RecursionMaxParallel)
                 RecursionMatchRespIP = XmlAttributeHelper.GetBoolAttribute(x1, "MatchResponseIP", RecursionMatchRespIP)
                 RecursionDns0x20 = XmlAttributeHelper.GetBoolAttribute(x1, "Dns0x20", RecursionDns0x20)
@@ -724,8 +724,8 @@ Partial Friend NotInheritable Class ServerConfig
             x1 = xDns("ResponseFiltering")
             If Not x1 Is Nothing Then
                 ResponseFilterEnabled = XmlAttributeHelper.GetBoolAttribute(x1, "Enabled", ResponseFilterEnabled)
-                RemoveFilter = AccessList.csr(x1("Remove")).csg
-                TrustedFilter = AccessList.csr(x1("Trusted")).csg
+                RemoveFilter = AccessList.FromXML(x1("Remove")).Items
+                TrustedFilter = AccessList.FromXML(x1("Trusted")).Items
             End If
             x1 = xDns("Caching")
             If Not x1 Is Nothing Then
@@ -739,28 +739,28 @@ Partial Friend NotInheritable Class ServerConfig
             x1 = xDns("ZoneTransfers")
             If Not x1 Is Nothing Then
                 If ver < New Version(5, 2, 25) Then
-                    ZoneTransferAcl = AccessList.csr(x1)
+                    ZoneTransferAcl = AccessList.FromXML(x1)
                 Else
                     ZoneTransferKeys = New Dictionary(Of DomName, MasterKeyInfo)
                     Try
                         For Each xK In XmlAttributeHelper.GetChildElementsByName(x1("AllowKeys"), "Key")
                             Dim tk As New MasterKeyInfo
-                            tk.gwh = DomName.Parse(xK.GetAttribute("Name"), True)
-                            tk.gwi = MasterKeyInfo.gwy(xK.GetAttribute("Algorithm"))
+                            tk.KeyName = DomName.Parse(xK.GetAttribute("Name"), True)
+                            tk.Algorithm = MasterKeyInfo.ParseAlgorithm(xK.GetAttribute("Algorithm"))
                             Dim str = xK.GetAttribute("Secret")
                             If ver < New Version(5, 2, 26) Then
-                                tk.gwq(str)
+                                tk.SetSecretBase64(str)
                             ElseIf str.StartsWith("#") Then
-                                tk.gwq(str.Substring(1))
+                                tk.SetSecretBase64(str.Substring(1))
                             Else
-                                tk.gwj = SillyXORDecode(str)
+                                tk.Secret = SillyXORDecode(str)
                             End If
-                            ZoneTransferKeys.Add(tk.gwh, tk)
+                            ZoneTransferKeys.Add(tk.KeyName, tk)
                         Next
                     Catch
                     End Try
                     Try
-                        ZoneTransferAcl = AccessList.csr(x1("AllowIPs"))
+                        ZoneTransferAcl = AccessList.FromXML(x1("AllowIPs"))
                     Catch
                     End Try
                 End If
@@ -781,14 +781,14 @@ Partial Friend NotInheritable Class ServerConfig
                         Try
                             Dim master = New MasterServer With {.Address = SdnsIP.Parse(xS.GetAttribute("IP"))}
                             If xS.HasAttribute("KeyName") Then
-                                master.TSigKey = New MasterKeyInfo With {.gwh = DomName.Parse(xS.GetAttribute("KeyName"), True), .gwi = MasterKeyInfo.gwy(xS.GetAttribute("KeyAlgorithm"))}
+                                master.TSigKey = New MasterKeyInfo With {.KeyName = DomName.Parse(xS.GetAttribute("KeyName"), True), .Algorithm = MasterKeyInfo.ParseAlgorithm(xS.GetAttribute("KeyAlgorithm"))}
                                 Dim str = xS.GetAttribute("KeySecret")
                                 If ver < New Version(5, 2, 26) Then
-                                    master.TSigKey.gwq(str)
+                                    master.TSigKey.SetSecretBase64(str)
                                 ElseIf str.StartsWith("#") Then
-                                    master.TSigKey.gwq(str.Substring(1))
+                                    master.TSigKey.SetSecretBase64(str.Substring(1))
                                 Else
-                                    master.TSigKey.gwj = SillyXORDecode(str)
+                                    master.TSigKey.Secret = SillyXORDecode(str)
                                 End If
                             End If
                             MasterServers.Add(master.Address, master)
@@ -823,7 +823,7 @@ Partial Friend NotInheritable Class ServerConfig
                         NatAliases.Add(SdnsIP.Parse(xA.GetAttribute("External")), SdnsIP.Parse(xA.GetAttribute("Internal")))
                     Next
                 End If
-                NatLanIPs = AccessList.csr(x1("LANIPs")).csg
+                NatLanIPs = AccessList.FromXML(x1("LANIPs")).Items
                 NatSelfOnLan = XmlAttributeHelper.GetBoolAttribute(x1, "SelfOnLAN", NatSelfOnLan)
             End If
             x1 = xDns("SuspendedZones")
@@ -875,7 +875,7 @@ Partial Friend NotInheritable Class ServerConfig
                 NxDomainExceptDnsbl = XmlAttributeHelper.GetBoolAttribute(x1, "ExceptDNSBL", NxDomainExceptDnsbl)
                 Dim x2 = x1("ExceptIPs")
                 If Not x2 Is Nothing Then
-                    NxDomainExceptIPs = AccessList.csr(x2).csg
+                    NxDomainExceptIPs = AccessList.FromXML(x2).Items
                 End If
                 x2 = x1("ExceptDomains")
                 If Not x2 Is Nothing Then
@@ -899,28 +899,28 @@ Partial Friend NotInheritable Class ServerConfig
             If Not x1 Is Nothing Then
                 For Each xK In XmlAttributeHelper.GetChildElementsByName(x1, "Key")
                     Dim key As New TSigUpdateKey
-                    key.gwh = DomName.Parse(xK.GetAttribute("Name"), False)
+                    key.KeyName = DomName.Parse(xK.GetAttribute("Name"), False)
                     Dim val As String
                     If ver < New Version(5, 2, 26) Then
-                        key.gwi = MasterKeyInfo.TsigStatus.HmacMD5
+                        key.Algorithm = MasterKeyInfo.TsigStatus.HmacMD5
                         val = xK.GetAttribute("Value")
                     Else
-                        key.gwi = MasterKeyInfo.gwy(XmlAttributeHelper.GetStringAttribute(xK, "Algorithm", ""))
-                        If key.gwi = 0 Then Continue For
+                        key.Algorithm = MasterKeyInfo.ParseAlgorithm(XmlAttributeHelper.GetStringAttribute(xK, "Algorithm", ""))
+                        If key.Algorithm = 0 Then Continue For
                         val = xK.GetAttribute("Secret")
                     End If
                     If val.StartsWith("#") Then
-                        key.gwq(val.Substring(1))
+                        key.SetSecretBase64(val.Substring(1))
                     Else
-                        key.gwj = SillyXORDecode(val)
+                        key.Secret = SillyXORDecode(val)
                     End If
-                    key.dcg = CType(XmlAttributeHelper.GetIntAttribute(xK, "AllowUpdate", TSigUpdateKey.kr.All), TSigUpdateKey.kr)
-                    If key.dcg <> TSigUpdateKey.kr.All Then
+                    key.AllowUpdate = CType(XmlAttributeHelper.GetIntAttribute(xK, "AllowUpdate", TSigUpdateKey.kr.All), TSigUpdateKey.kr)
+                    If key.AllowUpdate <> TSigUpdateKey.kr.All Then
                         For Each dom In XmlAttributeHelper.GetChildElementsByName(xK, "Domain")
-                            key.dcf.Add(DomName.Parse(dom.InnerText, True))
+                            key.Domains.Add(DomName.Parse(dom.InnerText, True))
                         Next
                     End If
-                    TSigUpdateKeys.Add(key.gwh, key)
+                    TSigUpdateKeys.Add(key.KeyName, key)
                 Next
             End If
             x1 = xDns("Misc")
@@ -963,7 +963,7 @@ Partial Friend NotInheritable Class ServerConfig
             Else
                 HttpApiPassword = Text.Encoding.UTF8.GetString(SillyXORDecode(s))
             End If
-            If Not AccessList.csr(x1("ACL")).csj() Then HttpApiEnabled = False
+            If Not AccessList.FromXML(x1("ACL")).AllIn Then HttpApiEnabled = False
             If ver < New Version(5, 3, 0) Then
                 Dim aa As Boolean
                 Dim ip As SdnsIP
@@ -1073,12 +1073,12 @@ Partial Friend NotInheritable Class ServerConfig
         Friend Shadow As Boolean
         Friend ShadowAA As Boolean
 
-        Public Overrides Sub SerializeState(ByVal opts As Serialization.OptionSet)
-            opts.dsk("Domain", DomainName)
-            opts.dsm("Extended", Extended, False)
-            opts.dsm("Shadow", Shadow, False)
-            opts.dsm("ShadowAA", ShadowAA, False)
-            opts.dsu(Of SortedItemList(Of SdnsIP))("IP", Addresses, Function(lst) lst, AddressOf ParseAddresses)
+        Public Overrides Sub SerializeState(ByVal opts As JsonMapX.Mapper)
+            opts.Map("Domain", DomainName)
+            opts.MapDef("Extended", Extended, False)
+            opts.MapDef("Shadow", Shadow, False)
+            opts.MapDef("ShadowAA", ShadowAA, False)
+            opts.MapStringArray(Of SortedItemList(Of SdnsIP))("IP", Addresses, Function(lst) lst, AddressOf ParseAddresses)
         End Sub
     End Class
 
@@ -1096,7 +1096,7 @@ Partial Friend NotInheritable Class ServerConfig
 
         Public Overrides Function ToString() As String
             If TSigKey IsNot Nothing Then
-                Return Address.ToString() & " (" & TSigKey.gwh.ToString(False) & ")"
+                Return Address.ToString() & " (" & TSigKey.KeyName.ToString(False) & ")"
             Else
                 Return Address.ToString()
             End If
@@ -1106,9 +1106,9 @@ Partial Friend NotInheritable Class ServerConfig
             Return Address.CompareTo(other.Address)
         End Function
 
-        Public Overrides Sub SerializeState(ByVal opts As Serialization.OptionSet)
-            opts.dsk("IP", Address)
-            opts.dsl(Of MasterKeyInfo)("TSigKey", TSigKey)
+        Public Overrides Sub SerializeState(ByVal opts As JsonMapX.Mapper)
+            opts.Map("IP", Address)
+            opts.MapDefNull(Of MasterKeyInfo)("TSigKey", TSigKey)
         End Sub
     End Class
 End Class

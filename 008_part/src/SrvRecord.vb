@@ -25,16 +25,16 @@ NotInheritable Class SrvRecord
         Return Target.Length + 6
     End Function
 
-    Friend Overrides Function ToWireBytes() As Byte()
+    Friend Overrides Function GetDataBytes() As Byte()
         Dim d(Target.Length + 5) As Byte
-        ArrayUtility.gem(d, 0, Priority)
-        ArrayUtility.gem(d, 2, Weight)
-        ArrayUtility.gem(d, 4, Port)
+        ArrayUtility.SetInt(d, 0, Priority)
+        ArrayUtility.SetInt(d, 2, Weight)
+        ArrayUtility.SetInt(d, 4, Port)
         Target.CopyBytesTo(d, 6)
         Return d
     End Function
 
-    Protected Overrides Function IsEqualTo(ByVal other As DnsRecord) As Boolean
+    Protected Overrides Function ContentEquals(ByVal other As DnsRecord) As Boolean
         Dim x As SrvRecord = other
         If Priority <> x.Priority Then Return False
         If Weight <> x.Weight Then Return False
@@ -43,21 +43,21 @@ NotInheritable Class SrvRecord
     End Function
 
     Friend Shared Function ReadFrom(ByVal owner As DomName, ByVal ttlx As Integer, ByVal buf As RecordReader, ByVal comm As String) As SrvRecord
-        If buf.gro() < 7 Then Return Nothing
+        If buf.Remaining() < 7 Then Return Nothing
         Dim pri(2) As UShort
         For i = 0 To 2
-            pri(i) = buf.gru()
+            pri(i) = buf.ReadUInt16()
         Next
         Dim ta As DomName = Nothing
-        If Not buf.gsd(ta, False) Then Return Nothing
+        If Not buf.TryReadDomain(ta, False) Then Return Nothing
         Return New SrvRecord(owner, ttlx, pri(0), pri(1), pri(2), ta, comm)
     End Function
 
-    Friend Overrides Function TryWrite(ByVal b As MessageBase) As Boolean
-        Return b.__ne694b0a096e912c52322633d(Priority) AndAlso _
-        b.__ne694b0a096e912c52322633d(Weight) AndAlso _
-        b.__ne694b0a096e912c52322633d(Port) AndAlso _
-        b.__n2e624f817358743b4f5702d9(Target, False)
+    Friend Overrides Function WriteTo(ByVal b As MessageBase) As Boolean
+        Return b.TryWriteUInt16(Priority) AndAlso _
+        b.TryWriteUInt16(Weight) AndAlso _
+        b.TryWriteUInt16(Port) AndAlso _
+        b.TryWriteName(Target, False)
     End Function
 
     Friend Shared Function ParseFromText(ByVal owner As DomName, ByVal ttlx As Integer, ByVal args As RecordTools.LookupResult2, ByVal root As DomName) As SrvRecord

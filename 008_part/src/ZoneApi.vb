@@ -25,33 +25,33 @@ Friend NotInheritable Class ZoneApi
         End If
     End Function
 
-    Private Shared Async Function UpsertZoneAsync(ByVal domain As DomName, ByVal zoneText As String, ByVal ip As SdnsIP, ByVal interval As Integer) As Task(Of Boolean)
+    Friend Shared Async Function UpsertZoneAsync(ByVal domain As DomName, ByVal zoneText As String, ByVal ip As SdnsIP, ByVal interval As Integer) As Task(Of Boolean)
         Dim records As DnsMessage = Nothing
         Dim zone As ManagedZone = Nothing
         ' Without ip, the zone content comes from zoneText, which must be present and parse.
         If ip Is Nothing Then
             If String.IsNullOrEmpty(zoneText) Then Return False
-            records = RecordTools.dks(zoneText, domain, False)
-            If records.cdr() Then Return False
+            records = RecordTools.ParseZoneText(zoneText, domain, False)
+            If records.HasErrors() Then Return False
         End If
         If ZoneManager.Zones.TryGetValue(domain, zone) Then
             ' If the zone changes between having and lacking ip, or ip differs, the zone is
             ' removed and re-created below rather than updated.
-            If zone.epq.gxo Is Nothing And ip IsNot Nothing OrElse zone.epq.gxo IsNot Nothing And ip Is Nothing OrElse zone.epq.gxo IsNot Nothing And ip IsNot Nothing AndAlso zone.epq.gxo <> ip Then
+            If zone.ZoneSettings.PrimaryIP Is Nothing And ip IsNot Nothing OrElse zone.ZoneSettings.PrimaryIP IsNot Nothing And ip Is Nothing OrElse zone.ZoneSettings.PrimaryIP IsNot Nothing And ip IsNot Nothing AndAlso zone.ZoneSettings.PrimaryIP <> ip Then
                 ZoneManager.RemoveZone(zone)
             Else
                 ' -1 keeps the existing interval. A new zone gets 0 instead.
                 If interval <> -1 Then
-                    zone.epq.gxi = interval
+                    zone.ZoneSettings.Group = interval
                 End If
-                zone.epq.gyr(zoneText)
-                zone.eqw()
+                zone.ZoneSettings.ParseFile(zoneText)
+                zone.SaveZoneSettings()
                 ' Zones with ip set return before their records are replaced.
-                If zone.epq.gxo IsNot Nothing Then Return True
-                Await zone.erk("Zone updated through HTTP API (v. 1)",
+                If zone.ZoneSettings.PrimaryIP IsNot Nothing Then Return True
+                Await zone.UpdateRecordsAsync("Zone updated through HTTP API (v. 1)",
                                Function(ctx As ZoneChangeContext) As IEnumerable(Of DnsRecord)
-                                   Dim selection = RecordSelection.gvc(ctx, records, True)
-                                   If selection.gvb.Count = 0 AndAlso selection.gva.Count = 0 Then Return Nothing
+                                   Dim selection = RecordSelection.Compare(ctx, records, True)
+                                   If selection.Added.Count = 0 AndAlso selection.Removed.Count = 0 Then Return Nothing
                                    Return records
                                End Function)
                 Return True
@@ -60,12 +60,12 @@ Friend NotInheritable Class ZoneApi
         ' A limit of zero or less means unlimited. A zone removed above no longer counts here.
         If LicenseManager.GetEditionLimit() > 0 And ZoneManager.Zones.Count >= LicenseManager.GetEditionLimit() Then Return False
         zone = New ManagedZone(domain, ip, If(interval = -1, 0, interval))
-        zone.epq.gyr(zoneText)
+        zone.ZoneSettings.ParseFile(zoneText)
         ' Parsed records are used only for zones without ip. Zones with ip are filled by the
         ' transfer dispatched below.
-        zone.eqi(If(ip Is Nothing, records, Nothing))
+        zone.LoadNewRecords(If(ip Is Nothing, records, Nothing))
         ZoneManager.AddZone(zone, True, "Zone added through HTTP API (v. 1)")
-        zone.eqx(True)
+        zone.OnRecordsChanged(True)
         If ip IsNot Nothing Then
             ZoneManager.DispatchTransfer(zone)
         End If

@@ -87,7 +87,7 @@ Friend NotInheritable Class ZoneConfig
 
     Friend Shared Function FromJson(ByVal name As DomName, ByVal jsonObj As Json.[Object]) As ZoneConfig
         Dim zone As New ZoneConfig(name)
-        zone.SerializeState(New Serialization.OptionSet With {.dsi = True, .dsj = jsonObj})
+        zone.SerializeState(New JsonMapX.Mapper With {.DeSerialize = True, .obj = jsonObj})
         Return zone
     End Function
     Friend Shared Function FromText(ByVal name As DomName, ByVal text As String) As ZoneConfig
@@ -97,9 +97,9 @@ Friend NotInheritable Class ZoneConfig
     ''' FromJson runs this with the parsed object, so this member list also defines what is read
     ''' back.
     ''' </summary>
-    Public Overrides Sub SerializeState(ByVal f As Serialization.OptionSet)
+    Public Overrides Sub SerializeState(ByVal f As JsonMapX.Mapper)
         Dim isSec = IsSecondary()
-        f.dsp("Type", isSec, CType(Function(is_sec As Boolean)
+        f.MapString("Type", isSec, CType(Function(is_sec As Boolean)
                                        Return If(is_sec, "Secondary", "Primary")
                                    End Function, Func(Of Boolean, String)),
             CType(Function(s As String)
@@ -115,19 +115,19 @@ Friend NotInheritable Class ZoneConfig
                       End If
                   End Function, Func(Of String, Boolean)),
             CType(Function(b As Boolean) False, Func(Of Boolean, Boolean)),
-            CType(Function() f.dsj.Members.ContainsKey("PrimaryIP"), Func(Of Boolean)))
+            CType(Function() f.obj.Members.ContainsKey("PrimaryIP"), Func(Of Boolean)))
         ' A secondary keeps only its primary address and transfer key. TTL, update, notify and
         ' DNSSEC settings belong to primaries.
         If isSec Then
-            f.dsk("PrimaryIP", PrimaryIP)
-            f.dsl("ZTKey", ZTKey)
+            f.Map("PrimaryIP", PrimaryIP)
+            f.MapDefNull("ZTKey", ZTKey)
         Else
-            f.dsm("DefaultTTL", DefaultTTL, 3600)
-            f.dsk("AllowUpdate", AllowUpdate,
-                  CType(Function(ai As AccessList) ai.csk(), Func(Of AccessList, Boolean)),
+            f.MapDef("DefaultTTL", DefaultTTL, 3600)
+            f.Map("AllowUpdate", AllowUpdate,
+                  CType(Function(ai As AccessList) ai.None, Func(Of AccessList, Boolean)),
                   CType(Function() (New AccessList), Func(Of AccessList)))
-            f.dsm("NotifyNS", NotifyNS, True)
-            f.dsu("AlsoNotify", AlsoNotify,
+            f.MapDef("NotifyNS", NotifyNS, True)
+            f.MapStringArray("AlsoNotify", AlsoNotify,
                   CType(Function(l As List(Of SdnsIP)) l, Func(Of List(Of SdnsIP), IEnumerable)),
                   CType(Function(jarr As IEnumerable(Of String)) New List(Of SdnsIP)(jarr.Select(New Func(Of String, SdnsIP)(AddressOf SdnsIP.Parse))), Func(Of IEnumerable(Of String), List(Of SdnsIP))),
                   CType(Function(l As List(Of SdnsIP)) l.Count = 0, Func(Of List(Of SdnsIP), Boolean)),
@@ -135,51 +135,51 @@ Friend NotInheritable Class ZoneConfig
             Dim reverseSn As IpRange = GetReverseSn()
             ' Read and written through the accessors, so a name-derived range survives a round
             ' trip unchanged.
-            f.dsq("ReverseSN", reverseSn,
+            f.MapStringDefNull("ReverseSN", reverseSn,
                   CType(Function(v As IpRange) v.ToString(), Func(Of IpRange, String)),
                   CType(Function(s As String) IpRange.Parse(s), Func(Of String, IpRange)))
             SetReverseSn(reverseSn)
-            f.dsm("AutoSign", AutoSign, False)
+            f.MapDef("AutoSign", AutoSign, False)
             ' Repeat and validity days are kept only while AutoSign is on. ZSK generation settings
             ' are also nested under GenZSK.
             If AutoSign Then
-                f.dsk("AutoSignRepeatDays", AutoSignRepeatDays)
-                f.dsk("AutoSignValidDays", AutoSignValidDays)
-                f.dsm("GenZSK", GenZSK, False)
+                f.Map("AutoSignRepeatDays", AutoSignRepeatDays)
+                f.Map("AutoSignValidDays", AutoSignValidDays)
+                f.MapDef("GenZSK", GenZSK, False)
                 If GenZSK Then
-                    f.dsk("GenZSKDays", GenZSKDays)
-                    f.dsp(Of DnssecUtil.DnssecAlgorithm)("GenZSKAlgo", GenZSKAlgo,
-                          New Func(Of DnssecUtil.DnssecAlgorithm, String)(AddressOf AlgorithmHelper.fcl),
+                    f.Map("GenZSKDays", GenZSKDays)
+                    f.MapString(Of DnssecUtil.DnssecAlgorithm)("GenZSKAlgo", GenZSKAlgo,
+                          New Func(Of DnssecUtil.DnssecAlgorithm, String)(AddressOf AlgorithmHelper.GetName),
                           New Func(Of String, DnssecUtil.DnssecAlgorithm)(AddressOf DnssecUtil.ParseAlgorithm))
-                    f.dsk("GenZSKKeySize", GenZSKKeySize)
-                    f.dsk("GenZSKRemoveDays", GenZSKRemoveDays)
+                    f.Map("GenZSKKeySize", GenZSKKeySize)
+                    f.Map("GenZSKRemoveDays", GenZSKRemoveDays)
                 End If
             End If
-            f.dsm("NSEC3", NSEC3, False)
+            f.MapDef("NSEC3", NSEC3, False)
             If NSEC3 Then
-                f.dsk("NSEC3SaltLength", NSEC3SaltLength)
-                f.dsk("NSEC3Iterations", NSEC3Iterations)
+                f.Map("NSEC3SaltLength", NSEC3SaltLength)
+                f.Map("NSEC3Iterations", NSEC3Iterations)
             End If
             ' A null or empty key file counts as absent and comes back as Nothing.
-            f.dsk("DNSSECKeyFile", DNSSECKeyFile,
+            f.Map("DNSSECKeyFile", DNSSECKeyFile,
                   CType(Function(s As String) String.IsNullOrEmpty(s), Func(Of String, Boolean)),
                   CType(Function() Nothing, Func(Of String)))
-            f.dsm("DefaultKSKDays", DefaultKSKDays, 180)
-            f.dsm("DefaultZSKDays", DefaultZSKDays, 45)
+            f.MapDef("DefaultKSKDays", DefaultKSKDays, 180)
+            f.MapDef("DefaultZSKDays", DefaultZSKDays, 45)
         End If
-        f.dsm("Group", Group, 0)
-        f.dsm("Suspended", Suspended, False)
-        f.dsk("AllowZT", AllowZT,
-              CType(Function(ai As AccessList) ai.csk(), Func(Of AccessList, Boolean)),
+        f.MapDef("Group", Group, 0)
+        f.MapDef("Suspended", Suspended, False)
+        f.Map("AllowZT", AllowZT,
+              CType(Function(ai As AccessList) ai.None, Func(Of AccessList, Boolean)),
               CType(Function() (New AccessList), Func(Of AccessList)))
         ' Keyed by each key's gwh. A null or empty dictionary counts as absent, and its default is
         ' Nothing, not an empty dictionary.
-        f.dsk("AllowZTKeys", AllowZTKeys,
-              CType(Function(v As MasterKeyInfo) v.gwh, Func(Of MasterKeyInfo, DomName)),
+        f.Map("AllowZTKeys", AllowZTKeys,
+              CType(Function(v As MasterKeyInfo) v.KeyName, Func(Of MasterKeyInfo, DomName)),
               CType(Function(d As Dictionary(Of DomName, MasterKeyInfo)) d Is Nothing OrElse d.Count = 0, Func(Of Dictionary(Of DomName, MasterKeyInfo), Boolean)),
               CType(Function() Nothing, Func(Of Dictionary(Of DomName, MasterKeyInfo))))
-        f.dsm("Comments", Comments, "")
-        f.dsm("Account", Account, "")
+        f.MapDef("Comments", Comments, "")
+        f.MapDef("Account", Account, "")
     End Sub
 
     ''' <summary>
@@ -204,15 +204,15 @@ Friend NotInheritable Class ZoneConfig
                 s = ""
             End If
         End While
-        If Not AllowZT.csk() Then
+        If Not AllowZT.None Then
             tw.WriteLine(";$AllowZT " & AllowZT.ToString)
         End If
         If AllowZTKeys IsNot Nothing Then
             For Each ztk As MasterKeyInfo In AllowZTKeys.Values
-                tw.WriteLine(";$AllowZTKey " & ztk.gwr())
+                tw.WriteLine(";$AllowZTKey " & ztk.ToFileText())
             Next
         End If
-        If Not AllowUpdate.csk() Then
+        If Not AllowUpdate.None Then
             tw.WriteLine(";$AllowUpdate " & AllowUpdate.ToString)
         End If
         If Not NotifyNS Then
@@ -220,7 +220,7 @@ Friend NotInheritable Class ZoneConfig
         End If
         If AlsoNotify.Count > 0 Then
             Dim v As New AccessList
-            AlsoNotify.ForEach(Sub(an As SdnsIP) v.csl(an))
+            AlsoNotify.ForEach(Sub(an As SdnsIP) v.Add(an))
             tw.WriteLine(";$AlsoNotify " & v.ToString)
         End If
         If Not String.IsNullOrEmpty(DNSSECKeyFile) Then
@@ -228,7 +228,7 @@ Friend NotInheritable Class ZoneConfig
         End If
         ' ZTKey is written only for secondaries.
         If PrimaryIP IsNot Nothing AndAlso ZTKey IsNot Nothing Then
-            tw.WriteLine(";$ZTKey " & ZTKey.gwr())
+            tw.WriteLine(";$ZTKey " & ZTKey.ToFileText())
         End If
     End Sub
     ''' <summary>
@@ -281,31 +281,31 @@ Friend NotInheritable Class ZoneConfig
                     ' Directive names ignore case. Unknown directives are skipped.
                     Select Case line.Substring(1, i - 1).ToUpperInvariant
                         Case "ALLOWZT"
-                            If args.Length > 0 Then AllowZT = AccessList.csp(args) ' ZT allowed for this zone from these ips
+                            If args.Length > 0 Then AllowZT = AccessList.FromString(args) ' ZT allowed for this zone from these ips
                         Case "ALLOWZTKEY"
-                            If MasterKeyInfo.gws(args, ztk) Then
+                            If MasterKeyInfo.TryParseFileText(args, ztk) Then
                                 If AllowZTKeys Is Nothing Then AllowZTKeys = New Dictionary(Of DomName, MasterKeyInfo)
                                 ' Dictionary.Add throws on a repeated key, so two keys with the
                                 ' same gwh make the parse fail.
-                                AllowZTKeys.Add(ztk.gwh, ztk)
+                                AllowZTKeys.Add(ztk.KeyName, ztk)
                             End If
                         Case "NONOTIFY"
                             NotifyNS = False
                         Case "ALSONOTIFY"
                             If args.Length > 0 Then
-                                Dim ai As AccessList = AccessList.csp(args)
+                                Dim ai As AccessList = AccessList.FromString(args)
                                 ' Only IPv4 lists are taken. Each range adds only its first
                                 ' address.
-                                If ai.csh = AccessList.ja.IPv4 Then
-                                    NotifyIterator.fns(ai.csg, Sub(x As IpRange) AlsoNotify.Add(x.First))
+                                If ai.State = AccessList.StateEnum.Some Then
+                                    NotifyIterator.ForEach(ai.Items, Sub(x As WelviLix.SimpleDNS.IPRange) AlsoNotify.Add(x.FirstIP))
                                 End If
                             End If
                         Case "ALLOWUPDATE"
-                            If args.Length > 0 Then AllowUpdate = AccessList.csp(args)
+                            If args.Length > 0 Then AllowUpdate = AccessList.FromString(args)
                         Case "DNSSECKEYFILE"
                             If args.Length > 0 Then DNSSECKeyFile = args
                         Case "ZTKEY"
-                            MasterKeyInfo.gws(args, ZTKey)
+                            MasterKeyInfo.TryParseFileText(args, ZTKey)
                     End Select
                 End If
             End If

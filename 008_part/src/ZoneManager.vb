@@ -36,7 +36,7 @@ Friend NotInheritable Class ZoneManager
             zone.DBIndex = NextZoneId
             NextZoneId += 1
             Database.Modify("INSERT INTO zone (id,name,settings) VALUES (@p1,@p2,@p3);",
-                      New Object() {zone.DBIndex, zone.Name.ToString(False), Serialization.Serialize(Of ZoneConfig)(zone.ZoneSettings).EncodeJson(True, 0)})
+                      New Object() {zone.DBIndex, zone.Name.ToString(False), JsonMapX.Serialize(Of ZoneConfig)(zone.ZoneSettings).EncodeJson(True, 0)})
             ' A record row is written only when the zone has records. An empty zone gets just its
             ' zone row, and LoadZones later reads a NULL recorddata for it.
             If zone.GetRecordSet().RecordCount > 0 Then
@@ -324,13 +324,13 @@ Friend NotInheritable Class ZoneManager
                 Case DNSRecType.[NULL]
                     name = r.Name
                     Dim data As IWireWritable = CType(r, NullRecord).Data
-                    If data.GetLength() = 4 Then
+                    If data.Length = 4 Then
                         hasSerial = True
                         serial = SerialNumber.FromPosition(data, 0)
                     End If
                     ' Flag bit 1 set means the zone is suspended. PTR entries leave the suspended
                     ' state unchanged.
-                    If (r.Flags And 1) = 1 Then
+                    If (r.TTL And 1) = 1 Then
                         isAA = TriState.True
                     Else
                         isAA = TriState.False

@@ -77,7 +77,7 @@ Public NotInheritable Class ZoneSigner
                     ' replaces the original.
                     If CopyDnskeyRecords Then
                         soaRec = CType(record, SoaRecord)
-                        soa = New SoaRecord(soaRec.Name, soaRec.TTL, soaRec.PrimaryServer, soaRec.ResponsiblePerson, soaRec.Serial.Increment, soaRec.Refresh, soaRec.Retry, soaRec.Expire, soaRec.MinimumTtl, soaRec.Comment)
+                        soa = New SoaRecord(soaRec.Name, soaRec.TTL, soaRec.PrimaryServer, soaRec.ResponsiblePerson, soaRec.Serial.NextDateSerial, soaRec.Refresh, soaRec.Retry, soaRec.Expire, soaRec.MinimumTtl, soaRec.Comment)
                         soaRec = Nothing
                     Else
                         soa = CType(record, SoaRecord)
@@ -189,7 +189,7 @@ Public NotInheritable Class ZoneSigner
                             ' The signed data is the RRSIG header followed by the canonical RRset.
                             Dim data(sigHeader.Length + rrSet.Length - 1) As Byte
                             sigHeader.WriteTo(data, 0)
-                            rrSet.WriteTo(data, sigHeader.Length)
+                            rrSet.CopyTo(data, sigHeader.Length)
                             results.Add(New RRSIGrec(rs.Owner, rs.Records(0).TTL, sigHeader, New IWireWritable(key.SignData2(data)), "Key: " & key.Id))
                         End If
                     Next
@@ -350,13 +350,13 @@ Public NotInheritable Class ZoneSigner
             Dim ttl As Integer = Records(0).TTL
             Dim sink As New IPacketSink
             For Each rdata As Byte() In rdatas
-                sink.WriteName(Owner)
-                sink.WriteValue(CUShort(RecType))
+                sink.AppendDomName(Owner)
+                sink.AppendNum(CUShort(RecType))
                 ' Class 1 (IN).
-                sink.WriteValue(CUShort(1))
-                sink.WriteValue(ttl)
-                sink.WriteValue(CUShort(rdata.Length))
-                sink.WriteBytes(rdata)
+                sink.AppendNum(CUShort(1))
+                sink.AppendNum(ttl)
+                sink.AppendNum(CUShort(rdata.Length))
+                sink.Append(rdata)
             Next
             Return sink
         End Function
@@ -364,7 +364,7 @@ Public NotInheritable Class ZoneSigner
         Public NotInheritable Class CanonicalComparer
             Implements IComparer(Of Byte())
             Public Function Compare(ByVal x As Byte(), ByVal y As Byte()) As Integer Implements IComparer(Of Byte()).Compare
-                Return ArrayUtility.CompareBytes(x, y)
+                Return ArrayUtility.CompareDataTo(x, y)
             End Function
         End Class
     End Class
@@ -388,9 +388,9 @@ Friend NotInheritable Class ZoneTransferWriter
         ' packet.
         message.SaveState()
         If tsigKey IsNot Nothing Then
-            tsig = New TsigResponseWriter With {.Context = tsigKey, .KeyInfo = keyInfo}
+            tsig = New TsigResponseWriter With {.Context = tsigKey, .Key = keyInfo}
             ' Space is reserved for the TSIG record that SignPacket appends.
-            message.SizeLimit -= tsig.KeyInfo.TsigSize
+            message.SizeLimit -= tsig.Key.TsigSize
         End If
     End Sub
 
@@ -402,7 +402,7 @@ Friend NotInheritable Class ZoneTransferWriter
             If Not message.TryAddRecord(1, record, -1) Then Throw New Exception("Could not add record to empty zone transfer packet?")
         End If
         ' With packet splitting on, each record goes in its own packet.
-        If ServerHost.Settings.PacketSplitting Then EndPacket()
+        If ServerHost.Settings.OneRecordPerMessage Then EndPacket()
     End Sub
 
     Friend Sub FlushPacket()
@@ -413,7 +413,7 @@ Friend NotInheritable Class ZoneTransferWriter
     Private Sub EndPacket()
         Dim data() As Byte = message.ToArray
         If tsig IsNot Nothing Then
-            data = tsig.SignPacket(data, DnsConstants.DnsResponseCode.NoError)
+            data = tsig.Sign(data, DnsConstants.DnsResponseCode.NoError)
         End If
         packets.Add(data)
         message.RestoreState()

@@ -221,28 +221,4 @@ Friend Class DNSPacketReader
         If Not TrySkipRecs(count) Then Throw New Exception("Failed to skip record")
     End Sub
 
-    Friend Function TryParseRec(ByRef rec As DNSRecord, Optional IgnoreClass As Boolean = False) As Boolean
-        Dim recName As DomName = Nothing
-        If Not TryReadDomain(recName, False) Then Return False
-        If Remaining() < 10 Then Return False
-        Dim recType = CType(ReadUInt16(), DNSRecType)
-        ' And binds tighter than Or, so this rejects type 0 and types 251 to 255, which are
-        ' query-only codes.
-        If CInt(recType) = 0 Or CInt(recType) > 250 And CInt(recType) < 256 Then Return False
-        If IgnoreClass Then
-            Skip(2)
-        ElseIf ReadUInt16() <> 1 Then
-            Return False
-        End If
-        ' rec is assigned before its data is parsed, so on a false return it may hold a record
-        ' without valid data.
-        rec = DNSRecord.CreateNew(recName, recType)
-        rec.TTL = ReadInt32()
-        Dim rdLen As Integer = ReadUInt16()
-        If Remaining() < rdLen Then Return False
-        ' The sub-reader limits data parsing to rdLen bytes, and CurPos moves past the RDATA
-        ' whether or not parsing succeeds.
-        Return rec.TryParseMsgData(ReadReader(rdLen))
-    End Function
-
 End Class

@@ -1,5 +1,8 @@
 Imports System.Threading
 
+''' <summary>
+''' Runs posted callbacks one at a time, in order, on the thread of whoever posts while none runs.
+''' </summary>
 Friend Class OneAtATimeSyncContext
     Inherits SynchronizationContext
 
@@ -44,6 +47,11 @@ Friend Class OneAtATimeSyncContext
                  CrossThreadWaitHandle.Set()
              End Sub, Nothing)
         CrossThreadWaitHandle.WaitOne()
+    End Sub
+
+    ''' <summary>Runs the action after the jobs already waiting (the server's UI context).</summary>
+    Public Sub Enqueue(a As Action)
+        Post(Sub(dummy) a.Invoke(), Nothing)
     End Sub
 
     Public Function WrapAsyncCB(cb As AsyncCallback) As AsyncCallback

@@ -6,6 +6,10 @@ Imports System.Security.Cryptography.X509Certificates
 Imports WelviLix.SimpleDNS.DNSSEC
 Imports WelviLix.Captcha
 
+''' <summary>
+''' The codes of the GUI/command port that the server and its clients share, the stream cipher of
+''' remote sessions and the port's registry value.
+''' </summary>
 Friend Class GUIConnection
     Friend Enum ToClient As Byte
         TrayState = 1
@@ -118,6 +122,13 @@ Friend Class GUIConnection
         End Sub
     End Class
 
+    ''' <summary>The kind byte before the text of a MsgBox message.</summary>
+    Friend Enum TxtMsgFmt As Byte
+        Information = 0
+        Warning = 1
+        [Error] = 2
+    End Enum
+
     Friend Enum FileType As Byte
         MainOptions = 1
         IPBlocks = 2
@@ -126,9 +137,9 @@ Friend Class GUIConnection
         PlugInsSettings = 8
     End Enum
 
-    Friend Shared Function GetPortFromRegistry() As Integer
+    Friend Shared Function GetPortFromRegistry(ByVal InstanceID As String) As Integer
         Dim reg As Microsoft.Win32.RegistryKey
-        reg = My.Computer.Registry.LocalMachine.OpenSubKey(
+        reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(
             "SOFTWARE\WelviLix\Simple DNS Plus" & If(String.IsNullOrEmpty(InstanceID), "",
                                      "\" & InstanceID))
         If reg Is Nothing Then Return 53053
