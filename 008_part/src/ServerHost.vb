@@ -111,6 +111,7 @@ Friend NotInheritable Class ServerHost
     Friend Shared Sub StartServing()
         StopSource = New CancellationTokenSource
         ListenEndpoints = New List(Of ListenEndpoint)
+        IsServing = True
         For Each ep In Settings.ListenEndpoints
             Select Case ep.Kind
                 Case DnsEndpoint.EndpointType.DNS
@@ -134,7 +135,6 @@ Friend NotInheritable Class ServerHost
         Next
         DnsStatistics.ClockSource = Timestamp.Now()
         Metrics.StopReason = ""
-        IsServing = True
         PluginManager.StartPlugins()
     End Sub
 
@@ -283,7 +283,8 @@ Friend NotInheritable Class ServerHost
 
     ''' <summary>An event for the log and, where enabled, the system event log.</summary>
     Friend Shared Sub LogEvent(ByVal kind As EventLogEntryType, ByVal id As Integer, ByVal text As String, ByVal details As String)
-        DiagnosticLog.Write(0, "[" & kind.ToString() & " " & id & "] " & text, False)
+        DiagnosticLog.Write(0, "[" & kind.ToString() & " " & id & "] " & text, kind = EventLogEntryType.Error AndAlso Not String.IsNullOrEmpty(details))
+        If kind = EventLogEntryType.Error AndAlso Not String.IsNullOrEmpty(details) Then DiagnosticLog.Write(1, details, False)
         If Settings Is Nothing OrElse Not Settings.WinEventsEnabled OrElse Settings.WinEventsExclude.Contains(id) Then Exit Sub
         Try
             EventLog.WriteEntry("Simple DNS Plus", text & If(String.IsNullOrEmpty(details), "", vbCrLf & vbCrLf & details), kind, id)
