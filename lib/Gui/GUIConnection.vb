@@ -6,7 +6,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports WelviLix.SimpleDNS.DNSSEC
 Imports WelviLix.Captcha
 
-Friend Class GUIConnection
+Partial Friend Class GUIConnection
     Friend Enum ToClient As Byte
         TrayState = 1
         LogLine = 2
@@ -33,9 +33,11 @@ Friend Class GUIConnection
         DiscStatus = 8
         ConnPlugInView = 9
         DiscPlugInView = 10
+        Disconnect = 11
         GetAboutLicKey = 15
         GetExeName = 31
         GetExeHash = 32
+        GetPlugInTypes = 33
         GetFile = 35
         UploadFile = 36
         GetLocalIpInfo = 37
