@@ -16,6 +16,8 @@ Friend Class dhcpConfig
     Friend UpdateFwd As Boolean
     Friend UpdateRev As Boolean
     Friend LogParams As Boolean = False
+    ''' <summary>UDP port the service listens on; clients are answered on the next one (67 and 68).</summary>
+    Friend Port As Integer = 67
 
     Friend Function Save() As String
         Dim doc As New Xml.XmlDocument
@@ -33,6 +35,7 @@ Friend Class dhcpConfig
         configElem.SetAttribute("UpdateForward", If(UpdateFwd, "true", "false"))
         configElem.SetAttribute("UpdateReverse", If(UpdateRev, "true", "false"))
         configElem.SetAttribute("LogParams", If(LogParams, "true", "false"))
+        If Port <> 67 Then configElem.SetAttribute("Port", Port.ToString)
 
         elem = doc.CreateElement("Options")
         DefOptions.Save(elem)
@@ -90,6 +93,8 @@ Friend Class dhcpConfig
                             .UpdateRev = n.Value.ToLower = "true"
                         Case "LogParams"
                             .LogParams = (n.Value.ToLower = "true")
+                        Case "Port"
+                            .Port = Integer.Parse(n.Value)
                     End Select
                 Next
                 ' Save writes From and To only when DynAssign is set, so dynamic assignment is
