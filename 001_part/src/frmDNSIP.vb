@@ -6,13 +6,13 @@ Public Class frmDNSIP
     Inherits Form
 
     Friend NewItem As Boolean
-    Friend txtIP As New TextBox With {.Bounds = New Rectangle(118, 12, 110, 20), .MaxLength = 15}
-    Friend WithEvents btnOK As New Button With {.Text = "OK", .Bounds = New Rectangle(72, 44, 75, 23)}
-    Friend btnCancel As New Button With {.Text = "Cancel", .Bounds = New Rectangle(153, 44, 75, 23), .DialogResult = DialogResult.Cancel}
+    Friend txtIP As New TextBox With {.Bounds = New Rectangle(140, 12, 110, 20), .MaxLength = 15}
+    Friend WithEvents btnOK As New Button With {.Text = "OK", .Bounds = New Rectangle(94, 44, 75, 23)}
+    Friend btnCancel As New Button With {.Text = "Cancel", .Bounds = New Rectangle(175, 44, 75, 23), .DialogResult = DialogResult.Cancel}
 
     Public Sub New()
         Controls.AddRange({New Label With {.Text = "DNS server IP address:", .AutoSize = True, .Location = New Point(12, 15)}, txtIP, btnOK, btnCancel})
-        ClientSize = New Size(240, 79)
+        ClientSize = New Size(262, 79)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False

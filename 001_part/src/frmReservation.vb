@@ -14,18 +14,18 @@ Public Class frmReservation
     Private Groups As List(Of DhcpOptionsSet)
     Private OwnOptions As DhcpOptionsSet
 
-    Friend txtIP As New TextBox With {.Bounds = New Rectangle(150, 12, 110, 20), .MaxLength = 15}
-    Friend WithEvents radMAC As New RadioButton With {.Text = "Hardware (MAC) address:", .Bounds = New Rectangle(12, 40, 135, 20), .Checked = True}
-    Friend txtMAC As New TextBox With {.Bounds = New Rectangle(150, 40, 150, 20)}
-    Friend radName As New RadioButton With {.Text = "Client host name:", .Bounds = New Rectangle(12, 66, 135, 20)}
-    Friend txtName As New TextBox With {.Bounds = New Rectangle(150, 66, 150, 20), .Enabled = False}
-    Friend txtSupplyHN As New TextBox With {.Bounds = New Rectangle(150, 92, 150, 20)}
-    Friend WithEvents cmbOptions As New ComboBox With {.Bounds = New Rectangle(150, 124, 150, 21), .DropDownStyle = ComboBoxStyle.DropDownList}
-    Friend WithEvents btnEditOptions As New Button With {.Text = "Edit...", .Bounds = New Rectangle(306, 123, 80, 23), .Enabled = False}
-    Friend WithEvents btnNewGroup As New Button With {.Text = "New group...", .Bounds = New Rectangle(150, 151, 95, 23)}
-    Friend WithEvents btnDelGroup As New Button With {.Text = "Delete group", .Bounds = New Rectangle(251, 151, 95, 23), .Enabled = False}
-    Friend WithEvents btnOK As New Button With {.Text = "OK", .Bounds = New Rectangle(230, 190, 75, 23)}
-    Friend btnCancel As New Button With {.Text = "Cancel", .Bounds = New Rectangle(311, 190, 75, 23), .DialogResult = DialogResult.Cancel}
+    Friend txtIP As New TextBox With {.Bounds = New Rectangle(190, 12, 110, 20), .MaxLength = 15}
+    Friend WithEvents radMAC As New RadioButton With {.Text = "Hardware (MAC) address:", .AutoSize = True, .Location = New Point(12, 41), .Checked = True}
+    Friend txtMAC As New TextBox With {.Bounds = New Rectangle(190, 40, 150, 20)}
+    Friend radName As New RadioButton With {.Text = "Client host name:", .AutoSize = True, .Location = New Point(12, 67)}
+    Friend txtName As New TextBox With {.Bounds = New Rectangle(190, 66, 150, 20), .Enabled = False}
+    Friend txtSupplyHN As New TextBox With {.Bounds = New Rectangle(190, 92, 150, 20)}
+    Friend WithEvents cmbOptions As New ComboBox With {.Bounds = New Rectangle(190, 124, 150, 21), .DropDownStyle = ComboBoxStyle.DropDownList}
+    Friend WithEvents btnEditOptions As New Button With {.Text = "Edit...", .Bounds = New Rectangle(346, 123, 80, 23), .Enabled = False}
+    Friend WithEvents btnNewGroup As New Button With {.Text = "New group...", .Bounds = New Rectangle(190, 151, 95, 23)}
+    Friend WithEvents btnDelGroup As New Button With {.Text = "Delete group", .Bounds = New Rectangle(291, 151, 95, 23), .Enabled = False}
+    Friend WithEvents btnOK As New Button With {.Text = "OK", .Bounds = New Rectangle(270, 190, 75, 23)}
+    Friend btnCancel As New Button With {.Text = "Cancel", .Bounds = New Rectangle(351, 190, 75, 23), .DialogResult = DialogResult.Cancel}
 
     Public Sub New()
         Controls.AddRange({New Label With {.Text = "IP address:", .AutoSize = True, .Location = New Point(12, 15)}, txtIP,
@@ -34,7 +34,7 @@ Public Class frmReservation
                            New Label With {.Text = "DHCP options:", .AutoSize = True, .Location = New Point(12, 127)}, cmbOptions,
                            btnEditOptions, btnNewGroup, btnDelGroup, btnOK, btnCancel})
         Text = "DHCP Reservation"
-        ClientSize = New Size(398, 225)
+        ClientSize = New Size(438, 225)
         FormBorderStyle = FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False
