@@ -6,11 +6,7 @@ Imports System.Security.Cryptography.X509Certificates
 Imports WelviLix.SimpleDNS.DNSSEC
 Imports WelviLix.Captcha
 
-''' <summary>
-''' The codes of the GUI/command port that the server and its clients share, the stream cipher of
-''' remote sessions and the port's registry value.
-''' </summary>
-Friend Class GUIConnection
+Partial Friend Class GUIConnection
     Friend Enum ToClient As Byte
         TrayState = 1
         LogLine = 2
@@ -37,9 +33,11 @@ Friend Class GUIConnection
         DiscStatus = 8
         ConnPlugInView = 9
         DiscPlugInView = 10
+        Disconnect = 11
         GetAboutLicKey = 15
         GetExeName = 31
         GetExeHash = 32
+        GetPlugInTypes = 33
         GetFile = 35
         UploadFile = 36
         GetLocalIpInfo = 37
@@ -137,9 +135,9 @@ Friend Class GUIConnection
         PlugInsSettings = 8
     End Enum
 
-    Friend Shared Function GetPortFromRegistry(ByVal InstanceID As String) As Integer
+    Friend Shared Function GetPortFromRegistry() As Integer
         Dim reg As Microsoft.Win32.RegistryKey
-        reg = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(
+        reg = My.Computer.Registry.LocalMachine.OpenSubKey(
             "SOFTWARE\WelviLix\Simple DNS Plus" & If(String.IsNullOrEmpty(InstanceID), "",
                                      "\" & InstanceID))
         If reg Is Nothing Then Return 53053
