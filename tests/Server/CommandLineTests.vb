@@ -1,0 +1,125 @@
+Imports System.Net.Sockets
+Imports WelviLix.SimpleDNS
+Imports Xunit
+
+''' <summary>The command-line tool (002, Module1.Main) against the server's GUI port.</summary>
+<Collection("Server")>
+Public Class CommandLineTests
+
+    Private ReadOnly Server As ServerFixture
+
+    Public Sub New(ByVal fixture As ServerFixture)
+        Server = fixture
+    End Sub
+
+    Private Shared Function Run(ByVal ParamArray args As String()) As (Code As Integer, Output As String)
+        Dim sw As New IO.StringWriter
+        Dim saved = Console.Out
+        Console.SetOut(sw)
+        Try
+            Return (Module1.Main(args), sw.ToString())
+        Finally
+            Console.SetOut(saved)
+        End Try
+    End Function
+
+    ''' <summary>The tool does not wait for most commands, so their effect is waited for.</summary>
+    Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
+        Dim until = DateTime.UtcNow.AddSeconds(10)
+        Do Until condition()
+            If DateTime.UtcNow > until Then Throw New TimeoutException()
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
+    Private Function AnswerOf(ByVal name As String) As String
+        Dim msg = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery(name, DNSRecType.A)))
+        If msg.ResponseCode <> DnsConstants.DnsResponseCode.NoError Then Return msg.ResponseCode.ToString()
+        Return ServerFixture.Records(msg, 1).Single().ToDisplayString(False)
+    End Function
+
+    <Fact>
+    Public Sub GuiPortGreetsWithVersionAndLicenceState()
+        Using t As New TcpClient("127.0.0.1", Server.GuiPort), s = t.GetStream()
+            Dim hello(9) As Byte
+            s.ReadTimeout = 5000
+            Assert.Equal(10, s.Read(hello, 0, 10))
+            Assert.Equal(New Byte() {56, 252, 137, 86, 198}, hello.Take(5).ToArray())
+            Assert.Equal(CByte(LicenseState.None), hello(9))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ZoneIsAddedUpdatedAndRemoved()
+        Dim file = IO.Path.Combine(Server.DataDir, "ZoneFiles", "test.org.txt")
+        IO.File.WriteAllText(file, "@ 3600 IN SOA ns1.test.org. hostmaster.test.org. 1 3600 600 1209600 300" & vbLf & "www 600 IN A 192.0.2.1" & vbLf)
+        Assert.Equal(0, Run("-z", "z:test.org", "f:test.org.txt").Code)
+        WaitFor(Function() ZoneManager.Zones.ContainsKey(DomName.Parse("test.org", False)))
+        Assert.Equal("192.0.2.1", AnswerOf("www.test.org"))
+        IO.File.WriteAllText(file, "@ 3600 IN SOA ns1.test.org. hostmaster.test.org. 1 3600 600 1209600 300" & vbLf & "www 600 IN A 192.0.2.2" & vbLf)
+        Assert.Equal(0, Run("-r", "test.org", file).Code)
+        WaitFor(Function() AnswerOf("www.test.org") = "192.0.2.2")
+        ' The version saved first had serial 1, so the update moved the serial on.
+        Assert.True(ZoneManager.Zones(DomName.Parse("test.org", False)).Soa.Serial > New SerialNumber(1UI))
+        Assert.Equal(0, Run("-u", "test.org").Code)
+        WaitFor(Function() Not ZoneManager.Zones.ContainsKey(DomName.Parse("test.org", False)))
+        Assert.Equal("Refused", AnswerOf("www.test.org"))
+    End Sub
+
+    <Fact>
+    Public Sub BackupWritesTheDatabaseOrReportsTheError()
+        Dim file = IO.Path.Combine(Server.DataDir, "backup.db")
+        Assert.Equal(0, Run("-b", file).Code)
+        Assert.Equal("SQLite format 3", Text.Encoding.ASCII.GetString(IO.File.ReadAllBytes(file), 0, 15))
+        Dim failed = Run("-b", IO.Path.Combine(Server.DataDir, "missing", "backup.db"))
+        Assert.Equal(1, failed.Code)
+        Assert.Contains("Error message received from service", failed.Output)
+    End Sub
+
+    <Fact>
+    Public Sub CacheIsClearedAndRemoteManagementEnabled()
+        Dim cached As New DnsMessage2
+        cached.AddRecordToSection(1, New ARecord(DomName.Parse("cached.test", False), DnsRecord.ExpiryTtl(600), SdnsIPv4.Parse("192.0.2.9")), False, False, Nothing)
+        CacheManager.CacheReply(cached, DomName.Parse("cached.test", False), DNSRecType.A)
+        Assert.Equal(1, CacheManager.RecordsCachedCount())
+        Assert.Equal(0, Run("-c").Code)
+        WaitFor(Function() CacheManager.RecordsCachedCount() = 0)
+        Assert.Equal(0, Run("-m", "s3cret").Code)
+        WaitFor(Function() ServerHost.Settings.RemoteManEnabled)
+        Assert.Equal(ServerConfig.HashPassword("s3cret"), ServerHost.Settings.RemoteManPassword)
+    End Sub
+
+    <Theory>
+    <InlineData("-b", "<to-file> parameter is required")>
+    <InlineData("-m", "Password parameter is required")>
+    <InlineData("-u", "Missing argument <zone-name>")>
+    <InlineData("-z", "Missing argument z:<zone-name>")>
+    <InlineData("-z z:a.test", "Missing argument f:<file-name>")>
+    <InlineData("-r a.test", "Invalid number of arguments")>
+    <InlineData("-s", "Failed to start sdnsgui.exe")>
+    Public Sub MissingParameterOrProgramIsRefused(ByVal args As String, ByVal message As String)
+        Dim r = Run(args.Split(" "c))
+        Assert.Equal(1, r.Code)
+        Assert.Contains(message, r.Output)
+    End Sub
+
+    <Fact>
+    Public Sub HelpWithoutArguments()
+        Dim r = Run()
+        Assert.Equal(1, r.Code)
+        Assert.Contains("SDNSPLUS -z z:<zone-name>", r.Output)
+        Assert.Equal(0, Run("-?").Code)
+    End Sub
+
+    <Fact>
+    Public Sub StopEndsTheServerAndItsZonesComeBackOnRestart()
+        Assert.Equal(0, Run("-x").Code)
+        Assert.True(ServerHost.WaitForExit(10000))
+        Dim r = Run("-c")
+        Assert.Equal(0, r.Code)
+        Assert.Contains("Failed to connect to service module", r.Output)
+        Server.Restart()
+        Assert.Equal("192.0.2.80", AnswerOf("www.example.com"))
+    End Sub
+
+End Class
