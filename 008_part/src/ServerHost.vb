@@ -43,8 +43,9 @@ Friend NotInheritable Class ServerHost
     ''' instance use (see GetDataDirectory).
     ''' </summary>
     Public Shared Function Main(ByVal args As String()) As Integer
+        DataDirectory = GetDataDirectory()
         Dim i = Array.FindIndex(args, Function(a) a.ToLowerInvariant() = "-data")
-        DataDirectory = If(i >= 0 AndAlso i + 1 < args.Length, IO.Path.GetFullPath(args(i + 1)), GetDataDirectory())
+        If i >= 0 AndAlso i + 1 < args.Length Then DataDirectory = IO.Path.GetFullPath(args(i + 1))
         DiagnosticLog.ConsoleOutput = True
         AddHandler Console.CancelKeyPress, Sub(s, e)
                                                 e.Cancel = True
