@@ -436,7 +436,7 @@ Friend NotInheritable Partial Class DnsRequest
             r(35) = 3
             r(40) = CByte((size >> 8) And &HFF)
             r(41) = CByte(size And &HFF)
-            ServerHost.Settings.BindVersionText.WritePrefixedTo(r, 42)
+            ServerHost.Settings.BindVersionText.CopyLenAndBytes(r, 42)
             Return New Byte()() {r}
         Else
             Description = "BIND version"

@@ -158,7 +158,7 @@ Partial Friend NotInheritable Class PlugInHost
 				Dim txt As LookupResult(Of String) = Await CType(GetPlugIn(), ILookupTXT).
 										LookupTXT(context.QName, New PlugInRequestContext(context, DNSRecType.TXT))
 				If txt IsNot Nothing Then
-					Dim rr = New ResponseRecord(context.QName, DNSRecType.TXT, txt.TTL, PascalString.FromAsciiTruncated(txt.Value), "")
+					Dim rr = New ResponseRecord(context.QName, DNSRecType.TXT, txt.TTL, PascalString.Parse(txt.Value), "")
 					answer.AddRecordToSection(1, rr, False, True, Nothing)
 				End If
 			End If
@@ -389,10 +389,10 @@ Partial Friend NotInheritable Class PlugInHost
 		For Each z In ZoneManager.Zones.Values
 			If z.ZoneSettings.PrimaryIP Is Nothing Then
 				If z.ZoneSettings.GetReverseSn() IsNot Nothing AndAlso
-				 z.ZoneSettings.GetReverseSn().First.IsIPv4 = ip.IsIPv4 AndAlso
+				 z.ZoneSettings.GetReverseSn().FirstIP.IsIPv4 = ip.IsIPv4 AndAlso
 				 z.ZoneSettings.GetReverseSn().Contains(ip) Then
 					If revZone Is Nothing OrElse
-					z.ZoneSettings.GetReverseSn().PrefixLength > revZone.ZoneSettings.GetReverseSn().PrefixLength Then
+					z.ZoneSettings.GetReverseSn().MaskSize > revZone.ZoneSettings.GetReverseSn().MaskSize Then
 						revZone = z
 					End If
 				End If

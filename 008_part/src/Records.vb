@@ -243,14 +243,14 @@ Friend NotInheritable Class ResponseRecord
     End Sub
 
     Friend Sub New(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal text As String, Optional ByVal comment As String = "")
-        Me.New(name, recType, ttl, PascalString.FromAsciiTruncated(text), comment)
+        Me.New(name, recType, ttl, PascalString.Parse(text), comment)
     End Sub
 
     Friend Overrides Function GetDataLength() As Integer
         Return GetDataBytes().Length
     End Function
     Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
-        Return String.Join(" ", Strings.Select(Function(s) s.ToQuotedString()))
+        Return String.Join(" ", Strings.Select(Function(s) s.ToMFString()))
     End Function
     Protected Overrides Function ContentEquals(ByVal other As DnsRecord) As Boolean
         Return Strings.SequenceEqual(DirectCast(other, ResponseRecord).Strings)
@@ -258,7 +258,7 @@ Friend NotInheritable Class ResponseRecord
     Friend Overrides Function GetDataBytes() As Byte()
         Dim sink As New IPacketSink
         For Each s In Strings
-            s.WriteTo(sink)
+            s.AppendToBABuilder(sink)
         Next
         Return sink.ToBytes()
     End Function
@@ -277,7 +277,7 @@ Friend NotInheritable Class ResponseRecord
         Do
             Dim len As Integer = reader.ReadByte()
             If reader.Remaining() < len Then Return Nothing
-            strings.Add(PascalString.FromArray(reader.ReadBytes(len)))
+            strings.Add(PascalString.FromBytes(reader.ReadBytes(len)))
         Loop While reader.Remaining() > 0
         Return New ResponseRecord(name, recType, ttl, strings, comment)
     End Function
@@ -286,7 +286,7 @@ Friend NotInheritable Class ResponseRecord
         Dim strings As New List(Of PascalString)
         Do While data.HasMore()
             Dim s As PascalString
-            If Not PascalString.TryParseEscaped(data.NextField(), s, False) Then Return Nothing
+            If Not PascalString.TryParseMFString(data.NextField(), s, False) Then Return Nothing
             strings.Add(s)
         Loop
         If strings.Count = 0 Then Return Nothing

@@ -93,8 +93,8 @@ Partial Friend NotInheritable Class ServerConfig
     Friend SuspendedSynthA As SdnsIPv4
     Friend SuspendedSynthAaaa As SdnsIPv6
     Friend SuspendedSynthMx As DomName
-    Friend SuspendedSynthTxt As PascalString = PascalString.FromAsciiTruncated("Suspended Zone. These are synthesized (false) DNS records provided to alert you that the requested domain is currently suspended on this DNS server")
-    Friend Shared ReadOnly SuspendedSynthTxtDefault As PascalString = PascalString.FromAsciiTruncated("Suspended Zone. These are synthesized (false) DNS records provided to alert you that the requested domain is currently suspended on this DNS server")
+    Friend SuspendedSynthTxt As PascalString = PascalString.Parse("Suspended Zone. These are synthesized (false) DNS records provided to alert you that the requested domain is currently suspended on this DNS server")
+    Friend Shared ReadOnly SuspendedSynthTxtDefault As PascalString = PascalString.Parse("Suspended Zone. These are synthesized (false) DNS records provided to alert you that the requested domain is currently suspended on this DNS server")
 #End Region
 
 #Region "Lame requests"
@@ -103,7 +103,7 @@ Partial Friend NotInheritable Class ServerConfig
     Friend LameSynthAaaa As SdnsIPv6
     Friend LameSynthMx As DomName
     Friend LameSynthTxt As PascalString
-    Friend LameSynthTxtDefault As PascalString = PascalString.FromAsciiTruncated("These are synthesized (false) DNS records provided to alert you that the requested domain is not hosted here, and that this DNS server will not perform recursion for your IP address")
+    Friend LameSynthTxtDefault As PascalString = PascalString.Parse("These are synthesized (false) DNS records provided to alert you that the requested domain is not hosted here, and that this DNS server will not perform recursion for your IP address")
 #End Region
 
 #Region "NXDOMAIN"
@@ -111,7 +111,7 @@ Partial Friend NotInheritable Class ServerConfig
     Friend NxDomainIPv4 As SdnsIPv4
     Friend NxDomainIPv6 As SdnsIPv6
     Friend NxDomainTxt As PascalString
-    Friend NxDomainTxtDefault As PascalString = PascalString.FromAsciiTruncated("This domain name does not exist. These are synthesized records replacing an NXDOMAIN response.")
+    Friend NxDomainTxtDefault As PascalString = PascalString.Parse("This domain name does not exist. These are synthesized records replacing an NXDOMAIN response.")
     Friend NxDomainOnlyWww As Boolean
     Friend NxDomainExceptAa As Boolean
     Friend NxDomainExceptDnsbl As Boolean
@@ -338,7 +338,7 @@ Partial Friend NotInheritable Class ServerConfig
             EdnsPayload = 1280
         End If
         opts.Map("DNS_Misc_BINDVer", BindVersionEnabled)
-        opts.MapText("DNS_Misc_BINDVerTXT", BindVersionText)
+        opts.Map("DNS_Misc_BINDVerTXT", BindVersionText)
         opts.Map("DNS_Misc_LCC", LccEnabled)
         opts.Map("DNS_Misc_LCCMax", LccMax)
         opts.Map("DNS_Misc_UdpRootProc", UdpRootProc)
@@ -839,7 +839,7 @@ Partial Friend NotInheritable Class ServerConfig
                     DomName.TryParse(x1.GetAttribute("SynthMX"), SuspendedSynthMx, False)
                 End If
                 If x1.HasAttribute("SynthTXT") Then
-                    SuspendedSynthTxt = PascalString.FromAsciiTruncated(x1.GetAttribute("SynthTXT"))
+                    SuspendedSynthTxt = PascalString.Parse(x1.GetAttribute("SynthTXT"))
                 End If
             End If
             x1 = xDns("LameRequests")
@@ -855,7 +855,7 @@ Partial Friend NotInheritable Class ServerConfig
                     DomName.TryParse(x1.GetAttribute("SynthMX"), LameSynthMx, False)
                 End If
                 If x1.HasAttribute("SynthTXT") Then
-                    LameSynthTxt = PascalString.FromAsciiTruncated(x1.GetAttribute("SynthTXT"))
+                    LameSynthTxt = PascalString.Parse(x1.GetAttribute("SynthTXT"))
                 End If
             End If
             x1 = xDns("NXDomain")
@@ -868,7 +868,7 @@ Partial Friend NotInheritable Class ServerConfig
                     SdnsIPv6.TryParse(x1.GetAttribute("IPv6"), NxDomainIPv6)
                 End If
                 If x1.HasAttribute("TXT") Then
-                    NxDomainTxt = PascalString.FromAsciiTruncated(x1.GetAttribute("TXT"))
+                    NxDomainTxt = PascalString.Parse(x1.GetAttribute("TXT"))
                 End If
                 NxDomainOnlyWww = XmlAttributeHelper.GetBoolAttribute(x1, "OnlyWWW", NxDomainOnlyWww)
                 NxDomainExceptAa = XmlAttributeHelper.GetBoolAttribute(x1, If(ver < New Version(5, 2, 107), "OnlyNonAA", "ExceptAA"), NxDomainExceptAa)
@@ -931,7 +931,7 @@ Partial Friend NotInheritable Class ServerConfig
                 StandardEmptyZones = XmlAttributeHelper.GetBoolAttribute(x1, "StandardEmptyZones", StandardEmptyZones)
                 EdnsPayload = CUShort(XmlAttributeHelper.GetIntAttribute(x1, "EDNSPayLoad", EdnsPayload))
                 BindVersionEnabled = XmlAttributeHelper.GetBoolAttribute(x1, "BINDVer", BindVersionEnabled)
-                BindVersionText = PascalString.FromAsciiTruncated(XmlAttributeHelper.GetStringAttribute(x1, "BINDVerTXT", ""))
+                BindVersionText = PascalString.Parse(XmlAttributeHelper.GetStringAttribute(x1, "BINDVerTXT", ""))
                 LccEnabled = XmlAttributeHelper.GetBoolAttribute(x1, "LCC", LccEnabled)
                 LccMax = XmlAttributeHelper.GetIntAttribute(x1, "LCCMax", LccMax)
                 If x1.HasAttribute("IgnoreRootRequests") Then

@@ -84,7 +84,16 @@ Friend NotInheritable Class ServerHost
         PluginManager.LoadPlugins()
         StartServing()
         StartGuiPort()
-        Maintenance = New Timer(Sub(state) UiContext.Post(Sub(s) ZoneManager.RunMaintenance(), Nothing), Nothing, 1000, 1000)
+        Maintenance = New Timer(Sub(state) UiContext.Post(AddressOf RunMaintenance, Nothing), Nothing, 1000, 1000)
+    End Sub
+
+    ''' <summary>The zones' refresh schedule, each second on the UI context.</summary>
+    Private Shared Sub RunMaintenance(ByVal state As Object)
+        Try
+            ZoneManager.RunMaintenance()
+        Catch ex As Exception
+            LogEvent(EventLogEntryType.Error, 108, "Error in zone maintenance: " & ex.Message, BuildExceptionReport(ex))
+        End Try
     End Sub
 
     ''' <summary>

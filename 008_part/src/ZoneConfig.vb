@@ -297,7 +297,7 @@ Friend NotInheritable Class ZoneConfig
                                 ' Only IPv4 lists are taken. Each range adds only its first
                                 ' address.
                                 If ai.State = AccessList.StateEnum.Some Then
-                                    NotifyIterator.ForEach(ai.Items, Sub(x As WelviLix.SimpleDNS.IPRange) AlsoNotify.Add(x.FirstIP))
+                                    NotifyIterator.ForEach(ai.Items, Sub(x As IpRange) AlsoNotify.Add(x.FirstIP))
                                 End If
                             End If
                         Case "ALLOWUPDATE"

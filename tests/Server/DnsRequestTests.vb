@@ -80,7 +80,7 @@ Public Class DnsRequestTests
         Dim q = ServerFixture.BuildQuery("version.bind", DNSRecType.TXT, cls:=3)
         Assert.Equal(DnsConstants.DnsResponseCode.NotImplemented, CType(Server.AskUdp(q)(3) And 15, DnsConstants.DnsResponseCode))
         ServerHost.Settings.BindVersionEnabled = True
-        ServerHost.Settings.BindVersionText = PascalString.FromAsciiTruncated("test 1.0")
+        ServerHost.Settings.BindVersionText = DNSCharStr.Parse("test 1.0")
         Try
             Dim reply = Server.AskUdp(q)
             Assert.Equal(0, reply(3) And 15)
