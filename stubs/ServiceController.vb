@@ -14,7 +14,7 @@ Friend NotInheritable Class ServiceController
     End Sub
 
     Friend Sub Start()
-        Dim exe = IO.Path.Combine(IO.Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly().Location), "sdnsmain.exe")
+        Dim exe = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ServiceController).Assembly.Location), "sdnsmain.exe")
         If Not IO.File.Exists(exe) Then Throw New InvalidOperationException("Service " & ServiceName & " is not installed (" & exe & " not found)")
         Process.Start("/bin/sh", "-c ""exec mono '" & exe & "' > /dev/null 2>&1 &""").WaitForExit()
     End Sub
