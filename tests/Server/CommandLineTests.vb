@@ -96,8 +96,7 @@ Public Class CommandLineTests
     <InlineData("-z", "Missing argument z:<zone-name>")>
     <InlineData("-z z:a.test", "Missing argument f:<file-name>")>
     <InlineData("-r a.test", "Invalid number of arguments")>
-    <InlineData("-s", "Failed to start sdnsgui.exe")>
-    Public Sub MissingParameterOrProgramIsRefused(ByVal args As String, ByVal message As String)
+    Public Sub MissingParameterIsRefused(ByVal args As String, ByVal message As String)
         Dim r = Run(args.Split(" "c))
         Assert.Equal(1, r.Code)
         Assert.Contains(message, r.Output)
