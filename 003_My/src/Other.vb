@@ -3,155 +3,6 @@ Imports System
 Imports System.Globalization
 Imports System.Text
 
-Friend Class DNSRec_NAPTR
-    Inherits DNSRec_BinData
-    Friend Sub New()
-        MyBase.New(DNSRecType.NAPTR)
-    End Sub
-    Friend Overrides Function DataToListFormat(ByVal IDNAware As Boolean) As String
-        Dim pos As Integer
-        Dim ret, regexp As String
-
-        ret = Data.GetUInt16(0).ToString & ", " & Data.GetUInt16(2).ToString & ", """ & _
-            DNSCharStr.FromBytes(Data, 5, CInt(Data(4))).ToString & """, "
-
-        pos = 5 + CInt(Data(4))
-        ret &= """" & DNSCharStr.FromBytes(Data, pos + 1, CInt(Data(pos))).ToString & """, "
-
-        pos += CInt(Data(pos)) + 1
-        regexp = DNSCharStr.FromBytes(Data, pos + 1, CInt(Data(pos))).ToString
-        ret &= """" & regexp & """"
-        ' The replacement is listed only when the regexp is empty.
-        If regexp.Length = 0 Then
-            pos += CInt(Data(pos)) + 1
-            ret &= ", " & DomName.FromBytes(Data, pos, Data.Length - pos).ToString(IDNAware)
-        End If
-        Return ret
-    End Function
-
-    Private Sub SetData(ByVal Order As UInt16, ByVal Preference As UInt16, _
-                ByVal Flags As DNSCharStr, ByVal Services As DNSCharStr, _
-                ByVal RegExp As DNSCharStr, ByVal Replacement As DomName)
-        Dim pos As Integer
-
-        ' A non-empty regexp forces the replacement to the root name.
-        If RegExp.Length > 0 Then Replacement = DomName.Root
-
-        ' The upper bound 6+… gives a length of 4 fixed bytes, plus 3 length bytes, plus the three
-        ' strings, plus the name.
-        ReDim Data(6 + Flags.Length + Services.Length + RegExp.Length + Replacement.Length)
-        Data.SetInt(0, Order)
-        Data.SetInt(2, Preference)
-        pos = 4
-        Data(pos) = CByte(Flags.Length)
-        Flags.CopyBytes(Data, pos + 1)
-        pos += Flags.Length + 1
-        Data(pos) = CByte(Services.Length)
-        Services.CopyBytes(Data, pos + 1)
-        pos += Services.Length + 1
-        Data(pos) = CByte(RegExp.Length)
-        RegExp.CopyBytes(Data, pos + 1)
-        pos += RegExp.Length + 1
-        Replacement.CopyBytesTo(Data, pos)
-    End Sub
-    Public ReadOnly Property Data_Order() As UInt16
-        Get
-            Return Data.GetUInt16(0)
-        End Get
-    End Property
-    Public ReadOnly Property Data_Preference() As UInt16
-        Get
-            Return Data.GetUInt16(2)
-        End Get
-    End Property
-    Public ReadOnly Property Data_Flags() As DNSCharStr
-        Get
-            Return DNSCharStr.FromBytes(Data, 5, CInt(Data(4)))
-        End Get
-    End Property
-    Public ReadOnly Property Data_Services() As DNSCharStr
-        Get
-            Dim pos As Integer
-
-            pos = 5 + CInt(Data(4))
-            Return DNSCharStr.FromBytes(Data, pos + 1, CInt(Data(pos)))
-        End Get
-    End Property
-    Public ReadOnly Property Data_RegExp() As DNSCharStr
-        Get
-            Dim pos As Integer
-
-            pos = 5 + CInt(Data(4))
-            pos += CInt(Data(pos)) + 1
-            Return DNSCharStr.FromBytes(Data, pos + 1, CInt(Data(pos)))
-        End Get
-    End Property
-    Public ReadOnly Property Data_Replacement() As DomName
-        Get
-            Dim pos As Integer
-
-            pos = 5 + CInt(Data(4))
-            pos += CInt(Data(pos)) + 1
-            pos += CInt(Data(pos)) + 1
-            Return DomName.FromBytes(Data, pos, Data.Length - pos)
-        End Get
-    End Property
-    Friend Overrides Function DataToMF() As String
-        Return Data_Order & " " & Data_Preference & " " & Data_Flags.ToMFString & " " & _
-            Data_Services.ToMFString & " " & Data_RegExp.ToMFString & " " & _
-            Data_Replacement.ToMFRecData
-    End Function
-    Friend Overrides Function TryParseMsgData(ByVal rdr As DNSPacketReader) As Boolean
-        Dim rd_start, pos As Integer
-        Dim len As Integer
-        Dim replacement As DomName
-
-        ' The minimum is 2+2 fixed bytes, three length bytes for empty strings, and one byte for
-        ' the root name.
-        If rdr.Remaining < 8 Then Return False
-        rd_start = rdr.CurPos
-
-        rdr.Skip(4)
-
-        ' Flags, services and regexp are each a length byte followed by that many bytes.
-        For i = 1 To 3
-            If rdr.Remaining < 1 Then Return False
-            len = CInt(rdr.ReadByte)
-            If rdr.Remaining < len Then Return False
-            rdr.Skip(len)
-        Next
-
-        If rdr.Remaining < 1 Then Return False
-        pos = rdr.CurPos
-        If Not rdr.TryReadDomain(replacement, False) Then Return False
-        ' The fields before the replacement are copied raw, but the replacement is written from
-        ' the parsed DomName. Data's size is therefore those prefix bytes plus replacement.Length,
-        ' not the span the name took in the message.
-        ReDim Data(pos - rd_start + replacement.Length - 1)
-        rdr.CurPos = rd_start
-        rdr.ReadBytesTo(Data, 0, pos - rd_start)
-        replacement.CopyBytesTo(Data, pos - rd_start)
-        Return True
-    End Function
-End Class
-Friend Class DNSRec_NSAP
-    Inherits DNSRec_BinData
-    Friend Sub New()
-        MyBase.New(DNSRecType.NSAP)
-    End Sub
-    Friend Overrides Function DataToListFormat(ByVal IDNAware As Boolean) As String
-        Return Data.ToHex
-    End Function
-    Friend Overrides Function DataToMF() As String
-        Return "0x" & Data.ToHex
-    End Function
-    Friend Overrides Function TryParseMsgData(ByVal rdr As DNSPacketReader) As Boolean
-        ' Empty record data is rejected; otherwise the whole remainder is kept as opaque bytes.
-        If rdr.Remaining <= 0 Then Return False
-        Data = rdr.ReadBytes(rdr.Remaining)
-        Return True
-    End Function
-End Class
 Friend Class DNSRec_LOC
     Inherits DNSRec_BinData
     Friend Sub New()
@@ -173,7 +24,7 @@ Friend Class DNSRec_LOC
             ' Latitude is stored unsigned, with 2^31 as the equator, in thousandths of an
             ' arc-second. For example, 2147483648 + 3600000 is one degree north, and stored values
             ' below 2^31 come back negative (south).
-            Return CInt(Data.GetUInt32(4) - 2147483648UL)
+            Return CInt(CLng(Data.GetUInt32(4)) - 2147483648L)
         End Get
         Set(ByVal value As Integer)
             ' ReDim here does not preserve contents. Data shorter than 16 bytes is replaced by 16
@@ -184,7 +35,7 @@ Friend Class DNSRec_LOC
     End Property
     Public Property Data_Longitude() As Integer
         Get
-            Return CInt(Data.GetUInt32(8) - 2147483648UL)
+            Return CInt(CLng(Data.GetUInt32(8)) - 2147483648L)
         End Get
         Set(ByVal value As Integer)
             If Data Is Nothing OrElse Data.Length < 16 Then ReDim Data(15)
@@ -373,6 +224,25 @@ Friend Class DNSRec_LOC
         If value >= 10 Then Return CByte((value \ 10) * &H10 + &H1)
         If value >= 0 Then Return CByte(value * &H10)
         Return &H0
+    End Function
+    Friend Overrides Function DataFieldCount() As Integer
+        Return 6
+    End Function
+    ''' <summary>
+    ''' Latitude, longitude, then altitude, size, horizontal and vertical precision in metres.
+    ''' </summary>
+    Friend Overrides Function DataToString(ByVal Index As Integer, Optional ByVal IDNAware As Boolean = True) As String
+        Dim cm As Long
+        Select Case Index
+            Case 0 : Return MFDegree(Data_Latitude, True)
+            Case 1 : Return MFDegree(Data_Longitude, False)
+            Case 2 : cm = Data_Altitude
+            Case 3 : cm = Data_Size
+            Case 4 : cm = Data_HorPrec
+            Case 5 : cm = Data_VerPrec
+            Case Else : Throw New ArgumentException("Invalid data field index")
+        End Select
+        Return (cm / 100).ToString("0.00", System.Globalization.CultureInfo.InvariantCulture)
     End Function
     Friend Overrides Function TryParseMsgData(ByVal rdr As DNSPacketReader) As Boolean
         If rdr.Remaining < 1 Then Return False
