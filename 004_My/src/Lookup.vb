@@ -331,7 +331,7 @@ Friend Class LookupParser
                 sb.AppendLine("    Signer's name: " & rr.Data_SignName.ToString(OutputNative))
                 sb.AppendLine("    Signature: " & Convert.ToBase64String(rr.Data_Signature))
             ' The second type value is shown with the same fields as DS.
-            Case DNSRecType.DS, CType(32766, DNSRecType)
+            Case DNSRecType.DS, DNSRecType.DLV
                 Dim rr = DirectCast(Rec, DNSRec_like_DS)
                 sb.AppendLine("    Key tag: " & rr.Data_KeyTag)
                 sb.AppendLine("    Algorithm: " & DirectCast(rr.Data_Algorithm, Byte) & " (" & rr.Data_Algorithm.ToDisplay & ")")

@@ -216,7 +216,7 @@ Partial Friend Class frmMain
                 WelviLix.SimpleDNS.DNSRecType.CERT,
                 WelviLix.SimpleDNS.DNSRecType.CNAME,
                 WelviLix.SimpleDNS.DNSRecType.DHCID,
-                CType(32766, WelviLix.SimpleDNS.DNSRecType),
+                WelviLix.SimpleDNS.DNSRecType.DLV,
                 WelviLix.SimpleDNS.DNSRecType.DNAME,
                 WelviLix.SimpleDNS.DNSRecType.DNSKEY,
                 WelviLix.SimpleDNS.DNSRecType.DS,

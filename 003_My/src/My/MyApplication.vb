@@ -11,11 +11,11 @@ Namespace My
             Try
                 InstanceID = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & "\instance.txt").Trim
             Catch : End Try
-            AppDataDir = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\Northbeam Labs\Simple DNS Plus"
+            AppDataDir = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) & "\WelviLix\Simple DNS Plus"
             ' A non-empty instance ID gets its own subfolder, so separate instances keep separate
             ' data.
             If InstanceID.Length > 0 Then AppDataDir &= "\" & InstanceID
-            UserDataDir = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Northbeam Labs\Simple DNS Plus"
+            UserDataDir = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\WelviLix\Simple DNS Plus"
             If InstanceID.Length > 0 Then UserDataDir &= "\" & InstanceID
             ' Only the per-user folder is created here. AppDataDir is not created.
             If Not My.Computer.FileSystem.DirectoryExists(UserDataDir) Then My.Computer.FileSystem.CreateDirectory(UserDataDir)
