@@ -19,6 +19,7 @@ Public Class frmFind
         Dim n As TreeNode = ShowNode(cn)
         frmMain.NameTree.SelectedNode = n
         n.EnsureVisible()
+        frmMain.NameTree.Focus()
         Close()
     End Sub
 

@@ -873,6 +873,8 @@ GotCompleteResp:
 NotCompleteResp:
         If ReqType = WelviLix.SimpleDNS.DNSRecType.AXFR Then
             If GetRespFromTCPBuf() Then
+                buf = RespBuf
+                bufLen = RespLen
                 GoTo NextResp
             End If
         End If
