@@ -732,8 +732,6 @@ Err1:
 
             Case 3
                 'response received
-                WS.Close()
-
                 If bag.Result Then
                     If ReqType = CType(65535, WelviLix.SimpleDNS.DNSRecType) Then
                         ParseWHOIS()

@@ -11,7 +11,9 @@ Friend Module ClientTestKit
 
     ''' <summary>RDATA of a record given in its text fields, through the record class's own parser.</summary>
     Friend Function RData(type As DNSRecType, ParamArray fields As String()) As Byte()
-        Dim r = DNSRecord.CreateNew(DomName.Root, type)
+        ' The tests also see the server's DnsRecord (VB names ignore case), so DNSRecord.CreateNew is
+        ' reached through a subclass of the client's record base.
+        Dim r = DNSRec_Unknown.CreateNew(DomName.Root, type)
         Xunit.Assert.True(r.TryParseStringData(fields))
         Return r.GetDataCanonical()
     End Function

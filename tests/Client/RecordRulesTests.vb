@@ -8,7 +8,7 @@ Public Class RecordRulesTests
     ' One record read from a message by DNSPacketReader, as the look-up tool shows it.
     Private Shared Function Say(type As DNSRecType, data As Byte(), Optional name As String = "example.com") As String
         Dim rr = ClientTestKit.RR(name, type, 300, data)
-        Dim rec As DNSRecord = Nothing
+        Dim rec = DNSRec_Unknown.CreateNew(DomName.Root, type)
         Assert.True(New DNSPacketReader(rr, rr.Length, 0).TryParseRec(rec))
         Dim s = LookupParser.SayRec(rec, True).Replace(vbCrLf, vbLf)
         Assert.EndsWith("    TTL = 300 (5 minutes)" & vbLf, s)
@@ -31,7 +31,7 @@ Public Class RecordRulesTests
                      "    Serial number: 2024010101" & vbLf & "    Refresh interval: 3600" & vbLf & "    Retry interval: 600" & vbLf &
                      "    Expire interval: 1209600" & vbLf & "    Default / minimum TTL: 300" & vbLf,
                      Say(DNSRecType.SOA, RData(DNSRecType.SOA, "ns1.example.com", "hostmaster@example.com", "2024010101", "1h", "10m", "2w", "300")))
-        Dim soa = DNSRecord.CreateNew(DomName.Root, DNSRecType.SOA)
+        Dim soa = DNSRec_Unknown.CreateNew(DomName.Root, DNSRecType.SOA)
         Assert.False(soa.TryParseStringData({"ns1.example.com", "hostmaster@example.com", "1h", "1", "1", "1", "1"}))
         Assert.False(soa.TryParseStringData({"ns1.example.com", "hostmaster@example.com", "1", "1x", "1", "1", "1"}))
     End Sub
@@ -39,12 +39,12 @@ Public Class RecordRulesTests
     <Fact>
     Public Sub AddressTextAndBinaryRecords()
         Assert.Equal("    IPv6 address: 2001:db8::1" & vbLf, Say(DNSRecType.AAAA, RData(DNSRecType.AAAA, "2001:db8::1")))
-        Assert.False(DNSRecord.CreateNew(DomName.Root, DNSRecType.A).TryParseStringData({"2001:db8::1"}))
+        Assert.False(DNSRec_Unknown.CreateNew(DomName.Root, DNSRecType.A).TryParseStringData({"2001:db8::1"}))
         Assert.Equal("    Text: ""one""" & vbLf & "    Text: ""two words""" & vbLf, Say(DNSRecType.TXT, RData(DNSRecType.TXT, "one", "two words")))
         Assert.Equal("    CPU type: ""x86""" & vbLf & "    Operating system: ""Linux""" & vbLf, Say(DNSRecType.HINFO, RData(DNSRecType.HINFO, "x86", "Linux")))
         ' NSAP and ATMA take hex; a bad digit is refused.
         Assert.Equal("    NSAP address: 47000580FFFF" & vbLf, Say(DNSRecType.NSAP, RData(DNSRecType.NSAP, "47000580ffff")))
-        Assert.False(DNSRecord.CreateNew(DomName.Root, DNSRecType.NSAP).TryParseStringData({"4x"}))
+        Assert.False(DNSRec_Unknown.CreateNew(DomName.Root, DNSRecType.NSAP).TryParseStringData({"4x"}))
         Assert.Equal("    ATMA address: (E164) 15551234" & vbLf, Say(DNSRecType.ATMA, RData(DNSRecType.ATMA, "1", "15551234")))
         ' A NAPTR regexp makes the replacement the root.
         Assert.Equal("    Order: 100" & vbLf & "    Preference: 10" & vbLf & "    Flags: ""u""" & vbLf & "    Services: ""E2U+sip""" & vbLf &
