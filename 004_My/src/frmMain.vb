@@ -216,7 +216,7 @@ Partial Friend Class frmMain
                 WelviLix.SimpleDNS.DNSRecType.CERT,
                 WelviLix.SimpleDNS.DNSRecType.CNAME,
                 WelviLix.SimpleDNS.DNSRecType.DHCID,
-                CType(32766, WelviLix.SimpleDNS.DNSRecType),
+                WelviLix.SimpleDNS.DNSRecType.DLV,
                 WelviLix.SimpleDNS.DNSRecType.DNAME,
                 WelviLix.SimpleDNS.DNSRecType.DNSKEY,
                 WelviLix.SimpleDNS.DNSRecType.DS,
@@ -732,8 +732,6 @@ Err1:
 
             Case 3
                 'response received
-                WS.Close()
-
                 If bag.Result Then
                     If ReqType = CType(65535, WelviLix.SimpleDNS.DNSRecType) Then
                         ParseWHOIS()
@@ -873,6 +871,8 @@ GotCompleteResp:
 NotCompleteResp:
         If ReqType = WelviLix.SimpleDNS.DNSRecType.AXFR Then
             If GetRespFromTCPBuf() Then
+                buf = RespBuf
+                bufLen = RespLen
                 GoTo NextResp
             End If
         End If

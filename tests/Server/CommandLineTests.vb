@@ -17,7 +17,9 @@ Public Class CommandLineTests
         Dim saved = Console.Out
         Console.SetOut(sw)
         Try
-            Return (Module1.Main(args), sw.ToString())
+            ' 002's Module1.Main; the cache viewer has a Module1 too, so it is reached through its assembly.
+            Dim main = Reflection.Assembly.Load("sdnsplus").GetType("Module1").GetMethod("Main", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Return (CInt(main.Invoke(Nothing, {args})), sw.ToString())
         Finally
             Console.SetOut(saved)
         End Try
@@ -35,7 +37,7 @@ Public Class CommandLineTests
     Private Function AnswerOf(ByVal name As String) As String
         Dim msg = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery(name, DNSRecType.A)))
         If msg.ResponseCode <> DnsConstants.DnsResponseCode.NoError Then Return msg.ResponseCode.ToString()
-        Return ServerFixture.Records(msg, 1).Single().ToDisplayString(False)
+        Return ServerFixture.Records(msg, 1).Single().Display
     End Function
 
     <Fact>
@@ -79,7 +81,7 @@ Public Class CommandLineTests
     <Fact>
     Public Sub CacheIsClearedAndRemoteManagementEnabled()
         Dim cached As New DnsMessage2
-        cached.AddRecordToSection(1, New ARecord(DomName.Parse("cached.test", False), DnsRecord.ExpiryTtl(600), SdnsIPv4.Parse("192.0.2.9")), False, False, Nothing)
+        cached.AddRecordToSection(1, New ARecord(DomName.Parse("cached.test", False), ARecord.ExpiryTtl(600), SdnsIPv4.Parse("192.0.2.9")), False, False, Nothing)
         CacheManager.CacheReply(cached, DomName.Parse("cached.test", False), DNSRecType.A)
         Assert.Equal(1, CacheManager.RecordsCachedCount())
         Assert.Equal(0, Run("-c").Code)

@@ -21,7 +21,7 @@ Public Class DnsRequestTests
         Dim msg = ServerFixture.ParseReply(Handle(ServerFixture.BuildQuery("www.example.com", DNSRecType.A)).Result.Single())
         Assert.True(msg.IsAuthoritative)
         Assert.Equal(DnsConstants.DnsResponseCode.NoError, msg.ResponseCode)
-        Assert.Equal("192.0.2.80", DirectCast(ServerFixture.Records(msg, 1).Single(), ARecord).Address.ToString())
+        Assert.Equal("192.0.2.80", DirectCast(ServerFixture.Records(msg, 1).Single().Record, ARecord).Address.ToString())
     End Sub
 
     <Theory>
@@ -37,8 +37,8 @@ Public Class DnsRequestTests
             Dim q = ServerFixture.BuildQuery(c.Item1, c.Item2)
             Dim msg = ServerFixture.ParseReply(If(overTcp, Server.AskTcp(q), Server.AskUdp(q)))
             Dim answer = ServerFixture.Records(msg, 1).First()
-            Assert.Equal(c.Item2, answer.RecType)
-            Assert.Equal(c.Item3, answer.ToDisplayString(False))
+            Assert.Equal(c.Item2, answer.Type)
+            Assert.Equal(c.Item3, answer.Display)
         Next
     End Sub
 
@@ -46,12 +46,12 @@ Public Class DnsRequestTests
     Public Sub NegativeAnswersCarryTheSoa()
         Dim nx = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery("nope.example.com", DNSRecType.A)))
         Assert.Equal(DnsConstants.DnsResponseCode.NameError, nx.ResponseCode)
-        Dim soa = DirectCast(ServerFixture.Records(nx, 2).Single(), SoaRecord)
+        Dim soa = DirectCast(ServerFixture.Records(nx, 2).Single().Record, SoaRecord)
         Assert.Equal(300, soa.TTL)
         Dim noData = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery("www.example.com", DNSRecType.MX)))
         Assert.Equal(DnsConstants.DnsResponseCode.NoError, noData.ResponseCode)
         Assert.Empty(ServerFixture.Records(noData, 1))
-        Assert.IsType(Of SoaRecord)(ServerFixture.Records(noData, 2).Single())
+        Assert.IsType(Of SoaRecord)(ServerFixture.Records(noData, 2).Single().Record)
     End Sub
 
     <Fact>
@@ -66,13 +66,13 @@ Public Class DnsRequestTests
     <Fact>
     Public Sub WildcardCnameAndDelegation()
         Dim wild = ServerFixture.Records(ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery("foo.wild.example.com", DNSRecType.A))), 1).Single()
-        Assert.Equal("foo.wild.example.com A 192.0.2.99", wild.ToString(False))
+        Assert.Equal("foo.wild.example.com A 192.0.2.99", wild.Text)
         Dim chain = ServerFixture.Records(ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery("ftp.example.com", DNSRecType.A))), 1)
-        Assert.Equal({DNSRecType.CNAME, DNSRecType.A}, chain.Select(Function(r) r.RecType).ToArray())
+        Assert.Equal({DNSRecType.CNAME, DNSRecType.A}, chain.Select(Function(r) r.Type).ToArray())
         Dim referral = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery("x.sub.example.com", DNSRecType.A)))
         Assert.False(referral.IsAuthoritative)
-        Assert.Equal("sub.example.com NS ns.sub.example.com", ServerFixture.Records(referral, 2).Single().ToString(False))
-        Assert.Equal("ns.sub.example.com A 192.0.2.53", ServerFixture.Records(referral, 3).Single().ToString(False))
+        Assert.Equal("sub.example.com NS ns.sub.example.com", ServerFixture.Records(referral, 2).Single().Text)
+        Assert.Equal("ns.sub.example.com A 192.0.2.53", ServerFixture.Records(referral, 3).Single().Text)
     End Sub
 
     <Fact>
@@ -136,7 +136,7 @@ Public Class DnsRequestTests
             Assert.Equal(repeats + 1, DnsStatistics.RepeatRequests)
             plugin.Answer.SetResult(New LookupResult(Of SdnsIP) With {.Value = SdnsIP.Parse("192.0.2.7"), .TTL = 60})
             Dim answer = ServerFixture.Records(ServerFixture.ParseReply(first.Result.Single()), 1).Single()
-            Assert.Equal("pending.test A 192.0.2.7", answer.ToString(False))
+            Assert.Equal("pending.test A 192.0.2.7", answer.Text)
         Finally
             PluginManager.Plugins.RemovePlugin(host._pluginConfig.Id)
         End Try

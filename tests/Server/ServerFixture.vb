@@ -108,8 +108,9 @@ Public NotInheritable Class ServerFixture
         Return msg
     End Function
 
-    Friend Shared Function Records(ByVal msg As DnsMessage2, ByVal section As Integer) As List(Of DnsRecord)
-        Return msg._sections(section).SelectMany(Function(rs) rs).ToList()
+    ' The record class goes unnamed: the tests also see the client parts' DNSRecord, the same name in VB.
+    Friend Shared Function Records(ByVal msg As DnsMessage2, ByVal section As Integer) As List(Of (Type As DNSRecType, Text As String, Display As String, Record As Object))
+        Return msg._sections(section).SelectMany(Function(rs) rs).Select(Function(r) (r.RecType, r.ToString(False), r.ToDisplayString(False), CObj(r))).ToList()
     End Function
 
     Friend Function AskUdp(ByVal query As Byte()) As Byte()
