@@ -143,6 +143,7 @@ Public Class DHCPPlugIn
                 If Leases.TryGetValue(rq.ClientIP, l) AndAlso Not l.Declined AndAlso IsSameClient(l, rq) Then
                     l.Expires = DateTime.UtcNow
                     RaiseEvent MsgToViewUI(-1, l.GetViewMsg)
+                    If Not rq.NoName Then UpdateDns(l, True)
                 End If
         End Select
         Return Nothing
@@ -181,13 +182,28 @@ Public Class DHCPPlugIn
 
     ''' <summary>Records the lease in place of the address's and the client's earlier ones, and sends it to the GUI's views.</summary>
     Private Sub Grant(rq As dhcpRequest, ip As SdnsIPv4, res As dhcpReservation)
-        For Each old In Leases.Where(Function(x) x.IPAddr = ip OrElse (Not x.Declined AndAlso IsSameClient(x, rq))).ToList
-            Leases.Remove(old.IPAddr)
-        Next
         Dim lease As New dhcpLease With {.IPAddr = ip, .Expires = ExpiryFor(OptionsFor(res)), .ClientName = If(res?.SupplyHN, If(rq.ClientName, "")),
                                          .ClientID = rq.ClientID, .HWAddr = rq.HWAddr}
+        For Each old In Leases.Where(Function(x) x.IPAddr = ip OrElse (Not x.Declined AndAlso IsSameClient(x, rq))).ToList
+            Leases.Remove(old.IPAddr)
+            If Not rq.NoName AndAlso (old.IPAddr <> ip OrElse old.ClientName <> lease.ClientName) Then UpdateDns(old, True)
+        Next
         Leases.Add(lease)
         RaiseEvent MsgToViewUI(-1, lease.GetViewMsg)
+        If Not rq.NoName Then UpdateDns(lease, False)
+    End Sub
+
+    ''' <summary>
+    ''' The lease's name under the DNS suffix and its address, in the server's zones as UpdateForward
+    ''' and UpdateReverse ask; a released lease's records are removed. The server logs what fails.
+    ''' </summary>
+    Private Sub UpdateDns(l As dhcpLease, released As Boolean)
+        Dim name As DomName = Nothing
+        If String.IsNullOrEmpty(l.ClientName) OrElse Not DomName.TryParse(l.ClientName, name) Then Exit Sub
+        name = name & Config.DNSSuffix
+        Dim report As Action(Of Task) = Sub(t) If t.IsFaulted Then Host.AsyncError(t.Exception.InnerException)
+        If Config.UpdateFwd Then Host.UpdateHost(name, If(released, Nothing, l.IPAddr), -1, "DHCP lease of " & l.HWAddr.ToHex).ContinueWith(report)
+        If Config.UpdateRev Then Host.UpdatePTR(l.IPAddr, If(released, DomName.Root, name), -1, "DHCP lease of " & l.HWAddr.ToHex).ContinueWith(report)
     End Sub
 
     Private Function OptionsFor(res As dhcpReservation) As DhcpOptionsSet

@@ -190,10 +190,10 @@ Friend NotInheritable Class PluginSettings
       ruleGroup = New DnsRules.CompositeRule
       ruleGroup.MatchAll = False
       rule = DnsRules.CreateRule(RecordKind.DomainOnly)
-      DirectCast(rule, DnsRules.DomainRule).Domain = domain
+      DirectCast(rule, DnsRules.DomainRule).SetDomain(domain)
       ruleGroup.SubRules.Add(rule)
       rule = DnsRules.CreateRule(RecordKind.DomainOnly)
-      DirectCast(rule, DnsRules.DomainRule).Domain = DomName.Parse("*", True) & domain
+      DirectCast(rule, DnsRules.DomainRule).SetDomain(DomName.Parse("*", True) & domain)
       ruleGroup.SubRules.Add(rule)
       If Info.Domain = DomainName.GetHost Then
         'add a PTR condition

@@ -526,7 +526,7 @@ Friend NotInheritable Class DnsRules
                     If i.QType <> DNSRecType.PTR OrElse i.AnswerValue Is Nothing Then Return False
                     Return i.AnswerValue.IsIPv6
                 Case RecordKind.IsTCP_answer
-                    Return i.IsTCP()
+                    Return i.RA
                 Case RecordKind.IsTCP
                     Return i.IsTCP()
                 Case RecordKind.IsEDNS
@@ -722,18 +722,15 @@ Friend NotInheritable Class DnsRules
             json.Add("Domain", Domain.ToString)
         End Sub
         Protected Overrides Sub ReadJson(json As Json.Object)
-            Domain = DomName.Parse(json.GetString("Domain"), True)
-            ' domFWlc, fwc and fwcLevs are set only when loading. Matches relies on them, so a
-            ' Domain set any other way is compared exactly.
-            domFWlc = Domain.IsWildcard
-            If domFWlc Then
-                fwc = Domain.Parent
-                fwcLevs = fwc.SegmentCount
-            End If
-
+            SetDomain(DomName.Parse(json.GetString("Domain"), True))
         End Sub
         Protected Overrides Sub ReadXml(elm As Xml.XmlElement)
-            Domain = DomName.Parse(XmlAttributeHelper.GetStringAttribute(elm, "Domain", ""), True)
+            SetDomain(DomName.Parse(XmlAttributeHelper.GetStringAttribute(elm, "Domain", ""), True))
+        End Sub
+
+        ''' <summary>Sets Domain and, for a wildcard, the parent and level that Matches compares with.</summary>
+        Friend Sub SetDomain(d As DomName)
+            Domain = d
             domFWlc = Domain.IsWildcard
             If domFWlc Then
                 fwc = Domain.Parent

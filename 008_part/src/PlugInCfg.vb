@@ -77,6 +77,15 @@ Friend NotInheritable Class PlugInCollection
             s.map("LocalZones", LocalZoneCount)
         End If
     End Sub
+    ''' <summary>The settings row "plugins": JSON or, from older versions, XML; none for Nothing.</summary>
+    Friend Shared Function Load(ByVal text As String) As PlugInCollection
+        If text Is Nothing Then Return New PlugInCollection
+        If Not text.TrimStart().StartsWith("<") Then Return JsonMapX.DeSerialize(Of PlugInCollection)(text)
+        Dim doc As New Xml.XmlDocument, res As New PlugInCollection
+        doc.LoadXml(text)
+        res.TryLoadFromXml(doc)
+        Return res
+    End Function
     Friend Sub RegisterConfig()
         Database.SetJson("plugins", JsonMapX.Serialize(Of PlugInCollection)(Me))
     End Sub

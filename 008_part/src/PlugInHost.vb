@@ -374,7 +374,7 @@ Partial Friend NotInheritable Class PlugInHost
 		ServerHost.UiContext.Enqueue(
 			Sub()
 				_pluginConfig.Config = config
-				ServerHost.Settings.Save()
+				ServerHost.Plugins.RegisterConfig()
 			End Sub)
 	End Sub
 

@@ -37,6 +37,14 @@ Namespace Plugin
         Sub SaveConfig(ByVal config As String)
         ''' <summary>Reports an error of work the plug-in runs on its own.</summary>
         Sub AsyncError(ByVal ex As Exception)
+        ''' <summary>
+        ''' Points hostName at ip (an A or AAAA record) in the primary zone here that holds the name;
+        ''' ip Nothing removes the name's A and AAAA records. A negative ttl takes the zone's default.
+        ''' The task fails with the reason when no zone here takes it.
+        ''' </summary>
+        Function UpdateHost(ByVal hostName As DomName, ByVal ip As SdnsIP, ByVal ttl As Integer, ByVal comment As String) As Task
+        ''' <summary>Points ip at name (a PTR record) in the primary reverse zone here that holds ip; the root name removes its PTR records.</summary>
+        Function UpdatePTR(ByVal ip As SdnsIP, ByVal name As DomName, ByVal ttl As Integer, ByVal comment As String) As Task
     End Interface
 
     ''' <summary>A plug-in whose state the server keeps between runs.</summary>

@@ -18,6 +18,12 @@ Public Class DhcpServiceTests
         Public Sub AsyncError(ex As Exception) Implements IHost.AsyncError
             Errors.Add(ex)
         End Sub
+        Public Function UpdateHost(hostName As DomName, ip As SdnsIP, ttl As Integer, comment As String) As Task Implements IHost.UpdateHost
+            Return Task.CompletedTask
+        End Function
+        Public Function UpdatePTR(ip As SdnsIP, name As DomName, ttl As Integer, comment As String) As Task Implements IHost.UpdatePTR
+            Return Task.CompletedTask
+        End Function
     End Class
 
     Private Const Mac1 As String = "00155D000001"
