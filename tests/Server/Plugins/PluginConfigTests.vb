@@ -86,9 +86,12 @@ Public Class PluginConfigTests
             "<Config><a b=""1"" /></Config><ACL Recur=""true""><ip>192.0.2.1</ip></ACL></PlugIn>" &
             "<PlugIn DisplayName=""Any"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000003"" DLL=""a.dll"" TypeName=""A"" Domain=""."" />" &
             "<PlugIn DisplayName=""White list"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000004"" DLL=""DWListPlugIn.dll"" TypeName=""DWListPlugIn.WhiteList"" PIType=""Skip"">" &
-            "<Config>x|cfg|www.example.com|*.test</Config></PlugIn></config>")
+            "<Config>x|cfg|www.example.com|*.test</Config></PlugIn>" &
+            "<PlugIn DisplayName=""Recursive"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000005"" DLL=""a.dll"" TypeName=""A""><ACL Recur=""true"" none=""true"" /></PlugIn>" &
+            "<PlugIn DisplayName=""Scheduler"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000006"" DLL=""SchedulerPlugIn.dll"" TypeName=""SchedulerPlugIn.Scheduler"">" &
+            "<Config>x|cfg|A|A;1111111;A</Config></PlugIn></config>")
         ' Without First every instance comes before the zones.
-        Assert.Equal(3, c.LocalZoneCount)
+        Assert.Equal(5, c.LocalZoneCount)
         Dim host = c.Instances(0)
         Assert.Equal("<a b=""1"" />", host.Config)
         Assert.Equal(TriState.UseDefault, host.AskDNS)
@@ -101,6 +104,12 @@ Public Class PluginConfigTests
         Dim skip = c.Instances(2)
         Assert.Equal(("SkipPlugIn.dll", "SkipPlugIn", "cfg", TriState.UseDefault), (skip.Info.Name, skip.Info.Suffix, skip.Config, skip.AskDNS))
         Assert.Equal("1010", Decide(skip, "www.example.com", "mail.example.com", "a.test", "test"))
+        ' A group left with one rule gives it up to the rule list.
+        Assert.Equal("{""Type"":""RuleList"",""MatchAll"":true,""SubRules"":[{""Type"":""RD""}]}", Rules(c.Instances(3)))
+        ' The retired scheduler becomes the skip plug-in asked outside its schedules ("A": the schedules are negated).
+        Dim scheduled = c.Instances(4)
+        Assert.Equal(("SkipPlugIn.dll", "cfg", TriState.UseDefault), (scheduled.Info.Name, scheduled.Config, scheduled.AskDNS))
+        Assert.Equal("0", Decide(scheduled, "www.example.com"))
     End Sub
 
 End Class
