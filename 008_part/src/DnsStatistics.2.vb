@@ -379,7 +379,7 @@ Partial Class DnsStatistics
             WriteItem("notify", "Notify request not matched", UnmatchedNotifyRequests)
             WriteItem("maxrecur", "Exceeded max. parallel recursive", MaxRecursionDrops)
             WriteItem("ignoreroot", "Ignored UDP request for <root>", IgnoredUdpRequests)
-            WriteItem("ignoreudpany", "Ignored UDP 'ANY' request", IgnoredUdpRequests)
+            WriteItem("ignoreudpany", "Ignored UDP 'ANY' request", UnreportedDropCount)
             WriteItem("ignoreplugin", "Ignore DNS request plug-in", IgnoredPluginRequests)
 
             BeginSection("OutResp", "DNS Responses Sent")

@@ -9,7 +9,7 @@ Public NotInheritable Class DohListener
     Friend Prefix As String
 
     Friend Function TryStart(ByRef errorMessage As String) As Boolean
-        Prefix = (If(Options.UseSsl, "https://", "http://")) + Options.HostName.ToString(False) +
+        Prefix = (If(Options.UseSsl, "https://", "http://")) + If(Options.HostName = DomName.Root, "*", Options.HostName.ToString(False)) +
             If(Options.Port = If(Options.UseSsl, 443, 80), "", ":" & Options.Port) + "/doh/"
         _listener = New System.Net.HttpListener()
         ' Write failures, such as a client disconnecting mid-reply, are ignored instead of thrown.
@@ -39,11 +39,21 @@ Public NotInheritable Class DohListener
                 DiagnosticLog.Write(0, "DoH listener - error getting HTTP request context: " + ex.Message, False)
                 Exit Sub
             End Try
+            If AnsweredByListener(ctx.Request) Then Continue While
             ' HandleRequest is not awaited, so the next request is accepted while this one is
             ' still running.
             HandleRequest(ctx)
         End While
     End Sub
+
+    ''' <summary>
+    ''' Mono answers a POST or PUT that has no Content-Length and is not chunked with 411 itself,
+    ''' and still hands the request on, its response closed.
+    ''' </summary>
+    Friend Shared Function AnsweredByListener(ByVal req As System.Net.HttpListenerRequest) As Boolean
+        Return req.Headers("Content-Length") Is Nothing AndAlso (req.HttpMethod = "POST" OrElse req.HttpMethod = "PUT") AndAlso
+            Not String.Equals(req.Headers("Transfer-Encoding"), "chunked", StringComparison.OrdinalIgnoreCase)
+    End Function
 
     Friend Sub [Stop]()
         If _stopped Then Exit Sub

@@ -82,8 +82,10 @@ Friend NotInheritable Class ServerHost
         ZoneManager.LoadZones()
         ZoneManager.Initialize()
         PluginManager.LoadPlugins()
+        DnsStatistics.OpenCounters()
         StartServing()
         StartGuiPort()
+        ZoneApi.StartListener()
         Maintenance = New Timer(Sub(state) UiContext.Post(AddressOf RunMaintenance, Nothing), Nothing, 1000, 1000)
     End Sub
 
@@ -139,8 +141,8 @@ Friend NotInheritable Class ServerHost
                     Dim doh As New DohListener With {.Options = ep}
                     Dim err As String = Nothing
                     If doh.TryStart(err) Then DohListeners.Add(doh) Else LogEvent(EventLogEntryType.Error, 102, "Could not start DoH listener " & ep.ToString() & ": " & err, "")
-                Case Else
-                    LogEvent(EventLogEntryType.Warning, 103, "DNS over TLS is not available: " & ep.ToString(), "")
+                Case DnsEndpoint.EndpointType.DoT
+                    DotListener.Start(ep)
             End Select
         Next
         DnsStatistics.ClockSource = Timestamp.Now()
@@ -269,6 +271,7 @@ Friend NotInheritable Class ServerHost
                 d.Stop()
             Next
             DohListeners.Clear()
+            DotListener.StopAll()
             PluginManager.StopPlugins()
             Metrics.StopReason = reason
             LogEvent(EventLogEntryType.Information, 3, "Server stopped (" & reason & ")", "")
@@ -276,6 +279,7 @@ Friend NotInheritable Class ServerHost
         If exitProcess Then
             If Maintenance IsNot Nothing Then Maintenance.Dispose()
             If GuiListener IsNot Nothing Then GuiListener.Stop()
+            ZoneApi.StopListener()
             SyncLock Metrics.Connections
                 For Each c In Metrics.Connections.ToList()
                     c.Disconnect()
