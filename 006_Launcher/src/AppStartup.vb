@@ -17,11 +17,11 @@ Module AppStartup
     Friend PluginEntries As List(Of PluginEntry)
 
     Friend TrayHost As LogViewer.LogViewForm
-    Friend RemoteSession As uQqJhGVwAoARgwx0ZW6.RemoteClient
+    Friend RemoteSession As HostServices
     Friend MainWindow As LxGhZ5hwgWZFUyYdItD.MainForm
 
     Friend ViewPlugins As List(Of aFMXdlGAM3yI3cBuvMe.PluginInfo)
-    Friend TrayControllerInstance As Y0PxfyVbX98JQKsVJyG.TrayController
+    Friend TrayControllerInstance As MainTrayControl
     Friend StartTime As Date = Now
 
     Friend ShuttingDown As Boolean
@@ -75,7 +75,7 @@ Module AppStartup
         ShuttingDown = True
         Try
             If TrayControllerInstance IsNot Nothing Then
-                TrayControllerInstance.RemoveIcon()
+                TrayControllerInstance.HideTrayIcon()
             End If
             MU44XiFauZnolB3t5rC.HostServices.Close()
             If MainWindow IsNot Nothing Then MainWindow.Invoke(New Action(AddressOf MainWindow.Close))
@@ -86,7 +86,7 @@ Module AppStartup
     End Sub
 
     Private Sub WaitAndExit()
-        While PP1fo6BJxu9tYRwp9ni.ErrorForm.IsOpen
+        While frmError.frmErrorShowing
             Threading.Thread.Sleep(500)
         End While
         Try
@@ -128,7 +128,7 @@ Module AppStartup
             If Not trayMode Then
                 UserDataPath = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Contoso\Simple DNS Plus"
                 If Not My.Computer.FileSystem.DirectoryExists(UserDataPath) Then My.Computer.FileSystem.CreateDirectory(UserDataPath)
-                If My.Forms.frmRemoteConnect.ShowDialog = Windows.Forms.DialogResult.OK Then
+                If (New frmRemoteConnect).ShowDialog = Windows.Forms.DialogResult.OK Then
                     StartApplication(False)
                 Else
                     Exit Sub
@@ -167,14 +167,15 @@ Module AppStartup
     End Sub
 
     Private Sub StartApplication(trayMode As Boolean)
-        ServerConnection = Pw8t3C46W0ImQyUBpxm.Deserializer.Deserialize(Of DnsSettingsModels.DnsOptions2)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
+        ListenToServer()
+        ServerConnection = JsonMapX.DeSerialize(Of DnsSettingsModels.DnsOptions2)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
 
         If trayMode AndAlso Not ServerConnection.ShowTrayIcon Then
             MU44XiFauZnolB3t5rC.HostServices.Close()
             Exit Sub
         End If
 
-        PluginCatalogInstance = Pw8t3C46W0ImQyUBpxm.Deserializer.Deserialize(Of tDXNPnGkOGSa0kIggGF.PluginCatalog)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetPluginCatalog, ""))
+        PluginCatalogInstance = JsonMapX.DeSerialize(Of tDXNPnGkOGSa0kIggGF.PluginCatalog)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetPluginCatalog, ""))
 
         Dim rsaVerify As New Security.Cryptography.RSACryptoServiceProvider
         rsaVerify.ImportCspBlob(Convert.FromBase64String("BgIAAACkAABSU0ExAAIAAAEAAQCn1qsYha9BWPQW/Fzkcje1Xdxfn3mUdzer4UfwGEDUj8uUZ1eEY8rfgVk6WuUYpGKLAw7BkSvKJI1cSF2eFF/P"))
@@ -214,7 +215,7 @@ Module AppStartup
 
         If Not MU44XiFauZnolB3t5rC.HostServices.IsRemote Then
             If ServerConnection.ShowTrayIcon Then
-                TrayControllerInstance = New Y0PxfyVbX98JQKsVJyG.TrayController
+                TrayControllerInstance = New MainTrayControl
             End If
         End If
 
@@ -305,8 +306,8 @@ Module AppStartup
     End Function
 
     Private Sub OnUnhandledException(ByVal sender As Object, ByVal e As System.UnhandledExceptionEventArgs)
-        Dim frm As New PP1fo6BJxu9tYRwp9ni.ErrorForm
-        frm.ErrorException = If(TypeOf e.ExceptionObject Is Exception, CType(e.ExceptionObject, Exception), New Exception("Non-Exception exception object: " & e.ExceptionObject.GetType().ToString & " / " & e.ExceptionObject.ToString))
+        Dim frm As New frmError
+        frm.ex = If(TypeOf e.ExceptionObject Is Exception, CType(e.ExceptionObject, Exception), New Exception("Non-Exception exception object: " & e.ExceptionObject.GetType().ToString & " / " & e.ExceptionObject.ToString))
         frm.ShowDialog()
     End Sub
 

@@ -37,9 +37,9 @@ Public NotInheritable Class CachePathOptionsPage
             ' Trims spaces and trailing backslashes first, so the comparison and the existence
             ' check see the same value that will be saved.
             txtConfig_LostFocus(Nothing, Nothing)
-            ' A value equal to AppState.cto plus the suffix, ignoring case, passes even if the
+            ' A value equal to AppState.CommonDataPath plus the suffix, ignoring case, passes even if the
             ' folder does not exist.
-            If Not AppInfo.boq AndAlso txtConfig.Text.ToLowerInvariant() <> (AppState.cto.ToLowerInvariant() + StringTable.kn(-1842925389)) AndAlso Not My.Computer.FileSystem.DirectoryExists(txtConfig.Text) Then
+            If Not HostServices.IsRemote AndAlso txtConfig.Text.ToLowerInvariant() <> (AppState.CommonDataPath.ToLowerInvariant() + StringTable.kn(-1842925389)) AndAlso Not My.Computer.FileSystem.DirectoryExists(txtConfig.Text) Then
                 errstrparam = StringTable.kn(-1842925405)
                 errctrlparam = txtConfig
                 Return
@@ -88,8 +88,8 @@ Public NotInheritable Class CachePathOptionsPage
     End Sub
 
     Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
-        If AppInfo.boq Then
-            AppState.cup(StringTable.kn(-1842925471))
+        If HostServices.IsRemote Then
+            AppState.ShowRemoteUnavailable(StringTable.kn(-1842925471))
             Return
         End If
         With fbd

@@ -27,24 +27,24 @@ Public NotInheritable Class DnsRecordDialog
 
         If Not existing Is Nothing Then
             ' Entry section 
-            If existing.Network.IsSingle() Then
+            If existing.Network.IsSingleIP() Then
                 SingleRadio.Checked = True
             ElseIf existing.Network.IsRange() Then
                 RangeRadio.Checked = True
             Else
                 SubnetRadio.Checked = True
                 ' Set the mask length
-                If existing.Network.IPAddress.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 Then
+                If existing.Network.FirstIP.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 Then
                     ' MaskLengthUpDown accepts only 1 to 127, and NumericUpDown throws for a value
                     ' outside that range.
-                    MaskLengthUpDown.Value = CType(existing.Network.Bits, Decimal)
+                    MaskLengthUpDown.Value = CType(existing.Network.MaskSize, Decimal)
                 Else
                     ' Ipv4 masks are listed in reverse order
-                    SubnetMaskCombo.SelectedIndex = 31 - existing.Network.Bits
+                    SubnetMaskCombo.SelectedIndex = 31 - existing.Network.MaskSize
                 End If
             End If
             ' Set Ipv4 or Ipv6
-            If existing.Network.IPAddress.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
+            If existing.Network.FirstIP.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
                 ' Setting Checked raises AddressRadio_CheckedChanged, which switches both address
                 ' boxes to the entry's IP version before the values are assigned below.
                 IPv4Radio.Checked = True
@@ -52,10 +52,10 @@ Public NotInheritable Class DnsRecordDialog
                 IPv6Radio.Checked = True
             End If
             ' set the value
-            FirstAddressBox.Value = existing.Network.IPAddress
+            FirstAddressBox.Value = existing.Network.FirstIP
             ' The end address is set for every kind of entry, but the box is shown only for a
             ' range.
-            SecondAddressBox.Value = existing.Network.EndAddress
+            SecondAddressBox.Value = existing.Network.LastIP
 
             ' Expiry section
             If existing.IsPermanent Then
@@ -140,24 +140,24 @@ Public NotInheritable Class DnsRecordDialog
         If FirstAddressBox.IsBlank OrElse Not FirstAddressBox.IsValid Then
             ' Each failed check shows a message, focuses the bad field and returns, so the dialog
             ' stays open.
-            AppState.cUserMsg("Invalid IP address")
+            AppState.ShowWarning("Invalid IP address")
             FirstAddressBox.Focus() : Return
         End If
         If RangeRadio.Checked Then
             If SecondAddressBox.IsBlank OrElse Not SecondAddressBox.IsValid Then
-                AppState.cUserMsg("End address must be specified")
+                AppState.ShowWarning("End address must be specified")
                 SecondAddressBox.Focus() : Return
             ElseIf FirstAddressBox.Value.CompareTo(SecondAddressBox.Value) > 0 Then
-                AppState.cUserMsg("Start address must be less or equal to end address")
+                AppState.ShowWarning("Start address must be less or equal to end address")
                 FirstAddressBox.Focus() : Return
             End If
         End If
         If ExpiresAtRadio.Checked AndAlso ExpiryPicker.Value < Now() Then
-            AppState.cUserMsg("A temporary entry must have a date in the future")
+            AppState.ShowWarning("A temporary entry must have a date in the future")
             ExpiryPicker.Focus() : Return
         End If
         If ExpiresAfterRadio.Checked AndAlso TtlBox.Value = 0 Then
-            AppState.cUserMsg("A temporary entry for a certain duration must have a duration longer then zero")
+            AppState.ShowWarning("A temporary entry for a certain duration must have a duration longer then zero")
             TtlBox.Focus() : Return
         End If
 
@@ -165,15 +165,15 @@ Public NotInheritable Class DnsRecordDialog
         Dim item As New Entry
         ' Entry section
         If SingleRadio.Checked Then
-            item.Network = New AddressSpec(FirstAddressBox.Value)
+            item.Network = New IPRange(FirstAddressBox.Value)
         ElseIf RangeRadio.Checked Then
-            item.Network = New AddressSpec(FirstAddressBox.Value, SecondAddressBox.Value)
+            item.Network = New IPRange(FirstAddressBox.Value, SecondAddressBox.Value)
         ElseIf IPv4Radio.Checked Then
             ' The mask list runs from 31 bits down, so index 0 maps to 31 bits and index 30 to 1
             ' bit.
-            item.Network = New AddressSpec(FirstAddressBox.Value, CByte(31 - SubnetMaskCombo.SelectedIndex))
+            item.Network = New IPRange(FirstAddressBox.Value, CByte(31 - SubnetMaskCombo.SelectedIndex))
         Else
-            item.Network = New AddressSpec(FirstAddressBox.Value, Convert.ToByte(MaskLengthUpDown.Value))
+            item.Network = New IPRange(FirstAddressBox.Value, Convert.ToByte(MaskLengthUpDown.Value))
         End If
 
         ' Expiry section

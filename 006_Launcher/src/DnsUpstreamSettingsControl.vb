@@ -30,7 +30,7 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
             UserNameBox.Text = .LogFileName
             PasswordBox.Text = .ServerBanner
             BootstrapIpsCheckBox.Checked = .AutoReload
-            BootstrapIpsBox.Text = AppState.cuz(.ExcludedZones)
+            BootstrapIpsBox.Text = AppState.JoinToString(.ExcludedZones)
             OptionCheckBox.Checked = .ExcludeLocal
         End With
     End Sub
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
                     End If
                     ' The box is rewritten with the cleaned list because SaveSettings splits the
                     ' box text again.
-                    BootstrapIpsBox.Text = AppState.cuz(lst)
+                    BootstrapIpsBox.Text = AppState.JoinToString(lst)
                 End If
             End If
         End If

@@ -31,7 +31,7 @@ Public NotInheritable Class DomainActionForm
 
     Private Sub InsertDom(sender As Object, e As EventArgs) Handles btnOK.Click
         If ServerCombo.SelectedIndex < 0 Then
-            AppState.ShowErrMsg("Please select a Hosting Company")
+            AppState.ShowError("Please select a Hosting Company")
             Return
         End If
         Enabled = False
@@ -54,11 +54,11 @@ Public NotInheritable Class DomainActionForm
         ' The dialog closes only on success, so after an error the user can pick another company
         ' and retry.
         If ok Then
-            AppState.ShowOkMsg("Add Schedule OK: " & msg)
+            AppState.ShowInfo("Add Schedule OK: " & msg)
             Close()
             Return
         End If
-        AppState.ShowErrMsg("Error: " & msg)
+        AppState.ShowError("Error: " & msg)
 
     End Sub
 

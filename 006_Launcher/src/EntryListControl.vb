@@ -93,7 +93,7 @@ Public NotInheritable Class EntryListControl
     ''' <remarks>adds the new rule to the list if it's not already in the list.
     ''' if the new rule is in the list and the rule is an edit of an existing rule (showIndicator = false)
     ''' then the new rule replaces the edited rule.</remarks>
-    Private Sub acceptChange(ByVal showIndicator As Boolean, ByVal nuAddress As Entry, ByRef duplicateAddress As Boolean) Handles editDialog.SaveRequest
+    Private Sub acceptChange(ByVal showIndicator As Boolean, ByVal nuAddress As Entry, ByRef duplicateAddress As Boolean) Handles editDialog.Save
 
         ' check if nuAddress is duplicated
         For i As Integer = 0 To EntryList.Items.Count - 1
@@ -102,10 +102,10 @@ Public NotInheritable Class EntryListControl
             If Not showIndicator AndAlso EntryList.Items(i).Selected Then Continue For
 
             Dim t As Entry = DirectCast(EntryList.Items(i).Tag, Entry)
-            ' Entries clash only when both port and address match; Object.Equals also counts two
+            ' Entries clash only when both mask size and first address match; Object.Equals also counts two
             ' Nothing addresses as equal.
-            If (t.Endpoint.Port = nuAddress.Endpoint.Port) And Object.Equals(t.Endpoint.Address, nuAddress.Endpoint.Address) Then
-                AppState.ShowMessage(StringTable.GetString(-1842932978))
+            If (t.Network.MaskSize = nuAddress.Network.MaskSize) And Object.Equals(t.Network.FirstIP, nuAddress.Network.FirstIP) Then
+                AppState.ShowWarning(StringTable.GetString(-1842932978))
                 ' The duplicate is reported back through the ByRef flag and the list is left
                 ' unchanged.
                 duplicateAddress = True
@@ -133,9 +133,9 @@ Public NotInheritable Class EntryListControl
     ''' <remarks>the list item is returned in case it's needed, the return value
     ''' may be ignored.</remarks>
     Friend Function AddEntryItem(ByVal ai As Entry) As ListViewItem
-        Dim item As New ListViewItem(ai.Endpoint.ToString())
-        item.SubItems.Add(If(ai.selectAllAddresses, StringTable.GetString(-1842914309), ai.Zone.ToString(StringTable.GetString(-1842909802))))
-        item.SubItems.Add(ai.TypeName)
+        Dim item As New ListViewItem(ai.Network.ToString())
+        item.SubItems.Add(If(ai.IsPermanent, StringTable.GetString(-1842914309), ai.Expire.ToString(StringTable.GetString(-1842909802))))
+        item.SubItems.Add(ai.Description)
         item.Tag = ai
         EntryList.Items.Add(item)
         Return item

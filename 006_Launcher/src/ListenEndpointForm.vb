@@ -18,13 +18,13 @@ Public NotInheritable Class ListenEndpointForm
             .Add(New ComboDataSrcIP With {.IP = SdnsIPv4.Loopback})
             .Add(New ComboDataSrcIP With {.IP = SdnsIPv6.Loopback})
         End With
-        For Each addr As ServerSettings.AddressEntry In AppState.ctr
+        For Each addr As ServerSettings.AddressEntry In AppState.AllowedSubnets
             cmbQClass.Items.Add(New ComboDataSrcIP With {.IP = addr.abr})
         Next
 
         cmbQClass.SelectedIndex = 0
 
-        For Each srv As AppState.ServerEntry In AppState.cts
+        For Each srv As AppState.ServerEntry In AppState.HostCo
             cmbSrcIP.Items.Add(srv)
         Next
 
@@ -113,21 +113,21 @@ Public NotInheritable Class ListenEndpointForm
             Dim port As Integer
             ' This keeps the port in the range GetMatch can parse as UShort, with 0 excluded.
             If Not Integer.TryParse(txtDestPort.Text.Trim, port) OrElse port < 1 OrElse port > 65535 Then
-                AppState.cum("The dest. port must be a positive number from 1 to 65535")
+                AppState.ShowWarning("The dest. port must be a positive number from 1 to 65535")
                 Return False
             End If
         End If
         If cmbLabelType.SelectedIndex > 0 Then
             If txtRecMatch.IsBlank Then
-                AppState.cum("To match on all records use ""domain contains empty""")
+                AppState.ShowWarning("To match on all records use ""domain contains empty""")
                 Return False
             ElseIf (Not txtRecMatch.IsValid) OrElse txtRecMatch.Value = DomName.Root Then
-                AppState.cum("Invalid domain syntax.")
+                AppState.ShowWarning("Invalid domain syntax.")
                 Return False
             End If
         End If
         If cmbLabelType.SelectedIndex = 1 AndAlso cmbSrcIP.SelectedIndex < 0 Then
-            AppState.cum("No source IP address selected")
+            AppState.ShowWarning("No source IP address selected")
             Return False
         End If
         Return True

@@ -26,7 +26,7 @@ Public NotInheritable Class ListenSettingsForm
         Ipv4Combo.SelectedIndex = 0
         Ipv6Combo.Items.Add("(Default)")
         Ipv6Combo.SelectedIndex = 0
-        For Each ip As ServerSettings.AddressEntry In AppState.ctr
+        For Each ip As ServerSettings.AddressEntry In AppState.AllowedSubnets
             If ip.abr.IsIPv4() Then
                 Ipv4Combo.Items.Add(ip.abr)
                 If ip.abr = Data.IPv4Address Then

@@ -106,7 +106,7 @@ Partial Class LogViewForm
     Me.PauseLabel.AutoEllipsis = True
     Me.PauseLabel.BackColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(255, Byte), Integer), CType(CType(231, Byte), Integer))
     Me.PauseLabel.ForeColor = System.Drawing.Color.Black
-    Me.PauseLabel.Image = CType(resources.GetObject(""), System.Drawing.Image)
+    Me.PauseLabel.Image = CType(resources.GetObject("PauseLabel.Image"), System.Drawing.Image)
     Me.PauseLabel.ImageAlign = System.Drawing.ContentAlignment.BottomLeft
     Me.PauseLabel.Location = New System.Drawing.Point(0, 0)
     Me.PauseLabel.Margin = New System.Windows.Forms.Padding(0)

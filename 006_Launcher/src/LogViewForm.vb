@@ -31,7 +31,7 @@ Partial Public NotInheritable Class LogViewForm
   ''' Pairs with the Started command sent on Load.
   ''' </summary>
   Public Overrides Sub ResetSession()
-    AppState.LogView = Nothing
+    AppState.TrayHost = Nothing
     AppInfo.SendCommand(Commands.CommandId.Stopped)
   End Sub
 
@@ -132,9 +132,9 @@ Partial Public NotInheritable Class LogViewForm
   End Sub
 
   Friend Sub SaveLogToFile(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveItem.Click
-    Dim logFileLocation As String = AppState.DataFolder & "Log.txt"
+    Dim logFileLocation As String = AppState.UserDataPath & "\Log.txt"
     ' False overwrites any earlier Log.txt instead of appending.
-    Dim fw As StreamWriter = AppEnvironment.Computer.FileSystem.OpenTextFileWriter(logFileLocation, False)
+    Dim fw As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(logFileLocation, False)
 
     'write the current contents of the listbox to the file
     For Each s As String In Me.LogList.Items

@@ -16,7 +16,7 @@ Public NotInheritable Class MainTrayControl
         'Add any initialization after the InitializeComponent() call.
         ShowMenuItem.Font = New Font(ShowMenuItem.Font, FontStyle.Bold)
 
-        Me.SetTrayText(AppState.CurrentServer.ServerName.ToString(ShowNativeIDNs))
+        Me.SetTrayText(AppState.ServerConnection.ServerName.ToString(ShowNativeIDNs))
 
         Me.SetIconState(2)
 
@@ -76,7 +76,7 @@ Public NotInheritable Class MainTrayControl
     Public Sub SetTrayText(ByVal txt As String)
         ' NotifyIcon.Text throws when given more than 63 characters, so longer server names are
         ' cut; shorter text passes through unchanged.
-        Me.TrayIcon.Text = Strings.Left(txt, 63)
+        Me.TrayIcon.Text = Microsoft.VisualBasic.Left(txt, 63)
     End Sub
 
 #End Region
@@ -87,7 +87,7 @@ Public NotInheritable Class MainTrayControl
         ' Any failure to launch the helper, such as a missing file, is shown as an error instead
         ' of propagating.
         Try
-            System.Diagnostics.Process.Start(AppEnvironment.AppBase.Info.DirectoryPath() & "\SimpleSvcStop.exe")
+            System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath() & "\SimpleSvcStop.exe")
         Catch
             AppState.ShowError("Error starting SimpleSvcStop.exe")
         End Try
@@ -95,7 +95,7 @@ Public NotInheritable Class MainTrayControl
 
     Private Sub mnContStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenFolderItem.Click
         Try
-            System.Diagnostics.Process.Start(AppEnvironment.AppBase.Info.DirectoryPath() & "\SimpleSvcRun.exe")
+            System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath() & "\SimpleSvcRun.exe")
         Catch
             AppState.ShowError("Error starting SimpleSvcRun.exe")
         End Try
@@ -105,7 +105,7 @@ Public NotInheritable Class MainTrayControl
     Private Sub mnContExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnContExit.Click
         ' The default button is No, so pressing Enter keeps the tray icon.
         If MessageBox.Show("You can always start this program again from:" + vbCrLf + _
-                    "All Programs -> Simple DNS Server -> Start Simple DNS Manager", AppEnvironment.AppBase.Info.Title, _
+                    "All Programs -> Simple DNS Server -> Start Simple DNS Manager", My.Application.Info.Title, _
                      MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.Yes Then
             AppInfo.SendCommand(Commands.CommandId.TrayClosed)
         End If
@@ -115,14 +115,14 @@ Public NotInheritable Class MainTrayControl
 #End Region
 
     Private Sub ShowManager() Handles ShowMenuItem.Click, TrayIcon.MouseDoubleClick
-        If AppState.ManagerForm Is Nothing Then
-            AppState.ManagerForm = New MainForm
-            AppState.ManagerForm.Show()
+        If AppState.MainWindow Is Nothing Then
+            AppState.MainWindow = New MainForm
+            AppState.MainWindow.Show()
         Else
-            If AppState.ManagerForm.WindowState = FormWindowState.Minimized Then
-                AppState.ManagerForm.WindowState = AppState.ManagerForm.RestoreState
+            If AppState.MainWindow.WindowState = FormWindowState.Minimized Then
+                AppState.MainWindow.WindowState = AppState.MainWindow.RestoreWindowState
             End If
-            If Not AppState.ManagerForm Is Nothing Then AppState.ManagerForm.Activate()
+            If Not AppState.MainWindow Is Nothing Then AppState.MainWindow.Activate()
         End If
     End Sub
 

@@ -58,12 +58,12 @@ Public NotInheritable Class OptionsDialog
         Dim NodeKey As String = CStr(NavigationTree.SelectedNode.Tag)
         For I As Integer = 0 To Pages.Length - 1
             If CStr(Pages(I).Tag).Equals(NodeKey, StringComparison.OrdinalIgnoreCase) Then
-                AppState.ShowHelp(Pages(I).Identifier)
+                AppState.ShowHelpTopic(Pages(I).Identifier)
                 Exit Sub
             End If
         Next
         ' No page matched the selected node, so the general help topic opens.
-        AppState.ShowHelp(StringTable.GetString(-1842931652))
+        AppState.ShowHelpTopic(StringTable.GetString(-1842931652))
     End Sub
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -80,7 +80,7 @@ Public NotInheritable Class OptionsDialog
             Else
                 Pages(I).Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
             End If
-            Pages(I).LoadSettings(AppState.Settings)
+            Pages(I).LoadSettings(AppState.ServerConnection)
         Next
         ' Selecting the node raises AfterSelect, which shows the matching page.
         SelectNode(LastNodeSelected, Nothing)
@@ -153,7 +153,7 @@ Public NotInheritable Class OptionsDialog
 
             If Endpoint.Service = ServiceTypes.all AndAlso Endpoint.Port = 53 Then
                 If Endpoint.AllAddresses Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
                         If Not IPList.Contains(IPEx.Address) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -161,14 +161,14 @@ Public NotInheritable Class OptionsDialog
                     If Not IPList.Contains(SdnsIPv6.Loopback) Then IPList.Add(SdnsIPv6.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv4.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv4()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
                     If Not IPList.Contains(SdnsIPv4.Loopback) Then IPList.Add(SdnsIPv4.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv6.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv6()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -219,28 +219,28 @@ Public NotInheritable Class OptionsDialog
         End If
 
         'Overwrite the current config with the new settings and send it to the service
-        AppState.Settings = Obj
+        AppState.ServerConnection = Obj
         ' The local copy is replaced before sending, so the tray text and tree refresh below use
         ' the new settings.
-        AppInfo.SendToService(Commands.LogCategory.SetConfig, EntityJson.FromObject(Of ServerSettings)(AppState.Settings).EncodeJson(False, 0), String.Empty)
+        AppInfo.SendCommand(Commands.LogCategory.SetConfig, EntityJson.FromObject(Of ServerSettings)(AppState.ServerConnection).EncodeJson(False, 0), String.Empty)
 
-        If Not AppInfo.IsReadOnly Then
+        If Not HostServices.IsRemote Then
             ' The tray icon is created when enabled and missing. When disabled, it is removed and
             ' the service is told.
-            If AppState.Settings.Enabled AndAlso AppState.TrayControl Is Nothing Then
-                AppState.TrayControl = New MainTrayControl()
-            ElseIf Not AppState.Settings.Enabled AndAlso AppState.TrayControl IsNot Nothing Then
-                AppState.TrayControl.HideTrayIcon()
-                AppState.TrayControl.Dispose()
-                AppState.TrayControl = Nothing
-                AppInfo.NotifyService(Commands.CommandId.TrayRemoved)
+            If AppState.ServerConnection.Enabled AndAlso AppState.TrayControllerInstance Is Nothing Then
+                AppState.TrayControllerInstance = New MainTrayControl()
+            ElseIf Not AppState.ServerConnection.Enabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
+                AppState.TrayControllerInstance.HideTrayIcon()
+                AppState.TrayControllerInstance.Dispose()
+                AppState.TrayControllerInstance = Nothing
+                AppInfo.SendCommand(Commands.CommandId.TrayRemoved)
             End If
-            If AppState.Settings.Enabled Then
-                AppState.TrayControl.SetTrayText(AppState.Settings.ServerDomain.ToString(ShowNativeIDNs))
+            If AppState.ServerConnection.Enabled Then
+                AppState.TrayControllerInstance.SetTrayText(AppState.ServerConnection.ServerDomain.ToString(ShowNativeIDNs))
             End If
         End If
 
-        AppState.MainView.RefreshTree()
+        AppState.MainWindow.RefreshTree()
 
         ' Setting DialogResult closes the dialog. Every early Exit Sub above leaves it open for
         ' correction.

@@ -42,7 +42,7 @@ Public NotInheritable Class PluginEditDialog
 
     Private Sub LoadPlugin(ByVal isNew As Boolean)
         Me.Text = _record.Label & " Output Configuration"
-        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.InstallDir & "\" & _record.Appearance.File)
+        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & "\" & _record.Appearance.File)
         Dim obj As Object = a.CreateInstance(_record.Appearance.ClassName)
         _pluginInstance = CType(obj, IPlugInBase)
 
@@ -66,9 +66,9 @@ Public NotInheritable Class PluginEditDialog
         If TypeOf _pluginInstance IsNot IOptionsUI Then
             TabControlOptions.Controls.Remove(tabpageMain)
         Else
-            _optionsUI = CType(_pluginInstance, IOptionsUI).GetOptionsUI(_record.Id, AppState.ServerObj)
-            _optionsUI.RemoteGUI = AppInfo.RemoteGUI
-            _optionsUI.GetServerIPs = AddressOf AppState.GetServerIPs
+            _optionsUI = CType(_pluginInstance, IOptionsUI).GetOptionsUI(_record.Id, AppState.RemoteSession)
+            _optionsUI.RemoteGUI = HostServices.IsRemote
+            _optionsUI.GetServerIPs = AddressOf AppState.GetAllowedSubnets
 
             _optionsUI.Location = panelUI.Location
             tabpageMain.Controls.Add(_optionsUI)
@@ -107,7 +107,7 @@ Public NotInheritable Class PluginEditDialog
 
     Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         If txtName.Text.Trim.Length = 0 Then
-            AppState.Msg("You must specify a name")
+            AppState.ShowWarning("You must specify a name")
             txtName.Focus()
             Exit Sub
         End If
@@ -121,7 +121,7 @@ Public NotInheritable Class PluginEditDialog
         If cbActiveOnType.SelectedIndex = 2 Then
             If domainfilterDefault.ExtractRoot.List.Count = 0 Then
                 TabControlOptions.SelectedTab = tabpageIPFilter
-                AppState.Msg("You must define at least one filter item before using the domain name filter.")
+                AppState.ShowWarning("You must define at least one filter item before using the domain name filter.")
                 Exit Sub
             End If
         End If
@@ -150,7 +150,7 @@ Public NotInheritable Class PluginEditDialog
     End Function
 
     Private Sub lblMoreInfo_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblMoreInfo.LinkClicked
-        AppState.GotoURL(CStr(lblMoreInfo.Tag))
+        AppState.OpenUrl(CStr(lblMoreInfo.Tag))
     End Sub
 
     Private Sub cbActiveOnType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbActiveOnType.SelectedIndexChanged

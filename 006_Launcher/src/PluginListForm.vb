@@ -22,7 +22,7 @@ Public NotInheritable Class PluginListForm
         Dim dllFiles As ReadOnlyCollection(Of String)
         Try
             dllFiles = My.Computer.FileSystem.GetFiles( _
-                        AppState.PluginFolder, _
+                        AppState.PluginsPath, _
                         FileIO.SearchOption.SearchTopLevelOnly, _
                         "*.dll")
         Catch ex As Exception
@@ -75,8 +75,8 @@ Public NotInheritable Class PluginListForm
         ' first ItemCount entries. For example, ItemCount 2 with entries A, B, C, D gives A, B,
         ' marker, C, D.
         Dim i As Integer = 0
-        For Each fc As SessionRecord In AppState.PluginSettings.Items
-            If i = AppState.PluginSettings.ItemCount Then
+        For Each fc As SessionRecord In AppState.PluginCatalogInstance.Items
+            If i = AppState.PluginCatalogInstance.ItemCount Then
                 PluginList.Items.Add(New SessionRecord With {.Id = SessionRecord.EmptyId})
             End If
             i += 1
@@ -91,7 +91,7 @@ Public NotInheritable Class PluginListForm
         Next
         ' After the loop i equals the entry count. If ItemCount is at least that count, the loop
         ' never placed the marker, so it goes at the end. Either way exactly one marker is added.
-        If i <= AppState.PluginSettings.ItemCount Then
+        If i <= AppState.PluginCatalogInstance.ItemCount Then
             PluginList.Items.Add(New SessionRecord With {.Id = SessionRecord.EmptyId})
         End If
         If PluginList.Items.Count > 0 Then
@@ -286,28 +286,28 @@ Public NotInheritable Class PluginListForm
         Dim old_settings As ItemListSetting
         ' The previous settings are kept so their entry ids can be matched against open dock
         ' windows once the new list is in place.
-        old_settings = AppState.PluginSettings
-        AppState.PluginSettings = New ItemListSetting
+        old_settings = AppState.PluginCatalogInstance
+        AppState.PluginCatalogInstance = New ItemListSetting
         For i = 0 To PluginList.Items.Count - 1
             fc = CType(PluginList.Items(i), SessionRecord)
             ' The marker's position becomes ItemCount, and the marker itself is not stored. For
             ' example, A, B, marker, C saves entries A, B, C with ItemCount 2. Without a marker,
             ' ItemCount keeps the value a new ItemListSetting starts with.
             If fc.Id = SessionRecord.EmptyId Then
-                AppState.PluginSettings.ItemCount = i
+                AppState.PluginCatalogInstance.ItemCount = i
                 Continue For
             End If
-            AppState.PluginSettings.Items.Add(fc)
+            AppState.PluginCatalogInstance.Items.Add(fc)
         Next i
         AppInfo.SendCommand(Commands.LogCategory.SettingsChanged, _
-            EntityJson.ToJson(Of ItemListSetting)(AppState.PluginSettings).EncodeJson(False, 0), _
+            EntityJson.ToJson(Of ItemListSetting)(AppState.PluginCatalogInstance).EncodeJson(False, 0), _
             String.Empty)
-        AppState.SaveConfig()
+        AppState.LoadViewPlugins()
         ' An open panel whose entry id is still in AppState.CurrentItems gets the new settings.
         ' Any other open panel is closed.
         For Each oldEntry As SessionRecord In old_settings.Items
             Dim iw As TD.SandDock.DockControl
-            iw = AppState.DockManager.FindWindow(oldEntry.Id)
+            iw = AppState.MainWindow.DockManager.FindWindow(oldEntry.Id)
             If Not iw Is Nothing Then
                 Dim fImportEx As Boolean = False
                 For Each fc In AppState.CurrentItems
@@ -323,7 +323,7 @@ Public NotInheritable Class PluginListForm
             End If
         Next oldEntry
         ' The layout is saved after panels are closed, so closed panels are not part of it.
-        AppState.DockManager.SaveLayout()
+        AppState.MainWindow.DockManager.SaveLayout()
         Me.Close()
     End Sub
 

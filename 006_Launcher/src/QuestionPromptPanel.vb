@@ -20,7 +20,7 @@ Partial Public NotInheritable Class QuestionPromptPanel
             ' The plugin assembly and type named by the entry are loaded at run time. If the type
             ' is missing, questions is Nothing and the next line throws.
             Dim questions As IQuestions = CType( _
-                System.Reflection.Assembly.LoadFrom(AppState.ctj & StringTable.kn(-1842933850) & entry.Appearance.ada) _
+                System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & StringTable.kn(-1842933850) & entry.Appearance.ada) _
                 .CreateInstance(entry.Appearance.adb), IQuestions)
             ' The stored index must be within the plugin's question list.
             PromptLabel.Text = questions.QuestionList()(mQuestExtn_ID).ValuePrompt
@@ -33,7 +33,7 @@ Partial Public NotInheritable Class QuestionPromptPanel
         If ValueBox.Text.Trim.Length > 0 Then
             Return True
         Else
-            AppState.cum(StringTable.kn(-1842907877))
+            AppState.ShowWarning(StringTable.kn(-1842907877))
             Return False
         End If
     End Function

@@ -1,7 +1,7 @@
 Imports WelviLix.SimpleDNS
 
 Partial Friend NotInheritable Class ResolverSettings
-    Inherits ConfigSerializable
+    Inherits JhJsonMappable
 
     Friend Enabled As Boolean = False
     Friend QueryLimit As Integer = 250
@@ -12,7 +12,7 @@ Partial Friend NotInheritable Class ResolverSettings
     Friend IncludeList As New NameList
     Friend ExcludeList As New NameList
 
-    Private Shared ModeEncoding As New EntityJson.KeyedStringTable(Of CacheMode) From {
+    Private Shared ModeEncoding As New JsonMapX.EnumMap(Of CacheMode) From {
         {CacheMode.Standard, StringTable.GetString(-1842933932)},
         {CacheMode.OnlyMatching, StringTable.GetString(-1842933948)},
         {CacheMode.AllDynamicAndSecondary, StringTable.GetString(-1842934092)}}
@@ -20,26 +20,26 @@ Partial Friend NotInheritable Class ResolverSettings
     ''' <summary>
     ''' One method serves both directions: it reads when sio.Loading is set, otherwise it writes.
     ''' </summary>
-    Public Overrides Sub SyncSettings(sio As EntityJson.ConfigReader)
+    Public Overrides Sub JsonMap(sio As JsonMapX.Mapper)
 
-        If sio.Loading Then
+        If sio.DeSerialize Then
             ' The current format keeps the values in one nested object. Without it, the older flat
             ' keys are read.
-            If sio.Data.HasMember(StringTable.GetString(-1842934106)) Then
-                Dim o As Json.Object = sio.Data.GetObject(StringTable.GetString(-1842934106))
+            If sio.obj.HasMember(StringTable.GetString(-1842934106)) Then
+                Dim o As Json.Object = sio.obj.GetObject(StringTable.GetString(-1842934106))
                 Enabled = o.GetBool(StringTable.GetString(-1842934122))
                 QueryLimit = o.GetInt(StringTable.GetString(-1842934136))
                 RetryCount = o.GetInt(StringTable.GetString(-1842934022))
-                Mode = ModeEncoding.Decode(o.GetString(StringTable.GetString(-1842934037)))
+                Mode = ModeEncoding.Parse(o.GetString(StringTable.GetString(-1842934037)))
                 ' A missing lifetime defaults to 86400 seconds (24 × 3600, one day).
                 TimeToLive = o.GetInt(StringTable.GetString(-1842933948), 86400)
             Else
-                Enabled = sio.Data.GetBool(StringTable.GetString(-1842934050))
-                QueryLimit = sio.Data.GetInt(StringTable.GetString(-1842934068))
+                Enabled = sio.obj.GetBool(StringTable.GetString(-1842934050))
+                QueryLimit = sio.obj.GetInt(StringTable.GetString(-1842934068))
                 ' The older format has no retry count, so 1 is used here instead of the field
                 ' default of 5.
                 RetryCount = 1
-                TimeToLive = sio.Data.GetInt(StringTable.GetString(-1842934216))
+                TimeToLive = sio.obj.GetInt(StringTable.GetString(-1842934216))
                 ' In the older format the lifetime also encodes the mode. 0 means
                 ' AllDynamicAndSecondary with a one-day lifetime; any other value, such as 3600,
                 ' means OnlyMatching and is kept as the lifetime.
@@ -55,15 +55,15 @@ Partial Friend NotInheritable Class ResolverSettings
             o.Add(StringTable.GetString(-1842934122), Enabled)
             o.Add(StringTable.GetString(-1842934136), CLng(QueryLimit))
             o.Add(StringTable.GetString(-1842934022), CLng(RetryCount))
-            o.Add(StringTable.GetString(-1842934037), ModeEncoding.Encode(Mode))
+            o.Add(StringTable.GetString(-1842934037), ModeEncoding.GetString(Mode))
             o.Add(StringTable.GetString(-1842933948), CLng(TimeToLive))
-            sio.Data.Add(StringTable.GetString(-1842934106), o)
+            sio.obj.Add(StringTable.GetString(-1842934106), o)
         End If
 
         ' Both lists are handled outside the branch because AutoIO covers loading and saving
         ' alike.
-        sio.AutoIO(Of NameList)(StringTable.GetString(-1842934233), IncludeList, Function(list) list.ToJson(), AddressOf NameList.FromJson)
-        sio.AutoIO(Of NameList)(StringTable.GetString(-1842934247), ExcludeList, Function(list) list.ToJson(), AddressOf NameList.FromJson)
+        sio.MapObject(Of NameList)(StringTable.GetString(-1842934233), IncludeList, Function(list) list.ToJson(), AddressOf NameList.FromJson)
+        sio.MapObject(Of NameList)(StringTable.GetString(-1842934247), ExcludeList, Function(list) list.ToJson(), AddressOf NameList.FromJson)
 
     End Sub
 

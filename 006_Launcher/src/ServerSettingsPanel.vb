@@ -20,7 +20,7 @@ Public NotInheritable Class ServerSettingsPanel
         ' Index 0 is the "none" entry. The loop below starts at 1, and SaveSettings maps index 0
         ' or below to no address.
         ServerList.Items.Add(StringTable.kn(-1842917942))
-        For Each entry As ServerSettings.AddressEntry In AppState.ServerAddresses
+        For Each entry As ServerSettings.AddressEntry In AppState.AllowedSubnets
             ServerList.Items.Add(entry.Address)
         Next
         If settings.IsExternalIpUnset() Then
@@ -67,7 +67,7 @@ Public NotInheritable Class ServerSettingsPanel
         settings.ManagementPort = PortBox.Value
         ' Text still equal to the placeholder set in LoadSettings means the password was not
         ' edited, so the stored hash is kept; both sites must use the same table entry.
-        settings.KeyHash = If(PasswordBox.Text = StringTable.kn(-1842918097), storedKeyHash, AppInfo.HashPassword(PasswordBox.Text.Trim()))
+        settings.KeyHash = If(PasswordBox.Text = StringTable.kn(-1842918097), storedKeyHash, HostServices.HashPassword(PasswordBox.Text.Trim()))
     End Sub
 
     Private Sub EnableCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EnableCheckBox.CheckedChanged

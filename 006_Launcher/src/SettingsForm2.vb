@@ -10,11 +10,11 @@ Public NotInheritable Class SettingsForm2
         OverrideTtlCheck.Checked = settings.Enabled
         MinTtlBox.Value = settings.QueryLimit
         MaxTtlBox.Value = settings.RetryCount
-        ' Any mode other than IP6 or IP4 shows as MinimumTtlOption and is saved back as None.
+        ' Any mode other than AllDynamicAndSecondary or OnlyMatching shows as MinimumTtlOption and is saved back as Standard.
         Select Case settings.Mode
-            Case ResolverSettings.CacheMode.IP6
+            Case CacheMode.AllDynamicAndSecondary
                 RecordTtlOption.Checked = True
-            Case ResolverSettings.CacheMode.IP4
+            Case CacheMode.OnlyMatching
                 CustomTtlOption.Checked = True
             Case Else
                 MinimumTtlOption.Checked = True
@@ -50,17 +50,17 @@ Public NotInheritable Class SettingsForm2
             settings.QueryLimit = MinTtlBox.Value
             settings.RetryCount = MaxTtlBox.Value
             If RecordTtlOption.Checked Then
-                settings.Mode = ResolverSettings.CacheMode.IP6
+                settings.Mode = CacheMode.AllDynamicAndSecondary
             ElseIf CustomTtlOption.Checked Then
-                settings.Mode = ResolverSettings.CacheMode.IP4
+                settings.Mode = CacheMode.OnlyMatching
             Else
-                settings.Mode = ResolverSettings.CacheMode.None
+                settings.Mode = CacheMode.Standard
             End If
             settings.TimeToLive = DefaultTtl.Value
             settings.IncludeList.Items = TtlRecordsList.GetEntries
             settings.ExcludeList.Items = ResponseList.GetEntries
 
-            AppInfo.SaveSettings(Commands.LogCategory.General, EntityJson.FromObject(Of ResolverSettings)(settings).EncodeJson(True, 0), String.Empty)
+            AppInfo.SendCommand(Commands.LogCategory.General, JsonMapX.Serialize(Of ResolverSettings)(settings).EncodeJson(True, 0), String.Empty)
             ' Only this path sets DialogResult, so a failed check leaves the dialog open.
             DialogResult = Windows.Forms.DialogResult.OK
         End If

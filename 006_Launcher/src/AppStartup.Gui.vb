@@ -1,0 +1,67 @@
+Imports System.Threading
+Imports WelviLix.SimpleDNS
+
+''' <summary>The members of AppStartup that the forms call (as AppState / AppInfo) and that AppStartup held under no name.</summary>
+Partial Module AppStartup
+
+    ''' <summary>A TLS certificate the server can use: Value is its thumbprint, cvi its name.</summary>
+    Friend NotInheritable Class ServerEntry
+        Friend Value As String
+        Friend cvi As String
+        Public Overrides Function ToString() As String
+            Return cvi
+        End Function
+    End Class
+
+    Private ui As SynchronizationContext
+
+    ''' <summary>The server's TLS certificates (ToServ.GetTLSCerts: a JSON array of {Name, Thumbprint}).</summary>
+    Friend ReadOnly Property HostCo As List(Of ServerEntry)
+        Get
+            Dim rv As New List(Of ServerEntry)
+            Dim bin = HostServices.SendAndReceive(GUIConnection.ToServ.GetTLSCerts, Nothing)
+            If bin Is Nothing Then Return rv
+            Dim i = 0
+            For Each o As Json.Object In CType(Json.Parse(Text.Encoding.UTF8.GetString(bin), i), Json.Array)
+                rv.Add(New ServerEntry With {.Value = o.GetString("Thumbprint"), .cvi = o.GetString("Name")})
+            Next
+            Return rv
+        End Get
+    End Property
+
+    Friend Sub SendCommand(ByVal cmd As Commands.CommandId)
+        HostServices.Send(CType(cmd, GUIConnection.ToServ), Nothing)
+    End Sub
+
+    ''' <summary>Sends a settings text (JSON) to the server, which stores and applies it.</summary>
+    Friend Sub SendCommand(ByVal category As Commands.LogCategory, ByVal json As String, ByVal unused As String)
+        HostServices.Upload(CType(category, GUIConnection.FileType), json)
+    End Sub
+
+    ''' <summary>Sends a command with a JSON payload and returns the server's reply.</summary>
+    Friend Function ExecCommand(ByVal cmd As Commands.CommandId, ByVal json As String) As Byte()
+        Return HostServices.SendAndReceive(CType(cmd, GUIConnection.ToServ), Text.Encoding.UTF8.GetBytes(json))
+    End Function
+
+    ''' <summary>Routes what the server sends on its own to the log view and the tray icon, on the GUI's thread.</summary>
+    Private Sub ListenToServer()
+        If SynchronizationContext.Current Is Nothing Then SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
+        ui = SynchronizationContext.Current
+        AddHandler HostServices.MessageReceived, AddressOf OnServerMessage
+        AddHandler HostServices.Disconnected, Sub() ui.Post(Sub(s) ShutdownApp(), Nothing)
+    End Sub
+
+    Private Sub OnServerMessage(ByVal code As GUIConnection.ToClient, ByVal data As Byte())
+        ui.Post(Sub(s)
+                    Select Case code
+                        Case GUIConnection.ToClient.LogLine
+                            If TrayHost IsNot Nothing Then TrayHost.AppendMessage(data)
+                        Case GUIConnection.ToClient.LogLineMulti
+                            If TrayHost IsNot Nothing Then TrayHost.AppendPackedMessages(data)
+                        Case GUIConnection.ToClient.TrayState
+                            If TrayControllerInstance IsNot Nothing AndAlso data.Length > 0 Then TrayControllerInstance.SetIconState(data(0))
+                    End Select
+                End Sub, Nothing)
+    End Sub
+
+End Module
