@@ -48,7 +48,14 @@ Partial Module AppStartup
         If SynchronizationContext.Current Is Nothing Then SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         ui = SynchronizationContext.Current
         AddHandler HostServices.MessageReceived, AddressOf OnServerMessage
-        AddHandler HostServices.Disconnected, Sub() ui.Post(Sub(s) ShutdownApp(), Nothing)
+        AddHandler HostServices.Disconnected, AddressOf OnServerGone
+    End Sub
+
+    ''' <summary>When the server ends the session of a tray icon without main window (the icon's Exit), the program ends.</summary>
+    Private Sub OnServerGone()
+        ui.Post(Sub(s)
+                    If TrayControllerInstance IsNot Nothing AndAlso MainWindow Is Nothing Then ShutdownApp()
+                End Sub, Nothing)
     End Sub
 
     Private Sub OnServerMessage(ByVal code As GUIConnection.ToClient, ByVal data As Byte())

@@ -12,22 +12,22 @@ Module AppStartup
     End Class
 
 
-    Friend ServerConnection As New DnsSettingsModels.DnsOptions2
-    Friend AllowedSubnets As List(Of DnsSettingsModels.DnsOptions2.AddressEntry)
+    Friend ServerConnection As New ServerSettings
+    Friend AllowedSubnets As List(Of ServerSettings.LocalAddress)
     Friend PluginEntries As List(Of PluginEntry)
 
     Friend TrayHost As LogViewer.LogViewForm
     Friend RemoteSession As HostServices
     Friend MainWindow As LxGhZ5hwgWZFUyYdItD.MainForm
 
-    Friend ViewPlugins As List(Of aFMXdlGAM3yI3cBuvMe.PluginInfo)
+    Friend ViewPlugins As List(Of PluginSettings)
     Friend TrayControllerInstance As MainTrayControl
     Friend StartTime As Date = Now
 
     Friend ShuttingDown As Boolean
     Friend PluginsPath As String = My.Application.Info.DirectoryPath & "\plugins"
 
-    Friend PluginCatalogInstance As New tDXNPnGkOGSa0kIggGF.PluginCatalog
+    Friend PluginCatalogInstance As New PlugInCollection
     Friend Enabled As Boolean = True
 
     Friend LoginForm As zJUnp8LCr1mfBytv8dO.LoginDialog
@@ -89,8 +89,9 @@ Module AppStartup
         While frmError.frmErrorShowing
             Threading.Thread.Sleep(500)
         End While
+        ' The exit runs on the GUI's thread: Mono hangs closing an open dialog for a call from this one.
         Try
-            Application.Exit()
+            ui.Post(Sub(state) Application.Exit(), Nothing)
         Catch
             End
         End Try
@@ -168,14 +169,14 @@ Module AppStartup
 
     Private Sub StartApplication(trayMode As Boolean)
         ListenToServer()
-        ServerConnection = JsonMapX.DeSerialize(Of DnsSettingsModels.DnsOptions2)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
+        ServerConnection = JsonMapX.DeSerialize(Of ServerSettings)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
 
-        If trayMode AndAlso Not ServerConnection.ShowTrayIcon Then
+        If trayMode AndAlso Not ServerConnection.TrayBarEnabled Then
             MU44XiFauZnolB3t5rC.HostServices.Close()
             Exit Sub
         End If
 
-        PluginCatalogInstance = JsonMapX.DeSerialize(Of tDXNPnGkOGSa0kIggGF.PluginCatalog)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetPluginCatalog, ""))
+        PluginCatalogInstance = JsonMapX.DeSerialize(Of PlugInCollection)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetPluginCatalog, ""))
 
         Dim rsaVerify As New Security.Cryptography.RSACryptoServiceProvider
         rsaVerify.ImportCspBlob(Convert.FromBase64String("BgIAAACkAABSU0ExAAIAAAEAAQCn1qsYha9BWPQW/Fzkcje1Xdxfn3mUdzer4UfwGEDUj8uUZ1eEY8rfgVk6WuUYpGKLAw7BkSvKJI1cSF2eFF/P"))
@@ -214,7 +215,7 @@ Module AppStartup
 
 
         If Not MU44XiFauZnolB3t5rC.HostServices.IsRemote Then
-            If ServerConnection.ShowTrayIcon Then
+            If ServerConnection.TrayBarEnabled Then
                 TrayControllerInstance = New MainTrayControl
             End If
         End If
@@ -228,10 +229,10 @@ Module AppStartup
         Dim serviceName = "sdnsplus" & If(InstanceName.Length > 0, "_" & InstanceName, "")
         Dim waitTime = If(trayMode, New TimeSpan(0, 3, 0), New TimeSpan(0, 0, 15))
 
-        Dim svc As ServiceProcess.ServiceController
+        Dim svc As ServiceController
         Dim status As ServiceProcess.ServiceControllerStatus
         Try
-            svc = New ServiceProcess.ServiceController(serviceName)
+            svc = New ServiceController(serviceName)
             status = svc.Status
         Catch ex As Exception
             If Not trayMode Then ShowError("Error connecting to the Simple DNS Plus service (" & serviceName & "):" & vbNewLine & vbNewLine & ex.Message)
@@ -331,14 +332,14 @@ Module AppStartup
 
     Friend Sub LoadViewPlugins()
 
-        ViewPlugins = New List(Of aFMXdlGAM3yI3cBuvMe.PluginInfo)
+        ViewPlugins = New List(Of PluginSettings)
 
-        For Each plugin As aFMXdlGAM3yI3cBuvMe.PluginInfo In PluginCatalogInstance.Plugins
+        For Each plugin As PluginSettings In PluginCatalogInstance.Instances
             Try
-                Dim plugFile As String = ResolvePluginFile(plugin.TypeInfo.AssemblyFile)
+                Dim plugFile As String = ResolvePluginFile(plugin.Info.Name)
                 If plugFile Is Nothing Then Continue For
                 Dim plugAsm As Reflection.Assembly = Reflection.Assembly.LoadFrom(plugFile)
-                Dim plugInstance As IPlugInBase = CType(plugAsm.CreateInstance(plugin.TypeInfo.TypeName), IPlugInBase)
+                Dim plugInstance As IPlugInBase = CType(plugAsm.CreateInstance(plugin.Info.Suffix), IPlugInBase)
                 If TypeOf plugInstance Is IViewUI Then
                     ViewPlugins.Add(plugin)
                 End If
@@ -371,10 +372,10 @@ Module AppStartup
     Friend Function GetAllowedSubnets() As List(Of IPandSubnet)
         Dim result As New List(Of IPandSubnet)
         Dim item As IPandSubnet
-        For Each entry As DnsSettingsModels.DnsOptions2.AddressEntry In AllowedSubnets
+        For Each entry As ServerSettings.LocalAddress In AllowedSubnets
             item = New IPandSubnet
             item.IPAddr = WelviLix.SimpleDNS.SdnsIP.FromIPAddress(entry.Address.ToIPAddress())
-            item.SubnetMaskSize = entry.MaskSize
+            item.SubnetMaskSize = entry.PrefixLength
             result.Add(item)
         Next
         Return result
@@ -383,11 +384,11 @@ Module AppStartup
     Public Sub LoadAllowedSubnets()
         Dim bin = MU44XiFauZnolB3t5rC.HostServices.GetBytes(hBStTT0t7gkx1O6DlYT.HostMessageType.DataKind.AllowedSubnets)
 
-        AllowedSubnets = New List(Of DnsSettingsModels.DnsOptions2.AddressEntry)
+        AllowedSubnets = New List(Of ServerSettings.LocalAddress)
         Dim index = 0
         While index < bin.Length
             Dim len As Integer = bin(index)
-            AllowedSubnets.Add(New DnsSettingsModels.DnsOptions2.AddressEntry() With {.Address = WelviLix.SimpleDNS.SdnsIP.FromBytes(bin, index + 1, len - 1), .MaskSize = bin(index + len)})
+            AllowedSubnets.Add(New ServerSettings.LocalAddress() With {.Address = WelviLix.SimpleDNS.SdnsIP.FromBytes(bin, index + 1, len - 1), .PrefixLength = bin(index + len)})
             index += len + 1
         End While
     End Sub

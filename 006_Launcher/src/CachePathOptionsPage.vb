@@ -6,28 +6,28 @@ Public NotInheritable Class CachePathOptionsPage
         Identifier = StringTable.kn(-1842926512)
     End Sub
 
-    Friend Overrides Sub LoadConfig(conf As ServerSettings)
-        cbAppData.Checked = conf.LogLevel <> 0
-        If conf.LogLevel = 1 Then
+    Friend Overrides Sub LoadSettings(conf As ServerSettings)
+        cbAppData.Checked = conf.LogFilesBegin <> 0
+        If conf.LogFilesBegin = 1 Then
             rbAppDataInstall.Checked = True
-        ElseIf conf.LogLevel = 3 Then
+        ElseIf conf.LogFilesBegin = 3 Then
             rbAppDataPortable.Checked = True
         Else
             rbAppDataUserProfile.Checked = True
         End If
-        chInheritVariables.Checked = conf.ConsoleLogLevel <> 0
+        chInheritVariables.Checked = conf.LogFilesRecycle <> 0
         ' ConsoleLogLevel codes start at 2, not 1, and any nonzero value other than 2 or 3 loads
         ' as portable.
-        If conf.ConsoleLogLevel = 2 Then
+        If conf.LogFilesRecycle = 2 Then
             rbConfigInstall.Checked = True
-        ElseIf conf.ConsoleLogLevel = 3 Then
+        ElseIf conf.LogFilesRecycle = 3 Then
             rbConfigUserProfile.Checked = True
         Else
             rbConfigPortable.Checked = True
         End If
-        cb3rdpartyapps.Checked = conf.UseProxy
-        cbVariablesCurrent.Checked = conf.ProxyEnabled
-        txtConfig.Text = conf.DataDirectory
+        cb3rdpartyapps.Checked = conf.LogFilesRaw
+        cbVariablesCurrent.Checked = conf.LogFilesHttpFullReq
+        txtConfig.Text = conf.LogFilesPath
     End Sub
 
     Friend Overrides Sub ValidateInput(ByRef errstrparam As String, ByRef errctrlparam As Control)
@@ -53,32 +53,32 @@ Public NotInheritable Class CachePathOptionsPage
     ''' </summary>
     Friend Overrides Sub SaveSettings(conf As ServerSettings)
         If Not cbAppData.Checked Then
-            conf.LogLevel = 0
+            conf.LogFilesBegin = 0
         Else
             If rbAppDataInstall.Checked Then
-                conf.LogLevel = 1
+                conf.LogFilesBegin = 1
             ElseIf rbAppDataUserProfile.Checked Then
-                conf.LogLevel = 2
+                conf.LogFilesBegin = 2
             Else
-                conf.LogLevel = 3
+                conf.LogFilesBegin = 3
             End If
         End If
 
         If Not chInheritVariables.Checked Then
-            conf.ConsoleLogLevel = 0
+            conf.LogFilesRecycle = 0
         Else
             If rbConfigInstall.Checked Then
-                conf.ConsoleLogLevel = 2
+                conf.LogFilesRecycle = 2
             ElseIf rbConfigUserProfile.Checked Then
-                conf.ConsoleLogLevel = 3
+                conf.LogFilesRecycle = 3
             Else
-                conf.ConsoleLogLevel = 4
+                conf.LogFilesRecycle = 4
             End If
         End If
 
-        conf.UseProxy = cb3rdpartyapps.Checked
-        conf.ProxyEnabled = cbVariablesCurrent.Checked
-        conf.DataDirectory = txtConfig.Text
+        conf.LogFilesRaw = cb3rdpartyapps.Checked
+        conf.LogFilesHttpFullReq = cbVariablesCurrent.Checked
+        conf.LogFilesPath = txtConfig.Text
     End Sub
 
     Private Sub AppDataChecked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbAppData.CheckedChanged

@@ -18,15 +18,15 @@ Partial Public NotInheritable Class DnsForwarderPanel
     End Sub
 
     Friend Overrides Sub LoadSettings(ByVal src As ServerSettings)
-        EnableCheckBox.Checked = src.UseAltRoot
-        Ipv4Input.Value = src.BackupIPv4
-        Ipv6Input.Value = src.BackupIPv6
-        DomainTextBox.Text = src.BackupTrustAnchor.ToString()
-        exclusionState.FirstOption = src.UseBackupRoot
-        exclusionState.SecondOption = src.SkipValidation
-        exclusionState.ThirdOption = src.AllowUnsigned
-        exclusionState.Excluded = src.BlockedNames
-        exclusionState.SelectedKind = src.BlockTimeout.bsp()
+        EnableCheckBox.Checked = src.NxDomainEnabled
+        Ipv4Input.Value = src.NxDomainIPv4
+        Ipv6Input.Value = src.NxDomainIPv6
+        DomainTextBox.Text = src.NxDomainTxt.ToString()
+        exclusionState.FirstOption = src.NxDomainOnlyWww
+        exclusionState.SecondOption = src.NxDomainExceptAa
+        exclusionState.ThirdOption = src.NxDomainExceptDnsbl
+        exclusionState.Excluded = src.NxDomainExceptDomains
+        exclusionState.SelectedKind = src.NxDomainExceptIPs.ToIPACL()
     End Sub
 
     Friend Overrides Sub ValidateInput(ByRef errMsg As String, ByRef focusCtl As Control)
@@ -50,15 +50,15 @@ Partial Public NotInheritable Class DnsForwarderPanel
         ' With both addresses blank the feature is saved as off, so an enabled setting never has
         ' no address. This also unticks the box, which disables DetailsPanel.
         If Ipv4Input.IsBlank And Ipv6Input.IsBlank Then EnableCheckBox.Checked = False
-        dest.UseAltRoot = EnableCheckBox.Checked
-        dest.BackupIPv4 = Ipv4Input.Value
-        dest.BackupIPv6 = Ipv6Input.Value
-        dest.BackupTrustAnchor = DomainParser.cca(DomainTextBox.Text.Trim())
-        dest.UseBackupRoot = exclusionState.FirstOption
-        dest.SkipValidation = exclusionState.SecondOption
-        dest.AllowUnsigned = exclusionState.ThirdOption
-        dest.BlockedNames = exclusionState.Excluded
-        dest.BlockTimeout = exclusionState.SelectedKind.bsa
+        dest.NxDomainEnabled = EnableCheckBox.Checked
+        dest.NxDomainIPv4 = Ipv4Input.Value
+        dest.NxDomainIPv6 = Ipv6Input.Value
+        dest.NxDomainTxt = PascalString.FromAsciiTruncated(DomainTextBox.Text.Trim())
+        dest.NxDomainOnlyWww = exclusionState.FirstOption
+        dest.NxDomainExceptAa = exclusionState.SecondOption
+        dest.NxDomainExceptDnsbl = exclusionState.ThirdOption
+        dest.NxDomainExceptDomains = exclusionState.Excluded
+        dest.NxDomainExceptIPs = exclusionState.SelectedKind.Items
     End Sub
 
     Private Sub EnableCheckBox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _

@@ -165,15 +165,15 @@ Public NotInheritable Class DnsRecordDialog
         Dim item As New Entry
         ' Entry section
         If SingleRadio.Checked Then
-            item.Network = New IPRange(FirstAddressBox.Value)
+            item.Network = New WelviLix.SimpleDNS.IPRange(FirstAddressBox.Value)
         ElseIf RangeRadio.Checked Then
-            item.Network = New IPRange(FirstAddressBox.Value, SecondAddressBox.Value)
+            item.Network = New WelviLix.SimpleDNS.IPRange(FirstAddressBox.Value, SecondAddressBox.Value)
         ElseIf IPv4Radio.Checked Then
             ' The mask list runs from 31 bits down, so index 0 maps to 31 bits and index 30 to 1
             ' bit.
-            item.Network = New IPRange(FirstAddressBox.Value, CByte(31 - SubnetMaskCombo.SelectedIndex))
+            item.Network = New WelviLix.SimpleDNS.IPRange(FirstAddressBox.Value, CByte(31 - SubnetMaskCombo.SelectedIndex))
         Else
-            item.Network = New IPRange(FirstAddressBox.Value, Convert.ToByte(MaskLengthUpDown.Value))
+            item.Network = New WelviLix.SimpleDNS.IPRange(FirstAddressBox.Value, Convert.ToByte(MaskLengthUpDown.Value))
         End If
 
         ' Expiry section

@@ -19,21 +19,21 @@ Partial Public NotInheritable Class DnsRecordPage
   ''' they were.
   ''' </summary>
   Friend Overrides Sub LoadSettings(ByVal settings As ServerSettings)
-    Select Case settings.ServerMode
-      Case ServerSettings.ServerKind.DNSSEC_DO_OK
+    Select Case settings.LameAction
+      Case ServerSettings.LameAction2.ReferRoot
         RadioNone.Checked = True
-      Case ServerSettings.ServerKind.EDNS0Option
+      Case ServerSettings.LameAction2.Stealth
         RadioDefault.Checked = True
-      Case ServerSettings.ServerKind.None
+      Case ServerSettings.LameAction2.Refuse
         RadioSpecific.Checked = True
-      Case ServerSettings.ServerKind.EDNS0OptionDontIncludeInReplies
+      Case ServerSettings.LameAction2.Synth
         RadioCustom.Checked = True
     End Select
-    IPv4Box.Value = settings.AltIPv4
-    IPv6Box.Value = settings.AltIPv6
+    IPv4Box.Value = settings.LameSynthA
+    IPv6Box.Value = settings.LameSynthAaaa
     ' A root name stands for no domain, so the box is left unchanged rather than showing the root.
-    If Not settings.AltName.IsRoot Then DomainBox.Value = settings.AltName
-    TextBoxValue.Text = settings.AltTrustAnchor.ToString
+    If Not settings.LameSynthMx.IsRoot Then DomainBox.Value = settings.LameSynthMx
+    TextBoxValue.Text = settings.LameSynthTxt.ToString
   End Sub
 
   ''' <summary>
@@ -57,20 +57,20 @@ Partial Public NotInheritable Class DnsRecordPage
 
   Friend Overrides Sub SaveSettings(ByVal settings As ServerSettings)
     If RadioNone.Checked Then
-      settings.ServerMode = ServerSettings.ServerKind.DNSSEC_DO_OK
+      settings.LameAction = ServerSettings.LameAction2.ReferRoot
     ElseIf RadioDefault.Checked Then
-      settings.ServerMode = ServerSettings.ServerKind.EDNS0Option
+      settings.LameAction = ServerSettings.LameAction2.Stealth
     ElseIf RadioSpecific.Checked Then
-      settings.ServerMode = ServerSettings.ServerKind.None
+      settings.LameAction = ServerSettings.LameAction2.Refuse
     Else
-      settings.ServerMode = ServerSettings.ServerKind.EDNS0OptionDontIncludeInReplies
+      settings.LameAction = ServerSettings.LameAction2.Synth
     End If
     ' The fallback fields are saved whatever the mode; blank or invalid entries become Nothing,
     ' and the domain becomes Root, which LoadSettings shows as empty.
-    If IPv4Box.IsValid Then settings.AltIPv4 = IPv4Box.Value Else settings.AltIPv4 = Nothing
-    If IPv6Box.IsValid Then settings.AltIPv6 = IPv6Box.Value Else settings.AltIPv6 = Nothing
-    If DomainBox.IsValid Then settings.AltName = DomainBox.Value Else settings.AltName = WelviLix.SimpleDNS.DomName.Root
-    settings.AltTrustAnchor = DomainParser.FromString(TextBoxValue.Text.Trim)
+    If IPv4Box.IsValid Then settings.LameSynthA = IPv4Box.Value Else settings.LameSynthA = Nothing
+    If IPv6Box.IsValid Then settings.LameSynthAaaa = IPv6Box.Value Else settings.LameSynthAaaa = Nothing
+    If DomainBox.IsValid Then settings.LameSynthMx = DomainBox.Value Else settings.LameSynthMx = WelviLix.SimpleDNS.DomName.Root
+    settings.LameSynthTxt = PascalString.FromAsciiTruncated(TextBoxValue.Text.Trim)
   End Sub
 
   ''' <summary>

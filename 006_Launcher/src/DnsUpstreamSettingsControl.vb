@@ -21,17 +21,17 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
     End Sub
     Friend Overrides Sub LoadSettings(ByVal settings As ServerSettings)
         With settings
-            EnableCheckBox.Checked = .AcceptQueries
-            ServerBox.Text = .ConfigFileName
+            EnableCheckBox.Checked = .HttpApiEnabled
+            ServerBox.Text = .HttpApiPrefix
             ' The stored value must be -1 to 3; ComboBox.SelectedIndex throws
             ' ArgumentOutOfRangeException for any other value.
-            AuthModeBox.SelectedIndex = .ZoneVersion
-            CredentialsCheckBox.Checked = .Verbose
-            UserNameBox.Text = .LogFileName
-            PasswordBox.Text = .ServerBanner
-            BootstrapIpsCheckBox.Checked = .AutoReload
-            BootstrapIpsBox.Text = AppState.JoinToString(.ExcludedZones)
-            OptionCheckBox.Checked = .ExcludeLocal
+            AuthModeBox.SelectedIndex = .HttpApiAuth
+            CredentialsCheckBox.Checked = .HttpApiWinUser
+            UserNameBox.Text = .HttpApiUserId
+            PasswordBox.Text = .HttpApiPassword
+            BootstrapIpsCheckBox.Checked = .CorsEnabled
+            BootstrapIpsBox.Text = AppState.JoinToString(.CorsOrigins)
+            OptionCheckBox.Checked = .HttpApiEnableV1
         End With
     End Sub
     ''' <summary>
@@ -142,17 +142,17 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
     End Function
     Friend Overrides Sub SaveSettings(ByVal settings As ServerSettings)
         With settings
-            .AcceptQueries = EnableCheckBox.Checked
-            .ConfigFileName = ServerBox.Text.Trim.ToLower
+            .HttpApiEnabled = EnableCheckBox.Checked
+            .HttpApiPrefix = ServerBox.Text.Trim.ToLower
             ' The saved address always ends in "/".
-            If Not .ConfigFileName.EndsWith("/") Then .ConfigFileName &= "/"
-            .ZoneVersion = AuthModeBox.SelectedIndex
-            .Verbose = CredentialsCheckBox.Checked
-            .LogFileName = UserNameBox.Text.Trim.ToLower
-            .ServerBanner = PasswordBox.Text.Trim
-            .AutoReload = BootstrapIpsCheckBox.Checked
-            .ExcludedZones = New List(Of String)(BootstrapIpsBox.Text.Split(","c))
-            .ExcludeLocal = OptionCheckBox.Checked
+            If Not .HttpApiPrefix.EndsWith("/") Then .HttpApiPrefix &= "/"
+            .HttpApiAuth = AuthModeBox.SelectedIndex
+            .HttpApiWinUser = CredentialsCheckBox.Checked
+            .HttpApiUserId = UserNameBox.Text.Trim.ToLower
+            .HttpApiPassword = PasswordBox.Text.Trim
+            .CorsEnabled = BootstrapIpsCheckBox.Checked
+            .CorsOrigins = New List(Of String)(BootstrapIpsBox.Text.Split(","c))
+            .HttpApiEnableV1 = OptionCheckBox.Checked
         End With
     End Sub
     Private Sub EnableCheckBox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EnableCheckBox.CheckedChanged

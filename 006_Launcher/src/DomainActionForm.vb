@@ -65,7 +65,7 @@ Public NotInheritable Class DomainActionForm
 End Class
 
 Friend Module ComparableSequences
-    Public Function CreateSortedSequence(Of T As IComparable(Of T))(ByVal source As IEnumerable(Of T)) As AddressList(Of T)
-        Return New AddressList(Of T)(source)
+    Public Function CreateSortedSequence(Of T As IComparable(Of T))(ByVal source As IEnumerable(Of T)) As SortedItemList(Of T)
+        Return New SortedItemList(Of T)(source)
     End Function
 End Module

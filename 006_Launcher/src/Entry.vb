@@ -2,7 +2,7 @@ Imports WelviLix.SimpleDNS
 
 ''' <summary>An entry of an address list: an address, range or subnet, permanent or until Expire, with a description.</summary>
 Friend NotInheritable Class Entry
-    Friend Network As IPRange
+    Friend Network As WelviLix.SimpleDNS.IPRange
     Friend IsPermanent As Boolean
     Friend Expire As Date
     Friend Description As String
@@ -29,7 +29,7 @@ Friend NotInheritable Class NameList
     Friend Shared Function FromJson(ByVal obj As Json.Object) As NameList
         Dim rv As New NameList
         For Each o As Json.Object In obj.GetArray("Items")
-            rv.Items.Add(New Entry With {.Network = IPRange.Parse(o.GetString("IP")), .IsPermanent = Not o.HasMember("Expire"),
+            rv.Items.Add(New Entry With {.Network = WelviLix.SimpleDNS.IPRange.Parse(o.GetString("IP")), .IsPermanent = Not o.HasMember("Expire"),
                                          .Expire = If(o.HasMember("Expire"), o.GetDateTime("Expire").ToLocalTime, Date.MinValue), .Description = o.GetString("Desc")})
         Next
         Return rv

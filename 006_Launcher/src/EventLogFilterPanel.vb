@@ -23,14 +23,14 @@ Public NotInheritable Class EventLogFilterPanel
     ''' entry are ignored.
     ''' </summary>
     Friend Overrides Sub LoadSettings(ByVal Configuration As ServerSettings)
-        EnableCheckBox.Checked = Configuration.SyslogEnabled
+        EnableCheckBox.Checked = Configuration.WinEventsEnabled
 
         AddEntries()
 
         Dim lOpsViewEvent As Integer
-        For lOpsViewEvent = 0 To Configuration.PortList.Count - 1
+        For lOpsViewEvent = 0 To Configuration.WinEventsExclude.Count - 1
             ' An empty PortList leaves every entry ticked.
-            UncheckEntry(Configuration.PortList.Item(lOpsViewEvent))
+            UncheckEntry(Configuration.WinEventsExclude.Item(lOpsViewEvent))
         Next
 
     End Sub
@@ -41,7 +41,7 @@ Public NotInheritable Class EventLogFilterPanel
 
         ' The list is replaced on each save, so ids that are not in the list view are dropped from
         ' the stored settings.
-        Configuration.PortList = New List(Of Integer)
+        Configuration.WinEventsExclude = New List(Of Integer)
 
 
         Dim lL As Boolean = False
@@ -52,13 +52,13 @@ Public NotInheritable Class EventLogFilterPanel
             Else
                 ' Unticked ids are stored in list order. If 2 of 29 entries are unticked, PortList
                 ' holds exactly those 2 ids.
-                Configuration.PortList.Add(DirectCast(litem.Tag, Integer))
+                Configuration.WinEventsExclude.Add(DirectCast(litem.Tag, Integer))
             End If
         Next
 
         ' Filtering is saved as enabled only when the checkbox is ticked and at least one entry is
         ' ticked. After Clear it is saved as off, even though the excluded ids are still stored.
-        Configuration.SyslogEnabled = lL And EnableCheckBox.Checked
+        Configuration.WinEventsEnabled = lL And EnableCheckBox.Checked
     End Sub
 #End Region
 

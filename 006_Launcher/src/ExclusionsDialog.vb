@@ -18,7 +18,7 @@ Public NotInheritable Class ExclusionsDialog
         ''' Used as a set of names. The values are always Nothing.
         ''' </summary>
         Public Excluded As Dictionary(Of DomName, Object)
-        Public SelectedKind As RecordKind
+        Public SelectedKind As IPACL
     End Structure
 
     Friend Sub LoadState(ByVal d As DialogState)

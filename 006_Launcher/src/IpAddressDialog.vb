@@ -1,18 +1,18 @@
 Public NotInheritable Class IpAddressDialog
-    Friend Overrides Sub LoadSettings(ByVal wnd As DnsRecords.ConfigBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
-        ' wnd must be an IpConfig, or the cast throws. The Mode stored here later decides what
+    Friend Overrides Sub LoadSettings(ByVal wnd As DnsRules.RuleBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
+        ' wnd must be an IPAddressRule, or the cast throws. The Mode stored here later decides what
         ' CreateSettings builds.
-        Dim litem As DnsRecords.IpConfig = CType(CObj(wnd), DnsRecords.IpConfig)
+        Dim litem As DnsRules.IPAddressRule = CType(CObj(wnd), DnsRules.IPAddressRule)
         Mode = litem.Kind
         IpAddressInput.Value = litem.Address
-        UseDefaultCheck.Checked = litem.UseDefault
+        UseDefaultCheck.Checked = litem.Negated
         ' Any other kind leaves the prompt at its designer text.
         Select Case Mode
-            Case ItemKind.IPAddress
+            Case RecordKind.sourceIP
                 PromptLabel.Text = "IP address or range:"
-            Case ItemKind.IPSubnet
+            Case RecordKind.sourceIP_answer
                 PromptLabel.Text = "IP subnet:"
-            Case ItemKind.IPRange
+            Case RecordKind.sourceIP_additional
                 PromptLabel.Text = StringTable.GetString(-1842907412)
         End Select
     End Sub
@@ -20,10 +20,10 @@ Public NotInheritable Class IpAddressDialog
     ''' Builds a new object rather than editing the loaded one. LoadSettings must run first to set
     ''' Mode.
     ''' </summary>
-    Friend Overrides Function CreateSettings() As DnsRecords.ConfigBase
-        Dim litem As DnsRecords.IpConfig = CType(CObj(DnsRecords.CreateConfig(Mode)), DnsRecords.IpConfig)
+    Friend Overrides Function CreateSettings() As DnsRules.RuleBase
+        Dim litem As DnsRules.IPAddressRule = CType(CObj(DnsRules.CreateRule(Mode)), DnsRules.IPAddressRule)
         litem.Address = IpAddressInput.Value
-        litem.UseDefault = UseDefaultCheck.Checked
+        litem.Negated = UseDefaultCheck.Checked
         Return litem
     End Function
     Friend Overrides Function IsValid2() As Boolean

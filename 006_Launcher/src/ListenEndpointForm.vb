@@ -18,8 +18,8 @@ Public NotInheritable Class ListenEndpointForm
             .Add(New ComboDataSrcIP With {.IP = SdnsIPv4.Loopback})
             .Add(New ComboDataSrcIP With {.IP = SdnsIPv6.Loopback})
         End With
-        For Each addr As ServerSettings.AddressEntry In AppState.AllowedSubnets
-            cmbQClass.Items.Add(New ComboDataSrcIP With {.IP = addr.abr})
+        For Each addr As ServerSettings.LocalAddress In AppState.AllowedSubnets
+            cmbQClass.Items.Add(New ComboDataSrcIP With {.IP = addr.Address})
         Next
 
         cmbQClass.SelectedIndex = 0
@@ -36,20 +36,20 @@ Public NotInheritable Class ListenEndpointForm
         Updateact(Nothing, Nothing)
     End Sub
 
-    Friend Sub SetMatch(match As ListenEndpoint)
-        cmbLabelType.SelectedIndex = CInt(match.boa)
+    Friend Sub SetMatch(match As DnsEndpoint)
+        cmbLabelType.SelectedIndex = CInt(match.Kind)
         ' The endpoint kind cannot be changed when editing an existing entry.
         cmbLabelType.Enabled = False
 
-        If match.boa <> ListenEndpoint.EndpointKind.Https Then
-            If match.bob Then
+        If match.Kind <> DnsEndpoint.EndpointType.DoH Then
+            If match.IsAnyAddress Then
                 cmbQClass.SelectedIndex = 0
             Else
                 Dim ok As Boolean = False
                 ' Index 0 is the all-loopback-and-LAN entry and has no IP to compare, so the
                 ' search starts at 1.
                 For i = 1 To cmbQClass.Items.Count - 1
-                    If DirectCast(cmbQClass.Items(i), ComboDataSrcIP).IP = match.boc Then
+                    If DirectCast(cmbQClass.Items(i), ComboDataSrcIP).IP = match.Address Then
                         cmbQClass.SelectedIndex = i
                         ok = True
                         Exit For
@@ -59,52 +59,52 @@ Public NotInheritable Class ListenEndpointForm
                     With cmbQClass.Items
                         ' An address missing from the list is appended and flagged IsInList, so it
                         ' stays selectable and shows as "(in list)".
-                        .Add(New ComboDataSrcIP With {.IP = match.boc, .IsInList = True})
+                        .Add(New ComboDataSrcIP With {.IP = match.Address, .IsInList = True})
                         cmbQClass.SelectedIndex = cmbQClass.Items.Count - 1
                     End With
                 End If
             End If
         End If
 
-        ' The default port depends on both the kind and the bof flag, so a stored port counts as
+        ' The default port depends on both the kind and the UseSsl flag, so a stored port counts as
         ' "default" only for that pair.
-        If match.bod = ListenEndpoint.boi(match.boa, match.bof) Then cmbDestPort.SelectedIndex = 0 Else cmbDestPort.SelectedIndex = 1
+        If match.Port = DnsEndpoint.GetDefaultPort(match.Kind, match.UseSsl) Then cmbDestPort.SelectedIndex = 0 Else cmbDestPort.SelectedIndex = 1
         ' Setting cmbDestPort above raises Updateact, which overwrites this box with the default
         ' port. This line must come after it so that a custom port survives.
-        txtDestPort.Text = match.bod.ToString
-        If match.boa = ListenEndpoint.EndpointKind.Tls OrElse match.boa = ListenEndpoint.EndpointKind.Https Then _
-            txtRecMatch.Value = match.bog
+        txtDestPort.Text = match.Port.ToString
+        If match.Kind = DnsEndpoint.EndpointType.DoT OrElse match.Kind = DnsEndpoint.EndpointType.DoH Then _
+            txtRecMatch.Value = match.HostName
 
         ' If no server entry matches, nothing is selected, and ValidateMatch rejects that for
         ' index 1.
         For i = 0 To cmbSrcIP.Items.Count - 1
-            If DirectCast(cmbSrcIP.Items(i), AppState.ServerEntry).cvi = match.boe Then
+            If DirectCast(cmbSrcIP.Items(i), AppState.ServerEntry).cvi = match.CertificateName Then
                 cmbSrcIP.SelectedIndex = i
                 Exit For
             End If
         Next
 
-        If match.boa = ListenEndpoint.EndpointKind.Https Then
-            cbAllowTCP.Checked = match.bof
-            cbAllowUDP.Checked = match.boh
+        If match.Kind = DnsEndpoint.EndpointType.DoH Then
+            cbAllowTCP.Checked = match.UseSsl
+            cbAllowUDP.Checked = match.BehindProxy
         End If
     End Sub
 
-    Friend Function GetMatch() As ListenEndpoint
-        Dim ret = New ListenEndpoint
-        ret.boa = CType(cmbLabelType.SelectedIndex, ListenEndpoint.EndpointKind)
+    Friend Function GetMatch() As DnsEndpoint
+        Dim ret = New DnsEndpoint
+        ret.Kind = CType(cmbLabelType.SelectedIndex, DnsEndpoint.EndpointType)
         Dim sip = DirectCast(cmbQClass.SelectedItem, ComboDataSrcIP)
         ' Https endpoints ignore the address combo, so they always store the "all" flag with
         ' SdnsIPv4.Any.
-        ret.bob = (ret.boa = ListenEndpoint.EndpointKind.Https) OrElse (cmbQClass.SelectedIndex = 0)
-        ret.boc = If(ret.bob, SdnsIPv4.Any, DirectCast(cmbQClass.SelectedItem, ComboDataSrcIP).IP)
+        ret.IsAnyAddress = (ret.Kind = DnsEndpoint.EndpointType.DoH) OrElse (cmbQClass.SelectedIndex = 0)
+        ret.Address = If(ret.IsAnyAddress, SdnsIPv4.Any, DirectCast(cmbQClass.SelectedItem, ComboDataSrcIP).IP)
         ' This relies on ValidateMatch having passed. In default mode Updateact has already
         ' written the default port into the text box.
-        ret.bod = UShort.Parse(txtDestPort.Text.Trim)
-        ret.bog = txtRecMatch.Value
-        ret.bof = cbAllowTCP.Checked
-        If ret.boa = ListenEndpoint.EndpointKind.Tls Then ret.boe = DirectCast(cmbSrcIP.SelectedItem, AppState.ServerEntry).cvi
-        ret.boh = cbAllowUDP.Checked
+        ret.Port = UShort.Parse(txtDestPort.Text.Trim)
+        ret.HostName = txtRecMatch.Value
+        ret.UseSsl = cbAllowTCP.Checked
+        If ret.Kind = DnsEndpoint.EndpointType.DoT Then ret.CertificateName = DirectCast(cmbSrcIP.SelectedItem, AppState.ServerEntry).cvi
+        ret.BehindProxy = cbAllowUDP.Checked
         Return ret
     End Function
 
@@ -140,7 +140,7 @@ Public NotInheritable Class ListenEndpointForm
         cmbQClass.Visible = lblMatchQ.Visible
         Dim defaultPort As Integer
         If cmbLabelType.SelectedIndex >= 0 Then
-            defaultPort = ListenEndpoint.boi(CType(cmbLabelType.SelectedIndex, ListenEndpoint.EndpointKind), cbAllowTCP.Checked)
+            defaultPort = DnsEndpoint.GetDefaultPort(CType(cmbLabelType.SelectedIndex, DnsEndpoint.EndpointType), cbAllowTCP.Checked)
         Else
             defaultPort = 53
         End If
@@ -183,7 +183,7 @@ Public NotInheritable Class ListenEndpointForm
         btnViewHex.Enabled = cmbLabelType.SelectedIndex = 2 AndAlso cbAllowTCP.Checked AndAlso txtRecMatch.IsValid
     End Sub
 
-    Friend AddNewMatch As Func(Of ListenEndpoint, Boolean)
+    Friend AddNewMatch As Func(Of DnsEndpoint, Boolean)
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         If ValidateMatch() Then
             ' AddNewMatch must be assigned before OK is clicked. If it returns False the dialog
@@ -209,8 +209,8 @@ Public NotInheritable Class ListenEndpointForm
             If IsInList Then
                 Return IP.ToString() & " (in list)"
             Else
-                Dim match As New ListenEndpoint With {.bob = AllLoopbackAndLAN, .boc = IP}
-                Return match.bok
+                Dim match As New DnsEndpoint With {.IsAnyAddress = AllLoopbackAndLAN, .Address = IP}
+                Return match.GetAddressDescription()
             End If
         End Function
     End Class

@@ -11,11 +11,11 @@ Public NotInheritable Class ListenSettingsForm
         Identifier = "diag_tools"
     End Sub
 
-    Friend Overrides Sub SpecificDataToCtrl(ByVal Data As ServerSettings)
-        Ipv4Enable.Checked = Data.UseIPv4
-        Ipv4Combo.Enabled = Data.UseIPv4
-        Ipv6Enable.Checked = Data.AllowRecursion
-        Ipv6Combo.Enabled = Data.AllowRecursion
+    Friend Overrides Sub LoadSettings(ByVal Data As ServerSettings)
+        Ipv4Enable.Checked = Data.OutboundViaIPv4
+        Ipv4Combo.Enabled = Data.OutboundViaIPv4
+        Ipv6Enable.Checked = Data.OutboundViaIPv6
+        Ipv6Combo.Enabled = Data.OutboundViaIPv6
         ' The handler ignores its arguments, so passing Nothing just syncs both combos with the
         ' checkboxes.
         Ipv4Enable_CheckedChanged(Nothing, Nothing)
@@ -26,27 +26,27 @@ Public NotInheritable Class ListenSettingsForm
         Ipv4Combo.SelectedIndex = 0
         Ipv6Combo.Items.Add("(Default)")
         Ipv6Combo.SelectedIndex = 0
-        For Each ip As ServerSettings.AddressEntry In AppState.AllowedSubnets
-            If ip.abr.IsIPv4() Then
-                Ipv4Combo.Items.Add(ip.abr)
-                If ip.abr = Data.IPv4Address Then
+        For Each ip As ServerSettings.LocalAddress In AppState.AllowedSubnets
+            If ip.Address.IsIPv4() Then
+                Ipv4Combo.Items.Add(ip.Address)
+                If ip.Address = Data.OutboundIPv4 Then
                     ' If several entries match, the last one wins.
                     Ipv4Combo.SelectedIndex = Ipv4Combo.Items.Count - 1
                 End If
             Else
-                Ipv6Combo.Items.Add(ip.abr)
-                If ip.abr = Data.IPv6Address Then
+                Ipv6Combo.Items.Add(ip.Address)
+                If ip.Address = Data.OutboundIPv6 Then
                     Ipv6Combo.SelectedIndex = Ipv6Combo.Items.Count - 1
                 End If
             End If
         Next
 
-        If Data.UdpEnabled Then
+        If Data.RandomUdpPort Then
             DefaultRadio.Checked = True
         Else
             CustomRadio.Checked = True
         End If
-        PortBox.Value = Data.ApiPort
+        PortBox.Value = Data.UdpPort
 
         ExtraCheck.Checked = Data.EdnsEnabled
     End Sub
@@ -62,22 +62,22 @@ Public NotInheritable Class ListenSettingsForm
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal Data As ServerSettings)
-        Data.UseIPv4 = Ipv4Enable.Checked
-        Data.AllowRecursion = Ipv6Enable.Checked
+        Data.OutboundViaIPv4 = Ipv4Enable.Checked
+        Data.OutboundViaIPv6 = Ipv6Enable.Checked
         If Ipv4Combo.SelectedIndex = 0 Then
-            Data.IPv4Address = SdnsIPv4.FromIPAddress(System.Net.IPAddress.Any)
+            Data.OutboundIPv4 = SdnsIPv4.FromIPAddress(System.Net.IPAddress.Any)
         Else
             ' Items past index 0 are the address objects added in SpecificDataToCtrl.
-            Data.IPv4Address = CType(Ipv4Combo.SelectedItem, SdnsIPv4)
+            Data.OutboundIPv4 = CType(Ipv4Combo.SelectedItem, SdnsIPv4)
         End If
         If Ipv6Combo.SelectedIndex = 0 Then
-            Data.IPv6Address = SdnsIPv6.FromIPAddress(System.Net.IPAddress.IPv6Any)
+            Data.OutboundIPv6 = SdnsIPv6.FromIPAddress(System.Net.IPAddress.IPv6Any)
         Else
-            Data.IPv6Address = CType(Ipv6Combo.SelectedItem, SdnsIPv6)
+            Data.OutboundIPv6 = CType(Ipv6Combo.SelectedItem, SdnsIPv6)
         End If
-        Data.UdpEnabled = DefaultRadio.Checked
+        Data.RandomUdpPort = DefaultRadio.Checked
         ' The port is saved even when the default option is chosen and the box is disabled.
-        Data.ApiPort = PortBox.Value
+        Data.UdpPort = PortBox.Value
 
         Data.EdnsEnabled = ExtraCheck.Checked
     End Sub

@@ -44,7 +44,7 @@ Partial Public NotInheritable Class LogViewForm
     Dim line As String = System.Text.Encoding.UTF8.GetString(lineBytes)
     If Me._paused Then
       'while paused, we add lines to the holding queue so we don't miss anything.
-      While holdingQueue.Count >= AppState.Options.MaxLogLines
+      While holdingQueue.Count >= AppState.ServerConnection.ActiveLogLines
         holdingQueue.Dequeue()
       End While
       holdingQueue.Enqueue(line)
@@ -55,7 +55,7 @@ Partial Public NotInheritable Class LogViewForm
 
       'remove items from the beginning of the log limiting it to the number of lines we're to display.
       'This is necessary because list boxes don't handle large number of lines well.
-      While lb.Items.Count >= AppState.Options.MaxLogLines
+      While lb.Items.Count >= AppState.ServerConnection.ActiveLogLines
         lb.Items.RemoveAt(0)
       End While
 
@@ -77,13 +77,13 @@ Partial Public NotInheritable Class LogViewForm
       While i < packedLines.Length
         ' Trimming before each enqueue keeps the queue at MaxLogLines at most, even when one
         ' packet holds more lines than that.
-        While holdingQueue.Count >= AppState.Options.MaxLogLines
+        While holdingQueue.Count >= AppState.ServerConnection.ActiveLogLines
           'remove items until we get <= number of lines we want in the listbox
           holdingQueue.Dequeue()
         End While
         ' Each packed entry is a 2-byte unsigned length followed by that many UTF-8 bytes, so a
         ' 3-byte line takes 5 bytes and the loop ends once i reaches the array end.
-        Dim stringlength As Integer = ByteReader.ReadUShort(packedLines, i)
+        Dim stringlength As Integer = BufferExtensions.GetUInt16(packedLines, i)
         i += 2
         'convert the UTF-8 bytes of the line to a string
         holdingQueue.Enqueue(System.Text.Encoding.UTF8.GetString(packedLines, i, stringlength))
@@ -100,10 +100,10 @@ Partial Public NotInheritable Class LogViewForm
       While i < packedLines.Length
         'remove items from the beginning of the log limiting it to the number of lines we're to display.
         'This is necessary because list boxes don't handle large number of lines well.
-        While lb.Items.Count >= AppState.Options.MaxLogLines
+        While lb.Items.Count >= AppState.ServerConnection.ActiveLogLines
           lb.Items.RemoveAt(0)
         End While
-        Dim length As Integer = ByteReader.ReadUShort(packedLines, i)
+        Dim length As Integer = BufferExtensions.GetUInt16(packedLines, i)
         i += 2
         lb.Items.Add(System.Text.Encoding.UTF8.GetString(packedLines, i, length))
         i += length

@@ -24,8 +24,8 @@ Public NotInheritable Class LoginDialog
             ShowWarning("Enter the licence key")
             Exit Sub
         End If
-        Dim reply = HostServices.SendAndReceive(GUIConnection.ToServ.Activate, Text.Encoding.UTF8.GetBytes(KeyBox.Text.Trim))
-        Dim s = If(reply Is Nothing, "0Could not connect to service", Text.Encoding.UTF8.GetString(reply))
+        Dim reply = HostServices.SendAndReceive(GUIConnection.ToServ.Activate, System.Text.Encoding.UTF8.GetBytes(KeyBox.Text.Trim))
+        Dim s = If(reply Is Nothing, "0Could not connect to service", System.Text.Encoding.UTF8.GetString(reply))
         If s.StartsWith("1") Then
             DialogResult = DialogResult.OK
         Else

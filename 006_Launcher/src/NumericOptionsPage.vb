@@ -9,10 +9,10 @@ Public NotInheritable Class NumericOptionsPage
     End Sub
 
     Friend Overrides Sub LoadSettings(ByVal this As ServerSettings)
-        ListGroupBox.SetValue(this.CacheSettings)
-        NumberTextBox.Value = this.MaxCacheEntries
-        OptionCheckBox.Checked = this.CacheEnabled
-        AutoCheckBox.Checked = this.PrefetchEnabled
+        ListGroupBox.SetValue(this.RecursionAcl)
+        NumberTextBox.Value = this.RecursionMaxParallel
+        OptionCheckBox.Checked = this.RecursionMatchRespIP
+        AutoCheckBox.Checked = this.RecursionDns0x20
     End Sub
 
     ''' <summary>
@@ -22,11 +22,11 @@ Public NotInheritable Class NumericOptionsPage
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal that As ServerSettings)
-        that.CacheSettings = ListGroupBox.GetValue
+        that.RecursionAcl = ListGroupBox.GetValue
         ' The designer caps the text at 11 characters, the length of -2147483648.
-        that.MaxCacheEntries = NumberTextBox.Value
-        that.CacheEnabled = OptionCheckBox.Checked
-        that.PrefetchEnabled = AutoCheckBox.Checked
+        that.RecursionMaxParallel = NumberTextBox.Value
+        that.RecursionMatchRespIP = OptionCheckBox.Checked
+        that.RecursionDns0x20 = AutoCheckBox.Checked
     End Sub
 
 End Class

@@ -147,13 +147,13 @@ Public NotInheritable Class OptionsDialog
         Next
         ' Only endpoints serving all services on port 53 add to this list, and each address is
         ' added once.
-        Dim IPList As New AddressList(Of SdnsIP)
-        Dim Endpoint As ListenEndpoint
+        Dim IPList As New SortedItemList(Of SdnsIP)
+        Dim Endpoint As DnsEndpoint
         For Each Endpoint In Obj.ListenEndpoints
 
-            If Endpoint.Service = ServiceTypes.all AndAlso Endpoint.Port = 53 Then
-                If Endpoint.AllAddresses Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
+            If Endpoint.Kind = DnsEndpoint.EndpointType.DNS AndAlso Endpoint.Port = 53 Then
+                If Endpoint.IsAnyAddress Then
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If Not IPList.Contains(IPEx.Address) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -161,14 +161,14 @@ Public NotInheritable Class OptionsDialog
                     If Not IPList.Contains(SdnsIPv6.Loopback) Then IPList.Add(SdnsIPv6.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv4.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv4()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
                     If Not IPList.Contains(SdnsIPv4.Loopback) Then IPList.Add(SdnsIPv4.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv6.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.AllowedSubnets
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv6()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -186,8 +186,8 @@ Public NotInheritable Class OptionsDialog
         ' the error and saves nothing.
         For Each IP As SdnsIP In IPList
 
-            For Each zoneEntry As ServerSettings.ZoneCacheEntry In Obj.ZoneEntries.Values
-                For Each IPEx As SdnsIP In zoneEntry.NameServers
+            For Each zoneEntry As ServerSettings.ForwardZone In Obj.ForwardZones.Values
+                For Each IPEx As SdnsIP In zoneEntry.Addresses
                     If IP = IPEx Then
                         SelectNode(StringTable.GetString(-1842930489), Nothing)
                         AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842893848))
@@ -195,15 +195,15 @@ Public NotInheritable Class OptionsDialog
                     End If
                 Next
             Next
-            For Each IPEx As SdnsIP In Obj.ForwardServers
+            For Each IPEx As SdnsIP In Obj.SlaveAddresses
                 If IP = IPEx Then
                     SelectNode(StringTable.GetString(-1842920561), Nothing)
                     AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842894044))
                     Exit Sub
                 End If
             Next
-            For Each addressMapping As ServerSettings.AddressMapping In Obj.AddressMap.Values
-                If IP = addressMapping.Target Then
+            For Each addressMapping As ServerSettings.MasterServer In Obj.MasterServers.Values
+                If IP = addressMapping.Address Then
                     SelectNode(StringTable.GetString(-1842920561), Nothing)
                     AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842893986))
                     Exit Sub
@@ -212,7 +212,7 @@ Public NotInheritable Class OptionsDialog
         Next
 
         ' These two options cannot both be on.
-        If Obj.ReportErrors AndAlso Obj.AutoUpdate Then
+        If Obj.LogIdnNative AndAlso Obj.SyslogEnabled Then
             SelectNode(StringTable.GetString(-1842926477), Nothing)
             AppState.ShowError(StringTable.GetString(-1842894183))
             Exit Sub
@@ -222,21 +222,21 @@ Public NotInheritable Class OptionsDialog
         AppState.ServerConnection = Obj
         ' The local copy is replaced before sending, so the tray text and tree refresh below use
         ' the new settings.
-        AppInfo.SendCommand(Commands.LogCategory.SetConfig, EntityJson.FromObject(Of ServerSettings)(AppState.ServerConnection).EncodeJson(False, 0), String.Empty)
+        AppInfo.SendCommand(Commands.LogCategory.SetConfig, JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection).EncodeJson(False, 0), String.Empty)
 
         If Not HostServices.IsRemote Then
             ' The tray icon is created when enabled and missing. When disabled, it is removed and
             ' the service is told.
-            If AppState.ServerConnection.Enabled AndAlso AppState.TrayControllerInstance Is Nothing Then
+            If AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance Is Nothing Then
                 AppState.TrayControllerInstance = New MainTrayControl()
-            ElseIf Not AppState.ServerConnection.Enabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
+            ElseIf Not AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
                 AppState.TrayControllerInstance.HideTrayIcon()
                 AppState.TrayControllerInstance.Dispose()
                 AppState.TrayControllerInstance = Nothing
                 AppInfo.SendCommand(Commands.CommandId.TrayRemoved)
             End If
-            If AppState.ServerConnection.Enabled Then
-                AppState.TrayControllerInstance.SetTrayText(AppState.ServerConnection.ServerDomain.ToString(ShowNativeIDNs))
+            If AppState.ServerConnection.TrayBarEnabled Then
+                AppState.TrayControllerInstance.SetTrayText(AppState.ServerConnection.ServerName.ToString(ShowNativeIDNs))
             End If
         End If
 

@@ -1,16 +1,29 @@
 Public Class OptionsDialogBase
-    Friend Mode As ItemKind
+    Friend Mode As RecordKind
 
-    Friend Overridable Sub LoadSettings(ByVal wnd As DnsRecords.ConfigBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
+    Friend Overridable Sub LoadSettings(ByVal wnd As DnsRules.RuleBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
     End Sub
     ''' <summary>
     ''' Every dialog that is shown must override this, because the base version throws.
     ''' </summary>
-    Friend Overridable Function CreateSettings() As DnsRecords.ConfigBase
+    Friend Overridable Function CreateSettings() As DnsRules.RuleBase
         Throw New Exception("Should be overridden!")
     End Function
     Friend Overridable Function IsValid2() As Boolean
         Return True
+    End Function
+    Friend Function GetOptionsGroup() As GroupBox
+        Return OptionsGroup
+    End Function
+    Friend Function GetOkButton() As Button
+        Return OkButton
+    End Function
+    Friend Function GetCancelButton() As Button
+        Return CancelButton
+    End Function
+    ''' <summary>The box that negates the rule ("Not").</summary>
+    Friend Function GetUseDefaultCheck() As CheckBox
+        Return UseDefaultCheck
     End Function
     ''' <summary>
     ''' When IsValid2 fails, the dialog stays open with no result set, so the entry can be

@@ -12,16 +12,16 @@ Public NotInheritable Class OptionsPanel
     ''' The check fires rb_CheckedChanged, so the detail boxes are enabled to match.
     ''' </summary>
     Friend Overrides Sub LoadSettings(ByVal dev As ServerSettings)
-        If dev.PrintQueries Then
+        If dev.LogOnlyErrors Then
             DefaultModeRadio.Checked = True
         Else
             CustomModeRadio.Checked = True
         End If
-        ShowTrayIconCheck.Checked = dev.SaveOnExit
-        AutoStartCheck.Checked = dev.DebugMode
-        LogErrorsCheck.Checked = dev.ShowStats
-        VerboseLogCheck.Checked = dev.ShowTimestamps
-        ConfirmExitCheck.Checked = dev.ReportErrors
+        ShowTrayIconCheck.Checked = dev.LogRecords
+        AutoStartCheck.Checked = dev.LogEdns0
+        LogErrorsCheck.Checked = dev.LogOutgoing
+        VerboseLogCheck.Checked = dev.LogBlocked
+        ConfirmExitCheck.Checked = dev.LogIdnNative
     End Sub
 
     ''' <summary>
@@ -35,12 +35,12 @@ Public NotInheritable Class OptionsPanel
     ''' of its own.
     ''' </summary>
     Friend Overrides Sub SaveSettings(ByVal dev As ServerSettings)
-        dev.PrintQueries = DefaultModeRadio.Checked
-        dev.SaveOnExit = ShowTrayIconCheck.Checked
-        dev.DebugMode = AutoStartCheck.Checked
-        dev.ShowStats = LogErrorsCheck.Checked
-        dev.ShowTimestamps = VerboseLogCheck.Checked
-        dev.ReportErrors = ConfirmExitCheck.Checked
+        dev.LogOnlyErrors = DefaultModeRadio.Checked
+        dev.LogRecords = ShowTrayIconCheck.Checked
+        dev.LogEdns0 = AutoStartCheck.Checked
+        dev.LogOutgoing = LogErrorsCheck.Checked
+        dev.LogBlocked = VerboseLogCheck.Checked
+        dev.LogIdnNative = ConfirmExitCheck.Checked
     End Sub
 
     ''' <summary>

@@ -4,54 +4,54 @@ Public NotInheritable Class PluginEditDialog
     Friend _pluginInstance As IPlugInBase
     Private _optionsUI As OptionsUI
     Friend _catalog As PluginListForm
-    Private _record As New SessionRecord
+    Private _record As New PluginSettings
     Private _presenter As New EditDialogPresenter(Me, "")
 
     Friend Sub LoadNewPlugin(ByVal info As PluginInfo)
-        Me.Text = "New Output - " & info.Name & " Output Configuration"
+        Me.Text = "New Output - " & info.LoadedName & " Output Configuration"
 
-        _record.Appearance = info.ID
+        _record.Info = info.Key
         _record.Id = Guid.NewGuid
-        _record.Label = info.Name
+        _catalog.Labels(_record.Id) = info.LoadedName
         Dim num As Integer = 1
         ' Find the first free numbered name: if "X1" and "X2" exist, the new one is "X3".
         ' Numbering starts at 1, so a new name always ends in a digit.
-        Do While _catalog.ContainsName(info.Name & num)
+        Do While _catalog.ContainsName(info.LoadedName & num)
             num += 1
         Loop
-        _record.Title = info.Name & num
+        _record.DisplayName = info.LoadedName & num
         ' A new instance starts as "Always" (index 0).
-        _record.Mode = TriState.True
+        _record.AskDNS = TriState.True
         LoadPlugin(True)
     End Sub
 
-    Friend Sub LoadExistingPlugin(ByVal record As SessionRecord)
-        _record.Appearance = record.Appearance
-        _record.Title = record.Title
+    Friend Sub LoadExistingPlugin(ByVal record As PluginSettings)
+        _record.Info = record.Info
+        _record.DisplayName = record.DisplayName
         _record.Id = record.Id
-        _record.Label = _catalog.FindPlugin(record.Appearance).Name
-        _record.Description = record.Description
-        _record.IsEnabled = record.IsEnabled
-        _record.IsVisible = record.IsVisible
-        _record.Mode = record.Mode
-        _record.Items = record.Items
+        _catalog.Labels(_record.Id) = _catalog.FindPlugin(record.Info).LoadedName
+        _record.Config = record.Config
+        _record.IPListAllowRecursion = record.IPListAllowRecursion
+        _record.DNSBLWhiteList = record.DNSBLWhiteList
+        _record.AskDNS = record.AskDNS
+        _record.AskDNSWhen = record.AskDNSWhen
 
         LoadPlugin(False)
     End Sub
 
 
     Private Sub LoadPlugin(ByVal isNew As Boolean)
-        Me.Text = _record.Label & " Output Configuration"
-        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & "\" & _record.Appearance.File)
-        Dim obj As Object = a.CreateInstance(_record.Appearance.ClassName)
+        Me.Text = _catalog.Labels(_record.Id) & " Output Configuration"
+        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & "\" & _record.Info.Name)
+        Dim obj As Object = a.CreateInstance(_record.Info.Suffix)
         _pluginInstance = CType(obj, IPlugInBase)
 
-        txtName.Text = _record.Title
+        txtName.Text = _record.DisplayName
         ' Only IListsIPAddress plug-ins keep the domain filter tab. Otherwise the two checkboxes
         ' are never shown and keep their unchecked state.
         If TypeOf _pluginInstance Is IListsIPAddress Then
-            cbDefComboMatch.Checked = _record.IsEnabled
-            cbDefComboNotMatch.Checked = _record.IsVisible
+            cbDefComboMatch.Checked = _record.IPListAllowRecursion
+            cbDefComboNotMatch.Checked = _record.DNSBLWhiteList
         Else
             TabControlOptions.TabPages.Remove(tabPageDomainFilter)
         End If
@@ -86,22 +86,22 @@ Public NotInheritable Class PluginEditDialog
                 _optionsUI.Height = panelUI.Height
             End If
             ' A new instance passes Nothing so the plug-in starts from its own defaults.
-            _optionsUI.LoadData(If(isNew, Nothing, _record.Description))
+            _optionsUI.LoadData(If(isNew, Nothing, _record.Config))
 
             panelUI.Visible = False
         End If
 
-        If _record.Appearance.Kind = PluginKind.Always Then
+        If _record.Info.Domain = DomainName.Base Then
             TabControlOptions.TabPages.Remove(tabpageIPFilter)
         Else
-            ' This mapping of Mode to index must match CollectEntry and the order of the combo
+            ' This mapping of AskDNS to index must match CollectEntry and the order of the combo
             ' items. Index 2 is the list rule that enables domainfilterDefault.
-            Select Case _record.Mode
+            Select Case _record.AskDNS
                 Case TriState.True : cbActiveOnType.SelectedIndex = 0
                 Case TriState.False : cbActiveOnType.SelectedIndex = 1
                 Case TriState.UseDefault : cbActiveOnType.SelectedIndex = 2
             End Select
-            domainfilterDefault.BindData(_record.Items, _catalog, _record.Id)
+            domainfilterDefault.BindData(_record.AskDNSWhen, _catalog, _record.Id)
         End If
     End Sub
 
@@ -119,7 +119,7 @@ Public NotInheritable Class PluginEditDialog
         End If
         ' The list rule with an empty list would have nothing to match against, so it is refused.
         If cbActiveOnType.SelectedIndex = 2 Then
-            If domainfilterDefault.ExtractRoot.List.Count = 0 Then
+            If domainfilterDefault.ExtractRoot.SubRules.Count = 0 Then
                 TabControlOptions.SelectedTab = tabpageIPFilter
                 AppState.ShowWarning("You must define at least one filter item before using the domain name filter.")
                 Exit Sub
@@ -130,21 +130,21 @@ Public NotInheritable Class PluginEditDialog
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
-    Friend Function CollectEntry() As SessionRecord
+    Friend Function CollectEntry() As PluginSettings
 
-        _record.Title = txtName.Text.Trim
-        _record.IsEnabled = cbDefComboMatch.Checked
-        _record.IsVisible = cbDefComboNotMatch.Checked
-        If _optionsUI Is Nothing Then _record.Description = String.Empty Else _record.Description = _optionsUI.SaveData
+        _record.DisplayName = txtName.Text.Trim
+        _record.IPListAllowRecursion = cbDefComboMatch.Checked
+        _record.DNSBLWhiteList = cbDefComboNotMatch.Checked
+        If _optionsUI Is Nothing Then _record.Config = String.Empty Else _record.Config = _optionsUI.SaveData
 
-        ' For Always plug-ins, Mode and Items keep their loaded values.
-        If _record.Appearance.Kind <> PluginKind.Always Then
+        ' For Base plug-ins, AskDNS and AskDNSWhen keep their loaded values.
+        If _record.Info.Domain <> DomainName.Base Then
             Select Case cbActiveOnType.SelectedIndex
-                Case 0 : _record.Mode = TriState.True
-                Case 1 : _record.Mode = TriState.False
-                Case 2 : _record.Mode = TriState.UseDefault
+                Case 0 : _record.AskDNS = TriState.True
+                Case 1 : _record.AskDNS = TriState.False
+                Case 2 : _record.AskDNS = TriState.UseDefault
             End Select
-            _record.Items = domainfilterDefault.ExtractRoot
+            _record.AskDNSWhen = domainfilterDefault.ExtractRoot
         End If
         Return _record
     End Function

@@ -40,15 +40,15 @@ Public NotInheritable Class PluginListForm
                 Continue For
             End Try
             For Each t As Type In types
-                Dim tkind As PluginKind
-                tkind = TypeCategories.GetTypeCategory(t)
-                If tkind <> PluginKind.Ignore Then
+                Dim tkind As DomainName
+                tkind = LookupKinds.ClassifyKind(t)
+                If tkind <> 0 Then
                     Dim df As New PluginInfo
-                    df.Key = New PluginKey
+                    df.Key = New DnsNameKey
                     With df.Key
-                        .Kind = tkind
-                        .DllName = IO.Path.GetFileName(DLLpath)
-                        .FullName = t.FullName
+                        .Domain = tkind
+                        .Name = IO.Path.GetFileName(DLLpath)
+                        .Suffix = t.FullName
                     End With
 
                     Dim fb As Plugin.IPlugInBase
@@ -75,43 +75,43 @@ Public NotInheritable Class PluginListForm
         ' first ItemCount entries. For example, ItemCount 2 with entries A, B, C, D gives A, B,
         ' marker, C, D.
         Dim i As Integer = 0
-        For Each fc As SessionRecord In AppState.PluginCatalogInstance.Items
-            If i = AppState.PluginCatalogInstance.ItemCount Then
-                PluginList.Items.Add(New SessionRecord With {.Id = SessionRecord.EmptyId})
+        For Each fc As PluginSettings In AppState.PluginCatalogInstance.Instances
+            If i = AppState.PluginCatalogInstance.LocalZoneCount Then
+                PluginList.Items.Add(New PluginSettings With {.Id = EmptyId})
             End If
             i += 1
             Dim nk As PluginInfo
-            nk = FindPlugin(fc.Appearance)
+            nk = FindPlugin(fc.Info)
             If Not nk Is Nothing Then
-                fc.Appearance.Kind = nk.Key.Kind
+                fc.Info.Domain = nk.Key.Domain
             End If
             ' Entries with no loaded plugin are labelled "<error>", and editing them is refused.
-            fc.Label = If(nk Is Nothing, "<error>", nk.LoadedName)
+            Labels(fc.Id) = If(nk Is Nothing, "<error>", nk.LoadedName)
             PluginList.Items.Add(fc)
         Next
         ' After the loop i equals the entry count. If ItemCount is at least that count, the loop
         ' never placed the marker, so it goes at the end. Either way exactly one marker is added.
-        If i <= AppState.PluginCatalogInstance.ItemCount Then
-            PluginList.Items.Add(New SessionRecord With {.Id = SessionRecord.EmptyId})
+        If i <= AppState.PluginCatalogInstance.LocalZoneCount Then
+            PluginList.Items.Add(New PluginSettings With {.Id = EmptyId})
         End If
         If PluginList.Items.Count > 0 Then
             PluginList.SelectedIndex = 0
         End If
     End Sub
     Friend Function FindPlugin( _
-                ByVal index As PluginKey) _
+                ByVal index As DnsNameKey) _
             As PluginInfo
         Dim fp As PluginInfo
         For Each fp In Plugins
-            ' Keys match by reference, not by their field values.
-            If fp.Key Is index Then Return fp
+            ' Keys match by file name (any case) and type name.
+            If fp.Key = index Then Return fp
         Next
         Return Nothing
     End Function
     Friend Function FindEntry( _
                 ByVal searchId As Guid) _
-            As SessionRecord
-        For Each fc As SessionRecord In PluginList.Items
+            As PluginSettings
+        For Each fc As PluginSettings In PluginList.Items
             If fc.Id = searchId Then
                 Return fc
             End If
@@ -130,7 +130,7 @@ Public NotInheritable Class PluginListForm
         If PluginList.SelectedIndex >= 0 Then
             f = True
             root = CType(PluginList.Items(PluginList.SelectedIndex), _
-                         SessionRecord).Id = SessionRecord.EmptyId
+                         PluginSettings).Id = EmptyId
         End If
         EditButton.Enabled = f And Not root
         RemoveButton.Enabled = f And Not root
@@ -143,7 +143,7 @@ Public NotInheritable Class PluginListForm
         ' Names are compared case-insensitively.
         name = name.ToLower
         For i As Integer = 0 To PluginList.Items.Count - 1
-            If CType(PluginList.Items(i), SessionRecord).Title.ToLower = _
+            If CType(PluginList.Items(i), PluginSettings).DisplayName.ToLower = _
                     name Then Return True
         Next i
         Return False
@@ -152,8 +152,8 @@ Public NotInheritable Class PluginListForm
     Friend Sub OnEditorClosing(ByVal sender As Object, _
                                 ByVal e As System.Windows.Forms.FormClosingEventArgs)
         Dim efc As PluginEditDialog
-        Dim fc As SessionRecord
-        Dim fc2 As SessionRecord
+        Dim fc As PluginSettings
+        Dim fc2 As PluginSettings
         Dim i As Integer
         Dim i2 As Integer
         Dim s2 As String = Nothing
@@ -167,22 +167,22 @@ Public NotInheritable Class PluginListForm
             ' When editing, the selected row is skipped so an entry can keep its own name. When
             ' adding, every row is checked.
             If IsAdding Or PluginList.SelectedIndex <> i Then
-                fc2 = CType(PluginList.Items(i), SessionRecord)
-                If fc.Title.ToLower = fc2.Title.ToLower Then
-                    AppState.ShowError("A filter named " & fc.Title & _
+                fc2 = CType(PluginList.Items(i), PluginSettings)
+                If fc.DisplayName.ToLower = fc2.DisplayName.ToLower Then
+                    AppState.ShowError("A filter named " & fc.DisplayName & _
                         " already exists.")
-                    efc.NameTextBox.Focus()
+                    efc.txtName.Focus()
                     ' Cancelling the close keeps the editor open with its input intact.
                     e.Cancel = True
                     Return
                 End If
-                ' Instance conflicts are checked only against entries whose Appearance is the same
-                ' object. InstanceConflict supplies the message in s2.
-                If fc2.Appearance Is fc.Appearance Then
+                ' Instance conflicts are checked only against entries of the same plug-in.
+                ' InstanceConflict supplies the message in s2.
+                If fc2.Info = fc.Info Then
                     If efc._pluginInstance.InstanceConflict( _
-                                fc.Description, fc2.Description, s2) Then
+                                fc.Config, fc2.Config, s2) Then
                         AppState.ShowError(s2)
-                        efc.NameTextBox.Focus()
+                        efc.txtName.Focus()
                         e.Cancel = True
                         Return
                     End If
@@ -213,9 +213,9 @@ Public NotInheritable Class PluginListForm
         If PluginList.SelectedIndex >= 0 AndAlso EditButton.Enabled Then
             ' Clearing IsAdding makes the closing check skip the selected row.
             IsAdding = False
-            Dim fc As SessionRecord = CType(PluginList.SelectedItem,  _
-                                        SessionRecord)
-            If FindPlugin(fc.Appearance) Is Nothing Then
+            Dim fc As PluginSettings = CType(PluginList.SelectedItem,  _
+                                        PluginSettings)
+            If FindPlugin(fc.Info) Is Nothing Then
                 AppState.ShowError("Cannot edit a filter which is not installed")
                 Return
             End If
@@ -269,48 +269,48 @@ Public NotInheritable Class PluginListForm
             Handles OkButton.Click
 
         If PluginList.Items.Count > 0 Then
-            Dim fl_last As SessionRecord
+            Dim fl_last As PluginSettings
             fl_last = CType(PluginList.Items(PluginList.Items.Count - 1),  _
-                            SessionRecord)
+                            PluginSettings)
             ' A match-kind entry in the last position is refused, and nothing is saved.
-            If fl_last.Appearance.Kind = PluginKind.Match Then
+            If fl_last.Info.Domain = DomainName.Skip Then
                 AppState.ShowError("No filters exist after the match filter (" _
-                            & fl_last.Title & "/" & fl_last.Label & _
+                            & fl_last.DisplayName & "/" & Labels(fl_last.Id) & _
                             "), which restricts everything after it")
                 Return
             End If
         End If
 
         Dim i As Integer
-        Dim fc As SessionRecord
-        Dim old_settings As ItemListSetting
+        Dim fc As PluginSettings
+        Dim old_settings As PlugInCollection
         ' The previous settings are kept so their entry ids can be matched against open dock
         ' windows once the new list is in place.
         old_settings = AppState.PluginCatalogInstance
-        AppState.PluginCatalogInstance = New ItemListSetting
+        AppState.PluginCatalogInstance = New PlugInCollection
         For i = 0 To PluginList.Items.Count - 1
-            fc = CType(PluginList.Items(i), SessionRecord)
-            ' The marker's position becomes ItemCount, and the marker itself is not stored. For
-            ' example, A, B, marker, C saves entries A, B, C with ItemCount 2. Without a marker,
-            ' ItemCount keeps the value a new ItemListSetting starts with.
-            If fc.Id = SessionRecord.EmptyId Then
-                AppState.PluginCatalogInstance.ItemCount = i
+            fc = CType(PluginList.Items(i), PluginSettings)
+            ' The marker's position becomes LocalZoneCount, and the marker itself is not stored. For
+            ' example, A, B, marker, C saves entries A, B, C with LocalZoneCount 2. Without a marker,
+            ' LocalZoneCount keeps the value a new PlugInCollection starts with.
+            If fc.Id = EmptyId Then
+                AppState.PluginCatalogInstance.LocalZoneCount = i
                 Continue For
             End If
-            AppState.PluginCatalogInstance.Items.Add(fc)
+            AppState.PluginCatalogInstance.Instances.Add(fc)
         Next i
         AppInfo.SendCommand(Commands.LogCategory.SettingsChanged, _
-            EntityJson.ToJson(Of ItemListSetting)(AppState.PluginCatalogInstance).EncodeJson(False, 0), _
+            JsonMapX.Serialize(Of PlugInCollection)(AppState.PluginCatalogInstance).EncodeJson(False, 0), _
             String.Empty)
         AppState.LoadViewPlugins()
-        ' An open panel whose entry id is still in AppState.CurrentItems gets the new settings.
+        ' An open panel whose entry id is still in the new settings gets them.
         ' Any other open panel is closed.
-        For Each oldEntry As SessionRecord In old_settings.Items
+        For Each oldEntry As PluginSettings In old_settings.Instances
             Dim iw As TD.SandDock.DockControl
             iw = AppState.MainWindow.DockManager.FindWindow(oldEntry.Id)
             If Not iw Is Nothing Then
                 Dim fImportEx As Boolean = False
-                For Each fc In AppState.CurrentItems
+                For Each fc In AppState.PluginCatalogInstance.Instances
                     If oldEntry.Id = fc.Id Then
                         fImportEx = True
                         CType(iw.Controls(0), PluginPanel).ApplySettings(fc)
@@ -343,7 +343,7 @@ Public NotInheritable Class PluginListForm
         Dim doc As System.Xml.XmlDocument
         doc = New Xml.XmlDocument
         ' The copied JSON also carries the running application version.
-        Dim obj As Json.[Object] = EntityJson.ToJson(Of SessionRecord)(CType(PluginList.SelectedItem, SessionRecord))
+        Dim obj As Json.[Object] = JsonMapX.Serialize(Of PluginSettings)(CType(PluginList.SelectedItem, PluginSettings))
         obj.Add("DNSGUI-Version", My.Application.Info.Version.ToString())
         My.Computer.Clipboard.SetText(obj.EncodeJson(True, 0))
 

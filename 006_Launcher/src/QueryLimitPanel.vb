@@ -14,7 +14,7 @@ Partial Public NotInheritable Class QueryLimitPanel
     Friend Overrides Sub LoadSettings(ByVal src As ServerSettings)
         ' NumericUpDown rejects values outside 2 to 9999, so the stored setting must lie in that
         ' range.
-        LimitBox.Value = src.MaxConcurrentQueries
+        LimitBox.Value = src.ZoneVersionsRetain
     End Sub
 
     ''' <summary>
@@ -24,7 +24,7 @@ Partial Public NotInheritable Class QueryLimitPanel
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal dest As ServerSettings)
-        dest.MaxConcurrentQueries = CInt(LimitBox.Value)
+        dest.ZoneVersionsRetain = CInt(LimitBox.Value)
     End Sub
 
 End Class

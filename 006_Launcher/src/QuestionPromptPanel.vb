@@ -11,20 +11,20 @@ Partial Public NotInheritable Class QuestionPromptPanel
         InitializeComponent()
     End Sub
 
-    Friend Overrides Sub CopyDBtoForm(ByVal rr As DnsRecords.ConfigBase, ByVal hi As PluginListForm, ByVal hasFull As Boolean)
-        With DirectCast(rr, DnsRecords.PairRecord)
-            mQuestion_ID = .rw
-            mQuestExtn_ID = .rx
-            GetUseDefaultCheck().Checked = .sc
-            Dim entry As SessionRecord = hi.FindEntry(.rw)
+    Friend Overrides Sub LoadSettings(ByVal rr As DnsRules.RuleBase, ByVal hi As PluginListForm, ByVal hasFull As Boolean)
+        With DirectCast(rr, DnsRules.PluginQuestionRule)
+            mQuestion_ID = .PluginId
+            mQuestExtn_ID = .QuestionId
+            GetUseDefaultCheck().Checked = .Negated
+            Dim entry As PluginSettings = hi.FindEntry(.PluginId)
             ' The plugin assembly and type named by the entry are loaded at run time. If the type
             ' is missing, questions is Nothing and the next line throws.
             Dim questions As IQuestions = CType( _
-                System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & StringTable.kn(-1842933850) & entry.Appearance.ada) _
-                .CreateInstance(entry.Appearance.adb), IQuestions)
+                System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & StringTable.kn(-1842933850) & entry.Info.Name) _
+                .CreateInstance(entry.Info.Suffix), IQuestions)
             ' The stored index must be within the plugin's question list.
             PromptLabel.Text = questions.QuestionList()(mQuestExtn_ID).ValuePrompt
-            ValueBox.Text = .ry
+            ValueBox.Text = .QuestionConfig
         End With
     End Sub
 
@@ -38,12 +38,12 @@ Partial Public NotInheritable Class QuestionPromptPanel
         End If
     End Function
 
-    Friend Overrides Function CreateSettings() As DnsRecords.ConfigBase
-        Dim ExtnObj As DnsRecords.PairRecord = DirectCast(DnsRecords.qe(ItemKind.PluginQuestion), DnsRecords.PairRecord)
-        ExtnObj.rw = mQuestion_ID
-        ExtnObj.rx = mQuestExtn_ID
-        ExtnObj.ry = ValueBox.Text.Trim
-        ExtnObj.sc = GetUseDefaultCheck().Checked
+    Friend Overrides Function CreateSettings() As DnsRules.RuleBase
+        Dim ExtnObj As DnsRules.PluginQuestionRule = DirectCast(DnsRules.CreateRule(RecordKind.plugInQuestion), DnsRules.PluginQuestionRule)
+        ExtnObj.PluginId = mQuestion_ID
+        ExtnObj.QuestionId = mQuestExtn_ID
+        ExtnObj.QuestionConfig = ValueBox.Text.Trim
+        ExtnObj.Negated = GetUseDefaultCheck().Checked
         Return ExtnObj
     End Function
 

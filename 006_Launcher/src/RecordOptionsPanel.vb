@@ -13,45 +13,45 @@ Public NotInheritable Class RecordOptionsPanel
     End Sub
 
     Friend Overrides Sub LoadSettings(ByVal settings As ServerSettings)
-        EnabledCheck.Checked = settings.IgnoreErrors
-        StaticFlagCheck.Checked = settings.ServeStale
-        CachedFlagCheck.Checked = settings.DnsOverUdp
-        CompressFlagCheck.Checked = settings.DnsOverTcp
-        UdpSizeBox.Value = settings.EdnsBufferSize
-        TtlEnableCheck.Checked = settings.LogToFile
-        TtlTextBox.Text = settings.DefaultKey.ToString
+        EnabledCheck.Checked = settings.RoundRobin
+        StaticFlagCheck.Checked = settings.SendNotify
+        CachedFlagCheck.Checked = settings.AutoUpdateRoot
+        CompressFlagCheck.Checked = settings.StandardEmptyZones
+        UdpSizeBox.Value = settings.EdnsPayload
+        TtlEnableCheck.Checked = settings.BindVersionEnabled
+        TtlTextBox.Text = settings.BindVersionText.ToString
         ' CheckedChanged fires only when the value changes. The dependent controls start disabled,
         ' which matches an unchecked box.
-        ExtendedTimeCheck.Checked = settings.AllowZoneTransfer
-        TtlControl.Value = settings.MaxUdpPayload
+        ExtendedTimeCheck.Checked = settings.LccEnabled
+        TtlControl.Value = settings.LccMax
         ' Setting SelectedIndex raises SelectedIndexChanged, which enables the paired checkbox.
         ' Each combo holds three items, so an index outside -1 to 2 throws.
-        SecondaryModeCombo.SelectedIndex = settings.TcpBacklog
-        SecondaryOptionCheck.Checked = settings.RequireTls
-        PrimaryModeCombo.SelectedIndex = settings.IdleTimeout
-        ReverseOptionCheck.Checked = settings.KeepAlive
+        SecondaryModeCombo.SelectedIndex = settings.UdpRootProc
+        SecondaryOptionCheck.Checked = settings.UdpRootLog
+        PrimaryModeCombo.SelectedIndex = settings.UdpAnyProc
+        ReverseOptionCheck.Checked = settings.UdpAnyLog
     End Sub
     Friend Overrides Sub ValidateInput(ByRef errorText As String, ByRef focusControl As System.Windows.Forms.Control)
 
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal settings As ServerSettings)
-        settings.IgnoreErrors = EnabledCheck.Checked
-        settings.ServeStale = StaticFlagCheck.Checked
-        settings.DnsOverUdp = CachedFlagCheck.Checked
-        settings.DnsOverTcp = CompressFlagCheck.Checked
+        settings.RoundRobin = EnabledCheck.Checked
+        settings.SendNotify = StaticFlagCheck.Checked
+        settings.AutoUpdateRoot = CachedFlagCheck.Checked
+        settings.StandardEmptyZones = CompressFlagCheck.Checked
         ' CUShort throws OverflowException for values outside 0 to 65535.
-        settings.EdnsBufferSize = CUShort(UdpSizeBox.Value)
-        settings.DefaultKey = DomainParser.cca(TtlTextBox.Text.Trim)
+        settings.EdnsPayload = CUShort(UdpSizeBox.Value)
+        settings.BindVersionText = PascalString.FromAsciiTruncated(TtlTextBox.Text.Trim)
         ' This must follow the DefaultKey assignment because it reads the freshly parsed value. A
         ' checked box saves as off when cbp() is not above zero.
-        settings.LogToFile = TtlEnableCheck.Checked And settings.DefaultKey.cbp() > 0
-        settings.AllowZoneTransfer = ExtendedTimeCheck.Checked
-        settings.MaxUdpPayload = TtlControl.Value
-        settings.TcpBacklog = SecondaryModeCombo.SelectedIndex
-        settings.RequireTls = SecondaryOptionCheck.Checked
-        settings.IdleTimeout = PrimaryModeCombo.SelectedIndex
-        settings.KeepAlive = ReverseOptionCheck.Checked
+        settings.BindVersionEnabled = TtlEnableCheck.Checked And settings.BindVersionText.Length > 0
+        settings.LccEnabled = ExtendedTimeCheck.Checked
+        settings.LccMax = TtlControl.Value
+        settings.UdpRootProc = SecondaryModeCombo.SelectedIndex
+        settings.UdpRootLog = SecondaryOptionCheck.Checked
+        settings.UdpAnyProc = PrimaryModeCombo.SelectedIndex
+        settings.UdpAnyLog = ReverseOptionCheck.Checked
     End Sub
 
     Private Sub ExtendedTimeCheck_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExtendedTimeCheck.CheckedChanged

@@ -26,13 +26,13 @@ Public NotInheritable Class RecordTreeEditor
     ''' </summary>
     ''' <param name="theItems">The item collection</param>
     ''' <param name="theApp">The app</param>
-    Friend Sub BindData(theItems As DnsRecords.ClassRecord, theapp As PluginListForm, zoneid As Guid)
+    Friend Sub BindData(theItems As DnsRules.CompositeRule, theapp As PluginListForm, zoneid As Guid)
         ' These must be set before AddNodes and BuildMenus, which both read m_theapp for labels
         ' and the plugin list.
         m_theapp = theapp
         m_ThisZoneId = zoneid
         ' A missing record becomes an empty root, so Nodes(0) always exists.
-        If theItems Is Nothing Then theItems = New DnsRecords.ClassRecord
+        If theItems Is Nothing Then theItems = New DnsRules.CompositeRule
         AddNodes(theItems, RecordTree.Nodes)
         ' Selecting the root raises AfterSelect, which enables Add and Disable. All buttons start
         ' disabled.
@@ -45,13 +45,13 @@ Public NotInheritable Class RecordTreeEditor
     ''' Group items recurse into branch nodes with icon 0. All other items become leaves with icon
     ''' 1. Each branch is expanded.
     ''' </summary>
-    Friend Sub AddNodes(theBaseItem As DnsRecords.ClassRecord, theNodes As TreeNodeCollection)
+    Friend Sub AddNodes(theBaseItem As DnsRules.CompositeRule, theNodes As TreeNodeCollection)
         Dim aNode As New TreeNode(theBaseItem.AsStringUsingNames(m_theapp), 0, 0)
         aNode.Tag = theBaseItem
         theNodes.Add(aNode)
-        For Each aResp As DnsRecords.ConfigBase In theBaseItem.Items
-            If aResp.Kind = ItemKind.Group Then
-                AddNodes(DirectCast(aResp, DnsRecords.ClassRecord), aNode.Nodes)
+        For Each aResp As DnsRules.RuleBase In theBaseItem.SubRules
+            If aResp.Kind = RecordKind.all Then
+                AddNodes(DirectCast(aResp, DnsRules.CompositeRule), aNode.Nodes)
             Else
                 Dim bNode As New TreeNode(aResp.AsStringUsingNames(m_theapp), 1, 1)
                 bNode.Tag = aResp
@@ -72,18 +72,18 @@ Public NotInheritable Class RecordTreeEditor
         'Add Items
         addItem = AddMenuItem(AddMenu.Items, "Add") : With addItem
             ' This overload adds "..." to the text when HasPrompt says the kind opens a dialog.
-            AddMenuItem(.DropDownItems, "Question", ItemKind.AddQuestion)
-            AddMenuItem(.DropDownItems, "Query", ItemKind.AddQuery)
-            AddMenuItem(.DropDownItems, "Action", ItemKind.AddAction)
-            AddMenuItem(.DropDownItems, "List", ItemKind.AddList)
+            AddMenuItem(.DropDownItems, "Question", RecordKind.sourceIP)
+            AddMenuItem(.DropDownItems, "Query", RecordKind.sourceIPv4)
+            AddMenuItem(.DropDownItems, "Action", RecordKind.sourceIPv6)
+            AddMenuItem(.DropDownItems, "List", RecordKind.destIP)
             Dim subItem = AddMenuItem(.DropDownItems, "Group")
-            AddActionsToMenu(subItem, ItemKind.AddGroup)
+            AddActionsToMenu(subItem, RecordKind.plugIn)
         End With
         addItem = AddMenuItem(AddMenu.Items, "Insert Above") : With addItem
-            AddMenuItem(.DropDownItems, "Question", ItemKind.AboveQuestion)
-            AddMenuItem(.DropDownItems, "Query", ItemKind.AboveQuery)
+            AddMenuItem(.DropDownItems, "Question", RecordKind.domain)
+            AddMenuItem(.DropDownItems, "Query", RecordKind.DomainList)
             Dim subItem = AddMenuItem(.DropDownItems, "Group")
-            AddActionsToMenu(subItem, ItemKind.AboveGroup)
+            AddActionsToMenu(subItem, RecordKind.plugIn_domain)
         End With
 
         addItem = AddMenuItem(AddMenu.Items, "Insert Below") : With addItem
@@ -96,39 +96,39 @@ Public NotInheritable Class RecordTreeEditor
                      DNSRecType.NAPTR, DNSRecType.NS, DNSRecType.NSEC, DNSRecType.NSEC3, DNSRecType.NSEC3PARAM,
                      DNSRecType.PTR, DNSRecType.RP, DNSRecType.RRSIG, DNSRecType.SOA, DNSRecType.SRV,
                      DNSRecType.TLSA, DNSRecType.TXT, DNSRecType.ANY}
-                AddMenuItem(.DropDownItems, ModuleDNSRecTypes.Name(rt) & " = " & ModuleDNSRecTypes.LongName(rt), ItemKind.BelowRecord, Nothing, CInt(rt), False)
+                AddMenuItem(.DropDownItems, ModuleDNSRecTypes.Name(rt) & " = " & ModuleDNSRecTypes.LongName(rt), RecordKind.recType, Nothing, CInt(rt), False)
             Next
         End With
         addItem = AddMenuItem(AddMenu.Items, "Answer") : With addItem
-            AddMenuItem(.DropDownItems, "Question", ItemKind.AnswerQuestion)
-            AddMenuItem(.DropDownItems, "Query", ItemKind.AnswerQuery)
-            AddMenuItem(.DropDownItems, "Action", ItemKind.AnswerAction)
-            AddMenuItem(.DropDownItems, "List", ItemKind.AnswerList)
+            AddMenuItem(.DropDownItems, "Question", RecordKind.sourceIP_answer)
+            AddMenuItem(.DropDownItems, "Query", RecordKind.answerIPv4)
+            AddMenuItem(.DropDownItems, "Action", RecordKind.answerIPv6)
+            AddMenuItem(.DropDownItems, "List", RecordKind.destIP_answer)
             Dim subItem = AddMenuItem(.DropDownItems, "Group")
-            AddActionsToMenu(subItem, ItemKind.AnswerGroup)
+            AddActionsToMenu(subItem, RecordKind.plugIn_answer)
         End With
-        AddMenuItem(AddMenu.Items, "Change to Raw DNS Answer", ItemKind.RawAnswer)
+        AddMenuItem(AddMenu.Items, "Change to Raw DNS Answer", RecordKind.additionalHasIP)
         addItem = AddMenuItem(AddMenu.Items, "Change to")
-        AddMenuItem(addItem.DropDownItems, "Question", ItemKind.ChangeQuestion)
-        AddMenuItem(addItem.DropDownItems, "Query", ItemKind.ChangeQuery)
+        AddMenuItem(addItem.DropDownItems, "Question", RecordKind.sourceIP_additional)
+        AddMenuItem(addItem.DropDownItems, "Query", RecordKind.destIP_additional)
         Dim subItem2 = AddMenuItem(addItem.DropDownItems, "Group")
-        AddActionsToMenu(subItem2, ItemKind.ChangeGroup)
+        AddActionsToMenu(subItem2, RecordKind.plugIn_additional)
 
-        AddMenuItem(AddMenu.Items, "Question", ItemKind.Question)
-        AddMenuItem(AddMenu.Items, "Query", ItemKind.Query)
-        AddMenuItem(AddMenu.Items, "SetValue", ItemKind.SetValue)
-        AddMenuItem(AddMenu.Items, "Other", ItemKind.Other)
+        AddMenuItem(AddMenu.Items, "Question", RecordKind.IsTCP_answer)
+        AddMenuItem(AddMenu.Items, "Query", RecordKind.IsTCP)
+        AddMenuItem(AddMenu.Items, "SetValue", RecordKind.IsEDNS)
+        AddMenuItem(AddMenu.Items, "Other", RecordKind.TimePeriod)
         Dim cqList = AddMenuItem(AddMenu.Items, "CustomQuestion")
-        For Each aref As SessionRecord In m_theapp.GetPluginList().Items
+        For Each aref As PluginSettings In m_theapp.PluginList.Items
             ' The current zone is left out so its own plugin is never offered.
             If aref.Id = m_ThisZoneId Then Continue For
-            Dim cq = m_theapp.FindPlugin(aref.Appearance)
+            Dim cq = m_theapp.FindPlugin(aref.Info)
             If cq IsNot Nothing AndAlso cq.Questions.Count <> 0 Then
-                Dim subItem = AddMenuItem(cqList.DropDownItems, aref.Title)
-                ' The question's position is stored as Value and becomes QuestionIndex. A dialog
+                Dim subItem = AddMenuItem(cqList.DropDownItems, aref.DisplayName)
+                ' The question's position is stored as Value and becomes QuestionId. A dialog
                 ' opens only when the question has a ValuePrompt.
                 For idx = 0 To cq.Questions.Count - 1
-                    AddMenuItem(subItem.DropDownItems, cq.Questions(idx).Question, ItemKind.CustomQuestion, aref.Id, idx, Not String.IsNullOrEmpty(cq.Questions(idx).ValuePrompt))
+                    AddMenuItem(subItem.DropDownItems, cq.Questions(idx).Question, RecordKind.plugInQuestion, aref.Id, idx, Not String.IsNullOrEmpty(cq.Questions(idx).ValuePrompt))
                 Next
             End If
         Next
@@ -136,10 +136,10 @@ Public NotInheritable Class RecordTreeEditor
 
         addItem = AddMenuItem(AddMenu.Items, "Change to")
         ' Values 1 to 4 are handed to ClassRecord.SetMode.
-        AddMenuItem(addItem.DropDownItems, "Question", ItemKind.Group, Nothing, 1, False)
-        AddMenuItem(addItem.DropDownItems, "Query", ItemKind.Group, Nothing, 2, False)
-        AddMenuItem(addItem.DropDownItems, "Setvalue", ItemKind.Group, Nothing, 3, False)
-        AddMenuItem(addItem.DropDownItems, "Customquestion", ItemKind.Group, Nothing, 4, False)
+        AddMenuItem(addItem.DropDownItems, "Question", RecordKind.all, Nothing, 1, False)
+        AddMenuItem(addItem.DropDownItems, "Query", RecordKind.all, Nothing, 2, False)
+        AddMenuItem(addItem.DropDownItems, "Setvalue", RecordKind.all, Nothing, 3, False)
+        AddMenuItem(addItem.DropDownItems, "Customquestion", RecordKind.all, Nothing, 4, False)
 
     End Sub
 
@@ -147,14 +147,14 @@ Public NotInheritable Class RecordTreeEditor
     ''' AboveGroup lists only plugins marked Unique. Every other kind lists only plugins with
     ''' LoopOk. The menu is disabled when nothing qualifies.
     ''' </summary>
-    Private Sub AddActionsToMenu(theMenu As ToolStripMenuItem, theAction As ItemKind)
-        For Each aref As SessionRecord In m_theapp.GetPluginList().Items
+    Private Sub AddActionsToMenu(theMenu As ToolStripMenuItem, theAction As RecordKind)
+        For Each aref As PluginSettings In m_theapp.PluginList.Items
             If aref.Id = m_ThisZoneId Then Continue For
-            Dim act = m_theapp.FindPlugin(aref.Appearance)
+            Dim act = m_theapp.FindPlugin(aref.Info)
             If act Is Nothing Then Continue For
-            If (theAction = ItemKind.AboveGroup) AndAlso Not act.Unique Then Continue For
-            If Not ((theAction = ItemKind.AboveGroup) OrElse act.LoopOk) Then Continue For
-            AddMenuItem(theMenu.DropDownItems, aref.Title, theAction, aref.Id, 0, False)
+            If (theAction = RecordKind.plugIn_domain) AndAlso Not act.ListsDomainName Then Continue For
+            If Not ((theAction = RecordKind.plugIn_domain) OrElse act.ListsIPAddress) Then Continue For
+            AddMenuItem(theMenu.DropDownItems, aref.DisplayName, theAction, aref.Id, 0, False)
         Next
         If theMenu.DropDownItems.Count = 0 Then theMenu.Enabled = False
     End Sub
@@ -162,15 +162,15 @@ Public NotInheritable Class RecordTreeEditor
     Private Function AddMenuItem(theCollection As ToolStripItemCollection, itemtext As String) As ToolStripMenuItem
         Return AddMenuItem(theCollection, itemtext, 0, Nothing, 0, False)
     End Function
-    Private Function AddMenuItem(theCollection As ToolStripItemCollection, itemtext As String, theAction As ItemKind) As ToolStripMenuItem
-        Return AddMenuItem(theCollection, itemtext, theAction, Nothing, 0, DnsRecords.HasPrompt(theAction))
+    Private Function AddMenuItem(theCollection As ToolStripItemCollection, itemtext As String, theAction As RecordKind) As ToolStripMenuItem
+        Return AddMenuItem(theCollection, itemtext, theAction, Nothing, 0, RuleEditing.HasPrompt(theAction))
     End Function
-    Private Function AddMenuItem(theCollection As ToolStripItemCollection, itemtext As String, theAction As ItemKind, condRef As Guid, recType As Integer, hasprompt As Boolean) As ToolStripMenuItem
+    Private Function AddMenuItem(theCollection As ToolStripItemCollection, itemtext As String, theAction As RecordKind, condRef As Guid, recType As Integer, hasprompt As Boolean) As ToolStripMenuItem
         Dim newMenuItem As ToolStripMenuItem
         'Add New Option
         newMenuItem = DirectCast(theCollection.Add(itemtext & If(hasprompt, "...", String.Empty)), ToolStripMenuItem)
         ' Nothing is 0 for an enum, so submenu headers built with kind 0 get no click handler and
-        ' no tag. Any ItemKind whose value is 0 would also be unclickable.
+        ' no tag. Any RecordKind whose value is 0 would also be unclickable.
         If theAction <> Nothing Then
             AddHandler newMenuItem.Click, AddressOf NewMenuItemClick
             newMenuItem.Tag = New MenuActionTag With {.Action = theAction, .ItemId = condRef, .Value = recType, .NeedsPrompt = hasprompt}
@@ -187,31 +187,31 @@ Public NotInheritable Class RecordTreeEditor
         If RecordTree.SelectedNode Is Nothing Then Return
         Dim mytag = DirectCast(DirectCast(sender, ToolStripMenuItem).Tag, MenuActionTag)
 
-        Dim theNode As DnsRecords.ConfigBase = DnsRecords.CreateItem(mytag.Action)
+        Dim theNode As DnsRules.RuleBase = DnsRules.CreateRule(mytag.Action)
         ' These fields are set before any dialog so that the dialog opens with the plugin,
         ' question, record type or mode already chosen.
         Select Case mytag.Action
-            Case ItemKind.CustomQuestion
-                With DirectCast(theNode, DnsRecords.PairRecord) : .QuestionGuid = mytag.ItemId : .QuestionIndex = mytag.Value : End With
-            Case ItemKind.AddGroup, ItemKind.AboveGroup, ItemKind.AnswerGroup, ItemKind.ChangeGroup
-                DirectCast(theNode, DnsRecords.NamedRecord).RefId = mytag.ItemId
-            Case ItemKind.BelowRecord
-                DirectCast(theNode, DnsRecords.ResourceRecord).RecordType = CType(mytag.Value, DNSRecType)
-            Case ItemKind.Group
-                DirectCast(theNode, DnsRecords.ClassRecord).SetMode(mytag.Value)
+            Case RecordKind.plugInQuestion
+                With DirectCast(theNode, DnsRules.PluginQuestionRule) : .PluginId = mytag.ItemId : .QuestionId = mytag.Value : End With
+            Case RecordKind.plugIn, RecordKind.plugIn_domain, RecordKind.plugIn_answer, RecordKind.plugIn_additional
+                DirectCast(theNode, DnsRules.PluginListRule).PluginId = mytag.ItemId
+            Case RecordKind.recType
+                DirectCast(theNode, DnsRules.RecordTypeRule).RecordType = CType(mytag.Value, DNSRecType)
+            Case RecordKind.all
+                DirectCast(theNode, DnsRules.CompositeRule).SetMode(mytag.Value)
         End Select
 
         If mytag.NeedsPrompt Then
             Dim proForm = theNode.GetEditDialog()
-            proForm.CreateUI(theNode, m_theapp, True)
+            proForm.LoadSettings(theNode, m_theapp, True)
             If proForm.ShowDialog() <> DialogResult.OK Then Return
             ' The dialog's result replaces the created item, so the object from CreateItem may be
             ' discarded.
             theNode = proForm.CreateSettings()
         End If
-        Dim newItem As New TreeNode(theNode.AsStringUsingNames(m_theapp), If(theNode.Kind = ItemKind.Group, 0, 1), If(theNode.Kind = ItemKind.Group, 0, 1))
+        Dim newItem As New TreeNode(theNode.AsStringUsingNames(m_theapp), If(theNode.Kind = RecordKind.all, 0, 1), If(theNode.Kind = RecordKind.all, 0, 1))
         newItem.Tag = theNode
-        If DirectCast(RecordTree.SelectedNode.Tag, DnsRecords.ConfigBase).Kind = ItemKind.Group Then
+        If DirectCast(RecordTree.SelectedNode.Tag, DnsRules.RuleBase).Kind = RecordKind.all Then
             RecordTree.SelectedNode.Nodes.Add(newItem)
         Else
             RecordTree.SelectedNode.Parent.Nodes.Add(newItem)
@@ -223,25 +223,25 @@ Public NotInheritable Class RecordTreeEditor
         AddMenu.Show(AddButton, 0, AddButton.Height)
     End Sub
 
-    Friend Function ExtractRoot() As DnsRecords.ClassRecord
+    Friend Function ExtractRoot() As DnsRules.CompositeRule
         Dim thecollection = BuildAnItem(RecordTree.Nodes(0))
-        ' EnsureMinimums runs only after the whole tree has been copied back.
-        thecollection.EnsureMinimums()
+        ' Flatten runs only after the whole tree has been copied back.
+        thecollection.Flatten()
         Return thecollection
     End Function
 
-    Private Function BuildAnItem(theNode As TreeNode) As DnsRecords.ClassRecord
-        Dim theItems As DnsRecords.ClassRecord = theNode.Tag
-        ' This clears and refills the Items of the same ClassRecord objects that BindData placed
+    Private Function BuildAnItem(theNode As TreeNode) As DnsRules.CompositeRule
+        Dim theItems As DnsRules.CompositeRule = theNode.Tag
+        ' This clears and refills the SubRules of the same ClassRecord objects that BindData placed
         ' in the node tags, so the bound records are changed in place. Child order follows the
         ' tree's node order.
-        theItems.Items.Clear()
+        theItems.SubRules.Clear()
         For Each aNode As TreeNode In theNode.Nodes
-            Dim aResp As DnsRecords.ConfigBase = aNode.Tag
-            If (aResp.Kind = ItemKind.Group) Then
-                theItems.Items.Add(BuildAnItem(aNode))
+            Dim aResp As DnsRules.RuleBase = aNode.Tag
+            If (aResp.Kind = RecordKind.all) Then
+                theItems.SubRules.Add(BuildAnItem(aNode))
             Else
-                theItems.Items.Add(aResp)
+                theItems.SubRules.Add(aResp)
             End If
         Next
         Return theItems
@@ -285,9 +285,9 @@ Public NotInheritable Class RecordTreeEditor
         ' A drop target must be a group, must not be the dragged node or its current parent, and a
         ' dragged group may not go into its own subtree, which would make a cycle. The dropped
         ' node is appended as the target's last child.
-        If destNode Is Nothing OrElse DirectCast(destNode.Tag, DnsRecords.ConfigBase).Kind <> ItemKind.Group OrElse destNode Is m_DraggedItem _
+        If destNode Is Nothing OrElse DirectCast(destNode.Tag, DnsRules.RuleBase).Kind <> RecordKind.all OrElse destNode Is m_DraggedItem _
                         OrElse m_DraggedItem.Parent Is destNode _
-                        OrElse (DirectCast(m_DraggedItem.Tag, DnsRecords.ConfigBase).Kind = ItemKind.Group AndAlso NodeChildOf(m_DraggedItem, destNode)) _
+                        OrElse (DirectCast(m_DraggedItem.Tag, DnsRules.RuleBase).Kind = RecordKind.all AndAlso NodeChildOf(m_DraggedItem, destNode)) _
                             Then Return Nothing Else Return destNode
     End Function
 
@@ -316,7 +316,7 @@ Public NotInheritable Class RecordTreeEditor
             AddButton.Enabled = True
             ToggleButton.Enabled = True
             ' Edit is enabled only for kinds that have a dialog.
-            EditButton.Enabled = DnsRecords.HasPrompt(DirectCast(RecordTree.SelectedNode.Tag, DnsRecords.ConfigBase).Kind)
+            EditButton.Enabled = RuleEditing.HasPrompt(DirectCast(RecordTree.SelectedNode.Tag, DnsRules.RuleBase).Kind)
             ' The root cannot be removed or moved.
             If RecordTree.SelectedNode Is RecordTree.Nodes(0) Then
                 RemoveButton.Enabled = False
@@ -333,14 +333,14 @@ Public NotInheritable Class RecordTreeEditor
 
     Private Sub EditButton_Click(sender As Object, e As EventArgs) Handles EditButton.Click
         If RecordTree.SelectedNode Is Nothing Then Return
-        Dim theNode As DnsRecords.ConfigBase = RecordTree.SelectedNode.Tag
-        If Not DnsRecords.HasPrompt(theNode.Kind) Then Return
+        Dim theNode As DnsRules.RuleBase = RecordTree.SelectedNode.Tag
+        If Not RuleEditing.HasPrompt(theNode.Kind) Then Return
 
         Dim proForm = theNode.GetEditDialog()
-        proForm.CreateUI(DirectCast(RecordTree.SelectedNode.Tag, DnsRecords.ConfigBase), m_theapp, False)
+        proForm.LoadSettings(DirectCast(RecordTree.SelectedNode.Tag, DnsRules.RuleBase), m_theapp, False)
         If proForm.ShowDialog() <> DialogResult.OK Then Return
         theNode = proForm.CreateSettings()
-        ' A new object may replace the tag. For a group, BuildAnItem later fills the Items of
+        ' A new object may replace the tag. For a group, BuildAnItem later fills the SubRules of
         ' whatever record the tag then holds, from the child nodes.
         RecordTree.SelectedNode.Tag = theNode
         RecordTree.SelectedNode.Text = theNode.AsStringUsingNames(m_theapp)
@@ -379,16 +379,16 @@ Public NotInheritable Class RecordTreeEditor
 
     Private Sub ToggleButton_Click(sender As Object, e As EventArgs) Handles ToggleButton.Click
         If RecordTree.SelectedNode Is Nothing Then Return
-        Dim theNode As DnsRecords.ConfigBase = RecordTree.SelectedNode.Tag
+        Dim theNode As DnsRules.RuleBase = RecordTree.SelectedNode.Tag
         ' This flips the flag on the tagged record itself. The label is then rebuilt from the
         ' changed record.
-        theNode.IsDisabled = Not theNode.IsDisabled
+        theNode.Negated = Not theNode.Negated
         RecordTree.SelectedNode.Text = theNode.AsStringUsingNames(m_theapp)
     End Sub
 
     Private NotInheritable Class NodeLabel
-        Friend _store As PluginListForm, _item As DnsRecords.ConfigBase
-        Friend Sub New(theitem As DnsRecords.ConfigBase, theapp As PluginListForm)
+        Friend _store As PluginListForm, _item As DnsRules.RuleBase
+        Friend Sub New(theitem As DnsRules.RuleBase, theapp As PluginListForm)
             _item = theitem
             _store = theapp
         End Sub
@@ -402,7 +402,7 @@ Public NotInheritable Class RecordTreeEditor
     ''' type, question index or group mode.
     ''' </summary>
     Private NotInheritable Class MenuActionTag
-        Friend Action As ItemKind
+        Friend Action As RecordKind
         Friend ItemId As Guid
         Friend Value As Integer
         Friend NeedsPrompt As Boolean

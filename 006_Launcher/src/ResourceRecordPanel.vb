@@ -6,21 +6,21 @@ Partial Public NotInheritable Class ResourceRecordPanel
         Identifier = StringTable.kn(-1842916854)
     End Sub
 
-    Friend Overrides Sub CopyDBtoForm(ByVal rr As ServerSettings)
-        Select Case rr.TransportMode
-            Case ServerSettings.TransportKind.None
+    Friend Overrides Sub LoadSettings(ByVal rr As ServerSettings)
+        Select Case rr.SuspendedAction
+            Case ServerSettings.SuspendedAction2.Refuse
                 DefaultRadio.Checked = True
-            Case ServerSettings.TransportKind.IPv4
+            Case ServerSettings.SuspendedAction2.NotHere
                 SecondRadio.Checked = True
-            Case ServerSettings.TransportKind.IPv6
+            Case ServerSettings.SuspendedAction2.Synth
                 CustomRadio.Checked = True
         End Select
-        Ipv4Box.Value = rr.RootIPv4
-        Ipv6Box.Value = rr.RootIPv6
+        Ipv4Box.Value = rr.SuspendedSynthA
+        Ipv6Box.Value = rr.SuspendedSynthAaaa
         ' RootName is shown only when it is not the root. SaveSettings writes the root back when
         ' the box is blank or invalid, so the root means no zone was entered.
-        If Not rr.RootName.IsRoot Then DomainBox.Value = rr.RootName
-        CommentBox.Text = rr.TrustAnchor.ToString
+        If Not rr.SuspendedSynthMx.IsRoot Then DomainBox.Value = rr.SuspendedSynthMx
+        CommentBox.Text = rr.SuspendedSynthTxt.ToString
     End Sub
 
     Friend Overrides Sub ValidateInput(ByRef message As String, ByRef ctl As System.Windows.Forms.Control)
@@ -47,18 +47,18 @@ Partial Public NotInheritable Class ResourceRecordPanel
 
     Friend Overrides Sub SaveSettings(ByVal rr As ServerSettings)
         If DefaultRadio.Checked Then
-            rr.TransportMode = ServerSettings.TransportKind.None
+            rr.SuspendedAction = ServerSettings.SuspendedAction2.Refuse
         ElseIf SecondRadio.Checked Then
-            rr.TransportMode = ServerSettings.TransportKind.IPv4
+            rr.SuspendedAction = ServerSettings.SuspendedAction2.NotHere
         Else
-            rr.TransportMode = ServerSettings.TransportKind.IPv6
+            rr.SuspendedAction = ServerSettings.SuspendedAction2.Synth
         End If
         ' Blank or invalid addresses are stored as Nothing rather than rejected. This also happens
         ' when custom mode is off and the fields were not checked.
-        If Ipv4Box.IsValid Then rr.RootIPv4 = DirectCast(Ipv4Box.Value, WelviLix.SimpleDNS.SdnsIPv4) Else rr.RootIPv4 = Nothing
-        If Ipv6Box.IsValid Then rr.RootIPv6 = DirectCast(Ipv6Box.Value, WelviLix.SimpleDNS.SdnsIPv6) Else rr.RootIPv6 = Nothing
-        If DomainBox.IsValid Then rr.RootName = DomainBox.Value Else rr.RootName = WelviLix.SimpleDNS.DomName.Root
-        rr.TrustAnchor = DomainParser.cca(CommentBox.Text.Trim)
+        If Ipv4Box.IsValid Then rr.SuspendedSynthA = DirectCast(Ipv4Box.Value, WelviLix.SimpleDNS.SdnsIPv4) Else rr.SuspendedSynthA = Nothing
+        If Ipv6Box.IsValid Then rr.SuspendedSynthAaaa = DirectCast(Ipv6Box.Value, WelviLix.SimpleDNS.SdnsIPv6) Else rr.SuspendedSynthAaaa = Nothing
+        If DomainBox.IsValid Then rr.SuspendedSynthMx = DomainBox.Value Else rr.SuspendedSynthMx = WelviLix.SimpleDNS.DomName.Root
+        rr.SuspendedSynthTxt = PascalString.FromAsciiTruncated(CommentBox.Text.Trim)
     End Sub
 
     Private Sub rbAnyChecked(ByVal sender As Object, ByVal e As System.EventArgs) Handles DefaultRadio.CheckedChanged, SecondRadio.CheckedChanged, CustomRadio.CheckedChanged

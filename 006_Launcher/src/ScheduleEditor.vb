@@ -7,17 +7,17 @@ Partial Public NotInheritable Class ScheduleEditor
         InitializeComponent()
 
         ' Index 0 is the "Mon." box and 6 is "Sun."; ApplyScheduleData and ReadScheduleData map
-        ' daySelection by this order.
+        ' Days by this order.
         daysChecks = New CheckBox() {Me.DayCheckBox1, Me.DayCheckBox2, Me.DayCheckBox3, Me.DayCheckBox4, Me.DayCheckBox5, Me.DayCheckBox6, Me.DayCheckBox7}
 
     End Sub
-    Friend Overrides Sub SetControl(ByVal obj As DnsRecords.ConfigBase, ByVal proot As PluginListForm, ByVal readOnly_Renamed As Boolean)
+    Friend Overrides Sub LoadSettings(ByVal obj As DnsRules.RuleBase, ByVal proot As PluginListForm, ByVal readOnly_Renamed As Boolean)
 
         If obj IsNot Nothing Then
-            ' Any obj that is not a ScheduleItem throws here; a null obj leaves the designer
+            ' Any obj that is not a ScheduleRule throws here; a null obj leaves the designer
             ' defaults in place.
-            ApplyScheduleData(CType(obj, DnsRecords.ScheduleItem).StateInfo)
-            GetUseDefaultCheck.Checked = obj.Enabled
+            ApplyScheduleData(CType(obj, DnsRules.ScheduleRule).Schedule)
+            GetUseDefaultCheck.Checked = obj.Negated
         End If
     End Sub
 
@@ -48,11 +48,11 @@ Partial Public NotInheritable Class ScheduleEditor
         Return True
 
     End Function
-    Friend Overrides Function CreateSettings() As DnsRecords.ConfigBase
-        Dim ps As DnsRecords.ScheduleItem = CType(DnsRecords.CreateInstance(ItemKind.Schedule), DnsRecords.ScheduleItem)
+    Friend Overrides Function CreateSettings() As DnsRules.RuleBase
+        Dim ps As DnsRules.ScheduleRule = CType(DnsRules.CreateRule(RecordKind.TimePeriod), DnsRules.ScheduleRule)
 
-        ps.StateInfo = Me.ReadScheduleData
-        ps.Enabled = Me.GetUseDefaultCheck.Checked
+        ps.Schedule = Me.ReadScheduleData
+        ps.Negated = Me.GetUseDefaultCheck.Checked
 
         Return ps
     End Function
@@ -71,10 +71,10 @@ Partial Public NotInheritable Class ScheduleEditor
         Me.EndDatePicker.Enabled = Me.DateRangeRadio.Checked
     End Sub
 
-    Friend Sub ApplyScheduleData(ByVal timeInfo As DnsRecords.ScheduleData)
+    Friend Sub ApplyScheduleData(ByVal timeInfo As DnsRules.WeekSchedule)
 
-        ' A True dayTimeRange means all times, so it selects AllTimesRadio, not the time window.
-        If timeInfo.dayTimeRange Then
+        ' A True IsAllDay means all times, so it selects AllTimesRadio, not the time window.
+        If timeInfo.IsAllDay Then
             Me.AllTimesRadio.Checked = True
         Else
             Me.AllDayRadio.Checked = True
@@ -82,15 +82,15 @@ Partial Public NotInheritable Class ScheduleEditor
 
         ' Only the time of day is read back, so the base date does not matter; 30600 seconds shows
         ' as 8:30.
-        Me.StartTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.beginSeconds)
-        Me.EndTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.endSeconds)
+        Me.StartTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.StartSeconds)
+        Me.EndTimePicker.Value = New DateTime(630822816000000000L).AddSeconds(timeInfo.EndSeconds)
 
 
         For i As Integer = 0 To 6
-            Me.daysChecks(i).Checked = timeInfo.daySelection(i)
+            Me.daysChecks(i).Checked = timeInfo.Days(i)
         Next
 
-        If timeInfo.totalDayRange Then
+        If timeInfo.AllDates Then
             Me.AllDatesRadio.Checked = True
         Else
             Me.DateRangeRadio.Checked = True
@@ -98,31 +98,31 @@ Partial Public NotInheritable Class ScheduleEditor
 
         ' Dates are loaded even when all dates is chosen, so switching to a range shows the saved
         ' values.
-        Me.StartDatePicker.Value = timeInfo.beginDate
-        Me.EndDatePicker.Value = timeInfo.endDate
+        Me.StartDatePicker.Value = timeInfo.StartDate
+        Me.EndDatePicker.Value = timeInfo.EndDate
 
 
     End Sub
 
 
-    Friend Function ReadScheduleData() As DnsRecords.ScheduleData
+    Friend Function ReadScheduleData() As DnsRules.WeekSchedule
 
-        Dim ps As New DnsRecords.ScheduleData
-        ps.dayTimeRange = Me.AllTimesRadio.Checked
+        Dim ps As New DnsRules.WeekSchedule
+        ps.IsAllDay = Me.AllTimesRadio.Checked
 
         ' Stays within 0..86399; 17:00 gives 61200.
-        ps.beginSeconds = CInt(Me.StartTimePicker.Value.TimeOfDay.TotalSeconds)
-        ps.endSeconds = CInt(Me.EndTimePicker.Value.TimeOfDay.TotalSeconds)
+        ps.StartSeconds = CInt(Me.StartTimePicker.Value.TimeOfDay.TotalSeconds)
+        ps.EndSeconds = CInt(Me.EndTimePicker.Value.TimeOfDay.TotalSeconds)
 
 
         For i As Integer = 0 To 6
-            ps.daySelection(i) = Me.daysChecks(i).Checked
+            ps.Days(i) = Me.daysChecks(i).Checked
         Next
 
 
-        ps.totalDayRange = Me.AllDatesRadio.Checked
-        ps.beginDate = Me.StartDatePicker.Value.Date
-        ps.endDate = Me.EndDatePicker.Value.Date
+        ps.AllDates = Me.AllDatesRadio.Checked
+        ps.StartDate = Me.StartDatePicker.Value.Date
+        ps.EndDate = Me.EndDatePicker.Value.Date
         Return ps
 
     End Function

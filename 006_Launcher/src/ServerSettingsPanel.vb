@@ -15,29 +15,29 @@ Public NotInheritable Class ServerSettingsPanel
     End Sub
 
     Friend Overrides Sub LoadSettings(ByVal settings As ServerSettings)
-        EnableCheckBox.Checked = settings.UseTcpFallback
+        EnableCheckBox.Checked = settings.RemoteManEnabled
 
         ' Index 0 is the "none" entry. The loop below starts at 1, and SaveSettings maps index 0
         ' or below to no address.
         ServerList.Items.Add(StringTable.kn(-1842917942))
-        For Each entry As ServerSettings.AddressEntry In AppState.AllowedSubnets
+        For Each entry As ServerSettings.LocalAddress In AppState.AllowedSubnets
             ServerList.Items.Add(entry.Address)
         Next
-        If settings.IsExternalIpUnset() Then
+        If settings.HasNoRemoteIP() Then
             ServerList.SelectedIndex = 0
         Else
             ' If no address matches, the selection stays at -1, and ValidateInput rejects the
             ' settings while the feature is enabled.
             For i As Integer = 1 To ServerList.Items.Count - 1
-                If CType(ServerList.Items(i), SdnsIP) = settings.ExternalIP Then
+                If CType(ServerList.Items(i), SdnsIP) = settings.RemoteManIP Then
                     ServerList.SelectedIndex = i
                     Exit For
                 End If
             Next
         End If
 
-        PortBox.Value = settings.ManagementPort
-        storedKeyHash = settings.KeyHash
+        PortBox.Value = settings.RemoteManPort
+        storedKeyHash = settings.RemoteManPassword
         PasswordBox.Text = If(storedKeyHash Is Nothing, String.Empty, StringTable.kn(-1842918097))
     End Sub
 
@@ -56,18 +56,18 @@ Public NotInheritable Class ServerSettingsPanel
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal settings As ServerSettings)
-        settings.UseTcpFallback = EnableCheckBox.Checked
+        settings.RemoteManEnabled = EnableCheckBox.Checked
 
         If ServerList.SelectedIndex <= 0 Then
-            settings.ExternalIP = Nothing
+            settings.RemoteManIP = Nothing
         Else
-            settings.ExternalIP = CType(ServerList.SelectedItem, SdnsIP)
+            settings.RemoteManIP = CType(ServerList.SelectedItem, SdnsIP)
         End If
 
-        settings.ManagementPort = PortBox.Value
+        settings.RemoteManPort = PortBox.Value
         ' Text still equal to the placeholder set in LoadSettings means the password was not
         ' edited, so the stored hash is kept; both sites must use the same table entry.
-        settings.KeyHash = If(PasswordBox.Text = StringTable.kn(-1842918097), storedKeyHash, HostServices.HashPassword(PasswordBox.Text.Trim()))
+        settings.RemoteManPassword = If(PasswordBox.Text = StringTable.kn(-1842918097), storedKeyHash, HostServices.HashPassword(PasswordBox.Text.Trim()))
     End Sub
 
     Private Sub EnableCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EnableCheckBox.CheckedChanged

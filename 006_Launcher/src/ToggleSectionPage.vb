@@ -11,16 +11,16 @@ Public NotInheritable Class ToggleSectionPage
     Friend Overrides Sub LoadSettings(ByVal this As ServerSettings)
         ' Setting Checked raises CheckedChanged, which enables both boxes and the note. If the
         ' value stays False, no event fires and they keep their disabled state from the designer.
-        EnableCheckBox.Checked = this.LogQueries
-        UpperGroupBox.SetValue(this.MinTtl.asString)
-        LowerGroupBox.SetValue(this.MaxTtl.asString)
+        EnableCheckBox.Checked = this.ResponseFilterEnabled
+        UpperGroupBox.SetValue(this.RemoveFilter.ToIPACL())
+        LowerGroupBox.SetValue(this.TrustedFilter.ToIPACL())
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal this As ServerSettings)
-        this.LogQueries = EnableCheckBox.Checked
+        this.ResponseFilterEnabled = EnableCheckBox.Checked
         ' Both boxes are saved even while disabled, so their values survive unchecking.
-        this.MinTtl = UpperGroupBox.GetValue.asUri
-        this.MaxTtl = LowerGroupBox.GetValue.asUri
+        this.RemoveFilter = UpperGroupBox.GetValue.Items
+        this.TrustedFilter = LowerGroupBox.GetValue.Items
     End Sub
 
     ''' <summary>

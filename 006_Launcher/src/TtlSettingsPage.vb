@@ -15,13 +15,13 @@ Partial Public NotInheritable Class TtlSettingsPage
     End Sub
 
     Friend Overrides Sub LoadSettings(ByVal obj As ServerSettings)
-        EnableCheckBox.Checked = obj.ClampTtl
-        MaxTtlControl.Value = obj.MaxTtlSeconds
-        MinTtlControl.Value = obj.MinTtlSeconds
-        MinValueBox.Value = obj.MaxCacheBytes
-        NegativeTtlCheckBox.Checked = obj.RetryCount > 0
-        NegativeTtlControl.Value = obj.RetryCount
-        ExtraOptionCheckBox.Checked = obj.UseStaleAnswers
+        EnableCheckBox.Checked = obj.CacheEnabled
+        MaxTtlControl.Value = obj.CacheMaxTtl
+        MinTtlControl.Value = obj.CacheMaxNegativeTtl
+        MinValueBox.Value = obj.CacheMaxRecords
+        NegativeTtlCheckBox.Checked = obj.CacheMinTtl > 0
+        NegativeTtlControl.Value = obj.CacheMinTtl
+        ExtraOptionCheckBox.Checked = obj.CacheReload
     End Sub
 
     Friend Overrides Sub ValidateInput(ByRef msg As String, ByRef ctrl As Control)
@@ -36,14 +36,14 @@ Partial Public NotInheritable Class TtlSettingsPage
     End Sub
 
     Friend Overrides Sub SaveSettings(ByVal obj As ServerSettings)
-        obj.ClampTtl = EnableCheckBox.Checked
-        obj.MaxTtlSeconds = MaxTtlControl.Value
-        obj.MinTtlSeconds = MinTtlControl.Value
-        obj.MaxCacheBytes = MinValueBox.Value
+        obj.CacheEnabled = EnableCheckBox.Checked
+        obj.CacheMaxTtl = MaxTtlControl.Value
+        obj.CacheMaxNegativeTtl = MinTtlControl.Value
+        obj.CacheMaxRecords = MinValueBox.Value
         ' Unchecked is stored as 0, and LoadSettings reads 0 back as unchecked, so zero means off
         ' rather than a usable value.
-        obj.RetryCount = If(NegativeTtlCheckBox.Checked, NegativeTtlControl.Value, 0)
-        obj.UseStaleAnswers = ExtraOptionCheckBox.Checked
+        obj.CacheMinTtl = If(NegativeTtlCheckBox.Checked, NegativeTtlControl.Value, 0)
+        obj.CacheReload = ExtraOptionCheckBox.Checked
     End Sub
 
     Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EnableCheckBox.CheckedChanged

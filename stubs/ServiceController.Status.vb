@@ -1,0 +1,35 @@
+' Stand-in for the state of the Windows service (System.ServiceProcess.ServiceController.Status and WaitForStatus), with
+' ServiceController.vb: the service "sdnsplus[_instance]" runs while the server's GUI port (HKLM SOFTWARE\WelviLix\
+' Simple DNS Plus[\instance] GuiPort, default 53053) takes connections.
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.ServiceProcess
+
+Partial Friend NotInheritable Class ServiceController
+
+    Friend ReadOnly Property Status As ServiceControllerStatus
+        Get
+            Dim i = ServiceName.IndexOf("_"c)
+            Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WelviLix\Simple DNS Plus" & If(i < 0, "", "\" & ServiceName.Substring(i + 1)))
+                Dim port = If(k Is Nothing OrElse k.GetValue("GuiPort") Is Nothing, 53053, CInt(k.GetValue("GuiPort")))
+                Try
+                    Using c As New TcpClient
+                        c.Connect(IPAddress.Loopback, port)
+                    End Using
+                    Return ServiceControllerStatus.Running
+                Catch ex As SocketException
+                    Return ServiceControllerStatus.Stopped
+                End Try
+            End Using
+        End Get
+    End Property
+
+    Friend Sub WaitForStatus(ByVal desired As ServiceControllerStatus, ByVal timeout As TimeSpan)
+        Dim until = Date.UtcNow + timeout
+        While Status <> desired
+            If Date.UtcNow > until Then Throw New System.ServiceProcess.TimeoutException("Time out has expired and the operation has not been completed.")
+            Threading.Thread.Sleep(250)
+        End While
+    End Sub
+
+End Class
