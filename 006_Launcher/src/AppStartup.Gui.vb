@@ -44,7 +44,7 @@ Partial Module AppStartup
     End Function
 
     ''' <summary>Routes what the server sends on its own to the log view and the tray icon, on the GUI's thread.</summary>
-    Private Sub ListenToServer()
+    Friend Sub ListenToServer()
         If SynchronizationContext.Current Is Nothing Then SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext)
         ui = SynchronizationContext.Current
         AddHandler HostServices.MessageReceived, AddressOf OnServerMessage

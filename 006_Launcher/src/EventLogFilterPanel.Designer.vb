@@ -86,7 +86,7 @@ Partial Class EventLogFilterPanel
         '
         'IconImageList
         '
-        Me.IconImageList.ImageStream = CType(resources.GetObject("az.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.IconImageList.Images.AddRange(New System.Drawing.Image() {CType(resources.GetObject("error"), System.Drawing.Image), CType(resources.GetObject("info"), System.Drawing.Image), CType(resources.GetObject("warning"), System.Drawing.Image)})
         Me.IconImageList.TransparentColor = System.Drawing.Color.Fuchsia
         Me.IconImageList.Images.SetKeyName(0, "error")
         Me.IconImageList.Images.SetKeyName(1, "info")

@@ -54,7 +54,7 @@ Partial Class RecordTreeEditor
         '
         'IconList
         '
-        Me.IconList.ImageStream = CType(resources.GetObject("m_ImageListTree.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.IconList.Images.AddRange(New System.Drawing.Image() {CType(resources.GetObject("table.bmp"), System.Drawing.Image), CType(resources.GetObject("text-x-log.bmp"), System.Drawing.Image)})
         Me.IconList.TransparentColor = System.Drawing.Color.Fuchsia
         Me.IconList.Images.SetKeyName(0, "table.bmp")
         Me.IconList.Images.SetKeyName(1, "text-x-log.bmp")

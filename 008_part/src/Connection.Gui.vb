@@ -98,6 +98,20 @@ Partial Friend NotInheritable Class Connection
         End Select
     End Sub
 
+    ''' <summary>A licence key (UTF-8) from the GUI's licence dialog: "1" when the server then holds a valid licence, else "0" and why.</summary>
+    <GuiCommand(InMsgType.Activate)>
+    Private Sub OnActivate(ByVal data As Byte())
+        Dim key = Encoding.UTF8.GetString(data).Trim
+        If Not LicenseManager.IsWellFormedKey(key) Then
+            SendMessage(MsgType.Response, "0The licence key is not valid")
+        ElseIf Not LicenseManager.IsKeyActivated(key) Then
+            SendMessage(MsgType.Response, "0The licence key could not be activated")
+        Else
+            LicenseManager.LoadLicense()
+            SendMessage(MsgType.Response, If(LicenseManager._licenseState = LicenseState.None OrElse LicenseManager._licenseState = LicenseState.Invalid, "0No valid licence", "1"))
+        End If
+    End Sub
+
     ''' <summary>The server program's path (UTF-8).</summary>
     <GuiCommand(InMsgType.GetExeName)>
     Private Sub OnGetExeName(ByVal data As Byte())

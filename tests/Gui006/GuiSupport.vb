@@ -1,0 +1,54 @@
+Imports System.Windows.Forms
+Imports System.Net
+Imports WelviLix.SimpleDNS
+
+''' <summary>The GUI's side of the tests: its connection to the fixture's server, message boxes answered, waiting.</summary>
+Friend NotInheritable Class GuiSupport
+
+    Private Shared listening As Boolean
+
+    ''' <summary>Connects the GUI's client to the server of the fixture, with the GUI's routing of server messages.</summary>
+    Friend Shared Sub Connect(ByVal server As ServerFixture)
+        Dim err As String = Nothing
+        HostServices.Close()
+        Xunit.Assert.True(HostServices.Connect(IPAddress.Loopback, server.GuiPort, err), err)
+        Listen()
+        Launcher.AppStartup.ServerConnection = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
+        Launcher.AppStartup.PluginCatalogInstance = JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, ""))
+        Launcher.AppStartup.LoadAllowedSubnets()
+    End Sub
+
+    ''' <summary>Routes the server's messages to the log view and the tray as the GUI's start does.</summary>
+    Friend Shared Sub Listen()
+        If Not listening Then Launcher.AppStartup.ListenToServer()
+        listening = True
+    End Sub
+
+    ''' <summary>Runs the GUI's message loop until the condition holds or 10 seconds pass.</summary>
+    Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
+        Dim until = Date.UtcNow.AddSeconds(10)
+        While Not condition()
+            If Date.UtcNow > until Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return True
+    End Function
+
+    ''' <summary>Runs an action that may show message boxes: each is closed as it opens, and its text returned.</summary>
+    Friend Shared Function Answering(ByVal action As Action) As List(Of String)
+        Dim texts As New List(Of String)
+        Using t As New Timer With {.Interval = 50}
+            AddHandler t.Tick, Sub()
+                                   For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToList
+                                       texts.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                       f.Close()
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+        Return texts
+    End Function
+
+End Class
