@@ -120,6 +120,13 @@ Partial Friend Class GUIConnection
         End Sub
     End Class
 
+    ''' <summary>The kind byte before the text of a MsgBox message.</summary>
+    Friend Enum TxtMsgFmt As Byte
+        Information = 0
+        Warning = 1
+        [Error] = 2
+    End Enum
+
     Friend Enum FileType As Byte
         MainOptions = 1
         IPBlocks = 2
