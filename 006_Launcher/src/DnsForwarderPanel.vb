@@ -53,7 +53,7 @@ Partial Public NotInheritable Class DnsForwarderPanel
         dest.NxDomainEnabled = EnableCheckBox.Checked
         dest.NxDomainIPv4 = Ipv4Input.Value
         dest.NxDomainIPv6 = Ipv6Input.Value
-        dest.NxDomainTxt = PascalString.FromAsciiTruncated(DomainTextBox.Text.Trim())
+        dest.NxDomainTxt = DNSCharStr.Parse(DomainTextBox.Text.Trim())
         dest.NxDomainOnlyWww = exclusionState.FirstOption
         dest.NxDomainExceptAa = exclusionState.SecondOption
         dest.NxDomainExceptDnsbl = exclusionState.ThirdOption

@@ -70,7 +70,7 @@ Partial Public NotInheritable Class DnsRecordPage
     If IPv4Box.IsValid Then settings.LameSynthA = IPv4Box.Value Else settings.LameSynthA = Nothing
     If IPv6Box.IsValid Then settings.LameSynthAaaa = IPv6Box.Value Else settings.LameSynthAaaa = Nothing
     If DomainBox.IsValid Then settings.LameSynthMx = DomainBox.Value Else settings.LameSynthMx = WelviLix.SimpleDNS.DomName.Root
-    settings.LameSynthTxt = PascalString.FromAsciiTruncated(TextBoxValue.Text.Trim)
+    settings.LameSynthTxt = DNSCharStr.Parse(TextBoxValue.Text.Trim)
   End Sub
 
   ''' <summary>

@@ -151,7 +151,7 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
             .HttpApiUserId = UserNameBox.Text.Trim.ToLower
             .HttpApiPassword = PasswordBox.Text.Trim
             .CorsEnabled = BootstrapIpsCheckBox.Checked
-            .CorsOrigins = New List(Of String)(BootstrapIpsBox.Text.Split(","c))
+            .CorsOrigins = New List(Of String)(BootstrapIpsBox.Text.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
             .HttpApiEnableV1 = OptionCheckBox.Checked
         End With
     End Sub

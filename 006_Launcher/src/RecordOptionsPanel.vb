@@ -42,7 +42,7 @@ Public NotInheritable Class RecordOptionsPanel
         settings.StandardEmptyZones = CompressFlagCheck.Checked
         ' CUShort throws OverflowException for values outside 0 to 65535.
         settings.EdnsPayload = CUShort(UdpSizeBox.Value)
-        settings.BindVersionText = PascalString.FromAsciiTruncated(TtlTextBox.Text.Trim)
+        settings.BindVersionText = DNSCharStr.Parse(TtlTextBox.Text.Trim)
         ' This must follow the DefaultKey assignment because it reads the freshly parsed value. A
         ' checked box saves as off when cbp() is not above zero.
         settings.BindVersionEnabled = TtlEnableCheck.Checked And settings.BindVersionText.Length > 0

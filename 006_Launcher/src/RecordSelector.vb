@@ -18,6 +18,7 @@ Public NotInheritable Class RecordSelector
     Private WithEvents EditButton As New Button With {.Location = New Point(264, 34), .Size = New Size(75, 23), .Text = "Edit..."}
     Private ReadOnly Tip As New ToolTip
 
+    Private acl As New IPACL
     Public Filter As GroupBoxStyle
     Public OkText As String = "OK"
     Public ResolveText As String = "One address, range (a-b) or subnet (a/n) per line; * for all, ! for none"
@@ -50,11 +51,13 @@ Public NotInheritable Class RecordSelector
     End Sub
 
     Friend Sub SetValue(ByVal acl As IPACL)
+        Me.acl = acl
         ListText.Text = acl.ToString
     End Sub
 
+    ''' <summary>The list as set, or as edited.</summary>
     Friend Function GetValue() As IPACL
-        Return IPACL.FromString(ListText.Text)
+        Return acl
     End Function
 
     Friend Sub SetData(ByVal acl As IPACL)
@@ -84,7 +87,7 @@ Public NotInheritable Class RecordSelector
                                      Next
                                      dlg.DialogResult = DialogResult.OK
                                  End Sub
-            If dlg.ShowDialog(Me) = DialogResult.OK Then ListText.Text = IPACL.FromString(String.Join(" ", lines.Lines)).ToString
+            If dlg.ShowDialog(Me) = DialogResult.OK Then SetValue(IPACL.FromString(String.Join(" ", lines.Lines)))
         End Using
     End Sub
 End Class

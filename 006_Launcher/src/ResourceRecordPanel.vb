@@ -58,7 +58,7 @@ Partial Public NotInheritable Class ResourceRecordPanel
         If Ipv4Box.IsValid Then rr.SuspendedSynthA = DirectCast(Ipv4Box.Value, WelviLix.SimpleDNS.SdnsIPv4) Else rr.SuspendedSynthA = Nothing
         If Ipv6Box.IsValid Then rr.SuspendedSynthAaaa = DirectCast(Ipv6Box.Value, WelviLix.SimpleDNS.SdnsIPv6) Else rr.SuspendedSynthAaaa = Nothing
         If DomainBox.IsValid Then rr.SuspendedSynthMx = DomainBox.Value Else rr.SuspendedSynthMx = WelviLix.SimpleDNS.DomName.Root
-        rr.SuspendedSynthTxt = PascalString.FromAsciiTruncated(CommentBox.Text.Trim)
+        rr.SuspendedSynthTxt = DNSCharStr.Parse(CommentBox.Text.Trim)
     End Sub
 
     Private Sub rbAnyChecked(ByVal sender As Object, ByVal e As System.EventArgs) Handles DefaultRadio.CheckedChanged, SecondRadio.CheckedChanged, CustomRadio.CheckedChanged

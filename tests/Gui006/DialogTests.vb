@@ -5,6 +5,7 @@ Imports Xunit
 ''' <summary>The checks of the GUI's dialogs: each refuses bad input with its message and stays open.</summary>
 <Collection("Server")>
 Public Class DialogTests
+    Implements IDisposable
 
     Public Sub New(ByVal server As ServerFixture)
         GuiSupport.Connect(server)
@@ -65,6 +66,10 @@ Public Class DialogTests
             Dim texts = GuiSupport.Answering(Sub() Assert.False(dlg.IsValid2()))
             Assert.Equal({"The Beginning of clean Time is later than the end of clean Time."}, texts)
         End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HostServices.Close()
     End Sub
 
 End Class

@@ -5,13 +5,22 @@ Imports Xunit
 ''' <summary>The options dialog on the server's options: saved settings are in force on the server; its checks refuse bad input.</summary>
 <Collection("Server")>
 Public Class OptionsTests
+    Implements IDisposable
     Private ReadOnly server As ServerFixture
+    Private ReadOnly original As String = ServerHost.Settings.ToJson().EncodeJson(False, 0)
 
     Public Sub New(ByVal server As ServerFixture)
         Me.server = server
         GuiSupport.Connect(server)
         Launcher.AppStartup.ServerConnection.TrayBarEnabled = False
         Launcher.AppStartup.MainWindow = New Launcher.MainForm
+    End Sub
+
+    ''' <summary>The server gets its options back, as the tests found them.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Launcher.AppStartup.SendCommand(Launcher.Commands.LogCategory.SetConfig, original, "")
+        Assert.True(GuiSupport.WaitFor(Function() ServerHost.IsServing AndAlso ServerHost.Settings.ToJson().EncodeJson(False, 0) = original))
+        HostServices.Close()
     End Sub
 
     Private Shared Function Page(Of T As Launcher.OptionsPanelBase)(ByVal dlg As Launcher.OptionsDialog) As T
@@ -29,10 +38,24 @@ Public Class OptionsTests
             dlg.OkButton.PerformClick()
             Assert.Equal(DialogResult.OK, dlg.DialogResult)
         End Using
-        Assert.True(GuiSupport.WaitFor(Function() ServerHost.Settings.BindVersionText.ToString = "gui-set 6.0"))
+        Assert.True(GuiSupport.WaitFor(Function() ServerHost.IsServing AndAlso ServerHost.Settings.BindVersionText.ToString = "gui-set 6.0"))
         Dim reply = server.AskUdp(ServerFixture.BuildQuery("version.bind", DNSRecType.TXT, cls:=3))
         Assert.Contains("gui-set 6.0", Text.Encoding.ASCII.GetString(reply))
         Assert.Equal("gui-set 6.0", JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, "")).BindVersionText.ToString)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsSavedUnchangedStayAsTheyWere()
+        Launcher.AppStartup.ServerConnection.TrayBarEnabled = ServerHost.Settings.TrayBarEnabled
+        Using dlg As New Launcher.OptionsDialog
+            dlg.Show()
+            dlg.OkButton.PerformClick()
+        End Using
+        Assert.True(GuiSupport.WaitFor(Function() ServerHost.IsServing))
+        ' A blank remote password box saves the hash of the blank password (the page's own rule).
+        Dim saved = ServerHost.Settings.ToJson()
+        saved.Members.Remove("Remote_Password")
+        Assert.Equal(original, saved.EncodeJson(False, 0))
     End Sub
 
     <Fact>

@@ -6,6 +6,7 @@ Imports Xunit
 ''' <summary>The start against the real server: the connection and its licence gate, the tray icon, the active log.</summary>
 <Collection("Server")>
 Public Class StartTests
+    Implements IDisposable
     Private ReadOnly server As ServerFixture
 
     Public Sub New(ByVal server As ServerFixture)
@@ -46,6 +47,10 @@ Public Class StartTests
             Assert.True(GuiSupport.WaitFor(Function() log.LogList.Items.Cast(Of String).Any(Function(l) l.Contains("www.example.com"))))
             log.ResetSession()
         End Using
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        HostServices.Close()
     End Sub
 
 End Class
