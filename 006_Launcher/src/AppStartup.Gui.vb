@@ -14,6 +14,8 @@ Partial Module AppStartup
     End Class
 
     Private ui As SynchronizationContext
+    Private trayClosing As Boolean
+    Private WithEvents reconnectTimer As New Windows.Forms.Timer With {.Interval = 5000}
 
     ''' <summary>The server's TLS certificates (ToServ.GetTLSCerts: a JSON array of {Name, Thumbprint}).</summary>
     Friend ReadOnly Property HostCo As List(Of ServerEntry)
@@ -30,6 +32,7 @@ Partial Module AppStartup
     End Property
 
     Friend Sub SendCommand(ByVal cmd As Commands.CommandId)
+        If cmd = Commands.CommandId.TrayClosed Then trayClosing = True
         HostServices.Send(CType(cmd, GUIConnection.ToServ), Nothing)
     End Sub
 
@@ -51,11 +54,27 @@ Partial Module AppStartup
         AddHandler HostServices.Disconnected, AddressOf OnServerGone
     End Sub
 
-    ''' <summary>When the server ends the session of a tray icon without main window (the icon's Exit), the program ends.</summary>
+    ''' <summary>
+    ''' The session ended: after the tray icon's Exit a program without main window ends; otherwise the server stopped, which
+    ''' the tray icon shows until the server answers again (tried every 5 seconds), when the icon follows it again.
+    ''' </summary>
     Private Sub OnServerGone()
         ui.Post(Sub(s)
-                    If TrayControllerInstance IsNot Nothing AndAlso MainWindow Is Nothing Then ShutdownApp()
+                    If trayClosing Then
+                        If MainWindow Is Nothing Then ShutdownApp()
+                    ElseIf TrayControllerInstance IsNot Nothing AndAlso Not HostServices.IsRemote Then
+                        TrayControllerInstance.SetIconState(1)
+                        reconnectTimer.Start()
+                    End If
                 End Sub, Nothing)
+    End Sub
+
+    Private Sub reconnectTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles reconnectTimer.Tick
+        Dim err As String = Nothing
+        If TrayControllerInstance Is Nothing OrElse HostServices.Connect(Net.IPAddress.Loopback, HostMessageType.GetDefaultPort(), err) Then
+            reconnectTimer.Stop()
+            If TrayControllerInstance IsNot Nothing Then SendCommand(Commands.CommandId.TrayStarted)
+        End If
     End Sub
 
     Private Sub OnServerMessage(ByVal code As GUIConnection.ToClient, ByVal data As Byte())

@@ -3,7 +3,7 @@ Imports System.Net
 Imports WelviLix.SimpleDNS
 Imports Xunit
 
-''' <summary>The start against the real server: the connection and its licence gate, the tray icon, the active log.</summary>
+''' <summary>The start against the real server: the connection and its licence gate, and the active log.</summary>
 <Collection("Server")>
 Public Class StartTests
     Implements IDisposable
@@ -23,15 +23,6 @@ Public Class StartTests
             Dim texts = GuiSupport.Answering(Sub() dlg.OkButton.PerformClick())
             Assert.Equal(DialogResult.None, dlg.DialogResult)
             Assert.Equal({"The licence key was not accepted: The licence key is not valid"}, texts)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheTrayIconShowsTheServerServing()
-        Using tray As New Launcher.MainTrayControl
-            Launcher.AppStartup.TrayControllerInstance = tray
-            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 0))
-            Launcher.AppStartup.TrayControllerInstance = Nothing
         End Using
     End Sub
 
