@@ -401,7 +401,7 @@ End Class
 Public NotInheritable Class ReportOptionPage
     Inherits OptionsPanelBase
     Private ReadOnly EnableCheck As CheckBox = AddRow(Of CheckBox)(Nothing, New CheckBox With {.Text = "Send log lines to a syslog server"})
-    Private ReadOnly AddressBox As ctlIP = AddRow("Syslog server IP address:", New ctlIP)
+    Private ReadOnly AddressBox As ctlIP = AddRow("Syslog server IP address:", New ctlIP With {.Size = New Size(280, 24)})
     Private ReadOnly PortBox As TextBoxInt = AddRow("Port:", New TextBoxInt With {.Minimum = 1, .Maximum = 65535, .Width = 60})
 
     Public Sub New()
