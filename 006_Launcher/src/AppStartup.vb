@@ -260,7 +260,7 @@ Module AppStartup
                 If Environment.OSVersion.Version.Major >= 6 Then
                     Dim sui = New ProcessStartInfo
                     sui.UseShellExecute = True
-                    sui.FileName = My.Application.Info.DirectoryPath & "\sdnsplus.exe"
+                    sui.FileName = IO.Path.Combine(My.Application.Info.DirectoryPath, "sdnsplus.exe")
                     sui.Arguments = "-ss"
                     sui.Verb = "runas"
                     sui.WindowStyle = ProcessWindowStyle.Minimized

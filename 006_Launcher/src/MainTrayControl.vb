@@ -87,7 +87,7 @@ Public NotInheritable Class MainTrayControl
         ' Any failure to launch the helper, such as a missing file, is shown as an error instead
         ' of propagating.
         Try
-            System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath() & "\SimpleSvcStop.exe")
+            System.Diagnostics.Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath(), "SimpleSvcStop.exe"))
         Catch
             AppState.ShowError("Error starting SimpleSvcStop.exe")
         End Try
@@ -95,7 +95,7 @@ Public NotInheritable Class MainTrayControl
 
     Private Sub mnContStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenFolderItem.Click
         Try
-            System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath() & "\SimpleSvcRun.exe")
+            System.Diagnostics.Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath(), "SimpleSvcRun.exe"))
         Catch
             AppState.ShowError("Error starting SimpleSvcRun.exe")
         End Try
