@@ -23,6 +23,8 @@ Partial Friend NotInheritable Class ServerConfig
     Public RandomUdpPort As Boolean
     Public UdpPort As Integer
     Public EdnsEnabled As Boolean
+    ''' <summary>The port other DNS servers are asked on (root servers, forwarders, name servers).</summary>
+    Friend OutboundPort As Integer
 #End Region
 
 #Region "DNS - Recursion"
@@ -245,6 +247,7 @@ Partial Friend NotInheritable Class ServerConfig
         opts.Map("DNS_Out_PortUDPRandom", RandomUdpPort)
         opts.Map("DNS_Out_PortUDP", UdpPort)
         opts.Map("DNS_Out_EDNS", EdnsEnabled, Function(v) False, Function() True)
+        opts.MapDef("DNS_Out_ServerPort", OutboundPort, 53)
         opts.Map(Of AccessList)("DNS_Recursion_Allow", RecursionAcl)
         opts.Map("DNS_Recursion_MaxParallel", RecursionMaxParallel)
         opts.Map("DNS_Recursion_MatchRespIP", RecursionMatchRespIP)
@@ -402,6 +405,7 @@ Partial Friend NotInheritable Class ServerConfig
         OutboundIPv6 = SdnsIPv6.FromIPAddress(System.Net.IPAddress.IPv6Any)
         RandomUdpPort = True
         UdpPort = 35053
+        OutboundPort = 53
         RecursionMatchRespIP = True
         RecursionDns0x20 = True
         EdnsEnabled = True
