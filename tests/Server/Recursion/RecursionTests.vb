@@ -113,6 +113,36 @@ Public Class RecursionTests
         Assert.Equal(DnsConstants.DnsResponseCode.Refused, reply.ResponseCode)
         Assert.False(reply.IsRecursionAvailable)
         Assert.Equal(sent, DnsStatistics.RequestsSent)
+        ' With the lame-request option ReferRoot it gets the root servers of the root hints instead.
+        ServerHost.Settings.LameAction = ServerConfig.LameAction2.ReferRoot
+        Try
+            reply = Ask("www.example.org", DNSRecType.A).Msg
+        Finally
+            ServerHost.Settings.LameAction = ServerConfig.LameAction2.Refuse
+        End Try
+        Assert.Equal(DnsConstants.DnsResponseCode.NoError, reply.ResponseCode)
+        Assert.Equal({"<root> NS a.root.test"}, ServerFixture.Records(reply, 2).Select(Function(r) r.Text))
+    End Sub
+
+    <Fact>
+    Public Sub NxDomainRedirectAndNatAliasApplyToRecursiveAnswers()
+        Dim s = ServerHost.Settings
+        s.NxDomainEnabled = True
+        s.NxDomainIPv4 = SdnsIPv4.Parse("192.0.2.1")
+        s.NatAliasEnabled = True
+        s.NatSelfOnLan = True
+        s.NatAliases.Add(SdnsIP.Parse("192.0.2.90"), SdnsIP.Parse("10.0.0.90"))
+        Try
+            Dim nx = Ask("nope.example.org", DNSRecType.A).Msg
+            Assert.Equal(DnsConstants.DnsResponseCode.NoError, nx.ResponseCode)
+            Assert.Equal({"nope.example.org A 192.0.2.1"}, ServerFixture.Records(nx, 1).Select(Function(r) r.Text))
+            Assert.Equal(DNSRecType.TXT, ServerFixture.Records(nx, 3).Single().Type)
+            Assert.Equal({"www.example.org A 10.0.0.90"}, Answers("www.example.org", DNSRecType.A))
+        Finally
+            s.NxDomainEnabled = False
+            s.NatAliasEnabled = False
+            s.NatAliases.Remove(SdnsIP.Parse("192.0.2.90"))
+        End Try
     End Sub
 
     <Fact>
