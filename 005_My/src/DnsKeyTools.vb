@@ -77,10 +77,10 @@ Friend NotInheritable Class DnsKeyTools
     End Function
 
     Friend NotInheritable Class DnsKeyPair
-        Friend Shared KeyFormats As JsonMapper.BidirectionalNameMap(Of KeyKind)
+        Friend Shared KeyFormats As JsonMapX.EnumMap(Of KeyKind)
 
         Shared Sub New()
-            Dim map = New JsonMapper.BidirectionalNameMap(Of KeyKind)
+            Dim map = New JsonMapX.EnumMap(Of KeyKind)
             map.Add(KeyKind.KEY, StringTable.GetString(-1683174909))
             map.Add(KeyKind.ZONE, StringTable.GetString(-1683174887))
             map.Add(KeyKind.REVOKE, StringTable.GetString(-1683174865))
@@ -127,7 +127,7 @@ Friend NotInheritable Class DnsKeyTools
         Friend Function ToJson(ByVal publicOnly As Boolean) As Json.Object
             Dim result As New Json.Object
             result.Add(StringTable.GetString(-1683174880), Me.Label)
-            result.Add(StringTable.GetString(-1683176628), KeyFormats.GetName(Me.Format))
+            result.Add(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Format))
             result.Add(StringTable.GetString(-1683174855), Me.Created)
             result.Add(StringTable.GetString(-1683174837), AlgorithmInfo.GetName(Me.Algorithm))
             result.Add(StringTable.GetString(-1683174821), CType(Me.KeySize, Long))
@@ -141,7 +141,7 @@ Friend NotInheritable Class DnsKeyTools
 
         Friend Shared Function FromJson(ByVal data As Json.Object) As DnsKeyPair
             Dim kind As KeyKind
-            If Not KeyFormats.TryGetKey(data.GetString(StringTable.GetString(-1683176628)), kind) Then Throw New Exception(StringTable.GetString(-1683175015))
+            If Not KeyFormats.TryParse(data.GetString(StringTable.GetString(-1683176628)), kind) Then Throw New Exception(StringTable.GetString(-1683175015))
             Dim keyAlgorithm As DnsAlgorithm
             If Not TryParseAlgorithm(data.GetString(StringTable.GetString(-1683174837)), keyAlgorithm) Then Throw New Exception(StringTable.GetString(-1683174984))
             Dim result As New DnsKeyPair(kind, keyAlgorithm, data.GetBinary(StringTable.GetString(-1683175033))) With {
@@ -233,20 +233,20 @@ Friend NotInheritable Class DnsKeyTools
 
         Friend Sub SaveToXml(ByVal element As Xml.XmlElement)
             element.SetAttribute(StringTable.GetString(-1683174880), Me.Label)
-            element.SetAttribute(StringTable.GetString(-1683176628), KeyFormats.GetName(Me.Format))
-            XmlAttributes.SetDate(element, StringTable.GetString(-1683174855), Me.Created)
+            element.SetAttribute(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Format))
+            XmlAttributes.SetDateTimeAttribute(element, StringTable.GetString(-1683174855), Me.Created)
             Dim savedAlgorithm = Me.Algorithm
             If Me.Algorithm = DnsAlgorithm.DSA_NSEC3 Then savedAlgorithm = DnsAlgorithm.DSA
             If Me.Algorithm = DnsAlgorithm.RSA_NSEC3 Then savedAlgorithm = DnsAlgorithm.RSA
             element.SetAttribute(StringTable.GetString(-1683174837), savedAlgorithm.ToString)
-            XmlAttributes.SetInt(element, StringTable.GetString(-1683174821), Me.KeySize)
+            XmlAttributes.SetIntAttribute(element, StringTable.GetString(-1683174821), Me.KeySize)
             element.SetAttribute(StringTable.GetString(-1683175139), Convert.ToBase64String(Me.ExportKeyBlob))
             element.SetAttribute(StringTable.GetString(-1683174675), Convert.ToBase64String(Me.ExportPublicKey))
-            XmlAttributes.SetBool(element, StringTable.GetString(-1683174786), Me.IsRevoked)
-            If Activated > #1/1/1970# Then XmlAttributes.SetDate(element, StringTable.GetString(-1683177069), Activated)
+            XmlAttributes.SetBoolAttribute(element, StringTable.GetString(-1683174786), Me.IsRevoked)
+            If Activated > #1/1/1970# Then XmlAttributes.SetDateTimeAttribute(element, StringTable.GetString(-1683177069), Activated)
             If Not String.IsNullOrEmpty(Note) Then element.SetAttribute(StringTable.GetString(-1683174797), Me.Note)
-            XmlAttributes.SetDate(element, StringTable.GetString(-1683175127), Date.UtcNow.AddDays(365))
-            XmlAttributes.SetBool(element, StringTable.GetString(-1683175120), False)
+            XmlAttributes.SetDateTimeAttribute(element, StringTable.GetString(-1683175127), Date.UtcNow.AddDays(365))
+            XmlAttributes.SetBoolAttribute(element, StringTable.GetString(-1683175120), False)
         End Sub
 
         Friend Shared Function LoadFromXml(ByVal element As Xml.XmlElement, ByVal nsec3 As Boolean, ByVal version As Integer, ByVal owner As IWin32Window, ByRef passphrase As String) As DnsKeyPair
@@ -265,27 +265,27 @@ Friend NotInheritable Class DnsKeyTools
                 If state.Algorithm = DnsAlgorithm.RSA Then state.Algorithm = DnsAlgorithm.RSA_NSEC3
             End If
             Dim key As DnsKeyPair
-            If XmlAttributes.GetBool(state.Element, StringTable.GetString(-1683175120), False) Then
+            If XmlAttributes.GetBoolAttribute(state.Element, StringTable.GetString(-1683175120), False) Then
                 If passphrase Is Nothing Then
                     Dim context As New PassphraseDialogContext With {.State = state, .Form = New PassphraseForm}
                     AddHandler context.Form.FormClosing, AddressOf context.OnFormClosing
                     If context.Form.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
                     passphrase = context.Form.textBox1.Text.Trim
                 End If
-                key = New DnsKeyPair(KeyFormats.GetKey(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, DecryptKeyBlob(state.KeyData, passphrase))
+                key = New DnsKeyPair(KeyFormats.Parse(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, DecryptKeyBlob(state.KeyData, passphrase))
             Else
-                key = New DnsKeyPair(KeyFormats.GetKey(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, state.KeyData)
+                key = New DnsKeyPair(KeyFormats.Parse(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, state.KeyData)
             End If
             key.Label = state.Element.GetAttribute(StringTable.GetString(-1683174880))
-            key.Created = XmlAttributes.GetDate(state.Element, StringTable.GetString(-1683174855), #1/1/2000#)
-            key.KeySize = XmlAttributes.GetInt(state.Element, StringTable.GetString(-1683174821), 0)
-            key.IsRevoked = XmlAttributes.GetBool(state.Element, StringTable.GetString(-1683174786), False)
+            key.Created = XmlAttributes.GetDateTimeAttribute(state.Element, StringTable.GetString(-1683174855), #1/1/2000#)
+            key.KeySize = XmlAttributes.GetIntAttribute(state.Element, StringTable.GetString(-1683174821), 0)
+            key.IsRevoked = XmlAttributes.GetBoolAttribute(state.Element, StringTable.GetString(-1683174786), False)
             If version >= 2 Then
-                key.Activated = XmlAttributes.GetDate(state.Element, StringTable.GetString(-1683177069), #1/1/1970#)
-                key.Note = XmlAttributes.GetString(state.Element, StringTable.GetString(-1683174797), String.Empty)
+                key.Activated = XmlAttributes.GetDateTimeAttribute(state.Element, StringTable.GetString(-1683177069), #1/1/1970#)
+                key.Note = XmlAttributes.GetStringAttribute(state.Element, StringTable.GetString(-1683174797), String.Empty)
             Else
                 key.Activated = #1/1/1970#
-                Dim expiration = XmlAttributes.GetDate(state.Element, StringTable.GetString(-1683175127), #1/1/1970#)
+                Dim expiration = XmlAttributes.GetDateTimeAttribute(state.Element, StringTable.GetString(-1683175127), #1/1/1970#)
                 key.Note = StringTable.GetString(-1683175249) & expiration.ToString() & StringTable.GetString(-1683175371)
             End If
             Return key
@@ -294,7 +294,7 @@ Friend NotInheritable Class DnsKeyTools
         Private Shared Function VerifyPassphrase(ByVal passphrase As String, ByVal keyAlgorithm As DnsAlgorithm, ByVal keyData() As Byte, ByVal expectedPublicKey() As Byte) As Boolean
             Try
                 Dim candidate As New DnsKeyPair(KeyKind.KEY, keyAlgorithm, DecryptKeyBlob(keyData, passphrase))
-                Return CanonicalOrder.AreEqual(candidate.ExportPublicKey, expectedPublicKey)
+                Return CanonicalOrder.DataEquals(candidate.ExportPublicKey, expectedPublicKey)
             Catch
                 Return False
             End Try

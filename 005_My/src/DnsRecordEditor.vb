@@ -1,7 +1,7 @@
 Imports WelviLix.SimpleDNS
 
 Friend Class DnsRecordEditor
-    Protected Overrides Sub ApplyReadOnly(ByVal Value As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal Value As Boolean)
         ExchangeTextBox.Email = False
 
         Select Case EditRecsType
@@ -14,18 +14,18 @@ Friend Class DnsRecordEditor
         ExchangeTextBox.ReadOnly = Value
     End Sub
 
-    Protected Overrides Sub LoadRecord(ByVal Data As DnsRecord)
+    Protected Overrides Sub LoadFromRecord(ByVal Data As DnsRecord)
         With DirectCast(Data, DnsRecordItem)
             ' NumericUpDown throws if the stored order lies outside the box's range of 0 to 65535.
-            PreferenceBox.Value = .Order
-            ExchangeTextBox.Value = .Text
+            PreferenceBox.Value = .Preference
+            ExchangeTextBox.Value = .HostName
         End With
     End Sub
 
-    Protected Overrides Sub SaveRecord(ByVal Data As DnsRecord)
+    Protected Overrides Sub SaveToRecord(ByVal Data As DnsRecord)
         With DirectCast(Data, DnsRecordItem)
-            .Order = PreferenceBox.Value
-            .Text = ExchangeTextBox.Value
+            .Preference = PreferenceBox.Value
+            .HostName = ExchangeTextBox.Value
         End With
     End Sub
 
@@ -34,11 +34,11 @@ Friend Class DnsRecordEditor
         If ExchangeTextBox.IsBlank Then
             ' Substring drops the label's last character, so "Order:" reads "Order"; the label
             ' text must not be empty.
-            Messages.DlgMessage("TXTAskBlank" & ExchangeLabel.Text.Substring(0, ExchangeLabel.Text.Length - 1) & "")
+            Messages.ShowError("TXTAskBlank" & ExchangeLabel.Text.Substring(0, ExchangeLabel.Text.Length - 1) & "")
             ExchangeTextBox.Focus()
             Return False
         ElseIf Not ExchangeTextBox.IsValid Then
-            Messages.DlgMessage("TXTAskInvalid" & ExchangeTextBox.DomType & "" & ExchangeLabel.Text.Substring(0, ExchangeLabel.Text.Length - 1) & "")
+            Messages.ShowError("TXTAskInvalid" & ExchangeTextBox.DomType & "" & ExchangeLabel.Text.Substring(0, ExchangeLabel.Text.Length - 1) & "")
             ExchangeTextBox.Focus()
             Return False
         Else
@@ -46,7 +46,7 @@ Friend Class DnsRecordEditor
         End If
     End Function
 
-    Protected Overrides Sub SetDefaultValues()
+    Protected Overrides Sub ClearFields()
         ' Only MX, RT and AFSDB get a default number; other types keep the box's current value.
         Select Case EditRecsType
             Case DNSRecType.MX : PreferenceBox.Value = 10

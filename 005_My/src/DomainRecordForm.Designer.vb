@@ -24,14 +24,14 @@ Partial Class DomainRecordForm
         Me.LayoutPanel = New System.Windows.Forms.TableLayoutPanel()
         Me.TypeLabel = New System.Windows.Forms.Label()
         Me.TypeCombo = New System.Windows.Forms.ComboBox()
-        Me.MainTableLayoutPanel.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
         Me.LayoutPanel.SuspendLayout()
         Me.SuspendLayout()
         '
-        'MainTableLayoutPanel
+        'GroupBox1
         '
-        Me.MainTableLayoutPanel.Controls.Add(Me.LayoutPanel)
-        Me.MainTableLayoutPanel.Size = New System.Drawing.Size(385, 110)
+        Me.GroupBox1.Controls.Add(Me.LayoutPanel)
+        Me.GroupBox1.Size = New System.Drawing.Size(385, 110)
         '
         'DomainLabel
         '
@@ -98,8 +98,8 @@ Partial Class DomainRecordForm
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.ClientSize = New System.Drawing.Size(419, 335)
         Me.Name = "MailServer"
-        Me.MainTableLayoutPanel.ResumeLayout(False)
-        Me.MainTableLayoutPanel.PerformLayout()
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
         Me.LayoutPanel.ResumeLayout(False)
         Me.LayoutPanel.PerformLayout()
         Me.ResumeLayout(False)

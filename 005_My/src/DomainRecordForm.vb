@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class DomainRecordForm
         End Function
     End Class
 
-    Protected Overrides Sub InitializeControls(ByVal justOneType As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal justOneType As Boolean)
         DomainBox.Email = False
 
         PriorityLayoutPanel.RowCount = 3
@@ -30,7 +30,7 @@ Partial Friend NotInheritable Class DomainRecordForm
         }
         AddHandler lnk.LinkClicked,
             Sub(sender_ As Object, e_ As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
-                Messages.OpenHelpPage("http://www.simpledns.com/help/records/mx/")
+                Messages.OpenUrl("http://www.simpledns.com/help/records/mx/")
             End Sub
         PriorityLayoutPanel.Controls.Add(lnk)
         ' Grows the form by the link's height plus margins.
@@ -83,7 +83,7 @@ Partial Friend NotInheritable Class DomainRecordForm
             ' Content"; an empty label text would throw.
             Case DomainBox.Validate(DomainLabel.Text.Substring(0, DomainLabel.Text.Length - 1), False, True)
                 Return False
-            Case NumericUpDownPriority.Value <> DomainBox.Value
+            Case NumericUpDownPriority.Value.ToString() <> DomainBox.Value.ToString()
                 Messages.ShowWarning("Priority and domain name cannot be the same")
                 Return False
             Case Else

@@ -14,11 +14,11 @@ Partial Friend NotInheritable Class IpAddressPage
         cbSub.Enabled = Not [readOnly]
     End Sub
 
-    Protected Overrides Sub ResetValue()
+    Protected Overrides Sub ClearFields()
         IPAddressInput.Text = String.Empty
     End Sub
 
-    Protected Overrides Sub LoadSettings(item As DnsRecord)
+    Protected Overrides Sub LoadFromRecord(item As DnsRecord)
         Dim itemHosts = DirectCast(item, IpSettings)
         IPAddressInput.Value = itemHosts.GetIP()
         cbSub.Checked = itemHosts.SubMatch
@@ -26,11 +26,11 @@ Partial Friend NotInheritable Class IpAddressPage
     End Sub
 
     ''' <summary>
-    ''' Validate sets this only when subdomain matching is checked, and SaveSettings writes it to
-    ''' the record, so Validate must run before saving.
+    ''' ValidateInput sets this only when subdomain matching is checked, and SaveSettings writes it to
+    ''' the record, so ValidateInput must run before saving.
     ''' </summary>
     Dim domain As DomName
-    Protected Overrides Function Validate() As Boolean
+    Protected Overrides Function ValidateInput() As Boolean
         If IPAddressInput.IsBlank Then
             Messages.ShowError("")
             IPAddressInput.Focus()
@@ -50,7 +50,7 @@ Partial Friend NotInheritable Class IpAddressPage
         Return False
     End Function
 
-    Protected Overrides Sub SaveSettings(item As DnsRecord)
+    Protected Overrides Sub SaveToRecord(item As DnsRecord)
         Dim itemHosts = DirectCast(item, IpSettings)
         itemHosts.IP = IPAddressInput.Value.GetBytes()
         itemHosts.SubMatch = cbSub.Checked

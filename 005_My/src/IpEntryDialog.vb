@@ -19,24 +19,24 @@ Friend NotInheritable Class IpEntryDialog
 
     ' The version radio is set before the values, so its CheckedChanged handler has already
     ' switched both address controls to that version.
-    If defval.FromIP.IsIPv4() Then
+    If defval.FirstIP.IsIPv4() Then
       Ipv4Radio.Checked = True
     Else
       Ipv6Radio.Checked = True
     End If
 
-    StartAddress.Value = defval.FromIP
-    EndAddress.Value = defval.ToIP
+    StartAddress.Value = defval.FirstIP
+    EndAddress.Value = defval.LastIP
 
-    If defval.IsSingle() Then
+    If defval.IsSingleIP() Then
       SingleRadio.Checked = True
     ElseIf defval.IsRange() Then
       RangeRadio.Checked = True
     Else
       PrefixRadio.Checked = True
-      PrefixUpDown.Value = New Decimal(CInt(defval.PrefixLength))
+      PrefixUpDown.Value = New Decimal(CInt(defval.MaskSize))
       ' The mask list only covers prefixes 31 down to 1.
-      If defval.FromIP.IsIPv4() Then MaskCombo.SelectedIndex = 31 - defval.PrefixLength
+      If defval.FirstIP.IsIPv4() Then MaskCombo.SelectedIndex = 31 - defval.MaskSize
     End If
 
     ' True only for the parameterless constructor; it is passed to listeners as configChange.
@@ -63,9 +63,9 @@ Friend NotInheritable Class IpEntryDialog
   Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
     If Not StartAddress.IsValid() Then
       If RangeRadio.Checked Then
-        Messages.MsgOK("Invalid IP address")
+        Messages.ShowError("Invalid IP address")
       Else
-        Messages.MsgOK("Invalid IPv6 address")
+        Messages.ShowError("Invalid IPv6 address")
       End If
       StartAddress.Focus()
       Exit Sub
@@ -73,13 +73,13 @@ Friend NotInheritable Class IpEntryDialog
 
     If RangeRadio.Checked Then
       If Not EndAddress.IsValid() Then
-        Messages.MsgOK("Invalid IP address")
+        Messages.ShowError("Invalid IP address")
         EndAddress.Focus()
         Exit Sub
       End If
       ' Equal start and end is accepted.
       If StartAddress.Value.CompareTo(EndAddress.Value) > 0 Then
-        Messages.MsgOK("'To' ip must be larger than or equal to 'from' ip")
+        Messages.ShowError("'To' ip must be larger than or equal to 'from' ip")
         EndAddress.Focus()
         Exit Sub
       End If

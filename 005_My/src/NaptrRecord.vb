@@ -8,7 +8,7 @@ Imports WelviLix.SimpleDNS
 ''' byte followed by that many bytes, then the replacement name to the end.
 ''' </summary>
 Friend NotInheritable Class NaptrRecord
-    Inherits DnsRecordBase
+    Inherits DnsRecord
 
 
     Friend Sub New()
@@ -16,18 +16,18 @@ Friend NotInheritable Class NaptrRecord
     End Sub
 
     Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        ToString2 = CanonicalOrder.RawBytesToJDWord(_bytes, 0).ToString & _
+        ToString2 = _bytes.GetUInt16(0).ToString & _
                     StringTable.GetString(-1683175740) & _
-                    CanonicalOrder.RawBytesToJDWord(_bytes, 2).ToString & _
+                    _bytes.GetUInt16(2).ToString & _
                     StringTable.GetString(-1683175715) & _
-                    CharacterString.RawBytesToJDString(_bytes, 5, _bytes(4)).ToString & _
+                    CharacterString.FromBytes(_bytes, 5, _bytes(4)).ToString & _
                     StringTable.GetString(-1683175725)
         Dim off As Integer = 5 + _bytes(4)
         ToString2 &= StringTable.GetString(-1683175628) & _
-                    CharacterString.RawBytesToJDString(_bytes, off + 1, _bytes(off)).ToString & _
+                    CharacterString.FromBytes(_bytes, off + 1, _bytes(off)).ToString & _
                     StringTable.GetString(-1683175725)
         off += _bytes(off) + 1
-        Dim s As String = CharacterString.RawBytesToJDString(_bytes, off + 1, _bytes(off)).ToString
+        Dim s As String = CharacterString.FromBytes(_bytes, off + 1, _bytes(off)).ToString
         ToString2 &= StringTable.GetString(-1683175628) & s & StringTable.GetString(-1683175628)
         ' The replacement is shown only when the regexp is empty, matching Init, which sets it to
         ' the root name otherwise.
@@ -42,45 +42,45 @@ Friend NotInheritable Class NaptrRecord
                     ByVal flags As CharacterString, ByVal services As CharacterString, _
                     ByVal regexp As CharacterString, ByVal replacement As DomName)
         ' A non-empty regexp replaces any given replacement with the root name.
-        If regexp.RawLength > 0 Then
+        If regexp.Length > 0 Then
             replacement = DomName.Root
         End If
         ' ReDim takes the upper bound, so the length is 7 plus the parts: 4 fixed bytes and 3
         ' length bytes. For example, flags 1, services 3, regexp 0 and replacement 1 gives 12
         ' bytes.
-        ReDim _bytes(6 + flags.RawLength + services.RawLength + regexp.RawLength + replacement.Length)
-        CanonicalOrder.RawWordToBytes(_bytes, 0, order)
-        CanonicalOrder.RawWordToBytes(_bytes, 2, preference)
+        ReDim _bytes(6 + flags.Length + services.Length + regexp.Length + replacement.Length)
+        _bytes.SetInt(0, order)
+        _bytes.SetInt(2, preference)
         Dim off As Integer = 4
-        _bytes(off) = CByte(flags.RawLength)
-        flags.CopyRawBytesTo(_bytes, off + 1)
-        off += flags.RawLength + 1
-        _bytes(off) = CByte(services.RawLength)
-        services.CopyRawBytesTo(_bytes, off + 1)
-        off += services.RawLength + 1
-        _bytes(off) = CByte(regexp.RawLength)
-        regexp.CopyRawBytesTo(_bytes, off + 1)
-        off += regexp.RawLength + 1
+        _bytes(off) = CByte(flags.Length)
+        flags.CopyBytes(_bytes, off + 1)
+        off += flags.Length + 1
+        _bytes(off) = CByte(services.Length)
+        services.CopyBytes(_bytes, off + 1)
+        off += services.Length + 1
+        _bytes(off) = CByte(regexp.Length)
+        regexp.CopyBytes(_bytes, off + 1)
+        off += regexp.Length + 1
         replacement.CopyBytesTo(_bytes, off)
     End Sub
 
     Public Function Order() As UInt16
-        Order = CanonicalOrder.RawBytesToJDWord(_bytes, 0)
+        Order = _bytes.GetUInt16(0)
     End Function
     Public Function Preference() As UInt16
-        Preference = CanonicalOrder.RawBytesToJDWord(_bytes, 2)
+        Preference = _bytes.GetUInt16(2)
     End Function
     Public Function Flags() As CharacterString
-        Flags = CharacterString.RawBytesToJDString(_bytes, 5, _bytes(4))
+        Flags = CharacterString.FromBytes(_bytes, 5, _bytes(4))
     End Function
     Public Function Services() As CharacterString
         Dim off As Integer = 5 + _bytes(4)
-        Services = CharacterString.RawBytesToJDString(_bytes, off + 1, _bytes(off))
+        Services = CharacterString.FromBytes(_bytes, off + 1, _bytes(off))
     End Function
     Public Function Regexp() As CharacterString
         Dim off As Integer = 5 + _bytes(4)
         off += _bytes(off) + 1
-        Regexp = CharacterString.RawBytesToJDString(_bytes, off + 1, _bytes(off))
+        Regexp = CharacterString.FromBytes(_bytes, off + 1, _bytes(off))
     End Function
     Public Function Replacement() As DomName
         ' Each step skips one length byte plus its content to reach the next field.

@@ -5,13 +5,6 @@ Partial Public NotInheritable Class RecordOptionsForm
     Inherits FormBase
 
     Friend WithEvents LimitUpDown As NumericUpDown
-    Friend WithEvents AddressDomain As TextBoxDomain
-    Friend WithEvents PrimaryAddress As ctlIP
-    Friend WithEvents SecondaryAddress As ctlIP
-    Friend WithEvents Ipv4Radio As RadioButton
-    Friend WithEvents RangeStartIp As ctlIP
-    Friend WithEvents QuaternaryAddress As ctlIP
-    Friend WithEvents AddressLabel As Label
 
     Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         ' This fixed entry is added before the sorted items, so it always stays at index 0.
@@ -29,7 +22,7 @@ Partial Public NotInheritable Class RecordOptionsForm
         FifthTtlControl.Value = Messages.DefaultSoa.MinimumTtl
         FirstTtlControl.Value = Messages.DefaultSoa.SecondaryTtl
         Dim mrt As DNSRecType
-        For Each mrt In Messages.MajorRecordTypes
+        For Each mrt In Messages.RecordTypes
             SecondCheckedListBox.Items.Add(ModuleDNSRecTypes.Name(mrt) & StringTable.GetString(-1683166103) & ModuleDNSRecTypes.LongName(mrt) & StringTable.GetString(-1683176148))
         Next
         For Each recType As DNSRecType In _defaultRecTypes
@@ -59,29 +52,29 @@ Partial Public NotInheritable Class RecordOptionsForm
                     Exit Sub
                 End If
             Case StringTable.GetString(-1683176637)
-                If Not PrimaryAddress.IsValid() Then
+                If Not GetPrimaryIp.IsValid() Then
                     Messages.ShowError(StringTable.GetString(-1683164218))
-                    PrimaryAddress.Focus()
+                    GetPrimaryIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
-                If Not SecondaryAddress.IsValid() Then
+                If Not GetSecondaryIp.IsValid() Then
                     Messages.ShowError(StringTable.GetString(-1683164184))
-                    SecondaryAddress.Focus()
+                    GetSecondaryIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
                 ' The family comparison comes after both validity checks because Value is only
                 ' compared once both addresses have passed IsValid.
-                If PrimaryAddress.Value.AddressFamily <> SecondaryAddress.Value.AddressFamily Then
+                If GetPrimaryIp.Value.AddressFamily <> GetSecondaryIp.Value.AddressFamily Then
                     Messages.ShowError(StringTable.GetString(-1683164414))
-                    PrimaryAddress.Focus()
+                    GetPrimaryIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
-                If PrimaryAddress.Value = SecondaryAddress.Value Then
+                If GetPrimaryIp.Value = GetSecondaryIp.Value Then
                     Messages.ShowError(StringTable.GetString(-1683164309))
-                    PrimaryAddress.Focus()
+                    GetPrimaryIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
@@ -146,7 +139,7 @@ Partial Public NotInheritable Class RecordOptionsForm
                     e.Cancel = True
                     Exit Sub
                 End If
-                If Not CheckDomainName(StringTable.GetString(-1683165051), AddressDomain, True) Then
+                If Not CheckDomainName(StringTable.GetString(-1683165051), GetNameTextBox, True) Then
                     e.Cancel = True
                     Exit Sub
                 End If
@@ -187,7 +180,7 @@ Partial Public NotInheritable Class RecordOptionsForm
                 ' preference, and the loop bound of 4 must match their length of 5.
                 Dim domainBoxes As TextBoxDomain() = {NinthDomainTextBox, TenthDomainTextBox, EleventhDomainTextBox, TwelfthDomainTextBox, ThirteenthDomainTextBox}
                 Dim item As DnsRecordItem
-                Dim spinners As NumericUpDown() = {FirstNumericUpDown, SecondNumericUpDown, ThirdNumericUpDown, FourthNumericUpDown, FifthNumericUpDown}
+                Dim spinners As NumericUpDown() = {FirstNumericUpDown, SecondNumericUpDown, ThirdNumericUpDown, FourthNumericUpDown, SetTtlSpinner}
                 _recordEntries = New List(Of DnsRecordItem)
                 For i As Integer = 0 To 4
                     ' Blank rows are skipped, so rows may be filled in any order and gaps are
@@ -221,24 +214,24 @@ Partial Public NotInheritable Class RecordOptionsForm
                 Next
                 ' With no rows filled, closing needs confirmation; Button2 makes Cancel the
                 ' default, so pressing Enter keeps the dialog open.
-                If _recordEntries.Count = 0 AndAlso MessageBox.Show(StringTable.GetString(-1683164958), ProductInfo.App.Info.Title, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Cancel Then
+                If _recordEntries.Count = 0 AndAlso MessageBox.Show(StringTable.GetString(-1683164958), My.Application.Info.Title, MessageBoxButtons.OKCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Cancel Then
                     e.Cancel = True
                     Exit Sub
                 End If
             Case StringTable.GetString(-1683164265)
-                If Not RangeStartIp.IsValid() Then
+                If Not GetRangeStartIp.IsValid() Then
                     Messages.ShowError(StringTable.GetString(-1683165073))
-                    RangeStartIp.Focus()
+                    GetRangeStartIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
-                If Not QuaternaryAddress.IsValid() Then
+                If Not GetRangeEndIp.IsValid() Then
                     Messages.ShowError(StringTable.GetString(-1683163252))
-                    QuaternaryAddress.Focus()
+                    GetRangeEndIp.Focus()
                     e.Cancel = True
                     Exit Sub
                 End If
-                If RangeStartIp.Value = QuaternaryAddress.Value Then
+                If GetRangeStartIp.Value = GetRangeEndIp.Value Then
                     Messages.ShowError(StringTable.GetString(-1683163247))
                     e.Cancel = True
                 End If
@@ -286,9 +279,9 @@ Partial Public NotInheritable Class RecordOptionsForm
             FirstLabel.Text = TenthRadioButton.Text
             ThirdLabel.Text = TenthRadioButton.Text
             newWiz = StringTable.GetString(-1683176607)
-        ElseIf Ipv4Radio.Checked Then
-            FirstLabel.Text = Ipv4Radio.Text
-            AddressLabel.Text = Ipv4Radio.Text
+        ElseIf GetLastRadio.Checked Then
+            FirstLabel.Text = GetLastRadio.Text
+            GetSelectionLabel.Text = GetLastRadio.Text
             newWiz = StringTable.GetString(-1683164265)
         End If
         ' Leaving the record-kind page goes to the address-item page first, but only when there
@@ -331,7 +324,7 @@ Partial Public NotInheritable Class RecordOptionsForm
             Case StringTable.GetString(-1683164276)
                 ' Both option labels on this page depend on the record kind chosen on the previous
                 ' page.
-                If ThirdRadioButton.Checked Or Ipv4Radio.Checked Then
+                If ThirdRadioButton.Checked Or GetLastRadio.Checked Then
                     EleventhRadioButton.Text = StringTable.GetString(-1683163173)
                     TwelfthRadioButton.Text = StringTable.GetString(-1683163167)
                 Else
@@ -346,7 +339,7 @@ Partial Public NotInheritable Class RecordOptionsForm
                     TwelfthRadioButton.Focus()
                 End If
             Case StringTable.GetString(-1683176637)
-                PrimaryAddress.Focus()
+                GetPrimaryIp.Focus()
             Case StringTable.GetString(-1683176830)
                 If SixthRadioButton.Checked Then SixthRadioButton.Focus()
                 If SeventhRadioButton.Checked Then SeventhRadioButton.Focus()
@@ -362,7 +355,7 @@ Partial Public NotInheritable Class RecordOptionsForm
             Case StringTable.GetString(-1683176607)
                 NinthDomainTextBox.Focus()
             Case StringTable.GetString(-1683164265)
-                RangeStartIp.Focus()
+                GetRangeStartIp.Focus()
         End Select
     End Sub
 End Class

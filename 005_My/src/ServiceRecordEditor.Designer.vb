@@ -38,14 +38,14 @@ Partial Class ServiceRecordEditor
         Label4 = New System.Windows.Forms.Label
         Label5 = New System.Windows.Forms.Label
         Label6 = New System.Windows.Forms.Label
-        Me.TableLayoutPanel2.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
         Me.LayoutPanel.SuspendLayout()
         Me.SuspendLayout()
         '
-        'TableLayoutPanel2
+        'GroupBox1
         '
-        Me.TableLayoutPanel2.Controls.Add(Me.LayoutPanel)
-        Me.TableLayoutPanel2.Size = New System.Drawing.Size(385, 255)
+        Me.GroupBox1.Controls.Add(Me.LayoutPanel)
+        Me.GroupBox1.Size = New System.Drawing.Size(385, 255)
         '
         'Label1
         '
@@ -210,8 +210,8 @@ Partial Class ServiceRecordEditor
         Me.ClientSize = New System.Drawing.Size(419, 480)
         Me.Name = "EditCtl"
         Me.Text = "NAPTR Record"
-        Me.TableLayoutPanel2.ResumeLayout(False)
-        Me.TableLayoutPanel2.PerformLayout()
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
         Me.LayoutPanel.ResumeLayout(False)
         Me.LayoutPanel.PerformLayout()
         Me.ResumeLayout(False)

@@ -47,21 +47,21 @@ Friend NotInheritable Class ServiceRecordEditor
 
     Protected Overrides Sub SaveToRecord(ByVal arg As DnsRecord)
         Dim r As New RecordWriter
-        r.WriteUInt16(CUShort(PriorityBox.Value))
-        r.WriteUInt16(CUShort(WeightBox.Value))
-        CharacterString.MakeDName(FirstNameBox.Text.Trim).WriteToRaw(r)
-        CharacterString.MakeDName(SecondNameBox.Text.Trim).WriteToRaw(r)
+        r.AppendNum(CUShort(PriorityBox.Value))
+        r.AppendNum(CUShort(WeightBox.Value))
+        CharacterString.Parse(FirstNameBox.Text.Trim).AppendToBABuilder(r)
+        CharacterString.Parse(SecondNameBox.Text.Trim).AppendToBABuilder(r)
         ' The regexp and the replacement domain are exclusive. With a regexp, the trailing zero
         ' byte is the root name as the replacement; otherwise the zero byte is the length of an
         ' empty regexp string.
         If OptionalNameBox.Text.Trim.Length > 0 Then
-            CharacterString.MakeDName(OptionalNameBox.Text.Trim).WriteToRaw(r)
-            r.WriteUInt8(0)
+            CharacterString.Parse(OptionalNameBox.Text.Trim).AppendToBABuilder(r)
+            r.Append(CByte(0))
         Else
-            r.WriteUInt8(0)
-            r.WriteDomain(DomainBox.Value)
+            r.Append(CByte(0))
+            r.AppendDomName(DomainBox.Value)
         End If
-        DirectCast(arg, NaptrRecord).RawData = r.Data
+        DirectCast(arg, NaptrRecord).RawData = r.ToBytes()
     End Sub
 
     Private Sub TextBoxes_LostFocus(ByVal sender As Object, ByVal e As EventArgs) Handles _

@@ -41,7 +41,7 @@ Friend NotInheritable Class ZoneOptions
     ''' ignores later values.
     ''' </summary>
     Friend Sub New(ByVal domain As DomName)
-        m_Soa = ValueParser.LookupSpec(domain)
+        m_Soa = DnsUtilities.DnsHelpers.ParseArpaNetwork(domain)
         builtIn = m_Soa IsNot Nothing
     End Sub
 
@@ -69,7 +69,7 @@ Friend NotInheritable Class ZoneOptions
 
     Friend Shared Function FromJson(ByVal domain As DomName, ByVal obj As Json.Object) As ZoneOptions
         Dim options As New ZoneOptions(domain)
-        options.LoadFrom(New JsonMapper.MappingContext() With {.Read = True, .JsonObject = obj})
+        options.JsonMap(New JsonMapX.Mapper() With {.DeSerialize = True, .obj = obj})
         Return options
     End Function
 
@@ -82,11 +82,11 @@ Friend NotInheritable Class ZoneOptions
     ''' SOA record. A primary zone syncs TTL, update list, notify settings and DNSSEC timers. The
     ''' keys after the If are synced for both roles.
     ''' </summary>
-    Public Overrides Sub LoadFrom(ByVal jp As JsonMapper.MappingContext)
+    Public Overrides Sub JsonMap(ByVal jp As JsonMapX.Mapper)
         ' When writing, the role comes from whether a master address is set. The isDefault lambda
         ' always returns False, so the role key is always written.
         Dim secondary As Boolean = HasMaster()
-        jp.SyncMappedStringOrDefault(Of Boolean)(StringTable.Get(-1683176628), secondary,
+        jp.MapString(Of Boolean)(StringTable.Get(-1683176628), secondary,
             Function(value) If(value, StringTable.Get(-1683168323), StringTable.Get(-1683168341)),
             Function(text As String) As Boolean
                 text = text.ToLower()
@@ -101,66 +101,66 @@ Friend NotInheritable Class ZoneOptions
                 End If
             End Function,
             Function(value) False,
-            Function() jp.JsonObject.Members.ContainsKey(StringTable.Get(-1683176870)))
+            Function() jp.obj.Members.ContainsKey(StringTable.Get(-1683176870)))
         If secondary Then
-            jp.SyncIP(StringTable.Get(-1683176870), _masterAddress)
-            jp.SyncModelNonNull(Of ZoneEntry)(StringTable.Get(-1683168268), _soaRecord)
+            jp.Map(StringTable.Get(-1683176870), _masterAddress)
+            jp.MapDefNull(Of ZoneEntry)(StringTable.Get(-1683168268), _soaRecord)
         Else
-            jp.SyncIntExceptConstant(StringTable.Get(-1683168358), _defaultTtl, 3600)
-            jp.SyncValue(Of RangeSpec)(StringTable.Get(-1683168504), _updateList,
-                Function(spec) spec.IsEmpty(),
+            jp.MapDef(StringTable.Get(-1683168358), _defaultTtl, 3600)
+            jp.MapString(Of RangeSpec)(StringTable.Get(-1683168504), _updateList, Function(spec) spec.ToString(), AddressOf RangeSpec.FromString,
+                Function(spec) spec.None,
                 Function() New RangeSpec())
-            jp.SyncBoolExceptConstant(StringTable.Get(-1683170182), _allowNotify, True)
-            jp.SyncMappedStringArrayOrDefault(Of List(Of SdnsIP))(StringTable.Get(-1683168371), _notifyAddresses,
+            jp.MapDef(StringTable.Get(-1683170182), _allowNotify, True)
+            jp.MapStringArray(Of List(Of SdnsIP))(StringTable.Get(-1683168371), _notifyAddresses,
                 Function(list) list,
                 Function(texts) New List(Of SdnsIP)(texts.Select(Of SdnsIP)(AddressOf SdnsIP.Parse)),
                 Function(list) list.Count = 0,
                 Function() New List(Of SdnsIP))
             Dim soa As AddressSpec = GetSoa()
-            jp.SyncMappedNonNullString(Of AddressSpec)(StringTable.Get(-1683168490), soa,
+            jp.MapStringDefNull(Of AddressSpec)(StringTable.Get(-1683168490), soa,
                 Function(spec) spec.ToString(),
                 Function(text) AddressSpec.Parse(text))
             ' This writes back through SetSoa, so a built-in SOA spec survives a load that carries
             ' a different value.
             SetSoa(soa)
-            jp.SyncBoolExceptConstant(StringTable.Get(-1683168474), _hasNsec3, False)
+            jp.MapDef(StringTable.Get(-1683168474), _hasNsec3, False)
             ' The NSEC3 values, and inside them the rollover values, are synced only when their
             ' flag is set. With the flag off, loading leaves these fields at their current values.
             If _hasNsec3 Then
-                jp.SyncInt(StringTable.Get(-1683168455), _nsec3Iterations)
-                jp.SyncInt(StringTable.Get(-1683168418), _nsec3Salt)
-                jp.SyncBoolExceptConstant(StringTable.Get(-1683168410), _hasKeyRollover, False)
+                jp.Map(StringTable.Get(-1683168455), _nsec3Iterations)
+                jp.Map(StringTable.Get(-1683168418), _nsec3Salt)
+                jp.MapDef(StringTable.Get(-1683168410), _hasKeyRollover, False)
                 If _hasKeyRollover Then
-                    jp.SyncInt(StringTable.Get(-1683168389), _rolloverDays)
-                    jp.SyncMappedString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.ToText, AddressOf DnsKeyTools.ParseAlgorithm)
-                    jp.SyncInt(StringTable.Get(-1683168615), _keyBits)
-                    jp.SyncInt(StringTable.Get(-1683168603), _zskBits)
+                    jp.Map(StringTable.Get(-1683168389), _rolloverDays)
+                    jp.MapString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.ToText, AddressOf DnsKeyTools.ParseAlgorithm)
+                    jp.Map(StringTable.Get(-1683168615), _keyBits)
+                    jp.Map(StringTable.Get(-1683168603), _zskBits)
                 End If
             End If
-            jp.SyncBoolExceptConstant(StringTable.Get(-1683173542), _hasSigningExtras, False)
+            jp.MapDef(StringTable.Get(-1683173542), _hasSigningExtras, False)
             If _hasSigningExtras Then
-                jp.SyncInt(StringTable.Get(-1683173522), _signatureValidity)
-                jp.SyncInt(StringTable.Get(-1683173512), _signatureSkew)
+                jp.Map(StringTable.Get(-1683173522), _signatureValidity)
+                jp.Map(StringTable.Get(-1683173512), _signatureSkew)
             End If
-            jp.SyncStringOrDefault(StringTable.Get(-1683168564), _includeText,
+            jp.Map(StringTable.Get(-1683168564), _includeText,
                 Function(text) String.IsNullOrEmpty(text),
                 Function() Nothing)
-            jp.SyncIntExceptConstant(StringTable.Get(-1683168552), _refreshSeconds, 180)
-            jp.SyncIntExceptConstant(StringTable.Get(-1683168539), _retrySeconds, 45)
+            jp.MapDef(StringTable.Get(-1683168552), _refreshSeconds, 180)
+            jp.MapDef(StringTable.Get(-1683168539), _retrySeconds, 45)
         End If
-        jp.SyncIntExceptConstant(StringTable.Get(-1683168754), _serial, 0)
+        jp.MapDef(StringTable.Get(-1683168754), _serial, 0)
         ' This flag is synced separately from the role chosen above. Nothing here keeps the two in
         ' step.
-        jp.SyncBoolExceptConstant(StringTable.Get(-1683168766), _isSecondary, False)
-        jp.SyncValue(Of RangeSpec)(StringTable.Get(-1683170200), _transferList,
-            Function(spec) spec.IsEmpty(),
+        jp.MapDef(StringTable.Get(-1683168766), _isSecondary, False)
+        jp.MapString(Of RangeSpec)(StringTable.Get(-1683170200), _transferList, Function(spec) spec.ToString(), AddressOf RangeSpec.FromString,
+            Function(spec) spec.None,
             Function() New RangeSpec())
-        jp.SyncDictionaryByKeyOrDefault(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _recordMap,
-            Function(entry) entry.Name,
+        jp.Map(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _recordMap,
+            Function(entry) entry._keyName,
             Function(map) map Is Nothing OrElse map.Count = 0,
             Function() Nothing)
-        jp.SyncStringExceptConstant(StringTable.Get(-1683168736), _origin, String.Empty)
-        jp.SyncStringExceptConstant(StringTable.Get(-1683168717), _hostmaster, String.Empty)
+        jp.MapDef(StringTable.Get(-1683168736), _origin, String.Empty)
+        jp.MapDef(StringTable.Get(-1683168717), _hostmaster, String.Empty)
     End Sub
 
     ''' <summary>
@@ -195,7 +195,7 @@ Friend NotInheritable Class ZoneOptions
                 ' A trailing comment is cut off before the TTL is parsed. A value that fails to
                 ' parse leaves the default of 3600.
                 If pos >= 0 Then line = line.Substring(0, pos).Trim()
-                If ValueParser.TryParseTtl(line, ttl) Then _defaultTtl = ttl
+                If DnsUtilities.DnsHelpers.TryParseDuration(line, ttl) Then _defaultTtl = ttl
             ElseIf line.Length >= 2 Then
                 If line.StartsWith(StringTable.Get(-1683171043)) Then
                     line = line.Substring(1).Trim()
@@ -214,31 +214,31 @@ Friend NotInheritable Class ZoneOptions
                         keyword = line.Substring(1, pos - 1).ToUpperInvariant()
                         Select Case keyword
                             Case StringTable.Get(-1683168699)
-                                If value.Length > 0 Then _transferList = RangeSpec.Parse(value)
+                                If value.Length > 0 Then _transferList = RangeSpec.FromString(value)
                             Case StringTable.Get(-1683168681)
-                                If ZoneEntry.TryParse(value, entry) Then
+                                If DnsTsig.TsigRecord.TryParseMfString(value, entry) Then
                                     If _recordMap Is Nothing Then _recordMap = New Dictionary(Of DomName, ZoneEntry)
                                     ' Dictionary.Add throws on a second entry with the same name,
                                     ' which aborts the whole parse.
-                                    _recordMap.Add(entry.Name, entry)
+                                    _recordMap.Add(entry._keyName, entry)
                                 End If
                             Case StringTable.Get(-1683168668)
                                 _allowNotify = False
                             Case StringTable.Get(-1683168649)
                                 If value.Length > 0 Then
-                                    spec = RangeSpec.Parse(value)
+                                    spec = RangeSpec.FromString(value)
                                     ' Notify targets are taken only from a Multi spec. Each entry
                                     ' contributes its address, and its prefix length is dropped.
-                                    If spec.Mode = RangeSpec.RangeSpecState.Multi Then
-                                        Messages.ForEach(Of AddressSpec)(spec.RV, Sub(item) _notifyAddresses.Add(item.IPAddr))
+                                    If spec.State = RangeSpec.StateEnum.Some Then
+                                        Messages.ForEach(Of AddressSpec)(spec.Items, Sub(item) _notifyAddresses.Add(item.FirstIP))
                                     End If
                                 End If
                             Case StringTable.Get(-1683168892)
-                                If value.Length > 0 Then _updateList = RangeSpec.Parse(value)
+                                If value.Length > 0 Then _updateList = RangeSpec.FromString(value)
                             Case StringTable.Get(-1683168878)
                                 If value.Length > 0 Then _includeText = value
                             Case StringTable.Get(-1683168834)
-                                ZoneEntry.TryParse(value, _soaRecord)
+                                DnsTsig.TsigRecord.TryParseMfString(value, _soaRecord)
                         End Select
                     Else
                         ' Comment lines that are not directives build up the origin text, joined

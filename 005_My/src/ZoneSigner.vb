@@ -35,16 +35,16 @@ Public NotInheritable Class ZoneSigner
         Dim key As DnsKeyTools.DnsKeyPair
         Dim recType As DNSRecType
         Dim hasActiveKey As Boolean = False
-        ' A non-revoked Protect or Both key re-signs the key set, so the existing apex DNSKEYs and
+        ' A non-revoked KEY or REVOKE key re-signs the key set, so the existing apex DNSKEYs and
         ' their signatures are then discarded.
         keepApexKeys = True
         For Each key In SigningKeys
-            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Both Then
+            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
                 If key.IsRevoked = False Then
                     hasActiveKey = True
                 End If
             End If
-            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Protect OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Both Then
+            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.KEY OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
                 If key.IsRevoked = False Then
                     keepApexKeys = False
                 End If
@@ -57,7 +57,7 @@ Public NotInheritable Class ZoneSigner
                 End If
             End If
         Next
-        ' At least one non-revoked Remove or Both key is required, since only those keys sign sets
+        ' At least one non-revoked ZONE or REVOKE key is required, since only those keys sign sets
         ' other than DNSKEY.
         If hasActiveKey = False Then
             errorMessage = "No keys selected to remove (and protect others)"
@@ -65,11 +65,11 @@ Public NotInheritable Class ZoneSigner
         End If
         Dim hasApexKey As Boolean = False
         For Each rec In records
-            recType = rec.ayy
+            recType = rec.RecType
             Select Case recType
                 Case DNSRecType.DNSKEY
                     If keepApexKeys Then
-                        If DirectCast(rec, DnskeyRecord).ccn() AndAlso rec.ayz = Me.ZoneName Then
+                        If DirectCast(rec, DnskeyRecord).IsSecureEntryPoint() AndAlso rec.Name = Me.ZoneName Then
                             hasApexKey = True
                         End If
                         AddRecord(rec)
@@ -79,10 +79,10 @@ Public NotInheritable Class ZoneSigner
                 Case DNSRecType.RRSIG
                     If keepApexKeys Then
                         Dim sig As RrsigRecord = DirectCast(rec, RrsigRecord)
-                        If sig.ayi = DNSRecType.DNSKEY AndAlso rec.ayz = Me.ZoneName Then
+                        If sig.TypeCovered = DNSRecType.DNSKEY AndAlso rec.Name = Me.ZoneName Then
                             ' Kept signatures are reused unchanged and nothing re-signs them, so
                             ' an expired one stops preparation.
-                            If sig.ayq() < DateTime.UtcNow Then
+                            If sig.Expiration < DateTime.UtcNow Then
                                 errorMessage = "At least one NSEC domain has expired sigs"
                                 Return False
                             End If
@@ -91,7 +91,7 @@ Public NotInheritable Class ZoneSigner
                     End If
                 Case DNSRecType.SOA
                     Me.apexSoa = rec.Clone
-                    If Me.AutoUpdateSoa Then Me.apexSoa.dcg(Me.apexSoa.dcf.sa)
+                    If Me.AutoUpdateSoa Then Me.apexSoa.SetSerial(Me.apexSoa.Serial.NextSerial)
                     AddRecord(Me.apexSoa)
                 Case PrivateKeyRecType
                     errorMessage = "Zone contains private keys"
@@ -165,10 +165,10 @@ Public NotInheritable Class ZoneSigner
         If keepApexKeys = False Then
             For i As Integer = 0 To SigningKeys.Count - 1
                 Dim key As DnsKeyTools.DnsKeyPair = SigningKeys(i)
-                Dim keyRecord As DnskeyRecord = DnsRecord.azf(Me.ZoneName, DNSRecType.DNSKEY)
-                keyRecord.aza = Me.apexSoa.dcn
-                keyRecord.bwz = key.ToRdata()
-                keyRecord.azb = "Key tag " & key.Label & "/" & CStr(key.KeyTag)
+                Dim keyRecord As DnskeyRecord = DnsRecord.Create(Me.ZoneName, DNSRecType.DNSKEY)
+                keyRecord.TTL = Me.apexSoa.MinimumTtl
+                keyRecord.RawData = key.ToRdata()
+                keyRecord.Comment = "Key tag " & key.Label & "/" & CStr(key.KeyTag)
                 AddRecord(keyRecord)
             Next
         End If
@@ -194,11 +194,11 @@ Public NotInheritable Class ZoneSigner
                     For i As Integer = 0 To Me.SigningKeys.Count - 1
                         Dim key As DnsKeyTools.DnsKeyPair = SigningKeys(i)
                         If key.IsRevoked = False Then
-                            ' Protect keys sign only DNSKEY sets and Remove keys sign every other
-                            ' set. Both keys sign all sets, and revoked keys sign nothing.
-                            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Protect Then
+                            ' KEY keys sign only DNSKEY sets and ZONE keys sign every other
+                            ' set. REVOKE keys sign all sets, and revoked keys sign nothing.
+                            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.KEY Then
                                 If rrset.RecordType <> DNSRecType.DNSKEY Then Continue For
-                            ElseIf key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove Then
+                            ElseIf key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE Then
                                 If rrset.RecordType = DNSRecType.DNSKEY Then
                                     Continue For
                                 End If
@@ -207,28 +207,28 @@ Public NotInheritable Class ZoneSigner
                             If signData Is Nothing Then
                                 signData = rrset.ToSignableData()
                             End If
-                            sig = DnsRecord.azf(rrset.Name, DNSRecType.RRSIG)
-                            sig.aza = rrset.Records(0).aza
-                            sig.ayj(rrset.RecordType) 'type
-                            sig.ayl(key.Algorithm) 'alg
-                            sig.ayn(CByte(If(rrset.Name.IsWildcard, rrset.Name.SegmentCount - 1, rrset.Name.SegmentCount))) 'labels
-                            sig.ayp(rrset.Records(0).aza) 'orig ttl
-                            ' Remove keys get ZskLifetimeDays of validity and all other keys get
+                            sig = DnsRecord.Create(rrset.Name, DNSRecType.RRSIG)
+                            sig.TTL = rrset.Records(0).TTL
+                            sig.TypeCovered = rrset.RecordType 'type
+                            sig.Algorithm = key.Algorithm 'alg
+                            sig.Labels = CByte(If(rrset.Name.IsWildcard, rrset.Name.SegmentCount - 1, rrset.Name.SegmentCount)) 'labels
+                            sig.OriginalTtl = rrset.Records(0).TTL 'orig ttl
+                            ' ZONE keys get ZskLifetimeDays of validity and all other keys get
                             ' KskLifetimeDays.
-                            sig.ayr(signTime.AddDays(If(key.Format = DnsKeyTools.DnsKeyPair.KeyKind.Remove, Me.ZskLifetimeDays, Me.KskLifetimeDays))) 'sigexp
+                            sig.Expiration = signTime.AddDays(If(key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE, Me.ZskLifetimeDays, Me.KskLifetimeDays)) 'sigexp
                             ' Setting inception one hour back lets validators whose clocks run up
                             ' to an hour slow accept the signature.
-                            sig.ayt(signTime.AddHours(-1)) 'siginc
-                            sig.ayv(key.KeyTag) 'key tag
-                            sig.ayg = Me.ZoneName 'signername
-                            sig.azb = "Key tag " & key.Label
+                            sig.Inception = signTime.AddHours(-1) 'siginc
+                            sig.KeyTag = key.KeyTag 'key tag
+                            sig.SignerName = Me.ZoneName 'signername
+                            sig.Comment = "Key tag " & key.Label
                             ' The signature covers the bytes of ayx followed by the set's signable
                             ' data, so every field above must be set before ayx is read.
-                            Dim b1() As Byte = sig.ayx
-                            Dim b2(b1.Length + signData.amk - 1) As Byte
+                            Dim b1() As Byte = sig.HeaderBytes
+                            Dim b2(b1.Length + signData.Length - 1) As Byte
                             b1.CopyTo(b2, 0)
-                            signData.aml(b2, b1.Length)
-                            sig.ayh = key.Sign(b2) 'sig
+                            signData.CopyTo(b2, b1.Length)
+                            sig.Signature = key.Sign(b2) 'sig
                             Me.output.Add(sig)
                         End If
                     Next
@@ -251,13 +251,13 @@ Public NotInheritable Class ZoneSigner
     Sub BuildNsecChain()
         'make nsec chain
         Dim i As Integer
-        Dim soa As Integer = Me.apexSoa.dcn
+        Dim soa As Integer = Me.apexSoa.MinimumTtl
         For i = 0 To Me.sortedGroups.Count - 1
             Dim group As NameGroup = Me.sortedGroups(i)
-            Dim n As NsecRecord = DnsRecord.azf(group.Name, DNSRecType.NSEC)
-            n.aza = soa
-            n.cbw = Me.sortedGroups(If(i < Me.sortedGroups.Count - 1, i + 1, 0)).Name
-            n.cbx = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC, group.RecordSets.Keys})
+            Dim n As NsecRecord = DnsRecord.Create(group.Name, DNSRecType.NSEC)
+            n.TTL = soa
+            n.NextName = Me.sortedGroups(If(i < Me.sortedGroups.Count - 1, i + 1, 0)).Name
+            n.Types = TypeBitmap.Combine(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC, group.RecordSets.Keys})
             AddRecord(n)
             group = Nothing
         Next
@@ -273,7 +273,7 @@ Public NotInheritable Class ZoneSigner
         Dim rnd As New Random
         ' A salt length of 0 gives an empty salt.
         Dim salt(Me.Nsec3SaltLength - 1) As Byte
-        Dim soa As Integer = Me.apexSoa.dcn
+        Dim soa As Integer = Me.apexSoa.MinimumTtl
         Dim apexlabels As Integer = Me.ZoneName.SegmentCount
 RetryHash:
         rnd.NextBytes(salt)
@@ -282,8 +282,8 @@ RetryHash:
         For Each group As NameGroup In Me.groups.Values
             Dim n As Nsec3Record = _
             Me.CreateNsec3Record(group.Name, soa, salt, group.RecordSets.Keys)
-            If sorted.ContainsKey(n.ayz) Then GoTo RetryHash
-            sorted.Add(n.ayz, n)
+            If sorted.ContainsKey(n.Name) Then GoTo RetryHash
+            sorted.Add(n.Name, n)
             mydics.Add(group.Name, n)
         Next
         For Each group As NameGroup In Me.groups.Values
@@ -295,8 +295,8 @@ RetryHash:
                 If mydics.ContainsKey(dom) = False Then
                     Dim n As Nsec3Record = _
                     Me.CreateNsec3Record(dom, soa, salt, Nothing)
-                    If sorted.ContainsKey(n.ayz) Then GoTo RetryHash
-                    sorted.Add(n.ayz, n)
+                    If sorted.ContainsKey(n.Name) Then GoTo RetryHash
+                    sorted.Add(n.Name, n)
                     mydics.Add(dom, n)
                 End If
             Next
@@ -306,41 +306,41 @@ RetryHash:
         Dim result As New List(Of Nsec3Record)(sorted.Values)
         ' Saved before the loop overwrites it, to close the ring from the last record back to the
         ' first.
-        Dim firstHash() As Byte = result(0).cmx
+        Dim firstHash() As Byte = result(0).NextHash
         For i As Integer = 0 To result.Count - 2
-            result(i).cmx = result(i + 1).cmx
+            result(i).NextHash = result(i + 1).NextHash
             AddRecord(result(i))
         Next
-        result(result.Count - 1).cmx = firstHash
+        result(result.Count - 1).NextHash = firstHash
         AddRecord(result(result.Count - 1))
 
         'nsec3param
-        Dim paramRecord As Nsec3ParamRecord = DnsRecord.azf(Me.ZoneName, DNSRecType.NSEC3PARAM)
-        paramRecord.dlw = 0
-        paramRecord.dlv = ver 'hash algo
+        Dim paramRecord As Nsec3ParamRecord = DnsRecord.Create(Me.ZoneName, DNSRecType.NSEC3PARAM)
+        paramRecord.Flags = 0
+        paramRecord.HashAlgorithm = ver 'hash algo
         ' Nsec3Iterations must fit a byte (0 to 255), or CByte throws.
-        paramRecord.dlx = CByte(Me.Nsec3Iterations) 'iterations
-        paramRecord.dly = salt 'salt
-        paramRecord.aza = soa
+        paramRecord.Iterations = CByte(Me.Nsec3Iterations) 'iterations
+        paramRecord.Salt = salt 'salt
+        paramRecord.TTL = soa
         AddRecord(paramRecord)
     End Sub
 
     Private Function CreateNsec3Record(ByVal name As DomName, ByVal ttl As Integer, ByVal salt() As Byte, ByVal types As IEnumerable(Of DNSRecType)) As Nsec3Record
         Dim hash() As Byte = ComputeNsec3Hash(name, salt)
-        Dim rec As Nsec3Record = DnsRecord.azf(DomName.Parse(Nsec3Record.cna(hash), True) & ZoneName, DNSRecType.NSEC3)
-        rec.aza = ttl
-        rec.cmt = 1 'hash ver
-        rec.cmv = CByte(Me.Nsec3Iterations) 'hash iterations
-        rec.cmu = 0 'hash flags
-        rec.cmw = salt 'salt
+        Dim rec As Nsec3Record = DnsRecord.Create(DomName.Parse(Nsec3Record.ToBase32Hex(hash), True) & ZoneName, DNSRecType.NSEC3)
+        rec.TTL = ttl
+        rec.HashAlgorithm = 1 'hash ver
+        rec.Iterations = CByte(Me.Nsec3Iterations) 'hash iterations
+        rec.Flags = 0 'hash flags
+        rec.Salt = salt 'salt
         ' Only the apex record lists NSEC3PARAM, which BuildNsec3Chain adds there afterwards.
         If name = Me.ZoneName Then
-            rec.cmy = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC3PARAM, types})
+            rec.Types = TypeBitmap.Combine(New Object() {DNSRecType.RRSIG, DNSRecType.NSEC3PARAM, types})
         Else
-            rec.cmy = TypeBitmap.ale(New Object() {DNSRecType.RRSIG, types})
+            rec.Types = TypeBitmap.Combine(New Object() {DNSRecType.RRSIG, types})
         End If
-        rec.cmx = hash
-        rec.azb = "For: " & name.ToString(False)
+        rec.NextHash = hash
+        rec.Comment = "For: " & name.ToString(False)
         Return rec
     End Function
 
@@ -369,9 +369,9 @@ RetryHash:
     Friend Sub AddRecord(ByVal record As DnsRecord)
 
         Dim group As NameGroup = Nothing
-        If Me.groups.TryGetValue(record.ayz, group) = False Then
-            group = New NameGroup With {.Name = record.ayz}
-            Me.groups.Add(record.ayz, group)
+        If Me.groups.TryGetValue(record.Name, group) = False Then
+            group = New NameGroup With {.Name = record.Name}
+            Me.groups.Add(record.Name, group)
         End If
         group.Add(record)
 
@@ -389,24 +389,24 @@ RetryHash:
         Friend Function ToSignableData() As RecordWriter
             Dim list As New List(Of Byte())(Records.Count)
             For Each r In Records
-                list.Add(r.__nc57dbd131aeb346523cec441())
+                list.Add(r.CanonicalData())
             Next
             list.Sort(New ByteArrayComparer)
-            Dim ttl As Integer = Records(0).aza
+            Dim ttl As Integer = Records(0).TTL
             Dim res As New RecordWriter
             For Each b In list
-                res.amd(Name)
-                res.amf(RecordType)
-                res.amf(1US)
-                res.amf(ttl)
-                res.amf(CUShort(b.Length))
-                res.amc(b)
+                res.AppendDomName(Name)
+                res.AppendNum(CUShort(RecordType))
+                res.AppendNum(1US)
+                res.AppendNum(ttl)
+                res.AppendNum(CUShort(b.Length))
+                res.Append(b)
             Next
             Return res
         End Function
         Public NotInheritable Class ByteArrayComparer : Implements IComparer(Of Byte())
             Public Function Compare(ByVal x() As Byte, ByVal y() As Byte) As Integer Implements IComparer(Of Byte()).Compare
-                Return CanonicalOrder.cck(x, y)
+                Return x.CompareDataTo(y)
             End Function
         End Class
     End Class
@@ -417,9 +417,9 @@ RetryHash:
 
         Friend Sub Add(ByVal record As DnsRecord)
             Dim recSet As RecordSet = Nothing
-            If Me.RecordSets.TryGetValue(record.ayy, recSet) = False Then
-                recSet = New RecordSet With {.Name = record.ayz, .RecordType = record.ayy}
-                Me.RecordSets.Add(record.ayy, recSet)
+            If Me.RecordSets.TryGetValue(record.RecType, recSet) = False Then
+                recSet = New RecordSet With {.Name = record.Name, .RecordType = record.RecType}
+                Me.RecordSets.Add(record.RecType, recSet)
             End If
             recSet.Records.Add(record)
         End Sub

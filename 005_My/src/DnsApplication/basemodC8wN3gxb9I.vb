@@ -9,11 +9,11 @@ Imports m2drBpf8YnX3Eiv1BQ7
 Namespace DnsApplication
 Module Program
     Friend ZoneName As WelviLix.SimpleDNS.DomName
-    Friend Zones As List(Of KxbLX5A18XnqrfSF7uN.GwsNdBAJrRClY4kQWto)
+    Friend Zones As List(Of ZoneListEntry)
     Friend IsClosing As Boolean
     Friend DataFolder As String
-    Friend Options As vjwhiqMeArFvT4mjqWv.nTDNeyMOOGA2DVKrjEg
-    Friend State As New P6JZRcM9dDIycpZbfb4.zToP29MltW9kDWkT9K0
+    Friend Options As Json.Object
+    Friend State As New EditorState
     Friend InstanceName As String = ""
 
     Public ReadOnly RecordTypes() As WelviLix.SimpleDNS.DNSRecType = {WelviLix.SimpleDNS.DNSRecType.A, WelviLix.SimpleDNS.DNSRecType.AAAA, WelviLix.SimpleDNS.DNSRecType.AFSDB, WelviLix.SimpleDNS.DNSRecType.CAA, WelviLix.SimpleDNS.DNSRecType.CERT, WelviLix.SimpleDNS.DNSRecType.CNAME, WelviLix.SimpleDNS.DNSRecType.DNAME, WelviLix.SimpleDNS.DNSRecType.DS, WelviLix.SimpleDNS.DNSRecType.HINFO, WelviLix.SimpleDNS.DNSRecType.HTTPS, WelviLix.SimpleDNS.DNSRecType.LOC, WelviLix.SimpleDNS.DNSRecType.MX, WelviLix.SimpleDNS.DNSRecType.NAPTR, WelviLix.SimpleDNS.DNSRecType.NS, WelviLix.SimpleDNS.DNSRecType.PTR, WelviLix.SimpleDNS.DNSRecType.RP, WelviLix.SimpleDNS.DNSRecType.SOA, WelviLix.SimpleDNS.DNSRecType.SRV, WelviLix.SimpleDNS.DNSRecType.TLSA, WelviLix.SimpleDNS.DNSRecType.TXT, CType(65357, WelviLix.SimpleDNS.DNSRecType)}
@@ -26,7 +26,7 @@ Module Program
         ' Referencing My.Forms.frmMain before RunMainForm would create the default form instance,
         ' so nothing is done until the main window has started.
         If MainFormStarted Then
-            If My.Forms.frmMain.WindowState = FormWindowState.Minimized Then My.Forms.frmMain.WindowState = My.Forms.frmMain.SQVHVByu1W
+            If My.Forms.frmMain.WindowState = FormWindowState.Minimized Then My.Forms.frmMain.WindowState = My.Forms.frmMain.RestoreWindowState
             My.Forms.frmMain.Activate()
         End If
     End Sub
@@ -44,11 +44,11 @@ Module Program
 
         ' AndAlso binds tighter than OrElse, so this is true when the first argument is "-remote"
         ' or when sdnsmain.exe is not next to this program.
-        PayloadDecoder.PImklWBYgj = My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = "-remote" OrElse Not My.Computer.FileSystem.FileExists(My.Application.Info.DirectoryPath & "\sdnsmain.exe")
+        PayloadDecoder.IsRemote = My.Application.CommandLineArgs.Count > 0 AndAlso My.Application.CommandLineArgs(0) = "-remote" OrElse Not My.Computer.FileSystem.FileExists(My.Application.Info.DirectoryPath & "\sdnsmain.exe")
 
         ' The instance name is read only for a local connection. A missing or unreadable
         ' instance.txt leaves it empty.
-        If Not PayloadDecoder.PImklWBYgj Then
+        If Not PayloadDecoder.IsRemote Then
             Try
                 InstanceName = My.Computer.FileSystem.ReadAllText(My.Application.Info.DirectoryPath & "\instance.txt").Trim
             Catch
@@ -62,15 +62,15 @@ Module Program
         If Not My.Computer.FileSystem.DirectoryExists(DataFolder) Then My.Computer.FileSystem.CreateDirectory(DataFolder)
 
         Dim connectError As String = Nothing
-        If PayloadDecoder.PImklWBYgj Then
-            If My.Forms.frmRemoteConnect.ShowDialog = DialogResult.OK Then RunMainForm()
-        ElseIf Not PayloadDecoder.Connect(System.Net.IPAddress.Loopback, CodeTables.M9QESGItHm(), connectError) Then
+        If PayloadDecoder.IsRemote Then
+            If (New frmRemoteConnect).ShowDialog = DialogResult.OK Then RunMainForm()
+        ElseIf Not PayloadDecoder.Connect(System.Net.IPAddress.Loopback, CodeTables.GetDefaultPort(), connectError) Then
             ShowError(connectError)
         Else
             ' The guard name includes the instance name, so each installation keeps its own single
             ' copy. The guard is disposed only after the main window has closed.
             Using inst As New EPNFUuMZ6M1f7FtUsBn("sdnseditrecs" & If(InstanceName.Length > 0, "_" & InstanceName, ""), AddressOf OnNewInstance)
-                If inst.NEqMj4EkGu Then
+                If inst.IsFirstInstance Then
                     RunMainForm()
                 End If
             End Using
@@ -78,9 +78,9 @@ Module Program
     End Sub
 
     Private Sub RunMainForm()
-        ZoneName = PayloadDecoder.KxdkKFsxCc()
-        Zones = PayloadDecoder.xI7k4QR7UZ()
-        State = PayloadDecoder.iYikB6tDt9()
+        ZoneName = ZoneRequests.GetZoneName()
+        Zones = ZoneRequests.GetZoneList()
+        State = ZoneRequests.GetZoneDefaults()
 
         ' This is set before Application.Run, because Run blocks until the main window closes.
         MainFormStarted = True
@@ -88,10 +88,10 @@ Module Program
     End Sub
 
     Private Sub OnUnhandledException(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
-        Dim errorDialog As New z4SDj1fAEleiKQR4022
+        Dim errorDialog As New frmError
         ' ExceptionObject need not be an Exception, so other objects are wrapped with their type
         ' and text.
-        errorDialog.mPFEkwLSGi = If(TypeOf e.ExceptionObject Is Exception, DirectCast(e.ExceptionObject, Exception), New Exception("Non-Exception exception object: " & e.ExceptionObject.GetType.ToString & " / " & e.ExceptionObject.ToString))
+        errorDialog.ex = If(TypeOf e.ExceptionObject Is Exception, DirectCast(e.ExceptionObject, Exception), New Exception("Non-Exception exception object: " & e.ExceptionObject.GetType.ToString & " / " & e.ExceptionObject.ToString))
         errorDialog.ShowDialog()
     End Sub
 
@@ -112,18 +112,40 @@ Module Program
         Return result
     End Function
 
-    Friend Function PromptName(ByVal title As String, ByVal prompt As String, ByRef name As WelviLix.SimpleDNS.DomName, Optional ByVal isNew As Boolean = True, Optional ByVal validator As DomainNameValidator = Nothing) As Boolean
+    Friend Function PromptName(ByVal title As String, ByVal prompt As String, ByRef name As WelviLix.SimpleDNS.DomName, Optional ByVal isNew As Boolean = True, Optional ByVal validator As DomainValidatingHandler = Nothing) As Boolean
         Dim dialog As New PlaceholderSuffixDialog
         dialog.Text = title
         dialog.Label1.Text = prompt
         ' A new name starts empty. Otherwise the box is filled from the name passed in.
         If Not isNew Then dialog.txtName.Value = name
-        dialog.ToLgnBWY43 = validator
+        dialog.Validator = validator
         ' On cancel, the name passed in is left unchanged.
         If dialog.ShowDialog <> DialogResult.OK Then Return False
         name = dialog.txtName.Value
         Return True
     End Function
+
+    ''' <summary>The zone groups (from the server) that bulk updates can be limited to.</summary>
+    Friend ReadOnly Property AddressItems As List(Of NamedItem)
+        Get
+            Return State.Groups
+        End Get
+    End Property
+
+    ''' <summary>The primary name server a new zone's SOA gets (the server's zone defaults).</summary>
+    Friend ReadOnly Property DefaultTtl As WelviLix.SimpleDNS.DomName
+        Get
+            Return State.Soa.PrimaryServer
+        End Get
+    End Property
+
+    ''' <summary>The other SOA values of a new zone; Ttl is its responsible person, SecondaryTtl the record TTL.</summary>
+    Friend ReadOnly Property DefaultSoa As SoaDefaults
+        Get
+            Dim soa = State.Soa
+            Return New SoaDefaults With {.Ttl = soa.ResponsiblePerson, .Refresh = soa.Times(1), .Retry = soa.Times(2), .Expire = soa.Times(3), .MinimumTtl = soa.Times(4), .SecondaryTtl = soa.TTL}
+        End Get
+    End Property
 
     Friend Sub ShowError(ByVal message As String)
         MessageBox.Show(message, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)

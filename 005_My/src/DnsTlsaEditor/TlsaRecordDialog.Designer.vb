@@ -38,16 +38,16 @@ Partial Class TlsaRecordDialog
         Me.txtCert = New System.Windows.Forms.TextBox()
         Me.pnlAltName = New System.Windows.Forms.Panel()
         Me.pnlData = New System.Windows.Forms.Panel()
-        Me.Panel1.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
         Me.pnlAltName.SuspendLayout()
         Me.pnlData.SuspendLayout()
         Me.SuspendLayout()
         '
-        'Panel1
+        'GroupBox1
         '
-        Me.Panel1.Controls.Add(Me.pnlData)
-        Me.Panel1.Controls.Add(Me.pnlAltName)
-        Me.Panel1.Size = New System.Drawing.Size(385, 300)
+        Me.GroupBox1.Controls.Add(Me.pnlData)
+        Me.GroupBox1.Controls.Add(Me.pnlAltName)
+        Me.GroupBox1.Size = New System.Drawing.Size(385, 300)
         '
         'Label1
         '
@@ -220,7 +220,7 @@ Partial Class TlsaRecordDialog
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.ClientSize = New System.Drawing.Size(419, 525)
         Me.Name = "DnsTlsaEditor.TlsaRecordDialog"
-        Me.Panel1.ResumeLayout(False)
+        Me.GroupBox1.ResumeLayout(False)
         Me.pnlAltName.ResumeLayout(False)
         Me.pnlAltName.PerformLayout()
         Me.pnlData.ResumeLayout(False)

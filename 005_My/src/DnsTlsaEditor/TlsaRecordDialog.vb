@@ -11,12 +11,12 @@ Friend Class TlsaRecordDialog
         tableTop.Visible = False
     End Sub
 
-    Protected Overrides Sub PrepDialog(ByVal btn As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal btn As Boolean)
         Me.Height -= tableTop.Height
         tableTop.Visible = False
     End Sub
 
-    Protected Overrides Sub LoadData(ByVal r As RecordData)
+    Protected Overrides Sub LoadFromRecord(ByVal r As DnsRecord)
         Dim tr As TlsaRecord = CType(r, TlsaRecord)
 
         If r.Name.SegmentCount >= 3 Then
@@ -47,7 +47,7 @@ PARSED:
         txtUsage.Value = tr.Data(0)
         txtSelector.Value = tr.Data(1)
         txtMatch.Value = tr.Data(2)
-        txtCert.Text = HexConverter.FormatHex(HexConverter.Subsection(tr.Data, 3, -1)).ToLower()
+        txtCert.Text = HexConverter.ToHex(HexConverter.SubBuf(tr.Data, 3, -1)).ToLower()
 
         tr = Nothing
         ' Existing records keep their name, and ValidateData skips the name checks when txtPort is
@@ -57,11 +57,11 @@ PARSED:
         txtServer.ReadOnly = True
     End Sub
 
-    Protected Overrides Sub LoadDefaults()
+    Protected Overrides Sub ClearFields()
         txtServer.Text = txtName.Text
     End Sub
 
-    Protected Overrides Function ValidateData() As Boolean
+    Protected Overrides Function ValidateInput() As Boolean
         If Not txtPort.ReadOnly Then
             If txtPort.Text.Length = 0 Then DnsApplication.Program.ShowError("Port number is required") : Return False
             If ddProtocol.Text.Trim().Length = 0 Then DnsApplication.Program.ShowError("Protocol is required") : Return False
@@ -89,12 +89,12 @@ PARSED:
         Return True
     End Function
 
-    Protected Overrides Sub SaveData(ByVal r As RecordData)
-        Dim d As New ByteBuffers.ByteWriter
+    Protected Overrides Sub SaveToRecord(ByVal r As DnsRecord)
+        Dim d As New RecordWriter
         ' CByte throws outside 0-255, so these fields are capped with Maximum = 255.
-        d.WriteByte(CByte(txtUsage.Value))
-        d.WriteByte(CByte(txtSelector.Value))
-        d.WriteByte(CByte(txtMatch.Value))
+        d.Append(CByte(txtUsage.Value))
+        d.Append(CByte(txtSelector.Value))
+        d.Append(CByte(txtMatch.Value))
         Dim idx As Integer
         Dim bs As Byte() = Nothing
         Dim t As String = txtCert.Text.Trim()
@@ -102,10 +102,10 @@ PARSED:
             idx = t.IndexOf(" ")
             If idx < 0 Then idx = t.Length
             If Not DnsUtilities.DnsHelpers.TryParseHex(t.Substring(0, idx), bs) Then Throw New Exception("Bad hex")
-            d.WriteBytes(bs)
+            d.Append(bs)
             t = t.Substring(idx).Trim()
         End While
-        CType(r, TlsaRecord).Data = d.ToArray()
+        CType(r, TlsaRecord).Data = d.ToBytes()
     End Sub
 
     Private Sub txtPort_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtPort.TextChanged

@@ -1,6 +1,6 @@
 Namespace DnsTsig
 Partial Class TsigRecord
-    Inherits eTY3lH4OfnJIaS1geTe.DnsRecordData2
+    Inherits WelviLix.SimpleDNS.JhJsonMappable
 
     Friend _keyName As WelviLix.SimpleDNS.DomName
     Friend _algorithm As Algorithm
@@ -19,12 +19,12 @@ Partial Class TsigRecord
         _algorithm = Algorithm.HMAC_MD5
     End Sub
 
-    Public Overrides Sub SerializeFields(ByVal pc As YX0rIg4il1u0tieKbAR.haT3Yk4WpXfmODcHYHb.RecordSerializer)
-        pc.wWGIVMdHT4("Name", _keyName)
-        pc.UUOS7f199g("Algorithm", _algorithm,
+    Public Overrides Sub JsonMap(ByVal pc As WelviLix.SimpleDNS.JsonMapX.Mapper)
+        pc.Map("Name", _keyName)
+        pc.MapString("Algorithm", _algorithm,
                 Function(v As Algorithm) AlgorithmToString(v),
                 Function(s As String) AlgorithmFromString(s))
-        pc.UUOS7f199g("Secret", _secret,
+        pc.MapString("Secret", _secret,
                                    Function(v As Byte()) Convert.ToBase64String(v),
                                    Function(s As String) Convert.FromBase64String(s))
     End Sub

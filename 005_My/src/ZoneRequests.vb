@@ -1,0 +1,165 @@
+''' <summary>
+''' The editor's requests to the server, over the shared GUI-port client (HostServices). A zone name
+''' goes first, as BABuilder.AppendString writes it; records as their wire form (name, type, class, TTL, data length, data) each followed
+''' by its comment (a length and UTF-8 text); JSON as UTF-8 text. A reply of text that is not empty
+''' to an update is the server's error message.
+''' </summary>
+Friend Module ZoneRequests
+
+    ''' <summary>The zone to edit: the first argument other than -remote, as the GUI starts the editor.</summary>
+    Friend Function GetZoneName() As DomName
+        For Each a In My.Application.CommandLineArgs
+            Dim d As DomName
+            If a <> "-remote" AndAlso DomName.TryParse(a, d) Then Return d
+        Next
+        Return DomName.Root
+    End Function
+
+    Friend Function GetZoneList() As List(Of ZoneListEntry)
+        Dim rv As New List(Of ZoneListEntry)
+        Dim reply = Request(GUIConnection.ToServ.GetZoneList, Nothing)
+        For Each z As Json.Object In CType(Json.Parse(Text.Encoding.UTF8.GetString(reply), 0), Json.Array)
+            rv.Add(New ZoneListEntry With {.Name = DomName.Parse(z.GetString("Name"), False), .Secondary = z.GetString("Type") = "secondary", .Suspended = z.GetBool("Suspended", False)})
+        Next
+        Return rv
+    End Function
+
+    ''' <summary>The records a new zone gets and the zone groups.</summary>
+    Friend Function GetZoneDefaults() As EditorState
+        Dim st As New EditorState
+        Dim reply = Request(GUIConnection.ToServ.GetZoneDefaults, Nothing)
+        Dim pos As Integer = 0
+        Dim groups = CType(Json.Parse(ReadString(reply, pos), 0), Json.Array)
+        For Each g As Json.Object In groups
+            st.Groups.Add(New NamedItem With {.Rank = g.GetInt("ID"), .Name = g.GetString("Name")})
+        Next
+        st.Records = DecodeRecords(reply, pos)
+        Return st
+    End Function
+
+    ''' <summary>The zone's records as the server holds them, and its options.</summary>
+    Friend Function GetZone(ByVal zone As DomName, ByRef options As ZoneOptions) As List(Of DnsRecord)
+        Dim reply = Request(GUIConnection.ToServ.GetZone, NamePayload(zone, Nothing))
+        If reply.Length = 0 Then Throw New Exception("Zone " & zone.ToString(True) & " not found")
+        Dim pos As Integer = 0
+        options = ZoneOptions.FromText(zone, ReadString(reply, pos))
+        Return DecodeRecords(reply, pos)
+    End Function
+
+    Friend Function UpdateZoneRecords(ByVal zone As DomName, ByVal records As IEnumerable(Of DnsRecord)) As String
+        Return Update(GUIConnection.ToServ.UpdateZoneRecords, zone, EncodeRecords(records))
+    End Function
+
+    Friend Function UpdateZoneSettings(ByVal zone As DomName, ByVal options As ZoneOptions) As String
+        Return Update(GUIConnection.ToServ.UpdateZoneSettings, zone, Text.Encoding.UTF8.GetBytes(options.Serialize().EncodeJson(False, 0)))
+    End Function
+
+    Friend Function SendBulkUpdate(ByVal update As BulkUpdates.BulkUpdate) As String
+        Return Text.Encoding.UTF8.GetString(Request(GUIConnection.ToServ.BulkUpdate, Text.Encoding.UTF8.GetBytes(update.ToJson().EncodeJson(False, 0))))
+    End Function
+
+    Friend Function GetDnsSecKeys(ByVal zone As DomName) As List(Of DnsKeyTools.DnsKeyPair)
+        Dim reply = Request(GUIConnection.ToServ.GetDnsSecKeys, NamePayload(zone, Nothing))
+        Return CType(Json.Parse(Text.Encoding.UTF8.GetString(reply), 0), Json.Array).Select(Function(k) DnsKeyTools.DnsKeyPair.FromJson(CType(k, Json.Object))).ToList()
+    End Function
+
+    Friend Function UpdateDnsSecKeys(ByVal zone As DomName, ByVal keys As IEnumerable(Of DnsKeyTools.DnsKeyPair)) As String
+        Dim arr = keys.Select(Function(k) k.ToJson(False)).ToJsonArray()
+        Return Update(GUIConnection.ToServ.UpdateDnsSecKeys, zone, Text.Encoding.UTF8.GetBytes(arr.EncodeJson(False, 0)))
+    End Function
+
+    ''' <summary>Sends the zone name (a length and UTF-8 text) and data; returns the server's error text, or Nothing.</summary>
+    Private Function Update(ByVal code As GUIConnection.ToServ, ByVal zone As DomName, ByVal data As Byte()) As String
+        Dim err = Text.Encoding.UTF8.GetString(Request(code, NamePayload(zone, data)))
+        Return If(err.Length = 0, Nothing, err)
+    End Function
+
+    Private Function NamePayload(ByVal zone As DomName, ByVal data As Byte()) As Byte()
+        Dim b As New BABuilder
+        b.AppendString(zone.ToString(False))
+        If data IsNot Nothing Then b.Append(data)
+        Return b.ToBytes()
+    End Function
+
+    Private Function Request(ByVal code As GUIConnection.ToServ, ByVal data As Byte()) As Byte()
+        Dim reply = PayloadDecoder.SendAndReceive(code, data)
+        If reply Is Nothing Then Throw New Exception("The connection to the server was lost")
+        Return reply
+    End Function
+
+    Friend Function EncodeRecords(ByVal records As IEnumerable(Of DnsRecord)) As Byte()
+        Dim b As New BABuilder
+        For Each r In records
+            b.AppendDomName(r.Name)
+            b.AppendNum(CUShort(r.RecType))
+            b.AppendNum(1US)
+            b.AppendNum(r.TTL)
+            Dim data = r.RawData
+            b.AppendNum(CUShort(data.Length))
+            b.Append(data)
+            b.AppendString(r.Comment)
+        Next
+        Return b.ToBytes()
+    End Function
+
+    ''' <summary>Reads records from pos to the end of data.</summary>
+    Friend Function DecodeRecords(ByVal data As Byte(), ByVal pos As Integer) As List(Of DnsRecord)
+        Dim rv As New List(Of DnsRecord)
+        Dim rd As New PacketReader(data, pos, data.Length - pos)
+        While rd.Remaining > 0
+            Dim name As DomName
+            If Not rd.GetName(name, True) OrElse rd.Remaining < 10 Then Throw New Exception("Bad record data from the server")
+            Dim r = DnsRecord.Create(name, CType(rd.GetUInt16(), DNSRecType))
+            rd.Skip(2)
+            r.TTL = rd.GetInt32()
+            Dim len As Integer = rd.GetUInt16()
+            If Not r.TryReadRecord(New PacketReader(data, rd.Pos, len)) Then Throw New Exception("Bad record data from the server")
+            rd.Skip(len)
+            r.Comment = ReadString(data, rd.Pos)
+            rv.Add(r)
+        End While
+        Return rv
+    End Function
+
+    ''' <summary>A string as BABuilder.AppendString writes it: its UTF-8 length in 7-bit groups, then the bytes.</summary>
+    Friend Function ReadString(ByVal data As Byte(), ByRef pos As Integer) As String
+        Dim len As Integer = 0, shift As Integer = 0
+        Do
+            Dim b = data(pos)
+            pos += 1
+            len = len Or ((b And 127) << shift)
+            shift += 7
+            If b < 128 Then Exit Do
+        Loop
+        pos += len
+        Return Text.Encoding.UTF8.GetString(data, pos - len, len)
+    End Function
+End Module
+
+''' <summary>One zone of the server's zone list.</summary>
+Friend NotInheritable Class ZoneListEntry
+    Friend Name As DomName
+    Friend Secondary As Boolean
+    Friend Suspended As Boolean
+
+    Public Overrides Function ToString() As String
+        Return Name.ToString(ModuleCommon.ShowNativeIDNs)
+    End Function
+End Class
+
+''' <summary>The server's zone defaults: the records a new zone gets, and the zone groups.</summary>
+Friend NotInheritable Class EditorState
+    Friend Records As New List(Of DnsRecord)
+    Friend Groups As New List(Of NamedItem)
+
+    ''' <summary>The default SOA record, or a blank one when the defaults have none.</summary>
+    Friend Function Soa() As SoaRecord
+        Return If(Records.OfType(Of SoaRecord)().FirstOrDefault(), New SoaRecord With {.Name = DomName.Root})
+    End Function
+End Class
+
+''' <summary>SOA values for the bulk update wizard's SOA page; Ttl is the responsible person.</summary>
+Friend NotInheritable Class SoaDefaults
+    Friend Ttl As DomName
+    Friend Refresh, Retry, Expire, MinimumTtl, SecondaryTtl As Integer
+End Class
