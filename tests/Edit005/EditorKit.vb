@@ -1,0 +1,113 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+
+''' <summary>What the editor's tests share: dialogs driven to OK, message boxes answered, and a peer on the GUI port.</summary>
+Friend Module EditorKit
+
+    ''' <summary>
+    ''' Runs show (which opens a modal dialog); once the dialog is shown, fill runs and its OK button is
+    ''' clicked. Message boxes are closed as they open and their texts returned. A dialog still open after
+    ''' OK (its check refused) is cancelled.
+    ''' </summary>
+    Friend Function Drive(ByVal show As Action, ByVal fill As Action(Of Form), ByVal ok As Func(Of Form, Button)) As List(Of String)
+        Dim texts As New List(Of String)
+        Dim done As New HashSet(Of Form)
+        Dim t As New Timer With {.Interval = 30}
+        AddHandler t.Tick, Sub()
+                               For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                                   If f.GetType().Name = "MessageBoxForm" Then
+                                       texts.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                       f.Close()
+                                   ElseIf f.Modal AndAlso f.Visible AndAlso Not done.Contains(f) Then
+                                       done.Add(f)
+                                       ' Run from the message loop, so this timer goes on closing message boxes meanwhile.
+                                       f.BeginInvoke(Sub()
+                                                         fill(f)
+                                                         ok(f).PerformClick()
+                                                         If f.DialogResult = DialogResult.None Then f.DialogResult = DialogResult.Cancel
+                                                     End Sub)
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            show()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+        Return texts
+    End Function
+
+    ''' <summary>Opens the record dialog on record, fills it and clicks OK; True when the dialog took the entry.</summary>
+    Friend Function EditWith(ByVal dlg As RecordEditorBase, ByVal record As DnsRecord, ByVal isNew As Boolean, ByVal fill As Action, Optional ByRef messages As List(Of String) = Nothing) As Boolean
+        Dim rv As Boolean
+        If record.TTL = 0 Then record.TTL = 3600
+        messages = Drive(Sub() rv = dlg.EditRecord(Nothing, record, isNew, False), Sub(f) fill(), Function(f) dlg.btnOK)
+        Return rv
+    End Function
+
+    ''' <summary>
+    ''' The server end of the GUI port as recorded frames: sends the greeting, then answers each request with the
+    ''' next reply as a Response frame. Returns the requests (code and payload) it read.
+    ''' </summary>
+    Friend Function Peer(ByVal replies As IEnumerable(Of Byte()), ByRef port As Integer) As Task(Of List(Of Tuple(Of Byte, Byte())))
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        port = CType(l.LocalEndpoint, IPEndPoint).Port
+        Dim v = GetType(WelviLix.SimpleDNS.HostServices).Assembly.GetName().Version
+        Return Task.Run(Function()
+                            Dim got As New List(Of Tuple(Of Byte, Byte()))
+                            Using c = l.AcceptTcpClient(), st = c.GetStream()
+                                st.Write(New Byte() {56, 252, 137, 86, 198, CByte(v.Major), CByte(v.Minor), 0, 0, 0}, 0, 10)
+                                For Each reply In replies
+                                    Dim hdr = ReadFull(st, 5)
+                                    Dim len = (CInt(hdr(1)) << 24) Or (CInt(hdr(2)) << 16) Or (CInt(hdr(3)) << 8) Or hdr(4)
+                                    got.Add(Tuple.Create(hdr(0), ReadFull(st, len)))
+                                    Dim frame = New Byte() {22, CByte(reply.Length >> 24), CByte((reply.Length >> 16) And 255), CByte((reply.Length >> 8) And 255), CByte(reply.Length And 255)}.Concat(reply).ToArray()
+                                    st.Write(frame, 0, frame.Length)
+                                Next
+                            End Using
+                            l.Stop()
+                            Return got
+                        End Function)
+    End Function
+
+    Private Function ReadFull(ByVal st As NetworkStream, ByVal count As Integer) As Byte()
+        Dim b(count - 1) As Byte
+        Dim n = 0
+        While n < count
+            Dim r = st.Read(b, n, count - n)
+            If r = 0 Then Throw New IO.EndOfStreamException
+            n += r
+        End While
+        Return b
+    End Function
+
+    ''' <summary>A zone name as the editor sends it ahead of a request's data.</summary>
+    Friend Function NameBytes(ByVal zone As String) As Byte()
+        Dim b As New WelviLix.SimpleDNS.BABuilder
+        b.AppendString(zone)
+        Return b.ToBytes()
+    End Function
+
+    Friend Function Rec(ByVal name As String, ByVal type As WelviLix.SimpleDNS.DNSRecType, ByVal ttl As Integer, ByVal data As Byte()) As DnsRecord
+        Dim r = DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(name, False), type)
+        r.TTL = ttl
+        r.RawData = data
+        Return r
+    End Function
+
+    Friend Function Soa(ByVal zone As String, ByVal serial As UInteger) As SoaRecord
+        Dim s = CType(DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(zone, False), WelviLix.SimpleDNS.DNSRecType.SOA), SoaRecord)
+        s.TTL = 3600
+        s.PrimaryServer = WelviLix.SimpleDNS.DomName.Parse("ns1." & zone, False)
+        s.ResponsiblePerson = WelviLix.SimpleDNS.DomName.Parse("hostmaster." & zone, False)
+        s.SetSerial(New SerialNumbers.SerialNumber(serial))
+        For i = 1 To 4
+            s.Times(i) = {0, 3600, 600, 86400, 300}(i)
+        Next
+        Return s
+    End Function
+End Module
