@@ -16,7 +16,7 @@ Friend Class RecordEditorBase
     Friend GroupBox1 As New GroupBox With {.Dock = DockStyle.Fill}
     Friend PriorityLayoutPanel As New TableLayoutPanel With {.Dock = DockStyle.Bottom, .AutoSize = True, .ColumnCount = 1, .RowCount = 3, .Padding = New Padding(10, 0, 10, 0)}
     Friend LabelTitle As New Label With {.AutoSize = True, .Text = "Priority:"}
-    Friend NumericUpDownPriority As New NumericUpDown With {.Maximum = 65535, .Width = 80}
+    Friend NumericUpDownPriority As New NumericUpDown With {.Maximum = 65535, .Width = 359}
     Friend LabelPriority As New Label With {.AutoSize = True}
     Private ReadOnly buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .AutoSize = True, .Padding = New Padding(8)}
     Friend WithEvents btnOK As New Button With {.Text = "OK"}
