@@ -107,7 +107,7 @@ Friend NotInheritable Class ZoneOptions
             jp.MapDefNull(Of ZoneEntry)(StringTable.Get(-1683168268), _soaRecord)
         Else
             jp.MapDef(StringTable.Get(-1683168358), _defaultTtl, 3600)
-            jp.MapString(Of RangeSpec)(StringTable.Get(-1683168504), _updateList, Function(spec) spec.ToString(), AddressOf RangeSpec.FromString,
+            jp.Map(Of RangeSpec)(StringTable.Get(-1683168504), _updateList,
                 Function(spec) spec.None,
                 Function() New RangeSpec())
             jp.MapDef(StringTable.Get(-1683170182), _allowNotify, True)
@@ -152,7 +152,7 @@ Friend NotInheritable Class ZoneOptions
         ' This flag is synced separately from the role chosen above. Nothing here keeps the two in
         ' step.
         jp.MapDef(StringTable.Get(-1683168766), _isSecondary, False)
-        jp.MapString(Of RangeSpec)(StringTable.Get(-1683170200), _transferList, Function(spec) spec.ToString(), AddressOf RangeSpec.FromString,
+        jp.Map(Of RangeSpec)(StringTable.Get(-1683170200), _transferList,
             Function(spec) spec.None,
             Function() New RangeSpec())
         jp.Map(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _recordMap,

@@ -1,8 +1,9 @@
 ''' <summary>
 ''' The editor's requests to the server, over the shared GUI-port client (HostServices). A zone name
-''' goes first, as BABuilder.AppendString writes it; records as their wire form (name, type, class, TTL, data length, data) each followed
-''' by its comment (a length and UTF-8 text); JSON as UTF-8 text. A reply of text that is not empty
-''' to an update is the server's error message.
+''' goes first, as BABuilder.AppendString writes it; records as the server keeps them in its
+''' database (ZoneDataCodec: name, type, TTL, data length and data, then the comment's length and
+''' UTF-8 text); JSON as UTF-8 text. A reply of text that is not empty to an update is the server's
+''' error message.
 ''' </summary>
 Friend Module ZoneRequests
 
@@ -92,12 +93,13 @@ Friend Module ZoneRequests
         For Each r In records
             b.AppendDomName(r.Name)
             b.AppendNum(CUShort(r.RecType))
-            b.AppendNum(1US)
             b.AppendNum(r.TTL)
             Dim data = r.RawData
             b.AppendNum(CUShort(data.Length))
             b.Append(data)
-            b.AppendString(r.Comment)
+            Dim note = Text.Encoding.UTF8.GetBytes(If(r.Comment, ""))
+            b.AppendNum(CUShort(note.Length))
+            b.Append(note)
         Next
         Return b.ToBytes()
     End Function
@@ -108,14 +110,16 @@ Friend Module ZoneRequests
         Dim rd As New PacketReader(data, pos, data.Length - pos)
         While rd.Remaining > 0
             Dim name As DomName
-            If Not rd.GetName(name, True) OrElse rd.Remaining < 10 Then Throw New Exception("Bad record data from the server")
+            If Not rd.GetName(name, True) OrElse rd.Remaining < 8 Then Throw New Exception("Bad record data from the server")
             Dim r = DnsRecord.Create(name, CType(rd.GetUInt16(), DNSRecType))
-            rd.Skip(2)
             r.TTL = rd.GetInt32()
             Dim len As Integer = rd.GetUInt16()
-            If Not r.TryReadRecord(New PacketReader(data, rd.Pos, len)) Then Throw New Exception("Bad record data from the server")
+            If rd.Remaining < len + 2 OrElse Not r.TryReadRecord(New PacketReader(data, rd.Pos, len)) Then Throw New Exception("Bad record data from the server")
             rd.Skip(len)
-            r.Comment = ReadString(data, rd.Pos)
+            len = rd.GetUInt16()
+            If rd.Remaining < len Then Throw New Exception("Bad record data from the server")
+            r.Comment = Text.Encoding.UTF8.GetString(data, rd.Pos, len)
+            rd.Skip(len)
             rv.Add(r)
         End While
         Return rv

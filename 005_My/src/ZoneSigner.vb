@@ -1,5 +1,7 @@
 Imports WelviLix.SimpleDNS
 
+Namespace DnsSigning
+
 Public NotInheritable Class ZoneSigner
 
     ''' <summary>
@@ -426,3 +428,4 @@ RetryHash:
 
     End Class
 End Class
+End Namespace

@@ -1,3 +1,4 @@
+Imports DnsRecords
 Imports WelviLix.SimpleDNS
 Imports Xunit
 
@@ -9,7 +10,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub HostDialogMakesAnAOrAaaaRecord()
-        Dim r = DnsRecord.Create(Zone, DNSRecType.A)
+        Dim r = DnsRecords.DnsRecord.Create(Zone, DNSRecType.A)
         Dim dlg As New IpAddressPage
         Assert.True(EditWith(dlg, r, True, Sub() dlg.IPAddressInput.Text = "2001:db8::7"))
         Assert.Equal(DNSRecType.AAAA, r.RecType)
@@ -18,7 +19,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub MailExchangerDialogKeepsPreferenceAndHost()
-        Dim r = DnsRecord.Create(Zone, DNSRecType.MX)
+        Dim r = DnsRecords.DnsRecord.Create(Zone, DNSRecType.MX)
         Dim dlg As New DnsRecordEditor
         Assert.True(EditWith(dlg, r, True, Sub() dlg.ExchangeTextBox.Text = "mail.example.com"))
         Assert.Equal(10US, CType(r, DnsRecordItem).Preference)
@@ -27,7 +28,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub DomainDialogChangesTheTarget()
-        Dim r = CType(DnsRecord.Create(Zone, DNSRecType.NS), DnsRecordData)
+        Dim r = CType(DnsRecords.DnsRecord.Create(Zone, DNSRecType.NS), DnsRecordData)
         r.ContentText = DomName.Parse("ns1.example.com", False)
         Dim dlg As New DomainRecordForm
         Assert.True(EditWith(dlg, r, False, Sub() dlg.DomainBox.Text = "ns2.example.net"))
@@ -37,7 +38,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub NaptrDialogWritesTheRecordData()
-        Dim r = CType(DnsRecord.Create(Zone, DNSRecType.NAPTR), NaptrRecord)
+        Dim r = CType(DnsRecords.DnsRecord.Create(Zone, DNSRecType.NAPTR), NaptrRecord)
         Dim dlg As New ServiceRecordEditor
         Assert.True(EditWith(dlg, r, True, Sub()
                                                 dlg.PriorityBox.Text = "100"
@@ -55,7 +56,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub TlsaDialogNamesTheRecordAfterPortProtocolAndHost()
-        Dim r = DnsRecord.Create(Zone, DNSRecType.TLSA)
+        Dim r = DnsRecords.DnsRecord.Create(Zone, DNSRecType.TLSA)
         Dim dlg As New DnsTlsaEditor.TlsaRecordDialog
         Assert.True(EditWith(dlg, r, True, Sub()
                                                 dlg.txtPort.Text = "443"

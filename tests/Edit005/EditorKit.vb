@@ -1,3 +1,4 @@
+Imports DnsRecords
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Windows.Forms
@@ -41,7 +42,7 @@ Friend Module EditorKit
     End Function
 
     ''' <summary>Opens the record dialog on record, fills it and clicks OK; True when the dialog took the entry.</summary>
-    Friend Function EditWith(ByVal dlg As RecordEditorBase, ByVal record As DnsRecord, ByVal isNew As Boolean, ByVal fill As Action, Optional ByRef messages As List(Of String) = Nothing) As Boolean
+    Friend Function EditWith(ByVal dlg As RecordEditorBase, ByVal record As DnsRecords.DnsRecord, ByVal isNew As Boolean, ByVal fill As Action, Optional ByRef messages As List(Of String) = Nothing) As Boolean
         Dim rv As Boolean
         If record.TTL = 0 Then record.TTL = 3600
         messages = Drive(Sub() rv = dlg.EditRecord(Nothing, record, isNew, False), Sub(f) fill(), Function(f) dlg.btnOK)
@@ -92,15 +93,15 @@ Friend Module EditorKit
         Return b.ToBytes()
     End Function
 
-    Friend Function Rec(ByVal name As String, ByVal type As WelviLix.SimpleDNS.DNSRecType, ByVal ttl As Integer, ByVal data As Byte()) As DnsRecord
-        Dim r = DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(name, False), type)
+    Friend Function Rec(ByVal name As String, ByVal type As WelviLix.SimpleDNS.DNSRecType, ByVal ttl As Integer, ByVal data As Byte()) As DnsRecords.DnsRecord
+        Dim r = DnsRecords.DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(name, False), type)
         r.TTL = ttl
         r.RawData = data
         Return r
     End Function
 
-    Friend Function Soa(ByVal zone As String, ByVal serial As UInteger) As SoaRecord
-        Dim s = CType(DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(zone, False), WelviLix.SimpleDNS.DNSRecType.SOA), SoaRecord)
+    Friend Function Soa(ByVal zone As String, ByVal serial As UInteger) As DnsRecords.SoaRecord
+        Dim s = CType(DnsRecords.DnsRecord.Create(WelviLix.SimpleDNS.DomName.Parse(zone, False), WelviLix.SimpleDNS.DNSRecType.SOA), DnsRecords.SoaRecord)
         s.TTL = 3600
         s.PrimaryServer = WelviLix.SimpleDNS.DomName.Parse("ns1." & zone, False)
         s.ResponsiblePerson = WelviLix.SimpleDNS.DomName.Parse("hostmaster." & zone, False)

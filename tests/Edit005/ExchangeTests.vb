@@ -1,3 +1,4 @@
+Imports DnsRecords
 Imports WelviLix.SimpleDNS
 Imports Xunit
 
@@ -8,7 +9,7 @@ Public Class ExchangeTests
     <Fact>
     Public Sub ListsTheZoneAndSavesAChangedRecordWithTheSerialAdvanced()
         Dim zone = DomName.Parse("example.com", False)
-        Dim records As New List(Of DnsRecord) From {Soa("example.com", 2024010101UI), Rec("www.example.com", DNSRecType.A, 300, {192, 0, 2, 1})}
+        Dim records As New List(Of DnsRecords.DnsRecord) From {Soa("example.com", 2024010101UI), Rec("www.example.com", DNSRecType.A, 300, {192, 0, 2, 1})}
         Dim reply = NameBytes("{}").Concat(ZoneRequests.EncodeRecords(records)).ToArray()
         Dim port As Integer
         Dim peer = EditorKit.Peer({reply, New Byte() {}, reply}, port)
@@ -34,7 +35,7 @@ Public Class ExchangeTests
         Assert.Equal("example.com", ZoneRequests.ReadString(sent(1).Item2, pos))
         Dim saved = ZoneRequests.DecodeRecords(sent(1).Item2, pos)
         Assert.Equal({192, 0, 2, 9}, saved(1).RawData)
-        Assert.True(CType(saved(0), SoaRecord).Serial > New SerialNumbers.SerialNumber(2024010101UI))
+        Assert.True(CType(saved(0), DnsRecords.SoaRecord).Serial > New SerialNumbers.SerialNumber(2024010101UI))
     End Sub
 
 End Class

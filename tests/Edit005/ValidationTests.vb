@@ -1,3 +1,4 @@
+Imports DnsRecords
 Imports System.Windows.Forms
 Imports WelviLix.SimpleDNS
 Imports Xunit
@@ -10,7 +11,7 @@ Public Class ValidationTests
 
     Private Shared Function Refused(ByVal dlg As RecordEditorBase, ByVal type As DNSRecType, ByVal fill As Action) As List(Of String)
         Dim msgs As List(Of String) = Nothing
-        Assert.False(EditWith(dlg, DnsRecord.Create(Zone, type), True, fill, msgs))
+        Assert.False(EditWith(dlg, DnsRecords.DnsRecord.Create(Zone, type), True, fill, msgs))
         Return msgs
     End Function
 

@@ -1,3 +1,4 @@
+Imports DnsRecords
 Imports System.Windows.Forms
 Imports WelviLix.SimpleDNS
 Imports Xunit
@@ -99,7 +100,7 @@ Public Class ZoneJobTests
         Dim ksk As New DnsKeyTools.DnsKeyPair(DnsKeyTools.DnsKeyPair.KeyKind.KEY, DnsKeyTools.DnsAlgorithm.DSA, 1024) With {.Label = "k"}
         Dim zsk As New DnsKeyTools.DnsKeyPair(DnsKeyTools.DnsKeyPair.KeyKind.ZONE, DnsKeyTools.DnsAlgorithm.DSA, 1024) With {.Label = "z"}
         Dim www = Rec("www.example.com", DNSRecType.A, 300, {192, 0, 2, 1})
-        Dim signer As New ZoneSigner With {.ZoneName = Zone, .SigningKeys = New List(Of DnsKeyTools.DnsKeyPair) From {ksk, zsk}, .KskLifetimeDays = 30, .ZskLifetimeDays = 10}
+        Dim signer As New DnsSigning.ZoneSigner With {.ZoneName = Zone, .SigningKeys = New List(Of DnsKeyTools.DnsKeyPair) From {ksk, zsk}, .KskLifetimeDays = 30, .ZskLifetimeDays = 10}
         Dim err As String = Nothing
         Assert.True(signer.TryPrepare({Soa("example.com", 1UI), www}, err))
         Dim signed = signer.BuildSignedRecords()

@@ -1,3 +1,4 @@
+Namespace DnsRecords
 ''' <summary>
 ''' One record of the zone being edited: owner name, type, TTL, comment and the record data in wire
 ''' form (_bytes). The kinds below read and write their fields in that data.
@@ -129,6 +130,8 @@ Friend NotInheritable Class PacketReader
         Return True
     End Function
 End Class
+
+End Namespace
 
 Namespace ZoneFile
     ''' <summary>Splits record data text into tokens; quoted strings stay one token.</summary>

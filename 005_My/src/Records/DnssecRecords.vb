@@ -1,3 +1,4 @@
+Namespace DnsRecords
 ''' <summary>DNSKEY record: flags, protocol, algorithm, public key.</summary>
 Friend NotInheritable Class DnskeyRecord
     Inherits DnsRecord
@@ -236,3 +237,4 @@ Friend Module TypeBitmap
         Return String.Join(" ", names)
     End Function
 End Module
+End Namespace

@@ -1,3 +1,4 @@
+Namespace DnsRecords
 ''' <summary>A or AAAA record: the data is the address.</summary>
 Friend NotInheritable Class IpSettings
     Inherits DnsRecord
@@ -206,3 +207,4 @@ Friend NotInheritable Class SoaRecord
         Return b
     End Function
 End Class
+End Namespace
