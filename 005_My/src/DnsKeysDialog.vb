@@ -31,6 +31,7 @@ Friend NotInheritable Class DnsKeysDialog
         mk("Import...", Sub() ImportKeys())
         mk("Remove", Sub() RemoveKey())
         mk("Save", Sub() SaveKeys())
+        CancelButton = mk("Close", Sub() Close())
         Controls.Add(KeyList)
         Controls.Add(bar)
     End Sub

@@ -233,7 +233,12 @@ Friend Class frmMain
             Program.ShowError("The zone was not signed: " & err)
             Return
         End If
-        Records = signer.BuildSignedRecords()
+        Try
+            Records = signer.BuildSignedRecords()
+        Catch ex As Exception
+            Program.ShowError("The zone was not signed: " & ex.Message)
+            Return
+        End Try
         Changed()
         ' The signer advanced the serial already, and the signatures cover it.
         SaveZone(False)
