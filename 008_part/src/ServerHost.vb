@@ -43,8 +43,9 @@ Friend NotInheritable Class ServerHost
     ''' instance use (see GetDataDirectory).
     ''' </summary>
     Public Shared Function Main(ByVal args As String()) As Integer
+        DataDirectory = GetDataDirectory()
         Dim i = Array.FindIndex(args, Function(a) a.ToLowerInvariant() = "-data")
-        DataDirectory = If(i >= 0 AndAlso i + 1 < args.Length, IO.Path.GetFullPath(args(i + 1)), GetDataDirectory())
+        If i >= 0 AndAlso i + 1 < args.Length Then DataDirectory = IO.Path.GetFullPath(args(i + 1))
         DiagnosticLog.ConsoleOutput = True
         AddHandler Console.CancelKeyPress, Sub(s, e)
                                                 e.Cancel = True
@@ -83,7 +84,16 @@ Friend NotInheritable Class ServerHost
         PluginManager.LoadPlugins()
         StartServing()
         StartGuiPort()
-        Maintenance = New Timer(Sub(state) UiContext.Post(Sub(s) ZoneManager.RunMaintenance(), Nothing), Nothing, 1000, 1000)
+        Maintenance = New Timer(Sub(state) UiContext.Post(AddressOf RunMaintenance, Nothing), Nothing, 1000, 1000)
+    End Sub
+
+    ''' <summary>The zones' refresh schedule, each second on the UI context.</summary>
+    Private Shared Sub RunMaintenance(ByVal state As Object)
+        Try
+            ZoneManager.RunMaintenance()
+        Catch ex As Exception
+            LogEvent(EventLogEntryType.Error, 108, "Error in zone maintenance: " & ex.Message, BuildExceptionReport(ex))
+        End Try
     End Sub
 
     ''' <summary>
