@@ -6,7 +6,7 @@ Friend Structure CertRecDataType
     ''' <summary>
     ''' Index 0 is left empty so that codes 1 to 8 index this array directly.
     ''' </summary>
-    Public Shared TypeIDs() As String = {String.Empty, StringTable.GetString(2084705492), StringTable.GetString(2084705483), StringTable.GetString(2084705470), StringTable.GetString(2084705460), StringTable.GetString(2084705448), StringTable.GetString(2084705436), StringTable.GetString(2084705427), StringTable.GetString(2084705412)}
+    Public Shared TypeIDs() As String = {String.Empty, DTS(2084705492), DTS(2084705483), DTS(2084705470), DTS(2084705460), DTS(2084705448), DTS(2084705436), DTS(2084705427), DTS(2084705412)}
 
     Public Overrides Function ToString() As String
         ' Codes other than 1 to 8, 253 and 254 are shown as a decimal number, which TryParse reads
@@ -14,8 +14,8 @@ Friend Structure CertRecDataType
         If (Value >= 1 And Value < &H9) Then
             Return TypeIDs(Value)
         End If
-        If (Value = 253) Then Return StringTable.GetString(2084705654)
-        If (Value = 254) Then Return StringTable.GetString(2084705644)
+        If (Value = 253) Then Return DTS(2084705654)
+        If (Value = 254) Then Return DTS(2084705644)
         Return Value.ToString()
     End Function
 
@@ -29,11 +29,11 @@ Friend Structure CertRecDataType
                 Return True
             End If
         Next i
-        If (x = StringTable.GetString(2084705654)) Then
+        If (x = DTS(2084705654)) Then
             v = 253
             Return True
         End If
-        If (x = StringTable.GetString(2084705644)) Then
+        If (x = DTS(2084705644)) Then
             v = 254
             Return True
         End If

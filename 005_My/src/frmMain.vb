@@ -1,5 +1,4 @@
-Imports DnsApplication
-
+Namespace DnsApplication
 ''' <summary>
 ''' The editor's main window: the records of one zone as the server returns them (GetZone), the
 ''' record dialogs for the types they edit, and Save, which sends the records back
@@ -244,3 +243,4 @@ Friend Class frmMain
         SaveZone(False)
     End Sub
 End Class
+End Namespace

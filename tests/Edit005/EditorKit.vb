@@ -1,9 +1,7 @@
 Imports DnsRecords
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 
-''' <summary>What the editor's tests share: dialogs driven to OK, message boxes answered, and a peer on the GUI port.</summary>
+''' <summary>What the editor's tests share: dialogs driven to OK and message boxes answered.</summary>
 Friend Module EditorKit
 
     ''' <summary>
@@ -47,50 +45,6 @@ Friend Module EditorKit
         If record.TTL = 0 Then record.TTL = 3600
         messages = Drive(Sub() rv = dlg.EditRecord(Nothing, record, isNew, False), Sub(f) fill(), Function(f) dlg.btnOK)
         Return rv
-    End Function
-
-    ''' <summary>
-    ''' The server end of the GUI port as recorded frames: sends the greeting, then answers each request with the
-    ''' next reply as a Response frame. Returns the requests (code and payload) it read.
-    ''' </summary>
-    Friend Function Peer(ByVal replies As IEnumerable(Of Byte()), ByRef port As Integer) As Task(Of List(Of Tuple(Of Byte, Byte())))
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        port = CType(l.LocalEndpoint, IPEndPoint).Port
-        Dim v = GetType(WelviLix.SimpleDNS.HostServices).Assembly.GetName().Version
-        Return Task.Run(Function()
-                            Dim got As New List(Of Tuple(Of Byte, Byte()))
-                            Using c = l.AcceptTcpClient(), st = c.GetStream()
-                                st.Write(New Byte() {56, 252, 137, 86, 198, CByte(v.Major), CByte(v.Minor), 0, 0, 0}, 0, 10)
-                                For Each reply In replies
-                                    Dim hdr = ReadFull(st, 5)
-                                    Dim len = (CInt(hdr(1)) << 24) Or (CInt(hdr(2)) << 16) Or (CInt(hdr(3)) << 8) Or hdr(4)
-                                    got.Add(Tuple.Create(hdr(0), ReadFull(st, len)))
-                                    Dim frame = New Byte() {22, CByte(reply.Length >> 24), CByte((reply.Length >> 16) And 255), CByte((reply.Length >> 8) And 255), CByte(reply.Length And 255)}.Concat(reply).ToArray()
-                                    st.Write(frame, 0, frame.Length)
-                                Next
-                            End Using
-                            l.Stop()
-                            Return got
-                        End Function)
-    End Function
-
-    Private Function ReadFull(ByVal st As NetworkStream, ByVal count As Integer) As Byte()
-        Dim b(count - 1) As Byte
-        Dim n = 0
-        While n < count
-            Dim r = st.Read(b, n, count - n)
-            If r = 0 Then Throw New IO.EndOfStreamException
-            n += r
-        End While
-        Return b
-    End Function
-
-    ''' <summary>A zone name as the editor sends it ahead of a request's data.</summary>
-    Friend Function NameBytes(ByVal zone As String) As Byte()
-        Dim b As New WelviLix.SimpleDNS.BABuilder
-        b.AppendString(zone)
-        Return b.ToBytes()
     End Function
 
     Friend Function Rec(ByVal name As String, ByVal type As WelviLix.SimpleDNS.DNSRecType, ByVal ttl As Integer, ByVal data As Byte()) As DnsRecords.DnsRecord

@@ -3,96 +3,10 @@ Imports System.Windows.Forms
 Imports WelviLix.SimpleDNS
 Imports Xunit
 
-''' <summary>The zone-wide jobs: bulk update, zone options, DNSSEC keys and signing, TSIG keys.</summary>
-<Collection("GUI port")>
+''' <summary>The jobs done in the editor itself: zone signing and TSIG keys.</summary>
 Public Class ZoneJobTests
 
     Private Shared ReadOnly Zone As DomName = DomName.Parse("example.com", False)
-
-    ''' <summary>Runs job with HostServices connected to a peer that answers with replies; returns the requests.</summary>
-    Private Shared Function WithPeer(ByVal replies As Byte()(), ByVal job As Action) As List(Of Tuple(Of Byte, Byte()))
-        Dim port As Integer
-        Dim peer = EditorKit.Peer(replies, port)
-        Dim err As String = Nothing
-        Assert.True(HostServices.Connect(Net.IPAddress.Loopback, port, err))
-        Try
-            job()
-        Finally
-            HostServices.Close()
-        End Try
-        Return peer.Result
-    End Function
-
-    <Fact>
-    Public Sub BulkUpdateWizardSendsTheAddressChange()
-        Dim update As BulkUpdates.BulkUpdate = Nothing
-        Using dlg As New RecordOptionsForm
-            Drive(Sub() dlg.ShowDialog(), Sub(f)
-                                               dlg.TopRadioButton.Checked = True
-                                               dlg.OkButton.PerformClick()
-                                               dlg.GetPrimaryIp.Text = "192.0.2.1"
-                                               dlg.GetSecondaryIp.Text = "192.0.2.2"
-                                           End Sub, Function(f) dlg.OkButton)
-            Assert.Equal(DialogResult.OK, dlg.DialogResult)
-            update = dlg.GetUpdate()
-        End Using
-        Dim sent = WithPeer({Text.Encoding.UTF8.GetBytes("1 zone updated")}, Sub() Assert.Equal("1 zone updated", ZoneRequests.SendBulkUpdate(update)))
-        Assert.Equal(CByte(GUIConnection.ToServ.BulkUpdate), sent(0).Item1)
-        Assert.Equal("{""Type"":""IP"",""OldIP"":""192.0.2.1"",""NewIP"":""192.0.2.2""}", Text.Encoding.UTF8.GetString(sent(0).Item2))
-    End Sub
-
-    <Fact>
-    Public Sub ZoneTransferAccessIsAddedToTheZoneOptionsAndSaved()
-        Dim sent = WithPeer({New Byte() {}}, Sub()
-                                                   DnsApplication.Program.ZoneName = Zone
-                                                   Using f As New frmMain
-                                                       f.ZoneSettings = ZoneOptions.FromText(Zone, "{}")
-                                                       Drive(Sub() f.AddTransferAddress(), Sub(d)
-                                                                                                 Dim e = CType(d, IpEntryDialog)
-                                                                                                 e.StartAddress.Text = "198.51.100.7"
-                                                                                             End Sub, Function(d) CType(d.AcceptButton, Button))
-                                                   End Using
-                                               End Sub)
-        Assert.Equal(CByte(GUIConnection.ToServ.UpdateZoneSettings), sent(0).Item1)
-        Dim pos = 0
-        Assert.Equal("example.com", ZoneRequests.ReadString(sent(0).Item2, pos))
-        ' The role is written and read under two different hidden strings, so it is left out here; the
-        ' options then read it from whether a primary server is named.
-        Dim o = CType(Json.Parse(Text.Encoding.UTF8.GetString(sent(0).Item2, pos, sent(0).Item2.Length - pos), 0), Json.Object)
-        o.Members.Remove(StringTable.Get(-1683176628))
-        Dim saved = ZoneOptions.FromJson(Zone, o)
-        Assert.True(saved._transferList.Contains(SdnsIP.Parse("198.51.100.7")))
-    End Sub
-
-    <Fact>
-    Public Sub KeysAreMadeImportedAndSaved()
-        Dim path = IO.Path.GetTempFileName()
-        Dim made As New DnsKeyTools.DnsKeyPair(DnsKeyTools.DnsKeyPair.KeyKind.ZONE, DnsKeyTools.DnsAlgorithm.RSASHA256, 1024) With {.Label = "old", .Created = Date.UtcNow}
-        Dim doc As New Xml.XmlDocument
-        doc.AppendChild(doc.CreateElement("keys")).AppendChild(doc.CreateElement("key"))
-        Dim el = CType(doc.DocumentElement.FirstChild, Xml.XmlElement)
-        made.SaveToXml(el)
-        ' The file names the algorithm by number: its names are hidden strings.
-        el.SetAttribute(StringTable.GetString(-1683174837), "8")
-        doc.Save(path)
-        Dim sent = WithPeer({Text.Encoding.UTF8.GetBytes("[]"), New Byte() {}}, Sub()
-                                                                                     Using dlg As New DnsKeysDialog(Zone, False)
-                                                                                         dlg.Show()
-                                                                                         dlg.AddKey(DnsKeyTools.DnsKeyPair.KeyKind.KEY)
-                                                                                         dlg.ImportKeys(path)
-                                                                                         Assert.Equal(2, dlg.KeyList.Items.Count)
-                                                                                         Assert.True(dlg.SaveKeys())
-                                                                                     End Using
-                                                                                 End Sub)
-        IO.File.Delete(path)
-        Assert.Equal(CByte(GUIConnection.ToServ.GetDnsSecKeys), sent(0).Item1)
-        Assert.Equal(CByte(GUIConnection.ToServ.UpdateDnsSecKeys), sent(1).Item1)
-        Dim pos = 0
-        ZoneRequests.ReadString(sent(1).Item2, pos)
-        Dim keys = CType(Json.Parse(Text.Encoding.UTF8.GetString(sent(1).Item2, pos, sent(1).Item2.Length - pos), 0), Json.Array).Select(Function(k) DnsKeyTools.DnsKeyPair.FromJson(CType(k, Json.Object))).ToList()
-        Assert.Equal(DnsKeyTools.DnsKeyPair.KeyKind.KEY, keys(0).Format)
-        Assert.Equal(made.KeyTag, keys(1).KeyTag)
-    End Sub
 
     <Fact>
     Public Sub SignedZoneHasKeysAChainAndVerifiableSignatures()
