@@ -55,7 +55,7 @@ Module Program
             End Try
         End If
 
-        DataFolder = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\Northwind Labs\Simple DNS Plus"
+        DataFolder = Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\WelviLix\Simple DNS Plus"
         ' Each named instance gets its own subfolder, so its settings stay apart from the default
         ' instance.
         If InstanceName.Length > 0 Then DataFolder &= "\" & InstanceName
