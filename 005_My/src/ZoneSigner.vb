@@ -54,7 +54,7 @@ Public NotInheritable Class ZoneSigner
             ' Keys with an NSEC3 algorithm are refused unless UseNsec3 is set.
             If key.Algorithm = DnsKeyTools.DnsAlgorithm.DSA_NSEC3 Or key.Algorithm = DnsKeyTools.DnsAlgorithm.RSA_NSEC3 Then
                 If Me.UseNsec3 = False Then
-                    errorMessage = "Zone is using NSEC3 records"
+                    errorMessage = "One or more keys use the DSA/NSEC3 or RSA/NSEC3 algorithm, but zone is not configured to use NSEC3 when signing (see Zone Properties dialog / DNSSEC tab)."
                     Return False
                 End If
             End If
@@ -62,7 +62,7 @@ Public NotInheritable Class ZoneSigner
         ' At least one non-revoked ZONE or REVOKE key is required, since only those keys sign sets
         ' other than DNSKEY.
         If hasActiveKey = False Then
-            errorMessage = "No keys selected to remove (and protect others)"
+            errorMessage = "Keys do not include any ZSK or Simple keys (or they have the DNSKEY-only option set)."
             Return False
         End If
         Dim hasApexKey As Boolean = False
@@ -85,7 +85,7 @@ Public NotInheritable Class ZoneSigner
                             ' Kept signatures are reused unchanged and nothing re-signs them, so
                             ' an expired one stops preparation.
                             If sig.Expiration < DateTime.UtcNow Then
-                                errorMessage = "At least one NSEC domain has expired sigs"
+                                errorMessage = "Keys do not include any KSK or Simple keys (or they have the DNSKEY-only option set), and one or more of the existing signature records (RRSIG) that cover the DNSKEY-records have expired."
                                 Return False
                             End If
                             Me.keptKeySigs.Add(sig)
@@ -96,7 +96,7 @@ Public NotInheritable Class ZoneSigner
                     If Me.AutoUpdateSoa Then Me.apexSoa.SetSerial(Me.apexSoa.Serial.NextSerial)
                     AddRecord(Me.apexSoa)
                 Case PrivateKeyRecType
-                    errorMessage = "Zone contains private keys"
+                    errorMessage = "Zone contains one or more ALIAS records (DNSSEC signing does not work with ALIAS records)."
                     Return False
                 Case Else
                     If recType <> DNSRecType.NSEC Then
@@ -114,7 +114,7 @@ Public NotInheritable Class ZoneSigner
         End If
         ' Keeping apex keys needs at least one DNSKEY at the apex for which ccn is true.
         If keepApexKeys AndAlso Not hasApexKey Then
-            errorMessage = "Can't protect selected keys because there is no apex NSEC record"
+            errorMessage = "Keys do not include any KSK or Simple keys (or they all have the DNSKEY-only option set), and there are no existing DNSKEY-records with the Secure Entry Point (SEP) flag set."
             Return False
         End If
         isPrepared = True

@@ -86,6 +86,19 @@ Public Class ValidationTests
     End Sub
 
     <Fact>
+    Public Sub SignerRefusesWithoutAZoneKeyAndWithAnAlias()
+        Dim ksk As New DnsKeyTools.DnsKeyPair(DnsKeyTools.DnsKeyPair.KeyKind.KEY, DnsKeyTools.DnsAlgorithm.DSA, 1024)
+        Dim zsk As New DnsKeyTools.DnsKeyPair(DnsKeyTools.DnsKeyPair.KeyKind.ZONE, DnsKeyTools.DnsAlgorithm.DSA, 1024)
+        Dim err As String = Nothing
+        Dim signer As New DnsSigning.ZoneSigner With {.ZoneName = Zone, .SigningKeys = New List(Of DnsKeyTools.DnsKeyPair) From {ksk}}
+        Assert.False(signer.TryPrepare({Soa("example.com", 1UI)}, err))
+        Assert.StartsWith("Keys do not include any ZSK", err)
+        signer = New DnsSigning.ZoneSigner With {.ZoneName = Zone, .SigningKeys = New List(Of DnsKeyTools.DnsKeyPair) From {ksk, zsk}}
+        Assert.False(signer.TryPrepare({Soa("example.com", 1UI), Rec("example.com", DNSRecType.ALIAS, 300, DomName.Parse("www.example.net", False).GetBytes())}, err))
+        Assert.StartsWith("Zone contains one or more ALIAS records", err)
+    End Sub
+
+    <Fact>
     Public Sub RecordsFromTheServerMustBeWhole()
         Dim data = ZoneRequests.EncodeRecords({Rec("www.example.com", DNSRecType.A, 300, {192, 0, 2, 1})})
         Dim ex = Assert.Throws(Of Exception)(Sub() ZoneRequests.DecodeRecords(data.Take(data.Length - 6).ToArray(), 0))
