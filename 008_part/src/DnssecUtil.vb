@@ -276,7 +276,7 @@ Friend NotInheritable Class DnssecUtil
     Public Shared Function ComputeKeyTag(ByVal key As IWireWritable) As UShort
         Dim a As UInteger = 0
         For i As Integer = 0 To key.Length - 1
-            a += CUInt(If((i And 1) = 1, key(i), key(i) << 8))
+            a += If((i And 1) = 1, CUInt(key(i)), CUInt(key(i)) << 8)
         Next
         ' Carries above 16 bits are added back once into the low half.
         a += a >> 16 And &HFFFFUI
