@@ -123,9 +123,10 @@ Public NotInheritable Class OptionsDialog
 
         Dim I As Integer
         Dim Err As String = String.Empty
-        ' This object is filled only by the pages' SaveSettings. The current settings are replaced
-        ' only after every check below passes.
-        Dim Obj As New ServerSettings
+        ' This object starts as a copy of the current settings, so options that no page edits keep
+        ' their values, and the pages' SaveSettings fill in the rest. The current settings are
+        ' replaced only after every check below passes.
+        Dim Obj = JsonMapX.DeSerialize(Of ServerSettings)(JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection))
         Dim CtrlField As Control = Nothing
 
         '   CHECK FOR ERRORS. SAVE IF NO ERROR

@@ -4,7 +4,7 @@ Imports Xunit
 
 ''' <summary>The checks of the GUI's dialogs: each refuses bad input with its message and stays open.</summary>
 <Collection("Server")>
-Public Class DialogTests
+Public Class GuiDialogTests
     Implements IDisposable
 
     Public Sub New(ByVal server As ServerFixture)
