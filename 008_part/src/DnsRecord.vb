@@ -96,7 +96,7 @@ Partial Friend MustInherit Class DnsRecord
                 If reader.Remaining() <> 16 Then Return Nothing
                 rec = New AaaaRecord(name, ttl, reader.ReadBytes(16), comment)
             Case DNSRecType.NS, DNSRecType.CNAME, DNSRecType.PTR, DNSRecType.MD, DNSRecType.MF, DNSRecType.MB,
-                 DNSRecType.MG, DNSRecType.MR, DNSRecType.DNAME
+                 DNSRecType.MG, DNSRecType.MR, DNSRecType.DNAME, DNSRecType.master_zone_section
                 rec = DomainRecord.FromReader(name, recType, ttl, reader, comment)
             Case DNSRecType.ALIAS
                 Dim target As DomName = Nothing

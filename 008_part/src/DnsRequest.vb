@@ -582,6 +582,7 @@ Friend NotInheritable Partial Class DnsRequest
                     If keyResult Is Nothing Then
                         code = DnsConstants.DnsResponseCode.BadKey
                     Else
+                        tsigVerifier = keyResult.TsigKey
                         code = tsig.Verify(keyResult.TsigKey)
                         If code = DnsConstants.DnsResponseCode.NoError Then
                             isSignatureValid = True

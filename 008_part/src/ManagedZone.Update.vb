@@ -63,7 +63,12 @@ Partial Friend NotInheritable Class ManagedZone
                                 records.Insert(0, rec)
                                 changed = True
                             End If
-                        ElseIf Not records.Any(Function(r) r.Name = name AndAlso r.DataEquals(rec)) Then
+                        ElseIf records.Any(Function(r) r.Name = name AndAlso r.RecType <> DNSRecType.RRSIG AndAlso r.RecType <> DNSRecType.NSEC AndAlso
+                                               (r.RecType = DNSRecType.CNAME) <> (recType = DNSRecType.CNAME)) Then
+                            ' A CNAME beside other data at a name: the update record is ignored (RFC 2136 3.4.2.2).
+                        ElseIf Not records.Any(Function(r) r.Name = name AndAlso r.DataEquals(rec) AndAlso r.TTL = ttl) Then
+                            ' The same data (or a CNAME) is replaced.
+                            records.RemoveAll(Function(r) r.Name = name AndAlso (r.DataEquals(rec) OrElse recType = DNSRecType.CNAME AndAlso r.RecType = DNSRecType.CNAME))
                             records.Add(rec)
                             changed = True
                         End If

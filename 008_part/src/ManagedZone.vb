@@ -47,6 +47,7 @@ Partial Friend NotInheritable Class ManagedZone
     Friend Sub SetSuspended(ByVal value As Boolean)
         ZoneSettings.Suspended = value
         SaveZoneSettings()
+        ZoneList.OnZoneChanged(Me)
     End Sub
 
     Friend Sub SaveZoneSettings()

@@ -66,7 +66,8 @@ Friend NotInheritable Class MasterZoneSync
                             ' is skipped.
                             If .Data.Length() >= 4 Then
                                 With ZoneManager.Zones(zn)
-                                    SerialNumber.FromPosition(CType(cto, NullRecord).Data, 0)
+                                    ' A newer serial on the primary makes the zone check it now.
+                                    If .ZoneSettings.IsSecondary() AndAlso SerialNumber.FromPosition(CType(cto, NullRecord).Data, 0) > .GetRecordSet().GetSerial() Then .HandleNotify(Nothing)
                                     .SetSuspended((cto.TTL And 1) = 1)
                                 End With
                             End If

@@ -63,8 +63,11 @@ Friend MustInherit Class QueryItem
     ''' </summary>
     Friend Sub HandleNotify(ByVal announced As SoaRecord)
         If announced IsNot Nothing AndAlso Soa IsNot Nothing AndAlso announced.Serial <= Soa.Serial Then Return
-        NextCheck = DateTime.UtcNow
-        If State = ZoneState.Idle AndAlso Not IsSuspended() Then RefreshFromQueue()
+        ' The check runs on the server's UI context, where the zone manager schedules transfers.
+        ServerHost.UiContext.Post(Sub(s)
+                                      NextCheck = DateTime.UtcNow
+                                      If State = ZoneState.Idle AndAlso Not IsSuspended() Then RefreshFromQueue()
+                                  End Sub, Nothing)
     End Sub
 
 End Class

@@ -75,6 +75,8 @@ Partial Friend NotInheritable Class ServerConfig
     Friend ExpiredRetry As Integer
     Friend RefreshPerSec As Integer
     Friend OnlyPrimaryNotify As Boolean
+    ''' <summary>The DNS port of the primaries and master servers zones and zone lists come from.</summary>
+    Friend PrimaryPort As Integer
 #End Region
 
 #Region "DNS - NAT IP Alias"
@@ -123,6 +125,8 @@ Partial Friend NotInheritable Class ServerConfig
     Friend TSigUpdateKeys As Dictionary(Of DomName, TSigUpdateKey)
     Friend RoundRobin As Boolean
     Friend SendNotify As Boolean
+    ''' <summary>The port NOTIFY messages go to.</summary>
+    Friend NotifyPort As Integer
     Public AutoUpdateRoot As Boolean
     Public StandardEmptyZones As Boolean
     Public EdnsPayload As UShort
@@ -273,6 +277,7 @@ Partial Friend NotInheritable Class ServerConfig
         opts.Map("DNS_Secondary_MinSOARefresh", MinSoaRefresh)
         opts.Map("DNS_Secondary_MinSOARetry", MinSoaRetry)
         opts.Map("DNS_Secondary_MinSOAExpire", MinSoaExpire)
+        opts.MapDef("DNS_Secondary_PrimaryPort", PrimaryPort, 53)
         opts.MapEnum(Of SuspendedAction2)("DNS_SuspZone_Action", SuspendedAction, SuspendedActionNames)
         opts.MapDefNull("DNS_SuspZone_SynthA", SuspendedSynthA)
         opts.MapDefNull("DNS_SuspZone_SynthAAAA", SuspendedSynthAaaa)
@@ -328,6 +333,7 @@ Partial Friend NotInheritable Class ServerConfig
         opts.Map("DNS_NATIPAlias_SelfOnLAN", NatSelfOnLan)
         opts.Map("DNS_Misc_RoundRobin", RoundRobin)
         opts.Map("DNS_Misc_SendNotify", SendNotify)
+        opts.MapDef("DNS_Misc_NotifyPort", NotifyPort, 53)
         opts.Map("DNS_Misc_AutoUpdateRoot", AutoUpdateRoot)
         opts.Map("DNS_Misc_StandardEmptyZones", StandardEmptyZones)
         opts.Map(Of UShort)("DNS_Misc_EDNSPayLoad", EdnsPayload,
@@ -449,6 +455,7 @@ Partial Friend NotInheritable Class ServerConfig
         ExpiredRetry = 3 * 60 * 60
         RefreshPerSec = 25
         OnlyPrimaryNotify = False
+        PrimaryPort = 53
 
         '- Version -
         ZoneVersionsRetain = 25
@@ -489,6 +496,7 @@ Partial Friend NotInheritable Class ServerConfig
         '- Misc -
         RoundRobin = False
         SendNotify = True
+        NotifyPort = 53
         AutoUpdateRoot = True
         StandardEmptyZones = True
         EdnsPayload = 1280

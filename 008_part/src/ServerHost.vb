@@ -146,6 +146,7 @@ Friend NotInheritable Class ServerHost
         DnsStatistics.ClockSource = Timestamp.Now()
         Metrics.StopReason = ""
         PluginManager.StartPlugins()
+        UiContext.Post(Sub(s) QueryQueue.FillWorkers(), Nothing)
     End Sub
 
     Private Shared Sub StartDnsListeners(ByVal address As SdnsIP, ByVal port As Integer)

@@ -141,15 +141,20 @@ Friend NotInheritable Class TsigResponseWriter
     Friend Context As TsigContext
     ''' <summary>The MAC of the last message signed, which the reply to it is checked against.</summary>
     Friend Mac As Byte() = New Byte() {}
+    ''' <summary>Replies checked so far by VerifyReply.</summary>
+    Private Verified As Integer
 
     ''' <summary>
     ''' The reply with a TSIG record added. Without a key (the request's key was not known) the
-    ''' record carries no MAC, only the error.
+    ''' record carries no MAC, only the error. The messages after the first of a zone transfer are
+    ''' signed over the MAC before them and the timers only (RFC 8945 5.3.1).
     ''' </summary>
     Friend Function Sign(ByVal reply As Byte(), ByVal rcode As DnsConstants.DnsResponseCode) As Byte()
         Dim tsigError As UShort = If(rcode >= 16, CUShort(rcode), CUShort(0))
         Dim time = UnixNow()
-        If Key IsNot Nothing AndAlso tsigError = 0 Then
+        If Key IsNot Nothing AndAlso tsigError = 0 AndAlso Mac.Length > 0 Then
+            Mac = ComputeTimersMac(Key, Mac, reply, time, 300)
+        ElseIf Key IsNot Nothing AndAlso tsigError = 0 Then
             Mac = ComputeMac(Key, Context.RequestMac, reply, time, 300, tsigError, New Byte() {})
         Else
             Mac = New Byte() {}
@@ -162,6 +167,24 @@ Friend NotInheritable Class TsigResponseWriter
         Dim time = UnixNow()
         Mac = ComputeMac(Key, Nothing, request, time, 300, 0, New Byte() {})
         Return Append(request, Key.KeyName, DomName.Parse(MasterKeyInfo.GetAlgorithmName(Key.Algorithm), False), time, request.GetUInt16(0), 0)
+    End Function
+
+    ''' <summary>
+    ''' Checks the TSIG record of a reply to the request SignRequest signed (each later message of
+    ''' a transfer over the MAC of the one before): the reply without its TSIG record, or Nothing
+    ''' when it is unsigned or its MAC does not match.
+    ''' </summary>
+    Friend Function VerifyReply(ByVal reply As Byte()) As Byte()
+        Dim r As New RecordReader(reply)
+        If r.SecCt(3) = 0 OrElse Not r.TrySkipQuestions(r.SecCt(0)) OrElse Not r.TrySkipRecs(r.SecCt(1) + r.SecCt(2) + r.SecCt(3) - 1) Then Return Nothing
+        Dim t = r.ReadTsig(False)
+        If t Is Nothing OrElse t.KeyName.ToLower() <> Key.KeyName.ToLower() OrElse t.Error <> 0 Then Return Nothing
+        Dim expected = If(Verified > 0, ComputeTimersMac(Key, Mac, t.SignedMessage, t.TimeSigned, t.Fudge),
+                          ComputeMac(Key, Mac, t.SignedMessage, t.TimeSigned, t.Fudge, t.Error, t.OtherData))
+        If Not expected.DataEquals(t.RequestMac) Then Return Nothing
+        Mac = t.RequestMac
+        Verified += 1
+        Return t.SignedMessage
     End Function
 
     Private Function Append(ByVal msg As Byte(), ByVal keyName As DomName, ByVal algorithm As DomName, ByVal time As Long, ByVal originalId As UShort, ByVal tsigError As UShort) As Byte()
@@ -210,6 +233,20 @@ Friend NotInheritable Class TsigResponseWriter
         b.AppendNum(tsigError)
         b.AppendNum(CUShort(other.Length))
         b.Append(other)
+        Using h = key.CreateHmac()
+            Return h.ComputeHash(b.ToBytes())
+        End Using
+    End Function
+
+    ''' <summary>The MAC of a later message of a transfer: the prior MAC, the message and the timers.</summary>
+    Friend Shared Function ComputeTimersMac(ByVal key As MasterKeyInfo, ByVal priorMac As Byte(), ByVal msg As Byte(), ByVal time As Long, ByVal fudge As UShort) As Byte()
+        Dim b As New IPacketSink
+        b.AppendNum(CUShort(priorMac.Length))
+        b.Append(priorMac)
+        b.Append(msg)
+        b.AppendNum(CUShort(time >> 32))
+        b.Append(BitConverter.GetBytes(CUInt(time And UInteger.MaxValue)).Reverse().ToArray())
+        b.AppendNum(fudge)
         Using h = key.CreateHmac()
             Return h.ComputeHash(b.ToBytes())
         End Using

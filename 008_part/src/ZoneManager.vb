@@ -11,7 +11,7 @@ Friend NotInheritable Class ZoneManager
     Friend Shared MasterSyncs As SortedDictionary(Of SdnsIP, MasterZoneSync)
     Friend Shared NextPeerCheck As Timestamp
     Friend Shared Zones As Dictionary(Of DomName, ManagedZone)
-    Private Shared NextQueueScan As Timestamp
+    Friend Shared NextQueueScan As Timestamp
 
     Friend Shared TransferSessions As New List(Of QueryWorker)
     Friend Shared RefreshQueue As New Queue(Of QueryItem)
@@ -122,11 +122,11 @@ Friend NotInheritable Class ZoneManager
                     DispatchTransfer(sync)
                 End If
             Next
-            NextPeerCheck = Timestamp.Now.AddMinutes(ServerHost.Settings.SlaveVerifyInterval)
+            NextPeerCheck = Timestamp.Now.AddSeconds(ServerHost.Settings.SlaveVerifyInterval)
         End If
         If NextQueueScan <= Timestamp.Now Then
             ' The full scan runs at most once a day unless Initialize or ApplyServerRecords sets
-            ' NextQueueScan back to now.
+            ' NextQueueScan back to now, or a transfer worker moves it to an item's next check.
             NextQueueScan = Timestamp.Now.AddDays(1)
             For Each item In MasterSyncs.Values
                 If item.State = QueryItem.ZoneState.Idle Then

@@ -382,8 +382,8 @@ Friend NotInheritable Class ZoneTransferWriter
     Private packets As New List(Of Byte())
     Private disposed As Boolean
 
-    Friend Sub New(ByVal zoneName As DomName, ByVal id As UShort, ByVal tsigKey As TsigContext, ByVal keyInfo As MasterKeyInfo)
-        message = New DnsMessageBuilder(id, zoneName, DNSRecType.AXFR, DnsMessageBuilder.DnsFlags.Response Or DnsMessageBuilder.DnsFlags.AuthoritativeAnswer, DnsConstants.DnsOpCode.Query, DnsConstants.DnsResponseCode.NoError)
+    Friend Sub New(ByVal zoneName As DomName, ByVal id As UShort, ByVal tsigKey As TsigContext, ByVal keyInfo As MasterKeyInfo, Optional ByVal qType As DNSRecType = DNSRecType.AXFR)
+        message = New DnsMessageBuilder(id, zoneName, qType, DnsMessageBuilder.DnsFlags.Response Or DnsMessageBuilder.DnsFlags.AuthoritativeAnswer, DnsConstants.DnsOpCode.Query, DnsConstants.DnsResponseCode.NoError)
         ' The saved state is the header and question only. RestoreState returns to it after each
         ' packet.
         message.SaveState()
