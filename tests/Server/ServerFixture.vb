@@ -67,7 +67,7 @@ Public NotInheritable Class ServerFixture
         End Try
     End Sub
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
         Dim p = DirectCast(l.LocalEndpoint, IPEndPoint).Port
