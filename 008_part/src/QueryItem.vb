@@ -59,14 +59,14 @@ Friend MustInherit Class QueryItem
 
     ''' <summary>
     ''' A NOTIFY from the master: a check is due now unless the announced serial is not newer than
-    ''' the one held.
+    ''' the one held; during a transfer, another check follows it.
     ''' </summary>
     Friend Sub HandleNotify(ByVal announced As SoaRecord)
         If announced IsNot Nothing AndAlso Soa IsNot Nothing AndAlso announced.Serial <= Soa.Serial Then Return
         ' The check runs on the server's UI context, where the zone manager schedules transfers.
         ServerHost.UiContext.Post(Sub(s)
                                       NextCheck = DateTime.UtcNow
-                                      If State = ZoneState.Idle AndAlso Not IsSuspended() Then RefreshFromQueue()
+                                      If (State = ZoneState.Idle OrElse State = ZoneState.Transferring) AndAlso Not IsSuspended() Then RefreshFromQueue()
                                   End Sub, Nothing)
     End Sub
 

@@ -36,7 +36,11 @@ Friend NotInheritable Class QueryWorker
     Private Async Sub DoWork()
         Do While Queue.Count > 0
             Dim item = Queue.Dequeue()
+            ' A zone removed while it waited is not fetched.
+            Dim zone As ManagedZone = Nothing
+            If item.IsManagedZone() AndAlso Not (ZoneManager.Zones.TryGetValue(item.ZoneName, zone) AndAlso zone Is item) Then Continue Do
             MasterAddress = item.GetMasterAddress()
+            item.State = QueryItem.ZoneState.Transferring
             Try
                 Await RefreshAsync(item)
             Catch ex As Exception
