@@ -121,7 +121,7 @@ Partial Friend NotInheritable Class ManagedZone
     End Sub
 
     ''' <summary>
-    ''' A NOTIFY for name over UDP to each target (at the port of the option DNS_Misc_NotifyPort),
+    ''' A NOTIFY for name over UDP to each target (at the port of the option DNS_Out_ServerPort),
     ''' sent again until the target acknowledges it, five times at most (after 2, 4, 8 and 16 s).
     ''' </summary>
     Friend Shared Sub SendNotifyTo(ByVal name As DomName, ByVal soa As SoaRecord, ByVal targets As IEnumerable(Of SdnsIP))
@@ -137,7 +137,7 @@ Partial Friend NotInheritable Class ManagedZone
 
     Private Shared Async Sub NotifyAsync(ByVal msg As Byte(), ByVal ip As SdnsIP, ByVal zoneText As String)
         Using u As New UdpClient(ip.AddressFamily)
-            Dim target As New IPEndPoint(ip.ToIPAddress(), ServerHost.Settings.NotifyPort)
+            Dim target As New IPEndPoint(ip.ToIPAddress(), ServerHost.Settings.OutboundPort)
             Dim receive As Task(Of UdpReceiveResult) = Nothing
             For attempt = 1 To 5
                 Try

@@ -3,7 +3,7 @@ Imports WelviLix.SimpleDNS
 
 ''' <summary>
 ''' Fetches zones (and zone lists) from their master servers over TCP (at the port of the option
-''' DNS_Secondary_PrimaryPort), one item after another: for a zone, a serial check (SOA query) and,
+''' DNS_Out_ServerPort), one item after another: for a zone, a serial check (SOA query) and,
 ''' when the serial is newer or a full transfer is asked for, a zone transfer: IXFR from the
 ''' version held when the option DNS_Secondary_UseIXFR is on, else AXFR. With the item's TSIG key
 ''' the requests are signed and the replies checked.
@@ -61,7 +61,7 @@ Friend NotInheritable Class QueryWorker
         State = WorkerState.Connecting
         NoTaskBefore = Timestamp.Now().AddSeconds(30)
         Conn = New Socket(MasterAddress.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
-        Await Task.Factory.FromAsync(Conn.BeginConnect(MasterAddress.ToIPAddress(), ServerHost.Settings.PrimaryPort, Nothing, Nothing), AddressOf Conn.EndConnect)
+        Await Task.Factory.FromAsync(Conn.BeginConnect(MasterAddress.ToIPAddress(), ServerHost.Settings.OutboundPort, Nothing, Nothing), AddressOf Conn.EndConnect)
         State = WorkerState.Transferring
         Dim key = item.GetMasterKey()
         If item.IsManagedZone() AndAlso Not item.ForceTransfer AndAlso item.Soa IsNot Nothing Then

@@ -23,7 +23,10 @@ Partial Friend NotInheritable Class ServerConfig
     Public RandomUdpPort As Boolean
     Public UdpPort As Integer
     Public EdnsEnabled As Boolean
-    ''' <summary>The port other DNS servers are asked on (root servers, forwarders, name servers).</summary>
+    ''' <summary>
+    ''' The port other DNS servers are asked on (root servers, forwarders, name servers, the primaries
+    ''' and master servers of zones and zone lists) and NOTIFY messages go to.
+    ''' </summary>
     Friend OutboundPort As Integer
 #End Region
 
@@ -77,8 +80,6 @@ Partial Friend NotInheritable Class ServerConfig
     Friend ExpiredRetry As Integer
     Friend RefreshPerSec As Integer
     Friend OnlyPrimaryNotify As Boolean
-    ''' <summary>The DNS port of the primaries and master servers zones and zone lists come from.</summary>
-    Friend PrimaryPort As Integer
 #End Region
 
 #Region "DNS - NAT IP Alias"
@@ -127,8 +128,6 @@ Partial Friend NotInheritable Class ServerConfig
     Friend TSigUpdateKeys As Dictionary(Of DomName, TSigUpdateKey)
     Friend RoundRobin As Boolean
     Friend SendNotify As Boolean
-    ''' <summary>The port NOTIFY messages go to.</summary>
-    Friend NotifyPort As Integer
     Public AutoUpdateRoot As Boolean
     Public StandardEmptyZones As Boolean
     Public EdnsPayload As UShort
@@ -280,7 +279,6 @@ Partial Friend NotInheritable Class ServerConfig
         opts.Map("DNS_Secondary_MinSOARefresh", MinSoaRefresh)
         opts.Map("DNS_Secondary_MinSOARetry", MinSoaRetry)
         opts.Map("DNS_Secondary_MinSOAExpire", MinSoaExpire)
-        opts.MapDef("DNS_Secondary_PrimaryPort", PrimaryPort, 53)
         opts.MapEnum(Of SuspendedAction2)("DNS_SuspZone_Action", SuspendedAction, SuspendedActionNames)
         opts.MapDefNull("DNS_SuspZone_SynthA", SuspendedSynthA)
         opts.MapDefNull("DNS_SuspZone_SynthAAAA", SuspendedSynthAaaa)
@@ -336,7 +334,6 @@ Partial Friend NotInheritable Class ServerConfig
         opts.Map("DNS_NATIPAlias_SelfOnLAN", NatSelfOnLan)
         opts.Map("DNS_Misc_RoundRobin", RoundRobin)
         opts.Map("DNS_Misc_SendNotify", SendNotify)
-        opts.MapDef("DNS_Misc_NotifyPort", NotifyPort, 53)
         opts.Map("DNS_Misc_AutoUpdateRoot", AutoUpdateRoot)
         opts.Map("DNS_Misc_StandardEmptyZones", StandardEmptyZones)
         opts.Map(Of UShort)("DNS_Misc_EDNSPayLoad", EdnsPayload,
@@ -459,7 +456,6 @@ Partial Friend NotInheritable Class ServerConfig
         ExpiredRetry = 3 * 60 * 60
         RefreshPerSec = 25
         OnlyPrimaryNotify = False
-        PrimaryPort = 53
 
         '- Version -
         ZoneVersionsRetain = 25
@@ -500,7 +496,6 @@ Partial Friend NotInheritable Class ServerConfig
         '- Misc -
         RoundRobin = False
         SendNotify = True
-        NotifyPort = 53
         AutoUpdateRoot = True
         StandardEmptyZones = True
         EdnsPayload = 1280

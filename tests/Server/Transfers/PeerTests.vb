@@ -14,9 +14,10 @@ Public Class PeerTests
     <Fact>
     Public Sub SecondaryZoneIsLoadedAndFollowsItsPrimary()
         Dim name = DomName.Parse("peer.test", False)
-        Using primary As New PeerServer("""DNS_Misc_NotifyPort"":" & Server.DnsPort & ",""DNS_ZoneTransfer_Keys"":[" & KeyJson() & "],""DNS_TSIGUpdate_Keys"":[" & KeyJson() & "]",
+        Using primary As New PeerServer("""DNS_Out_ServerPort"":" & Server.DnsPort & ",""DNS_ZoneTransfer_Keys"":[" & KeyJson() & "],""DNS_TSIGUpdate_Keys"":[" & KeyJson() & "]",
                                         ("peer.test", "{""Type"":""Primary"",""AlsoNotify"":[""127.0.0.1""]}"))
-            ServerHost.Settings.PrimaryPort = primary.Port
+            Dim savedPort = ServerHost.Settings.OutboundPort
+            ServerHost.Settings.OutboundPort = primary.Port
             Try
                 ' The secondary here signs its requests with the key the primary knows (it allows no address).
                 Assert.True(ZoneApi.UpsertZoneAsync(name, ";$ZTKey tk.test hmac-sha256 " & Convert.ToBase64String(Secret), SdnsIP.Parse("127.0.0.1"), -1).Result)
@@ -29,7 +30,7 @@ Public Class PeerTests
                 WaitFor(Function() AnswerOf(Server.DnsPort, "www.peer.test") = "192.0.2.10")
                 Assert.Contains("incremental zone transfer for peer.test", primary.Log)
             Finally
-                ServerHost.Settings.PrimaryPort = 53
+                ServerHost.Settings.OutboundPort = savedPort
                 If ZoneManager.Zones.ContainsKey(name) Then ZoneManager.RemoveZone(ZoneManager.Zones(name))
             End Try
         End Using
@@ -38,12 +39,12 @@ Public Class PeerTests
     <Fact>
     Public Sub ZoneListOfTheMasterMakesTheSlaveFollowItsZones()
         Dim ip = SdnsIP.Parse("127.0.0.1"), name = DomName.Parse("list.test", False)
-        Dim settings = ServerHost.Settings
+        Dim settings = ServerHost.Settings, savedPort = ServerHost.Settings.OutboundPort
         settings.SlaveAddresses.Add(ip)
         settings.SendNotify = True
         Try
-            Using slave As New PeerServer("""DNS_Secondary_PrimaryPort"":" & Server.DnsPort & ",""DNS_MasterSlave_Masters"":[{""IP"":""127.0.0.1""}],""DNS_Misc_SendNotify"":false")
-                settings.NotifyPort = slave.Port
+            Using slave As New PeerServer("""DNS_Out_ServerPort"":" & Server.DnsPort & ",""DNS_MasterSlave_Masters"":[{""IP"":""127.0.0.1""}],""DNS_Misc_SendNotify"":false")
+                settings.OutboundPort = slave.Port
                 ' The whole list at the slave's start: the zones here become secondaries there.
                 WaitFor(Function() AnswerOf(slave.Port, "www.example.com") = "192.0.2.80")
                 ' A zone added here, then removed: the slave hears of each by a NOTIFY and takes the changes.
@@ -57,7 +58,7 @@ Public Class PeerTests
             If ZoneManager.Zones.ContainsKey(name) Then ZoneManager.RemoveZone(ZoneManager.Zones(name))
             settings.SlaveAddresses.Remove(ip)
             settings.SendNotify = False
-            settings.NotifyPort = 53
+            settings.OutboundPort = savedPort
         End Try
     End Sub
 

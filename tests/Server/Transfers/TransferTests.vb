@@ -116,8 +116,9 @@ Public Class TransferTests
     <Fact>
     Public Sub ChangeIsNotifiedAgainUntilAcknowledged()
         Using listener As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim savedPort = ServerHost.Settings.OutboundPort
             ServerHost.Settings.SendNotify = True
-            ServerHost.Settings.NotifyPort = DirectCast(listener.Client.LocalEndPoint, IPEndPoint).Port
+            ServerHost.Settings.OutboundPort = DirectCast(listener.Client.LocalEndPoint, IPEndPoint).Port
             Zone.ZoneSettings.AlsoNotify.Add(SdnsIP.Parse("127.0.0.1"))
             Try
                 Zone.AddRecordAsync(New ARecord(DomName.Parse("n.xfr.test", False), 600, New Byte() {192, 0, 2, 4}), "test").Wait()
@@ -134,7 +135,7 @@ Public Class TransferTests
                 listener.Send(again, again.Length, from)
             Finally
                 ServerHost.Settings.SendNotify = False
-                ServerHost.Settings.NotifyPort = 53
+                ServerHost.Settings.OutboundPort = savedPort
             End Try
         End Using
     End Sub
