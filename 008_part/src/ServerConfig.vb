@@ -23,10 +23,7 @@ Partial Friend NotInheritable Class ServerConfig
     Public RandomUdpPort As Boolean
     Public UdpPort As Integer
     Public EdnsEnabled As Boolean
-    ''' <summary>
-    ''' The port other DNS servers are asked on (root servers, forwarders, name servers, the primaries
-    ''' and master servers of zones and zone lists) and NOTIFY messages go to.
-    ''' </summary>
+    ''' <summary>The port other DNS servers are asked on (root servers, forwarders, name servers).</summary>
     Friend OutboundPort As Integer
 #End Region
 
