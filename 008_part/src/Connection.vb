@@ -51,7 +51,9 @@ Partial Friend NotInheritable Class Connection
     End Sub
 
     Friend Sub Disconnect()
-        Metrics.Connections.Remove(Me)
+        SyncLock Metrics.Connections
+            Metrics.Connections.Remove(Me)
+        End SyncLock
         Try
             Socket.Close()
         Catch

@@ -61,9 +61,15 @@ Friend Module DiagnosticLog
                 If LogBuffer.Count > ServerHost.Settings.ActiveLogLines Then LogBuffer.RemoveRange(0, LogBuffer.Count - ServerHost.Settings.ActiveLogLines)
             End SyncLock
         End If
-        Dim text = String.Join(vbCrLf, lines)
+        ' Several lines go as one message, each line a 2-byte length and its UTF-8 bytes.
+        Dim packed As New BABuilder
+        For Each l In lines
+            Dim b = Encoding.UTF8.GetBytes(l)
+            packed.AppendNum(CUShort(b.Length))
+            packed.Append(b)
+        Next
         For Each c In Viewers()
-            c.SendMessage(If(lines.Length > 1, MsgType.LogLineMulti, MsgType.LogLine), text)
+            If lines.Length > 1 Then c.SendMessage(MsgType.LogLineMulti, packed.ToBytes()) Else c.SendMessage(MsgType.LogLine, lines(0))
         Next
     End Sub
 
