@@ -1295,7 +1295,8 @@ IncompleteResp:
     End Sub
 
     Private Function ValCertCallback(sender As Object, certificate As System.Security.Cryptography.X509Certificates.X509Certificate, chain As System.Security.Cryptography.X509Certificates.X509Chain, errs As System.Net.Security.SslPolicyErrors) As Boolean
-        Invoke(Sub()
+        ' Posted, not waited for: under Mono the handshake calls this on a worker thread while the window's thread waits in AuthenticateAsClient.
+        BeginInvoke(New MethodInvoker(Sub()
                    pnlTLS.Visible = True
                    If errs = System.Net.Security.SslPolicyErrors.None Then
                        lblCert.Text = "SSL/TLS certificate OK"
@@ -1310,7 +1311,7 @@ IncompleteResp:
                            lblCert.Text = "SSL/TLS certificate validation failed"
                        End If
                    End If
-               End Sub)
+               End Sub))
         Return True
     End Function
 
