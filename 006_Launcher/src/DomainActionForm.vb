@@ -31,7 +31,7 @@ Public NotInheritable Class DomainActionForm
 
     Private Sub InsertDom(sender As Object, e As EventArgs) Handles btnOK.Click
         If ServerCombo.SelectedIndex < 0 Then
-            AppState.ShowErrMsg("Please select a Hosting Company")
+            AppState.ShowError("Please select a Hosting Company")
             Return
         End If
         Enabled = False
@@ -54,18 +54,18 @@ Public NotInheritable Class DomainActionForm
         ' The dialog closes only on success, so after an error the user can pick another company
         ' and retry.
         If ok Then
-            AppState.ShowOkMsg("Add Schedule OK: " & msg)
+            AppState.ShowInfo("Add Schedule OK: " & msg)
             Close()
             Return
         End If
-        AppState.ShowErrMsg("Error: " & msg)
+        AppState.ShowError("Error: " & msg)
 
     End Sub
 
 End Class
 
 Friend Module ComparableSequences
-    Public Function CreateSortedSequence(Of T As IComparable(Of T))(ByVal source As IEnumerable(Of T)) As AddressList(Of T)
-        Return New AddressList(Of T)(source)
+    Public Function CreateSortedSequence(Of T As IComparable(Of T))(ByVal source As IEnumerable(Of T)) As SortedItemList(Of T)
+        Return New SortedItemList(Of T)(source)
     End Function
 End Module

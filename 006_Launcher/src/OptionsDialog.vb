@@ -58,12 +58,12 @@ Public NotInheritable Class OptionsDialog
         Dim NodeKey As String = CStr(NavigationTree.SelectedNode.Tag)
         For I As Integer = 0 To Pages.Length - 1
             If CStr(Pages(I).Tag).Equals(NodeKey, StringComparison.OrdinalIgnoreCase) Then
-                AppState.ShowHelp(Pages(I).Identifier)
+                AppState.ShowHelpTopic(Pages(I).Identifier)
                 Exit Sub
             End If
         Next
         ' No page matched the selected node, so the general help topic opens.
-        AppState.ShowHelp(StringTable.GetString(-1842931652))
+        AppState.ShowHelpTopic(StringTable.GetString(-1842931652))
     End Sub
 
     Private Sub Form_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -80,7 +80,7 @@ Public NotInheritable Class OptionsDialog
             Else
                 Pages(I).Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
             End If
-            Pages(I).LoadSettings(AppState.Settings)
+            Pages(I).LoadSettings(AppState.ServerConnection)
         Next
         ' Selecting the node raises AfterSelect, which shows the matching page.
         SelectNode(LastNodeSelected, Nothing)
@@ -123,9 +123,10 @@ Public NotInheritable Class OptionsDialog
 
         Dim I As Integer
         Dim Err As String = String.Empty
-        ' This object is filled only by the pages' SaveSettings. The current settings are replaced
-        ' only after every check below passes.
-        Dim Obj As New ServerSettings
+        ' This object starts as a copy of the current settings, so options that no page edits keep
+        ' their values, and the pages' SaveSettings fill in the rest. The current settings are
+        ' replaced only after every check below passes.
+        Dim Obj = JsonMapX.DeSerialize(Of ServerSettings)(JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection))
         Dim CtrlField As Control = Nothing
 
         '   CHECK FOR ERRORS. SAVE IF NO ERROR
@@ -147,13 +148,13 @@ Public NotInheritable Class OptionsDialog
         Next
         ' Only endpoints serving all services on port 53 add to this list, and each address is
         ' added once.
-        Dim IPList As New AddressList(Of SdnsIP)
-        Dim Endpoint As ListenEndpoint
+        Dim IPList As New SortedItemList(Of SdnsIP)
+        Dim Endpoint As DnsEndpoint
         For Each Endpoint In Obj.ListenEndpoints
 
-            If Endpoint.Service = ServiceTypes.all AndAlso Endpoint.Port = 53 Then
-                If Endpoint.AllAddresses Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+            If Endpoint.Kind = DnsEndpoint.EndpointType.DNS AndAlso Endpoint.Port = 53 Then
+                If Endpoint.IsAnyAddress Then
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If Not IPList.Contains(IPEx.Address) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -161,14 +162,14 @@ Public NotInheritable Class OptionsDialog
                     If Not IPList.Contains(SdnsIPv6.Loopback) Then IPList.Add(SdnsIPv6.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv4.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv4()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
                     If Not IPList.Contains(SdnsIPv4.Loopback) Then IPList.Add(SdnsIPv4.Loopback)
 
                 ElseIf Endpoint.Address = SdnsIPv6.Any Then
-                    For Each IPEx As ServerSettings.AddressEntry In AppState.LocalAddresses
+                    For Each IPEx As ServerSettings.LocalAddress In AppState.AllowedSubnets
                         If (IPEx.Address.IsIPv6()) AndAlso (Not IPList.Contains(IPEx.Address)) Then IPList.Add(IPEx.Address)
                     Next
 
@@ -186,8 +187,8 @@ Public NotInheritable Class OptionsDialog
         ' the error and saves nothing.
         For Each IP As SdnsIP In IPList
 
-            For Each zoneEntry As ServerSettings.ZoneCacheEntry In Obj.ZoneEntries.Values
-                For Each IPEx As SdnsIP In zoneEntry.NameServers
+            For Each zoneEntry As ServerSettings.ForwardZone In Obj.ForwardZones.Values
+                For Each IPEx As SdnsIP In zoneEntry.Addresses
                     If IP = IPEx Then
                         SelectNode(StringTable.GetString(-1842930489), Nothing)
                         AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842893848))
@@ -195,15 +196,15 @@ Public NotInheritable Class OptionsDialog
                     End If
                 Next
             Next
-            For Each IPEx As SdnsIP In Obj.ForwardServers
+            For Each IPEx As SdnsIP In Obj.SlaveAddresses
                 If IP = IPEx Then
                     SelectNode(StringTable.GetString(-1842920561), Nothing)
                     AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842894044))
                     Exit Sub
                 End If
             Next
-            For Each addressMapping As ServerSettings.AddressMapping In Obj.AddressMap.Values
-                If IP = addressMapping.Target Then
+            For Each addressMapping As ServerSettings.MasterServer In Obj.MasterServers.Values
+                If IP = addressMapping.Address Then
                     SelectNode(StringTable.GetString(-1842920561), Nothing)
                     AppState.ShowError(StringTable.GetString(-1842893918) & IP.ToString() & StringTable.GetString(-1842893986))
                     Exit Sub
@@ -212,35 +213,35 @@ Public NotInheritable Class OptionsDialog
         Next
 
         ' These two options cannot both be on.
-        If Obj.ReportErrors AndAlso Obj.AutoUpdate Then
+        If Obj.LogIdnNative AndAlso Obj.SyslogEnabled Then
             SelectNode(StringTable.GetString(-1842926477), Nothing)
             AppState.ShowError(StringTable.GetString(-1842894183))
             Exit Sub
         End If
 
         'Overwrite the current config with the new settings and send it to the service
-        AppState.Settings = Obj
+        AppState.ServerConnection = Obj
         ' The local copy is replaced before sending, so the tray text and tree refresh below use
         ' the new settings.
-        AppInfo.SendToService(Commands.LogCategory.SetConfig, EntityJson.FromObject(Of ServerSettings)(AppState.Settings).EncodeJson(False, 0), String.Empty)
+        AppInfo.SendCommand(Commands.LogCategory.SetConfig, JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection).EncodeJson(False, 0), String.Empty)
 
-        If Not AppInfo.IsReadOnly Then
+        If Not HostServices.IsRemote Then
             ' The tray icon is created when enabled and missing. When disabled, it is removed and
             ' the service is told.
-            If AppState.Settings.Enabled AndAlso AppState.TrayControl Is Nothing Then
-                AppState.TrayControl = New MainTrayControl()
-            ElseIf Not AppState.Settings.Enabled AndAlso AppState.TrayControl IsNot Nothing Then
-                AppState.TrayControl.HideTrayIcon()
-                AppState.TrayControl.Dispose()
-                AppState.TrayControl = Nothing
-                AppInfo.NotifyService(Commands.CommandId.TrayRemoved)
+            If AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance Is Nothing Then
+                AppState.TrayControllerInstance = New MainTrayControl()
+            ElseIf Not AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
+                AppState.TrayControllerInstance.HideTrayIcon()
+                AppState.TrayControllerInstance.Dispose()
+                AppState.TrayControllerInstance = Nothing
+                AppInfo.SendCommand(Commands.CommandId.TrayRemoved)
             End If
-            If AppState.Settings.Enabled Then
-                AppState.TrayControl.SetTrayText(AppState.Settings.ServerDomain.ToString(ShowNativeIDNs))
+            If AppState.ServerConnection.TrayBarEnabled Then
+                AppState.TrayControllerInstance.SetTrayText(AppState.ServerConnection.ServerName.ToString(ShowNativeIDNs))
             End If
         End If
 
-        AppState.MainView.RefreshTree()
+        AppState.MainWindow.RefreshTree()
 
         ' Setting DialogResult closes the dialog. Every early Exit Sub above leaves it open for
         ' correction.
