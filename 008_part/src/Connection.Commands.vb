@@ -28,6 +28,7 @@ Partial Friend NotInheritable Class Connection
         ServerHost.Settings.RemoteManEnabled = True
         ServerHost.Settings.RemoteManPassword = ServerConfig.HashPassword(Encoding.UTF8.GetString(data))
         ServerHost.Settings.Save()
+        ApplyRemoteManagement()
         ServerHost.LogEvent(EventLogEntryType.Information, 7, "Remote management enabled", "")
     End Sub
 

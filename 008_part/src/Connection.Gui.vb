@@ -87,6 +87,7 @@ Partial Friend NotInheritable Class Connection
                 If serving Then ServerHost.StopServer("Options changed", False)
                 ServerHost.Settings = cfg
                 cfg.Save()
+                ApplyRemoteManagement()
                 ServerHost.LogEvent(EventLogEntryType.Information, 11, "Options changed by " & If(UseCipher, "remote ", "") & "GUI", "")
                 If serving Then ServerHost.StartServing()
                 SendTrayStates()

@@ -22,8 +22,11 @@ Partial Friend NotInheritable Class Connection
             Where(Function(m) m.IsDefined(GetType(GuiCommandAttribute), False)).
             ToDictionary(Function(m) m.GetCustomAttribute(Of GuiCommandAttribute)().Code)
 
-    ''' <summary>Accepts connections until the listener stops; each gets the greeting.</summary>
-    Friend Shared Async Sub AcceptLoop(ByVal listener As TcpListener)
+    ''' <summary>
+    ''' Accepts connections until the listener stops; each gets the greeting. With a key (remote
+    ''' management) every frame after the greeting is scrambled with it.
+    ''' </summary>
+    Friend Shared Async Sub AcceptLoop(ByVal listener As TcpListener, Optional ByVal key As Byte() = Nothing)
         Do
             Dim s As Socket
             Try
@@ -31,7 +34,7 @@ Partial Friend NotInheritable Class Connection
             Catch ex As Exception
                 Exit Sub
             End Try
-            Dim c As New Connection(False) With {.Socket = s}
+            Dim c As New Connection(key IsNot Nothing) With {.Socket = s, .Cipher = If(key Is Nothing, Nothing, New GUIConnection.JHScrambler(key))}
             SyncLock Metrics.Connections
                 Metrics.Connections.Add(c)
             End SyncLock

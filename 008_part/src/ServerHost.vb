@@ -85,6 +85,7 @@ Friend NotInheritable Class ServerHost
         DnsStatistics.OpenCounters()
         StartServing()
         StartGuiPort()
+        Connection.ApplyRemoteManagement()
         ZoneApi.StartListener()
         Maintenance = New Timer(Sub(state) UiContext.Post(AddressOf RunMaintenance, Nothing), Nothing, 1000, 1000)
     End Sub
@@ -280,6 +281,7 @@ Friend NotInheritable Class ServerHost
         If exitProcess Then
             If Maintenance IsNot Nothing Then Maintenance.Dispose()
             If GuiListener IsNot Nothing Then GuiListener.Stop()
+            Connection.ApplyRemoteManagement(False)
             ZoneApi.StopListener()
             SyncLock Metrics.Connections
                 For Each c In Metrics.Connections.ToList()

@@ -86,9 +86,16 @@ Public Class CommandLineTests
         Assert.Equal(1, CacheManager.RecordsCachedCount())
         Assert.Equal(0, Run("-c").Code)
         WaitFor(Function() CacheManager.RecordsCachedCount() = 0)
+        ServerHost.Settings.RemoteManIP = SdnsIP.Parse("127.0.0.1")
+        ServerHost.Settings.RemoteManPort = ServerFixture.FreePort()
         Assert.Equal(0, Run("-m", "s3cret").Code)
         WaitFor(Function() ServerHost.Settings.RemoteManEnabled)
         Assert.Equal(ServerConfig.HashPassword("s3cret"), ServerHost.Settings.RemoteManPassword)
+        ' A remote session on the remote management port, scrambled with the password.
+        Dim err As String = Nothing
+        Assert.True(HostServices.Connect(Net.IPAddress.Loopback, ServerHost.Settings.RemoteManPort, err, "s3cret"), err)
+        Assert.Contains("Remote_Enable", HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
+        HostServices.Close()
     End Sub
 
     <Theory>
