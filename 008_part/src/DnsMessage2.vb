@@ -643,6 +643,8 @@ Invalid:
             For sect = 1 To 3
                 builder.SaveState()
                 For Each rs In _sections(sect)
+                    ' Without the DO bit, signatures and denial records are left out unless asked for (RFC 4035 3.2.1).
+                    If Not req.DnssecOk AndAlso rs.Key().RecType <> req.QueryType AndAlso {DNSRecType.RRSIG, DNSRecType.NSEC, DNSRecType.NSEC3}.Contains(rs.Key().RecType) Then Continue For
                     ' Outside the required sections a state is saved per record set, so a set that
                     ' does not fit is dropped whole and the truncation flag is not set. Inside
                     ' them a state is saved per record, so only the failing record is removed and

@@ -155,6 +155,8 @@ Partial Friend MustInherit Class DnsRecord
                 Return SrvRecord.ParseFromText(name, ttl, data, origin)
             Case DNSRecType.RP, DNSRecType.MINFO
                 Return MailboxRecord.Parse(name, recType, ttl, data, origin)
+            Case DNSRecType.DNSKEY, DNSRecType.DS, DNSRecType.RRSIG, DNSRecType.NSEC, DNSRecType.NSEC3, DNSRecType.NSEC3PARAM
+                Return DnssecText.FromText(name, recType, ttl, data, origin)
             Case Else
                 Return RawDataRecord.FromText(name, recType, ttl, data)
         End Select

@@ -15,6 +15,31 @@ Friend NotInheritable Class DNSKEYrec
             Return (Data(1) And 1) = 1
         End Get
     End Property
+
+    ''' <summary>Flags, protocol, algorithm and the public key in Base64.</summary>
+    Friend Overrides Function ToMasterFileData() As String
+        Return (CInt(Data(0)) << 8 Or Data(1)) & " " & Data(2) & " " & Data(3) & " " & Convert.ToBase64String(Data.ToArray(), 4, Data.Length - 4)
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToMasterFileData()
+    End Function
+End Class
+
+''' <summary>Delegation signer: the digest of a child zone's key signing key (RFC 4034 5).</summary>
+Friend NotInheritable Class DSrec
+    Inherits RawDataRecord
+
+    Friend Sub New(ByVal name As DomName, ByVal ttl As Integer, ByVal data As IWireWritable, Optional ByVal comment As String = "")
+        MyBase.New(name, DNSRecType.DS, ttl, data, comment)
+    End Sub
+
+    ''' <summary>Key tag, algorithm, digest type and the digest in hex.</summary>
+    Friend Overrides Function ToMasterFileData() As String
+        Return (CInt(Data(0)) << 8 Or Data(1)) & " " & Data(2) & " " & Data(3) & " " & Data.ToArray().ToHex(4, Data.Length - 4)
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToMasterFileData()
+    End Function
 End Class
 
 Friend NotInheritable Class RRSIGrec
@@ -70,6 +95,28 @@ Friend NotInheritable Class RRSIGrec
     Private Shared Function UnixTime(ByVal t As Date) As UInteger
         Return CUInt(t.ToUniversalTime().Subtract(New Date(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc)).TotalSeconds)
     End Function
+
+    ''' <summary>When the signature starts to be valid.</summary>
+    Friend ReadOnly Property Inception As Date
+        Get
+            Return New Date(1970, 1, 1, 0, 0, 0, DateTimeKind.Utc).AddSeconds(Data.GetUInt32(12))
+        End Get
+    End Property
+
+    ''' <summary>Type covered, algorithm, labels, original TTL, expiration, inception, key tag, signer, signature.</summary>
+    Private Function ToText(ByVal signer As Func(Of DomName, String)) As String
+        Dim d = Data.ToArray()
+        Dim pos = 18
+        Dim name = DomName.FromBytes(d, pos)
+        Return ModuleDNSRecTypes.Name(TypeCovered) & " " & d(2) & " " & d(3) & " " & d.GetUInt32(4) & " " & Expiration.ToString("yyyyMMddHHmmss") & " " &
+            Inception.ToString("yyyyMMddHHmmss") & " " & d.GetUInt16(16) & " " & signer(name) & " " & Convert.ToBase64String(d, pos, d.Length - pos)
+    End Function
+    Friend Overrides Function ToMasterFileData() As String
+        Return ToText(Function(n) n.ToMFRecData())
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToText(Function(n) n.ToString(idn))
+    End Function
 End Class
 
 Friend NotInheritable Class NSECrec
@@ -82,6 +129,20 @@ Friend NotInheritable Class NSECrec
     Friend Sub New(ByVal name As DomName, ByVal ttl As Integer, ByVal nextName As DomName, ByVal types As TypeBitmap, ByVal comment As String)
         Me.New(name, ttl, New IWireWritable(nextName.GetBytes().Concat(types.ToBytes())), comment)
     End Sub
+
+    ''' <summary>The next owner name and the types at this name.</summary>
+    Private Function ToText(ByVal nextName As Func(Of DomName, String)) As String
+        Dim d = Data.ToArray()
+        Dim pos = 0
+        Dim name = DomName.FromBytes(d, pos)
+        Return nextName(name) & " " & TypeBitmap.FromBytes(d, pos).ToText()
+    End Function
+    Friend Overrides Function ToMasterFileData() As String
+        Return ToText(Function(n) n.ToMFRecData())
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToText(Function(n) n.ToString(idn))
+    End Function
 End Class
 
 Friend NotInheritable Class NSEC3rec
@@ -148,6 +209,14 @@ Friend NotInheritable Class NSEC3rec
         Return New IWireWritable(b)
     End Function
 
+    ''' <summary>Hash algorithm, flags, iterations, salt, next hashed owner and the types.</summary>
+    Friend Overrides Function ToMasterFileData() As String
+        Return DnssecText.HashParams(Data) & " " & ToBase32Hex(NextHashedOwner) & " " & Types.ToText()
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToMasterFileData()
+    End Function
+
     ''' <summary>Base32 with the extended hex alphabet (RFC 4648), lower case and unpadded.</summary>
     Friend Shared Function ToBase32Hex(ByVal hash As IWireWritable) As String
         Const alphabet As String = "0123456789abcdefghijklmnopqrstuv"
@@ -176,6 +245,25 @@ Friend NotInheritable Class NSEC3PARAMrec
     Friend Sub New(ByVal name As DomName, ByVal ttl As Integer, ByVal hashAlgorithm As Byte, ByVal flags As Byte, ByVal iterations As Byte, ByVal salt As IWireWritable, ByVal comment As String)
         Me.New(name, ttl, New IWireWritable(New Byte() {hashAlgorithm, flags, 0, iterations, CByte(salt.Length)}.Concat(salt.ToArray())), comment)
     End Sub
+
+    Friend ReadOnly Property Iterations As Integer
+        Get
+            Return CInt(Data(2)) << 8 Or Data(3)
+        End Get
+    End Property
+    Friend ReadOnly Property Salt As IWireWritable
+        Get
+            Return New IWireWritable(Data.ToArray().SubBuf(5, Data(4)))
+        End Get
+    End Property
+
+    ''' <summary>Hash algorithm, flags, iterations and salt.</summary>
+    Friend Overrides Function ToMasterFileData() As String
+        Return DnssecText.HashParams(Data)
+    End Function
+    Friend Overrides Function ToDisplayString(ByVal idn As Boolean) As String
+        Return ToMasterFileData()
+    End Function
 End Class
 
 ''' <summary>The type bitmap of NSEC and NSEC3 records (windows of 256 types).</summary>
@@ -213,6 +301,22 @@ Friend NotInheritable Class TypeBitmap
         Return r
     End Function
 
+    ''' <summary>The type mnemonics, as NSEC and NSEC3 records list them.</summary>
+    Friend Function ToText() As String
+        Return String.Join(" ", Types.Select(Function(t) ModuleDNSRecTypes.Name(CType(t, DNSRecType))))
+    End Function
+
+    ''' <summary>The types named by the remaining fields; Nothing when one is not a type.</summary>
+    Friend Shared Function FromText(ByVal data As RecordTools.LookupResult2) As TypeBitmap
+        Dim r As New TypeBitmap
+        Do While data.HasMore()
+            Dim t As DNSRecType
+            If Not ModuleDNSRecTypes.TryParseDNSRecType(data.NextField(), t) Then Return Nothing
+            r.Types.Add(CInt(t))
+        Loop
+        Return r
+    End Function
+
     Friend Function ToBytes() As Byte()
         Dim b As New IPacketSink
         For Each w In Types.GroupBy(Function(t) t >> 8)
@@ -228,6 +332,140 @@ Friend NotInheritable Class TypeBitmap
     End Function
 
 End Class
+
+''' <summary>
+''' The presentation (master file) form of the DNSSEC records (RFC 4034, 5155); the generic form of
+''' RFC 3597 (\# length hex) is read too.
+''' </summary>
+Friend Module DnssecText
+
+    ''' <summary>The record from the fields after its type; Nothing when they do not parse.</summary>
+    Friend Function FromText(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal data As RecordTools.LookupResult2, ByVal origin As DomName) As DnsRecord
+        If data.PeekField() = "\#" Then Return RawDataRecord.FromText(name, recType, ttl, data)
+        Dim b As New IPacketSink
+        Try
+            Select Case recType
+                Case DNSRecType.DNSKEY
+                    b.AppendNum(CUShort(Number(data, UShort.MaxValue)))
+                    b.Append(CByte(Number(data, 255)))
+                    b.Append(Algorithm(data))
+                    b.Append(Convert.FromBase64String(Rest(data)))
+                Case DNSRecType.DS
+                    b.AppendNum(CUShort(Number(data, UShort.MaxValue)))
+                    b.Append(Algorithm(data))
+                    b.Append(CByte(Number(data, 255)))
+                    Dim digest As Byte() = Nothing
+                    If Not DNSUtil.TryParseHex(Rest(data), digest) Then Return Nothing
+                    b.Append(digest)
+                Case DNSRecType.RRSIG
+                    Dim covered As DNSRecType
+                    If Not ModuleDNSRecTypes.TryParseDNSRecType(data.NextField(), covered) Then Return Nothing
+                    b.AppendNum(CUShort(covered))
+                    b.Append(Algorithm(data))
+                    b.Append(CByte(Number(data, 255)))
+                    b.AppendNum(CInt(Number(data, UInteger.MaxValue)))
+                    b.AppendNum(CInt(Time(data.NextField())))
+                    b.AppendNum(CInt(Time(data.NextField())))
+                    b.AppendNum(CUShort(Number(data, UShort.MaxValue)))
+                    Dim signer As DomName
+                    If Not data.dlf(origin, signer) Then Return Nothing
+                    b.AppendDomName(signer)
+                    b.Append(Convert.FromBase64String(Rest(data)))
+                Case DNSRecType.NSEC
+                    Dim nextName As DomName
+                    If Not data.dlf(origin, nextName) Then Return Nothing
+                    b.AppendDomName(nextName)
+                    Dim types = TypeBitmap.FromText(data)
+                    If types Is Nothing Then Return Nothing
+                    b.Append(types.ToBytes())
+                Case Else 'NSEC3, NSEC3PARAM
+                    b.Append(CByte(Number(data, 255)))
+                    b.Append(CByte(Number(data, 255)))
+                    b.AppendNum(CUShort(Number(data, UShort.MaxValue)))
+                    Dim salt As Byte() = Nothing
+                    Dim s = data.NextField()
+                    If s <> "-" AndAlso Not DNSUtil.TryParseHex(If(s, "x"), salt) Then Return Nothing
+                    salt = If(salt, New Byte() {})
+                    b.Append(CByte(salt.Length))
+                    b.Append(salt)
+                    If recType = DNSRecType.NSEC3 Then
+                        Dim hash = FromBase32Hex(data.NextField())
+                        If hash Is Nothing Then Return Nothing
+                        b.Append(CByte(hash.Length))
+                        b.Append(hash)
+                        Dim types = TypeBitmap.FromText(data)
+                        If types Is Nothing Then Return Nothing
+                        b.Append(types.ToBytes())
+                    End If
+            End Select
+        Catch ex As FormatException
+            Return Nothing
+        End Try
+        If data.HasMore() Then Return Nothing
+        Return RawDataRecord.Create(name, recType, ttl, b.ToBytes(), data.dla())
+    End Function
+
+    ''' <summary>The next field as a number from 0 to max; FormatException otherwise.</summary>
+    Private Function Number(ByVal data As RecordTools.LookupResult2, ByVal max As Long) As Long
+        Dim v As Long
+        If Not Long.TryParse(data.NextField(), Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, v) OrElse v > max Then Throw New FormatException()
+        Return v
+    End Function
+
+    ''' <summary>An algorithm by number or mnemonic (DNSSecAlgo).</summary>
+    Private Function Algorithm(ByVal data As RecordTools.LookupResult2) As Byte
+        Dim a As DNSSecAlgo
+        If Not DNSSecAlgo.TryParse(If(data.NextField(), ""), a) Then Throw New FormatException()
+        Return a
+    End Function
+
+    ''' <summary>A signature time: YYYYMMDDHHmmSS (UTC) or seconds since 1970.</summary>
+    Private Function Time(ByVal s As String) As UInteger
+        Dim t As Date
+        If s IsNot Nothing AndAlso s.Length = 14 AndAlso Date.TryParseExact(s, "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture,
+                Globalization.DateTimeStyles.AdjustToUniversal Or Globalization.DateTimeStyles.AssumeUniversal, t) Then
+            Return CUInt(t.Subtract(New Date(1970, 1, 1)).TotalSeconds)
+        End If
+        Dim v As UInteger
+        If Not UInteger.TryParse(s, v) Then Throw New FormatException()
+        Return v
+    End Function
+
+    ''' <summary>The remaining fields joined (Base64 and hex may be split by spaces).</summary>
+    Private Function Rest(ByVal data As RecordTools.LookupResult2) As String
+        Dim sb As New Text.StringBuilder
+        Do While data.HasMore()
+            sb.Append(data.NextField())
+        Loop
+        Return sb.ToString()
+    End Function
+
+    ''' <summary>Base32 with the extended hex alphabet, either case; Nothing when it is not.</summary>
+    Friend Function FromBase32Hex(ByVal s As String) As Byte()
+        Const alphabet As String = "0123456789abcdefghijklmnopqrstuv"
+        If s Is Nothing Then Return Nothing
+        Dim b As New IPacketSink
+        Dim buffer As Integer = 0, bits As Integer = 0
+        For Each c In s.ToLowerInvariant()
+            Dim v = alphabet.IndexOf(c)
+            If v < 0 Then Return Nothing
+            buffer = (buffer << 5 Or v) And &HFFF
+            bits += 5
+            If bits >= 8 Then
+                bits -= 8
+                b.Append(CByte(buffer >> bits And 255))
+            End If
+        Next
+        Return b.ToBytes()
+    End Function
+
+    ''' <summary>Hash algorithm, flags, iterations and salt (hex, or "-" when empty) of NSEC3 and NSEC3PARAM data.</summary>
+    Friend Function HashParams(ByVal data As IWireWritable) As String
+        Dim d = data.ToArray()
+        Return d(0) & " " & d(1) & " " & d.GetUInt16(2) & " " & If(d(4) = 0, "-", d.ToHex(5, d(4)))
+    End Function
+
+End Module
 
 Partial Friend MustInherit Class DnsRecord
 

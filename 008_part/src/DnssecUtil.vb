@@ -257,7 +257,8 @@ Friend NotInheritable Class DnssecUtil
         Friend Function SignData2(ByVal data As Byte()) As Byte()
             Select Case Algorithm
                 Case DnssecAlgorithm.Dsa, DnssecAlgorithm.DSA_NSEC3
-                    Return CType(pv, DSACryptoServiceProvider).SignData(data)
+                    ' The signature field is T, R and S (RFC 2536 3); the provider gives R and S.
+                    Return New Byte() {ExportPublicKey()(0)}.Concat(CType(pv, DSACryptoServiceProvider).SignData(data))
                 Case DnssecAlgorithm.Rsa, DnssecAlgorithm.RSA_NSEC3
                     Return CType(pv, RSACryptoServiceProvider).SignData(data, "SHA1")
                 Case DnssecAlgorithm.RSASHA256
@@ -270,13 +271,34 @@ Friend NotInheritable Class DnssecUtil
     End Class
 
     ''' <summary>
+    ''' The DS record of a key: the digest of the owner name (canonical wire form) followed by the
+    ''' DNSKEY record data (RFC 4034 5.1.4).
+    ''' </summary>
+    Friend Shared Function CreateDs(ByVal owner As DomName, ByVal ttl As Integer, ByVal dnskey As IWireWritable, ByVal digest As DnsSec.DsDigest) As DSrec
+        Dim hasher As HashAlgorithm
+        Select Case digest
+            Case DnsSec.DsDigest.SHA1 : hasher = SHA1.Create()
+            Case DnsSec.DsDigest.SHA256 : hasher = SHA256.Create()
+            Case DnsSec.DsDigest.SHA384 : hasher = SHA384.Create()
+            Case Else : Throw New ArgumentException("Digest type not supported")
+        End Select
+        Dim hash = hasher.ComputeHash(owner.ToLower().GetBytes().Concat(dnskey.ToArray()))
+        Dim d(3 + hash.Length) As Byte
+        d.SetInt(0, ComputeKeyTag(dnskey))
+        d(2) = dnskey(3)
+        d(3) = CByte(digest)
+        hash.CopyTo(d, 4)
+        Return New DSrec(owner, ttl, New IWireWritable(d))
+    End Function
+
+    ''' <summary>
     ''' DNSSEC key tag checksum over the whole record data, so flags and algorithm affect it as well
     ''' as the key.
     ''' </summary>
     Public Shared Function ComputeKeyTag(ByVal key As IWireWritable) As UShort
         Dim a As UInteger = 0
         For i As Integer = 0 To key.Length - 1
-            a += CUInt(If((i And 1) = 1, key(i), key(i) << 8))
+            a += If((i And 1) = 1, CUInt(key(i)), CUInt(key(i)) << 8)
         Next
         ' Carries above 16 bits are added back once into the low half.
         a += a >> 16 And &HFFFFUI

@@ -110,6 +110,7 @@ Partial Friend NotInheritable Class ManagedZone
         If ZoneSettings.IsPrimary() AndAlso newSoa IsNot Nothing AndAlso Soa IsNot Nothing AndAlso newSoa.Serial <= Soa.Serial Then
             list(list.IndexOf(newSoa)) = newSoa.WithSerial(Soa.Serial.NextDateSerial())
         End If
+        list = SignIfEnabled(list)
         LoadNewRecords(list)
         Database.Modify("UPDATE zonerecords SET current=0 WHERE zoneid=@p1;" & vbCrLf &
                         "INSERT INTO zonerecords (zoneid,serial,timestamp,savenote,recorddata,current) VALUES (@p1,@p2,@p3,@p4,@p5,1)",
@@ -166,6 +167,7 @@ Partial Friend NotInheritable Class ManagedZone
             If node Is Nothing Then
                 msg.ResponseCode = DnsConstants.DnsResponseCode.NameError
                 AddSoa(msg, data)
+                AddNameDenial(msg, data, qname)
                 Return msg
             End If
             owner = wildcard
@@ -186,6 +188,7 @@ Partial Friend NotInheritable Class ManagedZone
         End If
         If sets.Count = 0 Then
             AddSoa(msg, data)
+            AddAnswerProof(msg, data, qname, owner)
             Return msg
         End If
         For Each lst In sets
@@ -197,6 +200,7 @@ Partial Friend NotInheritable Class ManagedZone
                 msg.AddRecordSet(1, New RecordSet(recs.ToList()), True, False, True, Me)
             End If
         Next
+        If owner <> qname Then AddAnswerProof(msg, data, qname, owner)
         Dim first = sets(0)(0)
         If first.RecType = DNSRecType.CNAME AndAlso q.QType <> DNSRecType.CNAME AndAlso q.QType <> DNSRecType.ANY Then
             FollowCname(msg, q, DirectCast(first, DomainRecord).Target)
@@ -210,6 +214,7 @@ Partial Friend NotInheritable Class ManagedZone
         If cut = Name OrElse Not data.TryGetSet(cut, DNSRecType.NS, ns) Then Return False
         msg.IsAuthoritative = False
         msg.AddRecordSet(2, ns, True, False, True, Me)
+        AddDelegationProof(msg, data, cut)
         Return True
     End Function
 

@@ -45,6 +45,11 @@ Friend Module RecordTools
             Return Index < Fields.Count
         End Function
 
+        ''' <summary>The next field without taking it, or Nothing after the last.</summary>
+        Friend Function PeekField() As String
+            Return If(Index < Fields.Count, Fields(Index), Nothing)
+        End Function
+
         ''' <summary>The next field, or Nothing after the last.</summary>
         Friend Function NextField() As String
             If Index >= Fields.Count Then Return Nothing

@@ -339,6 +339,7 @@ Friend Class RawDataRecord
             Case DNSRecType.NSEC : Return If(data.Length >= 1, New NSECrec(name, ttl, w, comment), Nothing)
             Case DNSRecType.NSEC3 : Return If(data.Length >= 5, New NSEC3rec(name, ttl, w, comment), Nothing)
             Case DNSRecType.NSEC3PARAM : Return If(data.Length >= 5, New NSEC3PARAMrec(name, ttl, w, comment), Nothing)
+            Case DNSRecType.DS : Return If(data.Length >= 4, New DSrec(name, ttl, w, comment), Nothing)
             Case Else : Return New NullRecord(name, recType, ttl, w, comment)
         End Select
     End Function

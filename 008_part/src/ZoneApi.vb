@@ -65,6 +65,7 @@ Friend NotInheritable Class ZoneApi
         ' transfer dispatched below.
         zone.LoadNewRecords(If(ip Is Nothing, records, Nothing))
         ZoneManager.AddZone(zone, True, "Zone added through HTTP API (v. 1)")
+        If ip Is Nothing Then zone.RunSigningJob()
         zone.OnRecordsChanged(True)
         If ip IsNot Nothing Then
             ZoneManager.DispatchTransfer(zone)

@@ -96,6 +96,7 @@ Friend NotInheritable Class ZoneManager
             LastHourlyUpdate = Timestamp.Now
             For Each zone In Zones.Values
                 zone.UpdateLastQueue()
+                zone.RunSigningJob()
             Next
         End If
 
