@@ -279,7 +279,7 @@ Friend NotInheritable Class TypeBitmap
         Return Combine(New DNSRecType() {a, b}, types)
     End Function
 
-    Private Shared Function Combine(ByVal fixed As DNSRecType(), ByVal types As IEnumerable(Of DNSRecType)) As TypeBitmap
+    Friend Shared Function Combine(ByVal fixed As DNSRecType(), ByVal types As IEnumerable(Of DNSRecType)) As TypeBitmap
         Dim r As New TypeBitmap
         For Each t In fixed.Concat(If(types, Enumerable.Empty(Of DNSRecType)()))
             r.Types.Add(CInt(t))

@@ -280,8 +280,12 @@ Public NotInheritable Class ZoneSigner
         ' NSEC3PARAM is added after the chain, so the apex bitmap must list it explicitly.
         If name = Origin Then
             bitmap = TypeBitmap.Combine(DNSRecType.RRSIG, DNSRecType.NSEC3PARAM, types)
-        Else
+        ElseIf types IsNot Nothing AndAlso types.Any(Function(t As DNSRecType) t <> DNSRecType.NS) Then
             bitmap = TypeBitmap.Combine(DNSRecType.RRSIG, types)
+        Else
+            ' An empty non-terminal has no types, and the NS set of a delegation without DS is not
+            ' signed, so neither lists RRSIG (RFC 5155 7.1).
+            bitmap = TypeBitmap.Combine(New DNSRecType() {}, types)
         End If
         ' The own hash is passed as the next-hash value, and AddNsec3Chain later replaces it with
         ' the successor's.

@@ -170,7 +170,7 @@ Public Class DnssecTests
                          For Each r In Wire(msg, 2).Where(Function(x) x.Type = t)
                              Dim nextName = If(nsec3, DomName.Parse(NSEC3rec.ToBase32Hex(DirectCast(r.Record, NSEC3rec).NextHashedOwner), False) & z.Name,
                                                DomName.FromBytes(r.RData, 0))
-                             If r.Name = hashed Then Return "match"
+                             If r.Name = hashed Then Return "match" & If(nsec3, " " & DirectCast(r.Record, NSEC3rec).Types.ToText(), "")
                              Dim afterOwner = DomName.CompareCanonical(r.Name, hashed) < 0
                              Dim beforeNext = DomName.CompareCanonical(hashed, nextName) < 0
                              ' The last record of the chain covers what follows it and what precedes the first.
@@ -183,23 +183,25 @@ Public Class DnssecTests
         ' NSEC: the name and the wildcard are covered; NSEC3: the closest encloser matches, the next
         ' closer name and the wildcard are covered.
         If nsec3 Then
-            Assert.Equal("match", proves(nx, ""))
+            Assert.StartsWith("match", proves(nx, ""))
             Assert.Equal("cover", proves(nx, "nope"))
         Else
             Assert.Equal("cover", proves(nx, "a.b.nope"))
         End If
         Assert.Equal("cover", proves(nx, "*"))
         Dim noData = Ask("www." & name, DNSRecType.MX)
-        Assert.Equal("match", proves(noData, "www"))
+        Assert.StartsWith("match", proves(noData, "www"))
         Dim ent = Ask("_tcp." & name, DNSRecType.A)
-        Assert.Equal(If(nsec3, "match", "cover"), proves(ent, "_tcp"))
+        ' NSEC3: an empty non-terminal has its own record, listing no types (RFC 5155 7.1).
+        Assert.Equal(If(nsec3, "match ", "cover"), proves(ent, "_tcp"))
         Dim wild = Ask("x.wild." & name, DNSRecType.TXT)
         Assert.Equal(DNSRecType.TXT, Wire(wild, 1).First().Type)
         Assert.Equal("cover", proves(wild, "x.wild"))
         Dim wildNoData = Ask("x.wild." & name, DNSRecType.A)
-        Assert.Equal("match", proves(wildNoData, "*.wild"))
+        Assert.StartsWith("match", proves(wildNoData, "*.wild"))
         Dim referral = Ask("x.sub." & name, DNSRecType.A)
-        Assert.Equal("match", proves(referral, "sub"))
+        ' A delegation without DS: its NS set is not signed, so NSEC3 lists NS alone.
+        Assert.Equal(If(nsec3, "match NS", "match"), proves(referral, "sub"))
         For Each msg In {nx, noData, ent, wild, wildNoData, referral}
             Assert.True(VerifySection(msg, 2, keys) >= 1)
         Next
