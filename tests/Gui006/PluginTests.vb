@@ -1,0 +1,60 @@
+Imports System.Windows.Forms
+Imports WelviLix.SimpleDNS
+Imports Xunit
+
+''' <summary>The plug-in list and the tray icon against the server program, which loads plug-ins from bin/plugins.</summary>
+Public Class PluginTests
+    Implements IDisposable
+
+    Private ReadOnly server As New ServerProcess
+
+    Public Sub New()
+        Launcher.AppStartup.PluginsPath = IO.Path.Combine(server.BinDir, "plugins")
+        Launcher.AppStartup.LoadAllowedSubnets()
+        Launcher.AppStartup.MainWindow = New Launcher.MainForm
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub APlugInAddedInTheListIsLoadedByTheServer()
+        Dim log As New Launcher.LogViewForm
+        Launcher.AppStartup.TrayHost = log
+        Using f As New Form, list As New Launcher.PluginListForm
+            f.Controls.Add(log)
+            f.Show()
+            list.Show()
+            Dim info = list.Plugins.Single(Function(p) p.Key.Suffix = "DHCPPlugIn")
+            list.IsAdding = True
+            Using dlg As New Launcher.PluginEditDialog With {._catalog = list}
+                dlg.LoadNewPlugin(info)
+                AddHandler dlg.FormClosing, AddressOf list.OnEditorClosing
+                dlg.Show()
+                dlg.tabpageMain.Controls.OfType(Of Plugin.OptionsUI).Single.LoadData("<Config Server=""127.0.0.1"" Mask=""8"" DNSSuffix=""lan.example"" From=""127.0.0.100"" To=""127.0.0.200"" Port=""0"" />")
+                Assert.Empty(GuiSupport.Answering(Sub()
+                                                      dlg.btnOK.PerformClick()
+                                                      dlg.Close()
+                                                  End Sub))
+            End Using
+            Assert.Empty(GuiSupport.Answering(Sub() list.OkButton.PerformClick()))
+            Assert.True(GuiSupport.WaitFor(Function() log.LogList.Items.Cast(Of String).Any(Function(l) l.Contains("Loaded plug-in """ & info.LoadedName & "1"""))))
+            Assert.Equal(info.LoadedName & "1", JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, "")).Instances.Single.DisplayName)
+            log.ResetSession()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheTrayIconShowsTheServerStopping()
+        Launcher.AppStartup.MainWindow = Nothing
+        Using tray As New Launcher.MainTrayControl
+            Launcher.AppStartup.TrayControllerInstance = tray
+            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 0))
+            Assert.True(server.StopServer())
+            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 1))
+            Launcher.AppStartup.TrayControllerInstance = Nothing
+        End Using
+    End Sub
+
+End Class
