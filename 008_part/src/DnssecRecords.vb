@@ -108,8 +108,8 @@ Friend NotInheritable Class RRSIGrec
         Dim d = Data.ToArray()
         Dim pos = 18
         Dim name = DomName.FromBytes(d, pos)
-        Return ModuleDNSRecTypes.Name(TypeCovered) & " " & d(2) & " " & d(3) & " " & d.GetUInt32(4) & " " & Expiration.ToString("yyyyMMddHHmmss") & " " &
-            Inception.ToString("yyyyMMddHHmmss") & " " & d.GetUInt16(16) & " " & signer(name) & " " & Convert.ToBase64String(d, pos, d.Length - pos)
+        Return ModuleDNSRecTypes.Name(TypeCovered) & " " & d(2) & " " & d(3) & " " & d.GetUInt32(4) & " " & Expiration.ToString("yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture) & " " &
+            Inception.ToString("yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture) & " " & d.GetUInt16(16) & " " & signer(name) & " " & Convert.ToBase64String(d, pos, d.Length - pos)
     End Function
     Friend Overrides Function ToMasterFileData() As String
         Return ToText(Function(n) n.ToMFRecData())

@@ -30,7 +30,8 @@ Partial Friend NotInheritable Class ManagedZone
             DnsSecKeys = keys
             SaveDnsSecKeys()
         End SyncLock
-        If SignsOnChange() Then SignZone()
+        Dim err = If(SignsOnChange(), SignZone(), TextValue.GetEmpty())
+        If err.IsNotNull() Then ServerHost.LogEvent(EventLogEntryType.Error, 221, "Zone " & Name.ToString(False) & " not signed: " & err.Id, "")
     End Sub
 
     ''' <summary>Writes the keys to the zone's row and, when the zone names one, to its key file.</summary>
@@ -131,10 +132,14 @@ Partial Friend NotInheritable Class ManagedZone
     ''' <summary>SetRecords' step: a zone that signs on changes gets its new records signed.</summary>
     Private Function SignIfEnabled(ByVal records As List(Of DnsRecord)) As List(Of DnsRecord)
         If SignedByCaller OrElse Not SignsOnChange() Then Return records
-        If Not String.IsNullOrEmpty(ZoneSettings.DNSSECKeyFile) Then LoadKeyFile()
         Dim err As TextValue = Nothing
-        Dim signed = SignRecords(records, ZoneSettings.AutoSignValidDays, ZoneSettings.AutoSignValidDays, err)
-        If signed IsNot Nothing Then Return signed
+        Try
+            If Not String.IsNullOrEmpty(ZoneSettings.DNSSECKeyFile) Then LoadKeyFile()
+            Dim signed = SignRecords(records, ZoneSettings.AutoSignValidDays, ZoneSettings.AutoSignValidDays, err)
+            If signed IsNot Nothing Then Return signed
+        Catch ex As Exception
+            err = TextValue.FromText(ex.Message)
+        End Try
         ServerHost.LogEvent(EventLogEntryType.Error, 221, "Zone " & Name.ToString(False) & " not signed: " & err.Id, "")
         Return records
     End Function

@@ -290,6 +290,11 @@ Public Class DnssecTests
         Assert.Equal(keys.Select(Function(k) k.ToMasterFileData()), ServedKeys("file.test").Select(Function(k) k.ToMasterFileData()))
         Assert.Equal(1, VerifySection(Ask("ftp.file.test", DNSRecType.A), 1, keys))
         Assert.Equal(2, ManagedZone.KeysFromJson(IO.File.ReadAllText(file)).Count)
+        ' A key file that does not read leaves the zone loaded, unsigned.
+        IO.File.WriteAllText(file, "not keys")
+        Assert.True(ZoneApi.UpsertZoneAsync(z.Name, ";$DNSSECKeyFile file.test.keys" & vbLf & Zone, Nothing, -1).Result)
+        Assert.Empty(z.ZoneData.OfType(Of RRSIGrec)())
+        Assert.Equal(DnsConstants.DnsResponseCode.NameError, Ask("ftp.file.test", DNSRecType.A).ResponseCode)
     End Sub
 
     <Fact>
