@@ -89,6 +89,7 @@ Partial Friend NotInheritable Class Connection
         MapEditorOptions(m, cfg)
         zone.ZoneSettings = cfg
         zone.SaveZoneSettings()
+        zone.RunSigningJob()
         SendMessage(MsgType.Response, "")
     End Sub
 
@@ -179,8 +180,7 @@ Partial Friend NotInheritable Class Connection
                 .DeleteDate = jo.GetDateTime(StringTable.GetString(-1683177069), #1/1/1970#),
                 .Notes = jo.GetString(StringTable.GetString(-1683174797), "")})
         Next
-        zone.DnsSecKeys = keys
-        Database.Modify("UPDATE zone SET dnsseckeys=@p2 WHERE id=@p1", zone.DBIndex, keys.Select(Function(key) key.ToJson(False)).ToJsonArray().EncodeJson(False, 0))
+        zone.SetDnsSecKeys(keys)
         SendMessage(MsgType.Response, "")
     End Sub
 
