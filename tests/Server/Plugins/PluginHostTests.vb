@@ -78,6 +78,11 @@ Public Class PluginHostTests
         End Using
         Dim id = Guid.NewGuid()
         Dim config = "<Config Server=""127.0.0.1"" Mask=""8"" DNSSuffix=""dhcp.test"" From=""127.0.0.50"" To=""127.0.0.60"" UpdateForward=""true"" UpdateReverse=""true"" Port=""" & port & """ />"
+        ' The server in the tests loads its plug-ins from plugins/ beside the test assembly, as beside sdnsmain.exe:
+        ' the folder is there for this test only (the GUI's tests read it too).
+        Dim folder = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "plugins")
+        IO.Directory.CreateDirectory(folder)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin", "plugins", "DHCPPlugIn.dll"), IO.Path.Combine(folder, "DHCPPlugIn.dll"), True)
         Dim saved = ServerHost.Plugins
         ServerHost.Plugins = PlugInCollection.Load("{""Instances"":[{""ID"":""" & id.ToString() & """,""DisplayName"":""DHCP"",""Interface"":""NoDNS"",""DLL"":""DHCPPlugIn.dll""," &
                                                    """TypeName"":""DHCPPlugIn"",""AskDNS"":""Never"",""Config"":" & New Json.String(config).EncodeJson(False, 0) & "}],""LocalZones"":0}")
@@ -123,6 +128,7 @@ Public Class PluginHostTests
             PluginManager.StopPlugins()
             ServerHost.Plugins = saved
             PluginManager.LoadPlugins()
+            IO.Directory.Delete(folder, True)
         End Try
     End Sub
 
