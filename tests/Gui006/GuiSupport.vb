@@ -7,6 +7,20 @@ Friend NotInheritable Class GuiSupport
 
     Private Shared listening As Boolean
 
+    ''' <summary>
+    ''' Where the GUI posts the server's messages for its window thread: WaitFor runs them on the test's thread. (Under
+    ''' Mono a test can run on a second thread, whose window messages the toolkit does not deliver.)
+    ''' </summary>
+    Private NotInheritable Class PostedWork
+        Inherits Threading.SynchronizationContext
+        Friend ReadOnly Queue As New Concurrent.ConcurrentQueue(Of Action)
+        Public Overrides Sub Post(ByVal d As Threading.SendOrPostCallback, ByVal state As Object)
+            Queue.Enqueue(Sub() d(state))
+        End Sub
+    End Class
+
+    Private Shared ReadOnly Posts As New PostedWork
+
     ''' <summary>Connects the GUI's client to the server of the fixture, with the GUI's routing of server messages.</summary>
     Friend Shared Sub Connect(ByVal server As ServerFixture)
         Dim err As String = Nothing
@@ -20,8 +34,12 @@ Friend NotInheritable Class GuiSupport
 
     ''' <summary>Routes the server's messages to the log view and the tray as the GUI's start does.</summary>
     Friend Shared Sub Listen()
-        If Not listening Then Launcher.AppStartup.ListenToServer()
+        If listening Then Return
         listening = True
+        Dim previous = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Posts)
+        Launcher.AppStartup.ListenToServer()
+        Threading.SynchronizationContext.SetSynchronizationContext(previous)
     End Sub
 
     ''' <summary>Runs the GUI's message loop until the condition holds or 10 seconds pass.</summary>
@@ -30,6 +48,10 @@ Friend NotInheritable Class GuiSupport
         While Not condition()
             If Date.UtcNow > until Then Return False
             Application.DoEvents()
+            Dim work As Action = Nothing
+            While Posts.Queue.TryDequeue(work)
+                work()
+            End While
             Threading.Thread.Sleep(20)
         End While
         Return True

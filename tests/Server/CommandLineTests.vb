@@ -93,7 +93,7 @@ Public Class CommandLineTests
         Assert.Equal(ServerConfig.HashPassword("s3cret"), ServerHost.Settings.RemoteManPassword)
         ' A remote session on the remote management port, scrambled with the password.
         Dim err As String = Nothing
-        Assert.True(HostServices.Connect(Net.IPAddress.Loopback, ServerHost.Settings.RemoteManPort, err, "s3cret"), err)
+        WaitFor(Function() HostServices.Connect(Net.IPAddress.Loopback, ServerHost.Settings.RemoteManPort, err, "s3cret"))
         Assert.Contains("Remote_Enable", HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
         HostServices.Close()
     End Sub

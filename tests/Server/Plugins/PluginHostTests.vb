@@ -101,8 +101,8 @@ Public Class PluginHostTests
                 client.Send(request, request.Length, New IPEndPoint(IPAddress.Loopback, port))
                 Assert.Equal(5, client.Receive(from)(242))
                 ' The lease gets the client's name under the suffix, both ways.
-                WaitFor(Function() Answer("pc1.dhcp.test", DNSRecType.A) = "NoError | pc1.dhcp.test A 127.0.0.50")
-                Assert.Equal("NoError | 50.0.0.127.in-addr.arpa PTR pc1.dhcp.test", Answer("50.0.0.127.in-addr.arpa", DNSRecType.PTR))
+                WaitFor(Function() Answer("pc1.dhcp.test", DNSRecType.A) = "NoError | pc1.dhcp.test A 127.0.0.50" AndAlso
+                            Answer("50.0.0.127.in-addr.arpa", DNSRecType.PTR) = "NoError | 50.0.0.127.in-addr.arpa PTR pc1.dhcp.test")
 
                 ' A view of the plug-in in the GUI opens over the GUI port and asks for the leases.
                 Using t As New TcpClient("127.0.0.1", Server.GuiPort), s = t.GetStream()
@@ -121,8 +121,8 @@ Public Class PluginHostTests
 
                 Dim release = DhcpPacket(7, ciaddr:="127.0.0.50")
                 client.Send(release, release.Length, New IPEndPoint(IPAddress.Loopback, port))
-                WaitFor(Function() Answer("pc1.dhcp.test", DNSRecType.A) = "NameError")
-                Assert.Equal("NameError", Answer("50.0.0.127.in-addr.arpa", DNSRecType.PTR))
+                ' The two records go in two updates: both are waited for.
+                WaitFor(Function() Answer("pc1.dhcp.test", DNSRecType.A) = "NameError" AndAlso Answer("50.0.0.127.in-addr.arpa", DNSRecType.PTR) = "NameError")
             End Using
         Finally
             PluginManager.StopPlugins()
