@@ -13,16 +13,21 @@ Public NotInheritable Class LookupServerFixture
     Implements IDisposable
 
     Friend ReadOnly DataDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "lookup-server-" & Guid.NewGuid().ToString("N"))
-    Friend ReadOnly Port As Integer
+    Friend ReadOnly Port, TlsPort As Integer
 
     Public Sub New()
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        Dim l As New TcpListener(IPAddress.Loopback, 0), l2 As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
+        l2.Start()
         Port = DirectCast(l.LocalEndpoint, IPEndPoint).Port
+        TlsPort = DirectCast(l2.LocalEndpoint, IPEndPoint).Port
         l.Stop()
+        l2.Stop()
         IO.Directory.CreateDirectory(DataDir)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Server", "Endpoints", "localhost.pfx"), IO.Path.Combine(DataDir, "tls.pfx"))
         Database.Open(IO.Path.Combine(DataDir, Database.FileName))
-        Database.SetJson("options", DirectCast(Json.Parse("{""DNS_In_EndPoints"":[{""type"":""DNS"",""port"":" & Port & ",""ip"":""127.0.0.1""}]," &
+        Database.SetJson("options", DirectCast(Json.Parse("{""DNS_In_EndPoints"":[{""type"":""DNS"",""port"":" & Port & ",""ip"":""127.0.0.1""}," &
+            "{""type"":""DoT"",""port"":" & TlsPort & ",""ip"":""127.0.0.1"",""hostname"":""localhost"",""certificate"":""tls.pfx""}]," &
             """DNS_Misc_SendNotify"":false,""DNS_ZoneTransfer_IPs"":{""State"":""Some"",""IPs"":[""127.0.0.1""]},""DNS_ZoneTransfer_OneRec"":true}", 0), Json.Object))
         Database.Close()
         ServerHost.DataDirectory = DataDir
@@ -83,7 +88,7 @@ Public Class LookupServerTests
     ' One lookup as the Look Up menu runs it: the protocol, the type, the text typed; the result text.
     Private Function LookUp(protocol As Integer, type As DNSRecType, text As String) As String
         C(Of ComboBox)("ddProtocol").SelectedIndex = protocol
-        C(Of NumericUpDown)("numDnsPort").Value = Server.Port
+        C(Of NumericUpDown)("numDnsPort").Value = If(protocol = 2, Server.TlsPort, Server.Port)
         C(Of ComboBox)("ddDomain").Text = text
         Invoke(F, T, "SetLookUpType", type)
         Invoke(F, T, "DoLookUp")
@@ -109,6 +114,13 @@ Public Class LookupServerTests
         Next
         Assert.Equal({"_sip._tcp.example.com", "example.com", "ftp.example.com", "www.example.com"},
                      C(Of ComboBox)("ddDomain").Items.Cast(Of String).OrderBy(Function(s) s, StringComparer.Ordinal))
+    End Sub
+
+    <Fact>
+    Public Sub LooksUpOverTls()
+        Dim result = LookUp(2, DNSRecType.A, "www.example.com")
+        Assert.Contains("A-record for www.example.com:" & vbLf & "    IP address: 192.0.2.80", result)
+        Assert.True(C(Of Panel)("pnlTLS").Visible)
     End Sub
 
     <Fact>
