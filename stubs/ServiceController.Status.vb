@@ -1,6 +1,6 @@
 ' Stand-in for the state of the Windows service (System.ServiceProcess.ServiceController.Status and WaitForStatus), with
-' ServiceController.vb: the service "sdnsplus[_instance]" runs while the server's GUI port (HKLM SOFTWARE\WelviLix\
-' Simple DNS Plus[\instance] GuiPort, default 53053) takes connections.
+' ServiceController.vb: the service "sdnsplus[_instance]" runs while the server's GUI port (registry value GuiPort,
+' as HostMessageType.GetDefaultPort reads it, default 53053) takes connections.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.ServiceProcess

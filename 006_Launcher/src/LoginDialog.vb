@@ -11,11 +11,11 @@ Public NotInheritable Class LoginDialog
         Text = My.Application.Info.Title
         Select Case HostServices.Mode
             Case ConnectionMode.LoginRequired
-                StateLabel.Text = "The licence of this Simple DNS Plus server is not valid."
+                StateLabel.Text = "The licence of this server is not valid."
             Case ConnectionMode.PasswordChangeRequired
-                StateLabel.Text = "The licence of this Simple DNS Plus server has expired."
+                StateLabel.Text = "The licence of this server has expired."
             Case Else
-                StateLabel.Text = "This Simple DNS Plus server is not licensed."
+                StateLabel.Text = "This server is not licensed."
         End Select
     End Sub
 

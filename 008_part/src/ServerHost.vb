@@ -58,7 +58,7 @@ Friend NotInheritable Class ServerHost
 
     ''' <summary>
     ''' The instance named in instance.txt beside the program, and its data folder:
-    ''' CommonApplicationData\WelviLix\Simple DNS Plus[\instance].
+    ''' CommonApplicationData\WelviLix\ and the product folder, then the instance, as the other parts compute it.
     ''' </summary>
     Friend Shared Function GetDataDirectory() As String
         Try
@@ -303,7 +303,7 @@ Friend NotInheritable Class ServerHost
         If kind = EventLogEntryType.Error AndAlso Not String.IsNullOrEmpty(details) Then DiagnosticLog.Write(1, details, False)
         If Settings Is Nothing OrElse Not Settings.WinEventsEnabled OrElse Settings.WinEventsExclude.Contains(id) Then Exit Sub
         Try
-            EventLog.WriteEntry("Simple DNS Plus", text & If(String.IsNullOrEmpty(details), "", vbCrLf & vbCrLf & details), kind, id)
+            EventLog.WriteEntry("sdnsplus", text & If(String.IsNullOrEmpty(details), "", vbCrLf & vbCrLf & details), kind, id)
         Catch ex As Exception
         End Try
     End Sub

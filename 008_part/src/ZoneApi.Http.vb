@@ -13,7 +13,7 @@ Partial Friend NotInheritable Class ZoneApi
     Friend Shared Sub StartListener()
         Dim cfg = ServerHost.Settings
         If Not cfg.HttpApiEnabled Then Exit Sub
-        Dim l As New HttpListener With {.IgnoreWriteExceptions = True, .Realm = "Simple DNS Plus"}
+        Dim l As New HttpListener With {.IgnoreWriteExceptions = True, .Realm = "DNS server"}
         ' A CORS preflight request carries no credentials.
         If cfg.HttpApiAuth <> 0 Then l.AuthenticationSchemeSelectorDelegate = Function(r) If(r.HttpMethod = "OPTIONS", AuthenticationSchemes.Anonymous, AuthenticationSchemes.Basic)
         Try
@@ -64,7 +64,7 @@ Partial Friend NotInheritable Class ZoneApi
             If req.HttpMethod = "OPTIONS" Then
                 status = Reply(ctx, 204, "text/plain", "")
             ElseIf cfg.HttpApiAuth <> 0 AndAlso (id Is Nothing OrElse id.Name <> cfg.HttpApiUserId OrElse id.Password <> cfg.HttpApiPassword) Then
-                ctx.Response.AddHeader("WWW-Authenticate", "Basic realm=""Simple DNS Plus""")
+                ctx.Response.AddHeader("WWW-Authenticate", "Basic realm=""DNS server""")
                 status = Reply(ctx, 401, "text/plain", "Unauthorized")
             Else
                 status = Await RouteAsync(ctx)

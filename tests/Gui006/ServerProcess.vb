@@ -12,15 +12,13 @@ Friend NotInheritable Class ServerProcess
 
     Friend ReadOnly BinDir As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin"))
     Private ReadOnly dataDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "sdns-gui-" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly savedGuiPort As Object
+    Private ReadOnly savedGuiPort As Integer
     Private ReadOnly server As Process
 
     Friend Sub New()
         Dim port = FreePort(), dnsPort = FreePort()
-        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\WelviLix\Simple DNS Plus")
-            savedGuiPort = key.GetValue("GuiPort")
-            key.SetValue("GuiPort", port, Microsoft.Win32.RegistryValueKind.DWord)
-        End Using
+        savedGuiPort = Connection.ReadGuiPort()
+        Connection.WriteGuiPort(port)
         IO.Directory.CreateDirectory(dataDir)
         Database.Open(IO.Path.Combine(dataDir, Database.FileName))
         Database.SetJson("options", CType(Json.Parse("{""DNS_In_EndPoints"":[{""type"":""DNS"",""port"":" & dnsPort & ",""ip"":""127.0.0.1""}]}", 0), Json.Object))
@@ -42,9 +40,7 @@ Friend NotInheritable Class ServerProcess
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not server.HasExited AndAlso Not StopServer() Then server.Kill()
         HostServices.Close()
-        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\WelviLix\Simple DNS Plus")
-            If savedGuiPort Is Nothing Then key.DeleteValue("GuiPort", False) Else key.SetValue("GuiPort", savedGuiPort)
-        End Using
+        Connection.WriteGuiPort(savedGuiPort)
         Try
             IO.Directory.Delete(dataDir, True)
         Catch ex As IO.IOException

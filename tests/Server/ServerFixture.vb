@@ -29,12 +29,10 @@ Public NotInheritable Class ServerFixture
     Friend ReadOnly DataDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "sdns-test-" & Guid.NewGuid().ToString("N"))
     Friend ReadOnly DnsPort As Integer = FreePort()
     Friend ReadOnly GuiPort As Integer = FreePort()
-    Private ReadOnly SavedGuiPort As Object
+    Private ReadOnly SavedGuiPort As Integer
 
     Public Sub New()
-        Dim key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\WelviLix\Simple DNS Plus")
-        SavedGuiPort = key.GetValue("GuiPort")
-        key.Close()
+        SavedGuiPort = Connection.ReadGuiPort()
         Connection.WriteGuiPort(GuiPort)
         IO.Directory.CreateDirectory(DataDir)
         Database.Open(IO.Path.Combine(DataDir, Database.FileName))
@@ -58,9 +56,7 @@ Public NotInheritable Class ServerFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ServerHost.StopServer("Tests done", True)
-        Dim key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\WelviLix\Simple DNS Plus")
-        If SavedGuiPort Is Nothing Then key.DeleteValue("GuiPort", False) Else key.SetValue("GuiPort", SavedGuiPort)
-        key.Close()
+        Connection.WriteGuiPort(SavedGuiPort)
         Try
             IO.Directory.Delete(DataDir, True)
         Catch ex As IO.IOException

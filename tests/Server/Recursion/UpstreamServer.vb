@@ -46,7 +46,14 @@ Public NotInheritable Class UpstreamServer
 
     Public Sub [Stop]()
         ServerHost.StopServer("Tests done", True)
-        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\WelviLix\Simple DNS Plus\" & Instance, False)
+        ' The instance's registry key (its GuiPort), under the vendor's product key.
+        Using vendor = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WelviLix")
+            For Each product In vendor.GetSubKeyNames()
+                Using k = vendor.OpenSubKey(product, True)
+                    k.DeleteSubKeyTree(Instance, False)
+                End Using
+            Next
+        End Using
         Try
             IO.Directory.Delete(DataDir, True)
         Catch ex As IO.IOException
