@@ -11,8 +11,4 @@ Friend Module Metrics
         Threading.Interlocked.Add(Activity, n)
     End Sub
 
-    Friend Function GetActivity() As Long
-        Return Threading.Interlocked.Read(Activity)
-    End Function
-
 End Module

@@ -116,12 +116,6 @@ Friend NotInheritable Class HostServices
         End Using
     End Function
 
-    Friend Shared ReadOnly Property IsConnected As Boolean
-        Get
-            Return sock IsNot Nothing
-        End Get
-    End Property
-
     ''' <summary>Fetches a text (JSON) with ToServ.GetFile.</summary>
     Friend Shared Function Request(ByVal kind As HostMessageType.RequestKind, ByVal data As String) As String
         Dim rv = SendAndReceive(GUIConnection.ToServ.GetFile, ConcatPayload(CByte(kind), data))

@@ -144,28 +144,13 @@ Public Class DnsRequestTests
 
     ''' <summary>A host plug-in whose answer comes when the test gives it.</summary>
     Private NotInheritable Class PendingPlugin
-        Implements IPlugInBase, ILookupHost
+        Inherits TestPluginBase
+        Implements ILookupHost
 
         Friend ReadOnly Answer As New TaskCompletionSource(Of LookupResult(Of SdnsIP))
 
-        Public Property Host As IHost Implements IPlugInBase.Host
-
         Public Function LookupHost(ByVal name As DomName, ByVal ipv6 As Boolean, ByVal request As IRequestContext) As Task(Of LookupResult(Of SdnsIP)) Implements ILookupHost.LookupHost
             Return Answer.Task
-        End Function
-
-        Public Sub LoadConfig(ByVal config As String, ByVal instanceID As Guid, ByVal dataPath As String) Implements IPlugInBase.LoadConfig
-        End Sub
-        Public Function StartService() As Task Implements IPlugInBase.StartService
-            Return Task.CompletedTask
-        End Function
-        Public Sub StopService() Implements IPlugInBase.StopService
-        End Sub
-        Public Function GetTypeInfo() As TypeInfo Implements IPlugInBase.GetTypeInfo
-            Return New TypeInfo With {.Name = "pending"}
-        End Function
-        Public Function InstanceConflict(ByVal config1 As String, ByVal config2 As String, ByRef errorMsg As String) As Boolean Implements IPlugInBase.InstanceConflict
-            Return False
         End Function
     End Class
 
