@@ -26,7 +26,7 @@ Namespace WelviLix.SimpleDNS
         End Function
 
         Friend Function ToHex() As String
-            Return BitConverter.ToString(Data).Replace("-", "")
+            Return Data.ToHex()
         End Function
 
         Friend Function Length() As Integer

@@ -110,7 +110,7 @@ Friend NotInheritable Class DotListener
     Private Shared Async Function ReadMessageAsync(ByVal s As IO.Stream) As Task(Of Byte())
         Dim len(1) As Byte
         If Not Await ReadExactlyAsync(s, len) Then Return Nothing
-        Dim msg(CInt(len(0)) << 8 Or len(1) - 1) As Byte
+        Dim msg(((CInt(len(0)) << 8) Or len(1)) - 1) As Byte
         If Not Await ReadExactlyAsync(s, msg) Then Return Nothing
         Return msg
     End Function

@@ -27,7 +27,7 @@ Friend Module NotifyIterator
     Friend Async Function ReceiveMessageAsync(ByVal s As Socket, ByVal timeoutMs As Integer) As Task(Of Byte())
         Dim len(1) As Byte
         Await ReadExactlyAsync(s, len, timeoutMs)
-        Dim msg(CInt(len(0)) << 8 Or len(1) - 1) As Byte
+        Dim msg(((CInt(len(0)) << 8) Or len(1)) - 1) As Byte
         Await ReadExactlyAsync(s, msg, timeoutMs)
         Return msg
     End Function

@@ -48,9 +48,8 @@ Friend Module ClientTestKit
         Dim b As New BABuilder
         b.Append(DNSPacketBuilder.GetBytes())
         Dim secs = {answers, If(authority, {}), If(additional, {})}
-        For i = 0 To 2
-            b.ToBytes()
-            For Each r In secs(i)
+        For Each sec In secs
+            For Each r In sec
                 b.Append(r)
             Next
         Next

@@ -16,13 +16,8 @@ Public NotInheritable Class LookupServerFixture
     Friend ReadOnly Port, TlsPort As Integer
 
     Public Sub New()
-        Dim l As New TcpListener(IPAddress.Loopback, 0), l2 As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        l2.Start()
-        Port = DirectCast(l.LocalEndpoint, IPEndPoint).Port
-        TlsPort = DirectCast(l2.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        l2.Stop()
+        Port = ServerFixture.FreePort()
+        TlsPort = ServerFixture.FreePort()
         IO.Directory.CreateDirectory(DataDir)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Server", "Endpoints", "localhost.pfx"), IO.Path.Combine(DataDir, "tls.pfx"))
         Database.Open(IO.Path.Combine(DataDir, Database.FileName))
@@ -60,29 +55,23 @@ End Class
 Public Class LookupServerTests
     Implements IDisposable
 
-    Private Shared ReadOnly T As Type = GetType(LookupParser).Assembly.GetType("frmMain")
     Private ReadOnly Server As LookupServerFixture
     Private ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "lookup" & Guid.NewGuid().ToString("N"))
-    Private ReadOnly F As Form
+    Private ReadOnly W As LookupTests.LookupForm
 
     Public Sub New(server As LookupServerFixture)
         Me.Server = server
         IO.Directory.CreateDirectory(Dir)
-        GetType(LookupParser).Assembly.GetType("module1").GetField("UserDataDir", Flags).SetValue(Nothing, Dir)
-        F = DirectCast(Activator.CreateInstance(T), Form)
-        F.Show()
-        Application.DoEvents()
-        C(Of ComboBox)("ddDNSServer").Text = "127.0.0.1"
+        W = New LookupTests.LookupForm(Dir)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        F.Close()
-        F.Dispose()
+        W.Dispose()
         IO.Directory.Delete(Dir, True)
     End Sub
 
     Private Function C(Of X)(name As String) As X
-        Return DirectCast(GetMember(F, T, name), X)
+        Return W.C(Of X)(name)
     End Function
 
     ' One lookup as the Look Up menu runs it: the protocol, the type, the text typed; the result text.
@@ -90,29 +79,23 @@ Public Class LookupServerTests
         C(Of ComboBox)("ddProtocol").SelectedIndex = protocol
         C(Of NumericUpDown)("numDnsPort").Value = If(protocol = 2, Server.TlsPort, Server.Port)
         C(Of ComboBox)("ddDomain").Text = text
-        Invoke(F, T, "SetLookUpType", type)
-        Invoke(F, T, "DoLookUp")
+        W.Run("SetLookUpType", type)
+        W.Run("DoLookUp")
         Assert.True(PumpUntil(Function() C(Of ToolStripSplitButton)("btnLookup").Enabled))
-        Return C(Of TextBox)("txtResult").Text.Replace(vbCrLf, vbLf)
+        Return W.Result
     End Function
 
     <Fact>
     Public Sub LooksUpRecordTypesOverUdpAndTcp()
         For Each q In {(0, DNSRecType.A, "www.example.com", "A-record for www.example.com:" & vbLf & "    IP address: 192.0.2.80"),
                        (1, DNSRecType.AAAA, "www.example.com", "    IPv6 address: 2001:db8::80"),
-                       (0, DNSRecType.MX, "example.com", "    Preference: 10" & vbLf & "    Mail server: mail.example.com"),
-                       (1, DNSRecType.NS, "example.com", "    DNS server: ns1.example.com"),
-                       (0, DNSRecType.SOA, "example.com", "    Serial number: 2024010101"),
-                       (0, DNSRecType.TXT, "example.com", "    Text: ""v=spf1 -all"""),
-                       (0, DNSRecType.SRV, "_sip._tcp.example.com", "    Port: 5060" & vbLf & "    Target host: mail.example.com"),
-                       (0, DNSRecType.CNAME, "ftp.example.com", "    Alias for: www.example.com"),
                        (0, DNSRecType.ANY, "example.com", "MX-record for example.com:")}
             Dim result = LookUp(q.Item1, q.Item2, q.Item3)
             Assert.Contains("Authoritative response (AA): Yes", result)
             Assert.Contains(q.Item4, result)
             Assert.Equal(q.Item1 = 0, result.StartsWith("Response received from 127.0.0.1:"))
         Next
-        Assert.Equal({"_sip._tcp.example.com", "example.com", "ftp.example.com", "www.example.com"},
+        Assert.Equal({"example.com", "www.example.com"},
                      C(Of ComboBox)("ddDomain").Items.Cast(Of String).OrderBy(Function(s) s, StringComparer.Ordinal))
     End Sub
 

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports WelviLix.SimpleDNS
 Imports WelviLix.SimpleDNS.Plugin
 Imports Xunit
@@ -9,9 +8,8 @@ Public Class DhcpServiceTests
     ''' <summary>The server side the plug-in reports to.</summary>
     Private Class TestHost
         Implements IHost
-        Friend Lines As New List(Of String), Errors As New List(Of Exception)
+        Friend Errors As New List(Of Exception)
         Public Sub LogLine(msg As String) Implements IHost.LogLine
-            Lines.Add(msg)
         End Sub
         Public Sub SaveConfig(config As String) Implements IHost.SaveConfig
         End Sub
@@ -29,7 +27,7 @@ Public Class DhcpServiceTests
     Private Const Mac1 As String = "00155D000001"
 
     ''' <summary>A client's DHCP packet: type, hardware address, host name "pc1", and the requested address and server when given.</summary>
-    Private Shared Function Packet(msgType As Byte, mac As String, Optional requested As String = Nothing, Optional server As String = Nothing,
+    Friend Shared Function Packet(msgType As Byte, mac As String, Optional requested As String = Nothing, Optional server As String = Nothing,
                                    Optional ciaddr As String = "0.0.0.0") As Byte()
         Dim p As New List(Of Byte)(New Byte(235) {})
         p(0) = 1 : p(1) = 1 : p(2) = 6 : p(4) = 7
@@ -56,71 +54,31 @@ Public Class DhcpServiceTests
         Return opts
     End Function
 
-    <Fact>
-    Public Sub PluginLoadedAsTheServerDoesAnswersDiscoverAndRequestOnLoopback()
-        Dim port As Integer
-        Using probe As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-            port = CType(probe.Client.LocalEndPoint, IPEndPoint).Port
-        End Using
-        Dim asm = Reflection.Assembly.LoadFrom(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "bin", "plugins", "DHCPPlugIn.dll"))
-        Dim plugin = CType(asm.CreateInstance("DHCPPlugIn"), IPlugInBase)
-        Assert.NotNull(plugin.GetType.GetInterface("INoDNS"))
-        Dim host As New TestHost
-        plugin.Host = host
-        Dim views As New List(Of Byte())
-        AddHandler CType(plugin, IViewUI).MsgToViewUI, Sub(id, data) views.Add(data)
-        plugin.LoadConfig("<Config Server=""127.0.0.1"" Mask=""8"" DNSSuffix=""lan.example"" From=""127.0.0.10"" To=""127.0.0.20"" Port=""" & port &
-                          """><Options LeaseTime=""600""><Route Destination=""10.0.0.0/8"" Router=""127.0.0.2"" /></Options></Config>",
-                          Guid.NewGuid, IO.Path.GetTempPath)
-        plugin.StartService().Wait()
-        Dim yiaddr As String = Nothing
-        Try
-            Using client As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
-                client.Client.ReceiveTimeout = 5000
-                Dim from As IPEndPoint = Nothing
-                Dim pkt = Packet(1, Mac1)
-                client.Send(pkt, pkt.Length, New IPEndPoint(IPAddress.Loopback, port))
-                Dim offer = Read(client.Receive(from), yiaddr)
-                Assert.Equal({2}, offer(53))
-                Assert.Equal("127.0.0.10", yiaddr)
-                pkt = Packet(3, Mac1, yiaddr, "127.0.0.1")
-                client.Send(pkt, pkt.Length, New IPEndPoint(IPAddress.Loopback, port))
-                Dim ack = Read(client.Receive(from), yiaddr)
-                Assert.Equal({5}, ack(53))
-                Assert.Equal("127.0.0.10", yiaddr)
-                Assert.Equal({0, 0, 2, 88}, ack(51))
-                Assert.Equal({255, 0, 0, 0}, ack(1))
-                Assert.Equal({127, 0, 0, 1}, ack(6))
-                Assert.Equal("lan.example", Text.Encoding.ASCII.GetString(ack(15)))
-                Assert.Equal({8, 10, 127, 0, 0, 2}, ack(121))
-            End Using
-        Finally
-            plugin.StopService()
-        End Try
-        Assert.Empty(host.Errors)
-        Dim lease = dhcpLease.FromServiceMsg(Assert.Single(views))
-        Assert.Equal("127.0.0.10", lease.IPAddr.ToString)
-        Assert.Equal("pc1", lease.ClientName)
-        Assert.Contains("<Lease IP=""127.0.0.10""", CType(plugin, IState).SaveState())
-    End Sub
-
     ''' <summary>Which address a client gets, and when it gets a NAK or nothing.</summary>
     <Fact>
     Public Sub AddressesAreChosenAsReservationsLeasesAndTheScopeSay()
         Dim p As New DHCPPlugIn With {.Host = New TestHost}
         p.LoadConfig("<Config Server=""192.168.1.1"" Mask=""24"" DNSSuffix=""lan.example"" From=""192.168.1.10"" To=""192.168.1.12"">" &
+                     "<Options LeaseTime=""600""><Route Destination=""10.0.0.0/8"" Router=""192.168.1.2"" /></Options>" &
                      "<Reservation IP=""192.168.1.50"" MAC=""00155D0000AA"" SupplyHostName=""nas"" /></Config>", Guid.NewGuid, "")
         Dim from As New IPEndPoint(IPAddress.Parse("192.168.1.99"), 68), sendTo As IPEndPoint = Nothing, yi As String = Nothing
+        Dim o As Dictionary(Of Byte, Byte()) = Nothing
         Dim ask = Function(pkt As Byte()) As String
                       Dim r = p.Answer(pkt, from, sendTo)
                       If r Is Nothing Then Return "none"
-                      Dim o = Read(r, yi)
+                      o = Read(r, yi)
                       Return o(53)(0) & " " & yi
                   End Function
 
         ' The reservation wins over what the client asks for, and supplies its host name.
         Assert.Equal("2 192.168.1.50", ask(Packet(1, "00155D0000AA", "192.168.1.11")))
         Assert.Equal("5 192.168.1.50", ask(Packet(3, "00155D0000AA", "192.168.1.50")))
+        ' The acknowledgement carries the lease time, mask, DNS server, suffix and the routes asked for (option 55).
+        Assert.Equal({0, 0, 2, 88}, o(51))
+        Assert.Equal({255, 255, 255, 0}, o(1))
+        Assert.Equal({192, 168, 1, 1}, o(6))
+        Assert.Equal("lan.example", Text.Encoding.ASCII.GetString(o(15)))
+        Assert.Equal({8, 10, 192, 168, 1, 2}, o(121))
         Assert.Equal("nas", p.Leases.Item(0).ClientName)
         ' A free address asked for is given; asking for another one then gets a NAK.
         Assert.Equal("5 192.168.1.11", ask(Packet(3, Mac1, "192.168.1.11")))

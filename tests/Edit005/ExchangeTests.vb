@@ -25,11 +25,6 @@ Public Class ExchangeTests
         HostServices.Close()
     End Sub
 
-    Private Function AnswerOf(ByVal name As String) As String
-        Dim msg = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery(name, DNSRecType.A)))
-        Return ServerFixture.Records(msg, 1).Single().Display
-    End Function
-
     <Fact>
     Public Sub ListsTheZoneAndAChangedRecordIsServed()
         Assert.Contains(ZoneRequests.GetZoneList(), Function(z) z.Name = Zone)
@@ -43,7 +38,7 @@ Public Class ExchangeTests
             Assert.Equal("198.51.100.2", f.RecordList.Items(2).SubItems(3).Text)
             Assert.True(CType(f.Records(0), DnsRecords.SoaRecord).Serial > New SerialNumbers.SerialNumber(1UI))
         End Using
-        Assert.Equal("198.51.100.2", AnswerOf("www.editor.test"))
+        Assert.Equal("198.51.100.2", AnswerOf(Server.DnsPort, "www.editor.test"))
     End Sub
 
     <Fact>
@@ -57,7 +52,7 @@ Public Class ExchangeTests
                                            End Sub, Function(f) dlg.OkButton)
             Assert.Equal("1 zone(s) updated", ZoneRequests.SendBulkUpdate(dlg.GetUpdate()))
         End Using
-        Assert.Equal("198.51.100.9", AnswerOf("www.editor.test"))
+        Assert.Equal("198.51.100.9", AnswerOf(Server.DnsPort, "www.editor.test"))
     End Sub
 
     <Fact>

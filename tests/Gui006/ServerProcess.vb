@@ -16,7 +16,7 @@ Friend NotInheritable Class ServerProcess
     Private ReadOnly server As Process
 
     Friend Sub New()
-        Dim port = FreePort(), dnsPort = FreePort()
+        Dim port = ServerFixture.FreePort(), dnsPort = ServerFixture.FreePort()
         savedGuiPort = Connection.ReadGuiPort()
         Connection.WriteGuiPort(port)
         IO.Directory.CreateDirectory(dataDir)
@@ -46,13 +46,5 @@ Friend NotInheritable Class ServerProcess
         Catch ex As IO.IOException
         End Try
     End Sub
-
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim p = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return p
-    End Function
 
 End Class

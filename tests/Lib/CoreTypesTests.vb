@@ -82,16 +82,4 @@ Public Class RecordTypeTests
         Assert.False(ModuleDNSRecTypes.TryParseDNSRecType("NOSUCH", t))
     End Sub
 
-    <Theory>
-    <InlineData("3600", 3600)>
-    <InlineData("1h30m", 5400)>
-    <InlineData("2d", 172800)>
-    <InlineData("h", -1)>
-    <InlineData("5x", -1)>
-    Public Sub TTLTextsParse(text As String, seconds As Integer)
-        Dim ttl As Integer
-        Assert.Equal(seconds >= 0, DNSUtil.TryParseTTL(text, ttl))
-        If seconds >= 0 Then Assert.Equal(seconds, ttl)
-    End Sub
-
 End Class

@@ -25,21 +25,6 @@ Public Class CommandLineTests
         End Try
     End Function
 
-    ''' <summary>The tool does not wait for most commands, so their effect is waited for.</summary>
-    Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim until = DateTime.UtcNow.AddSeconds(10)
-        Do Until condition()
-            If DateTime.UtcNow > until Then Throw New TimeoutException()
-            Threading.Thread.Sleep(50)
-        Loop
-    End Sub
-
-    Private Function AnswerOf(ByVal name As String) As String
-        Dim msg = ServerFixture.ParseReply(Server.AskUdp(ServerFixture.BuildQuery(name, DNSRecType.A)))
-        If msg.ResponseCode <> DnsConstants.DnsResponseCode.NoError Then Return msg.ResponseCode.ToString()
-        Return ServerFixture.Records(msg, 1).Single().Display
-    End Function
-
     <Fact>
     Public Sub GuiPortGreetsWithVersionAndLicenceState()
         Using t As New TcpClient("127.0.0.1", Server.GuiPort), s = t.GetStream()
@@ -57,15 +42,15 @@ Public Class CommandLineTests
         IO.File.WriteAllText(file, "@ 3600 IN SOA ns1.test.org. hostmaster.test.org. 1 3600 600 1209600 300" & vbLf & "www 600 IN A 192.0.2.1" & vbLf)
         Assert.Equal(0, Run("-z", "z:test.org", "f:test.org.txt").Code)
         WaitFor(Function() ZoneManager.Zones.ContainsKey(DomName.Parse("test.org", False)))
-        Assert.Equal("192.0.2.1", AnswerOf("www.test.org"))
+        Assert.Equal("192.0.2.1", AnswerOf(Server.DnsPort, "www.test.org"))
         IO.File.WriteAllText(file, "@ 3600 IN SOA ns1.test.org. hostmaster.test.org. 1 3600 600 1209600 300" & vbLf & "www 600 IN A 192.0.2.2" & vbLf)
         Assert.Equal(0, Run("-r", "test.org", file).Code)
-        WaitFor(Function() AnswerOf("www.test.org") = "192.0.2.2")
+        WaitFor(Function() AnswerOf(Server.DnsPort, "www.test.org") = "192.0.2.2")
         ' The version saved first had serial 1, so the update moved the serial on.
         Assert.True(ZoneManager.Zones(DomName.Parse("test.org", False)).Soa.Serial > New SerialNumber(1UI))
         Assert.Equal(0, Run("-u", "test.org").Code)
         WaitFor(Function() Not ZoneManager.Zones.ContainsKey(DomName.Parse("test.org", False)))
-        Assert.Equal("Refused", AnswerOf("www.test.org"))
+        Assert.Equal("RCODE 5", AnswerOf(Server.DnsPort, "www.test.org"))
     End Sub
 
     <Fact>
@@ -127,7 +112,7 @@ Public Class CommandLineTests
         Assert.Equal(0, r.Code)
         Assert.Contains("Failed to connect to service module", r.Output)
         Server.Restart()
-        Assert.Equal("192.0.2.80", AnswerOf("www.example.com"))
+        Assert.Equal("192.0.2.80", AnswerOf(Server.DnsPort, "www.example.com"))
     End Sub
 
 End Class

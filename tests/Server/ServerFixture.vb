@@ -110,12 +110,7 @@ Public NotInheritable Class ServerFixture
     End Function
 
     Friend Function AskUdp(ByVal query As Byte()) As Byte()
-        Using u As New UdpClient()
-            u.Client.ReceiveTimeout = 5000
-            u.Send(query, query.Length, New IPEndPoint(IPAddress.Loopback, DnsPort))
-            Dim from As New IPEndPoint(IPAddress.Any, 0)
-            Return u.Receive(from)
-        End Using
+        Return TransferKit.AskUdp(DnsPort, query)
     End Function
 
     Friend Function AskTcp(ByVal query As Byte()) As Byte()
@@ -123,22 +118,21 @@ Public NotInheritable Class ServerFixture
             s.ReadTimeout = 5000
             s.Write({CByte(query.Length >> 8), CByte(query.Length And 255)}, 0, 2)
             s.Write(query, 0, query.Length)
-            Dim len(1) As Byte
-            ReadAll(s, len)
-            Dim reply(CInt(len(0)) << 8 Or len(1) - 1) As Byte
-            ReadAll(s, reply)
-            Return reply
+            Dim len = ReadAll(s, 2)
+            Return ReadAll(s, CInt(len(0)) << 8 Or len(1))
         End Using
     End Function
 
-    Private Shared Sub ReadAll(ByVal s As IO.Stream, ByVal buf As Byte())
+    Friend Shared Function ReadAll(ByVal s As IO.Stream, ByVal count As Integer) As Byte()
+        Dim buf(count - 1) As Byte
         Dim pos = 0
-        Do While pos < buf.Length
-            Dim n = s.Read(buf, pos, buf.Length - pos)
+        Do While pos < count
+            Dim n = s.Read(buf, pos, count - pos)
             If n = 0 Then Throw New IO.EndOfStreamException()
             pos += n
         Loop
-    End Sub
+        Return buf
+    End Function
 
 End Class
 

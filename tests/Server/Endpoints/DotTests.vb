@@ -20,7 +20,7 @@ Public Class DotTests
 
     <Fact>
     Public Sub EndpointWhoseCertificateFileIsMissingIsNotStarted()
-        Dim port = Endpoints.FreePort()
+        Dim port = ServerFixture.FreePort()
         DotListener.Start(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.DoT, .Address = SdnsIPv4.Loopback, .Port = CUShort(port), .CertificateName = "missing.pfx"})
         Assert.Throws(Of Net.Sockets.SocketException)(Sub() Call New Net.Sockets.TcpClient("127.0.0.1", port).Close())
     End Sub

@@ -17,10 +17,10 @@ Friend Module Endpoints
     Friend Sub Ensure(ByVal server As ServerFixture)
         If Started Then Return
         Started = True
-        DohPort = FreePort()
-        DohsPort = FreePort()
-        DotPort = FreePort()
-        ApiPort = FreePort()
+        DohPort = ServerFixture.FreePort()
+        DohsPort = ServerFixture.FreePort()
+        DotPort = ServerFixture.FreePort()
+        ApiPort = ServerFixture.FreePort()
         Dim certs = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Server", "Endpoints")
         IO.File.Copy(IO.Path.Combine(certs, "localhost.pfx"), IO.Path.Combine(server.DataDir, "tls.pfx"), True)
         Dim monoDir = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "httplistener")
@@ -43,14 +43,6 @@ Friend Module Endpoints
             IO.File.Delete(f)
         Next
     End Sub
-
-    Friend Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim p = DirectCast(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return p
-    End Function
 
     ''' <summary>One HTTP request (any certificate accepted); the status, content type and body.</summary>
     Friend Function Http(ByVal method As String, ByVal url As String, Optional ByVal body As Byte() = Nothing, Optional ByVal contentType As String = Nothing,
@@ -99,22 +91,11 @@ Friend Module Endpoints
             For Each q In queries
                 ssl.Write({CByte(q.Length >> 8), CByte(q.Length And 255)}, 0, 2)
                 ssl.Write(q, 0, q.Length)
-                Dim len = ReadAll(ssl, 2)
-                replies.Add(ReadAll(ssl, CInt(len(0)) << 8 Or len(1)))
+                Dim len = ServerFixture.ReadAll(ssl, 2)
+                replies.Add(ServerFixture.ReadAll(ssl, CInt(len(0)) << 8 Or len(1)))
             Next
         End Using
         Return replies
-    End Function
-
-    Private Function ReadAll(ByVal s As IO.Stream, ByVal count As Integer) As Byte()
-        Dim buf(count - 1) As Byte
-        Dim pos = 0
-        Do While pos < count
-            Dim n = s.Read(buf, pos, count - pos)
-            If n = 0 Then Throw New IO.EndOfStreamException()
-            pos += n
-        Loop
-        Return buf
     End Function
 
     ''' <summary>The first answer record's display text.</summary>

@@ -29,43 +29,13 @@ Public Class PluginHostTests
 
     Private Shared ReadOnly Codes As String() = {"NoError", "FormatError", "ServerFailure", "NameError", "NotImplemented", "Refused"}
 
-    Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
-        Dim until = DateTime.UtcNow.AddSeconds(10)
-        Do Until condition()
-            If DateTime.UtcNow > until Then Throw New TimeoutException()
-            Thread.Sleep(50)
-        Loop
-    End Sub
-
     Private Shared Function Always(ByVal name As String) As PluginSettings
         Return New PluginSettings With {.DisplayName = name, .AskDNS = TriState.True}
     End Function
 
-    ''' <summary>A DHCP client's packet (RFC 2131) with the host name pc1.</summary>
-    Private Shared Function DhcpPacket(ByVal msgType As Byte, Optional ByVal requested As String = Nothing, Optional ByVal ciaddr As String = "0.0.0.0") As Byte()
-        Dim p As New List(Of Byte)(New Byte(235) {})
-        p(0) = 1 : p(1) = 1 : p(2) = 6
-        For i = 0 To 3
-            p(12 + i) = SdnsIPv4.Parse(ciaddr).GetBytes()(i)
-        Next
-        p(28) = 2 : p(33) = 1
-        p.AddRange({99, 130, 83, 99, 53, 1, msgType, 12, 3, 112, 99, 49})
-        If requested IsNot Nothing Then p.AddRange({50, 4}) : p.AddRange(SdnsIPv4.Parse(requested).GetBytes())
-        p.Add(255)
-        Return p.ToArray()
-    End Function
-
     Private Shared Function ReadFrame(ByVal s As IO.Stream) As (Code As Byte, Data As Byte())
-        Dim head(4) As Byte, data As Byte()
-        For i = 0 To 4
-            head(i) = CByte(s.ReadByte())
-        Next
-        ReDim data(head.GetInt32(1) - 1)
-        Dim pos = 0
-        Do While pos < data.Length
-            pos += s.Read(data, pos, data.Length - pos)
-        Loop
-        Return (head(0), data)
+        Dim head = ServerFixture.ReadAll(s, 5)
+        Return (head(0), ServerFixture.ReadAll(s, head.GetInt32(1)))
     End Function
 
     <Fact>
@@ -94,10 +64,10 @@ Public Class PluginHostTests
             Using client As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
                 client.Client.ReceiveTimeout = 5000
                 Dim from As IPEndPoint = Nothing
-                Dim discover = DhcpPacket(1)
+                Dim discover = DhcpServiceTests.Packet(1, "020000000001")
                 client.Send(discover, discover.Length, New IPEndPoint(IPAddress.Loopback, port))
                 Assert.Equal("127.0.0.50", New IPAddress(client.Receive(from).Skip(16).Take(4).ToArray()).ToString())
-                Dim request = DhcpPacket(3, "127.0.0.50")
+                Dim request = DhcpServiceTests.Packet(3, "020000000001", "127.0.0.50")
                 client.Send(request, request.Length, New IPEndPoint(IPAddress.Loopback, port))
                 Assert.Equal(5, client.Receive(from)(242))
                 ' The lease gets the client's name under the suffix, both ways.
@@ -119,7 +89,7 @@ Public Class PluginHostTests
                     Assert.Equal(("127.0.0.50", "pc1"), (lease.IPAddr.ToString(), lease.ClientName))
                 End Using
 
-                Dim release = DhcpPacket(7, ciaddr:="127.0.0.50")
+                Dim release = DhcpServiceTests.Packet(7, "020000000001", ciaddr:="127.0.0.50")
                 client.Send(release, release.Length, New IPEndPoint(IPAddress.Loopback, port))
                 ' The two records go in two updates: both are waited for.
                 WaitFor(Function() Answer("pc1.dhcp.test", DNSRecType.A) = "NameError" AndAlso Answer("50.0.0.127.in-addr.arpa", DNSRecType.PTR) = "NameError")

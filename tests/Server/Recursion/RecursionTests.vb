@@ -65,17 +65,8 @@ Public Class RecursionTests
             frame.Append(data)
             s.Write(frame.ToBytes(), 0, frame.Length)
             If Not reply Then Return Nothing
-            Dim head(4) As Byte
-            Dim n = 0
-            Do While n < 5
-                n += s.Read(head, n, 5 - n)
-            Loop
-            Dim body(CInt(head(3)) << 8 Or head(4) - 1) As Byte
-            n = 0
-            Do While n < body.Length
-                n += s.Read(body, n, body.Length - n)
-            Loop
-            Return Text.Encoding.UTF8.GetString(body)
+            Dim head = ServerFixture.ReadAll(s, 5)
+            Return Text.Encoding.UTF8.GetString(ServerFixture.ReadAll(s, head.GetInt32(1)))
         End Using
     End Function
 
