@@ -117,6 +117,10 @@ Public Class DnsRequestTests
         Dim tcp = ServerFixture.ParseReply(Server.AskTcp(q))
         Assert.False(tcp.IsRecursive)
         Assert.Equal(12, ServerFixture.Records(tcp, 1).Count)
+        ' A message of 256 bytes (its length's low byte 0) is read whole.
+        Dim q256 = ServerFixture.BuildQuery(String.Join(".", New String("a"c, 63), New String("b"c, 63), New String("c"c, 63), New String("d"c, 46)), DNSRecType.A)
+        Assert.Equal(256, q256.Length)
+        Assert.Equal(q256.Take(2), Server.AskTcp(q256).Take(2))
     End Sub
 
     <Fact>
