@@ -7,20 +7,24 @@ Imports System.ServiceProcess
 
 Partial Friend NotInheritable Class ServiceController
 
+    ''' <summary>The GUI port of the service's instance (the name's part after "_").</summary>
+    Friend Function GuiPort() As Integer
+        Dim i = ServiceName.IndexOf("_"c)
+        Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WelviLix\Simple DNS Plus" & If(i < 0, "", "\" & ServiceName.Substring(i + 1)))
+            Return If(k Is Nothing OrElse k.GetValue("GuiPort") Is Nothing, 53053, CInt(k.GetValue("GuiPort")))
+        End Using
+    End Function
+
     Friend ReadOnly Property Status As ServiceControllerStatus
         Get
-            Dim i = ServiceName.IndexOf("_"c)
-            Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WelviLix\Simple DNS Plus" & If(i < 0, "", "\" & ServiceName.Substring(i + 1)))
-                Dim port = If(k Is Nothing OrElse k.GetValue("GuiPort") Is Nothing, 53053, CInt(k.GetValue("GuiPort")))
-                Try
-                    Using c As New TcpClient
-                        c.Connect(IPAddress.Loopback, port)
-                    End Using
-                    Return ServiceControllerStatus.Running
-                Catch ex As SocketException
-                    Return ServiceControllerStatus.Stopped
-                End Try
-            End Using
+            Try
+                Using c As New TcpClient
+                    c.Connect(IPAddress.Loopback, GuiPort())
+                End Using
+                Return ServiceControllerStatus.Running
+            Catch ex As SocketException
+                Return ServiceControllerStatus.Stopped
+            End Try
         End Get
     End Property
 

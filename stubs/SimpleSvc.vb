@@ -18,13 +18,10 @@ Module SimpleSvc
                 svc.Start()
                 svc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
             Else
-                Using k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\WelviLix\Simple DNS Plus" & If(instance.Length = 0, "", "\" & instance))
-                    Dim v = If(k Is Nothing, Nothing, k.GetValue("GuiPort"))
-                    Using c As New TcpClient("127.0.0.1", If(v Is Nothing, 53053, CInt(v))), s = c.GetStream
-                        Dim hello(9) As Byte
-                        If s.Read(hello, 0, 10) <> 10 OrElse hello(0) <> 56 OrElse hello(1) <> 252 Then Return 1
-                        s.Write({102, 0, 0, 0, 0}, 0, 5)
-                    End Using
+                Using c As New TcpClient("127.0.0.1", svc.GuiPort()), s = c.GetStream
+                    Dim hello(9) As Byte
+                    If s.Read(hello, 0, 10) <> 10 OrElse hello(0) <> 56 OrElse hello(1) <> 252 Then Return 1
+                    s.Write({102, 0, 0, 0, 0}, 0, 5)
                 End Using
                 svc.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
             End If

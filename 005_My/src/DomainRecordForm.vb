@@ -63,8 +63,8 @@ Partial Friend NotInheritable Class DomainRecordForm
     End Sub
 
     Protected Overrides Sub ClearFields()
-        ' Requires at least one item in the type list.
-        TypeCombo.SelectedIndex = 0
+        ' The type being added, else the first of the list (which must not be empty).
+        TypeCombo.SelectedIndex = Math.Max(0, TypeCombo.Items.Cast(Of RecordTypeItem)().ToList().FindIndex(Function(t) t.RecordType = EditRecsType))
         DomainBox.Text = String.Empty
     End Sub
 

@@ -31,10 +31,6 @@ Friend Module AlgorithmInfo
     Friend Function GetName(ByVal a As DnsKeyTools.DnsAlgorithm) As String
         Return CByte(a).ToString()
     End Function
-
-    Friend Function ToText(ByVal a As DnsKeyTools.DnsAlgorithm) As String
-        Return GetName(a)
-    End Function
 End Module
 
 ''' <summary>Shows the editor's help topic (key) when the user presses F1 on the form.</summary>

@@ -120,22 +120,22 @@ Friend NotInheritable Class NaptrRecord
         Dim off As Integer, i As Integer, len As Integer
         ' 8 is the least possible size: 4 fixed bytes, 3 length bytes and at least 1 byte of name.
         If il.Remaining < 8 Then Return False
-        off = il.Pos
+        off = il.CurPos
         il.Skip(4) 'order, preference
         For i = 1 To 3
             If il.Remaining < 1 Then Return False
-            len = il.GetByte
+            len = il.ReadByte
             il.Skip(len)
         Next
         If il.Remaining < 1 Then Return False
-        Dim targ_off As Integer = il.Pos
+        Dim targ_off As Integer = il.CurPos
         Dim targ As DomName
-        If Not il.GetName(targ, False) Then Return False
+        If Not il.TryReadDomain(targ, False) Then Return False
         ReDim _bytes(targ_off - off + targ.Length - 1)
         ' Rewinds to copy the fixed part and strings as read. The name is written from the parsed
         ' DomName, not from the packet bytes.
-        il.Pos = off
-        il.GetBytes(_bytes, 0, targ_off - off)
+        il.CurPos = off
+        il.ReadBytesTo(_bytes, 0, targ_off - off)
         targ.CopyBytesTo(_bytes, targ_off - off)
         Return True
     End Function

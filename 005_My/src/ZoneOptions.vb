@@ -132,7 +132,7 @@ Friend NotInheritable Class ZoneOptions
                 jp.MapDef(StringTable.Get(-1683168410), _hasKeyRollover, False)
                 If _hasKeyRollover Then
                     jp.Map(StringTable.Get(-1683168389), _rolloverDays)
-                    jp.MapString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.ToText, AddressOf DnsKeyTools.ParseAlgorithm)
+                    jp.MapString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.GetName, AddressOf DnsKeyTools.ParseAlgorithm)
                     jp.Map(StringTable.Get(-1683168615), _keyBits)
                     jp.Map(StringTable.Get(-1683168603), _zskBits)
                 End If

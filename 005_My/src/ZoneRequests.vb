@@ -20,7 +20,7 @@ Friend Module ZoneRequests
         Dim rv As New List(Of ZoneListEntry)
         Dim reply = Request(GUIConnection.ToServ.GetZoneList, Nothing)
         For Each z As Json.Object In CType(Json.Parse(Text.Encoding.UTF8.GetString(reply), 0), Json.Array)
-            rv.Add(New ZoneListEntry With {.Name = DomName.Parse(z.GetString("Name"), False), .Secondary = z.GetString("Type") = "secondary", .Suspended = z.GetBool("Suspended", False)})
+            rv.Add(New ZoneListEntry With {.Name = DomName.Parse(z.GetString("Name"), False)})
         Next
         Return rv
     End Function
@@ -107,18 +107,18 @@ Friend Module ZoneRequests
     ''' <summary>Reads records from pos to the end of data.</summary>
     Friend Function DecodeRecords(ByVal data As Byte(), ByVal pos As Integer) As List(Of DnsRecord)
         Dim rv As New List(Of DnsRecord)
-        Dim rd As New PacketReader(data, pos, data.Length - pos)
+        Dim rd As New PacketReader(data, data.Length, pos)
         While rd.Remaining > 0
             Dim name As DomName
-            If Not rd.GetName(name, True) OrElse rd.Remaining < 8 Then Throw New Exception("Bad record data from the server")
-            Dim r = DnsRecord.Create(name, CType(rd.GetUInt16(), DNSRecType))
-            r.TTL = rd.GetInt32()
-            Dim len As Integer = rd.GetUInt16()
-            If rd.Remaining < len + 2 OrElse Not r.TryReadRecord(New PacketReader(data, rd.Pos, len)) Then Throw New Exception("Bad record data from the server")
+            If Not rd.TryReadDomain(name, True) OrElse rd.Remaining < 8 Then Throw New Exception("Bad record data from the server")
+            Dim r = DnsRecord.Create(name, CType(rd.ReadUInt16(), DNSRecType))
+            r.TTL = rd.ReadInt32()
+            Dim len As Integer = rd.ReadUInt16()
+            If rd.Remaining < len + 2 OrElse Not r.TryReadRecord(New PacketReader(data, rd.CurPos + len, rd.CurPos)) Then Throw New Exception("Bad record data from the server")
             rd.Skip(len)
-            len = rd.GetUInt16()
+            len = rd.ReadUInt16()
             If rd.Remaining < len Then Throw New Exception("Bad record data from the server")
-            r.Comment = Text.Encoding.UTF8.GetString(data, rd.Pos, len)
+            r.Comment = Text.Encoding.UTF8.GetString(data, rd.CurPos, len)
             rd.Skip(len)
             rv.Add(r)
         End While
@@ -127,24 +127,16 @@ Friend Module ZoneRequests
 
     ''' <summary>A string as BABuilder.AppendString writes it: its UTF-8 length in 7-bit groups, then the bytes.</summary>
     Friend Function ReadString(ByVal data As Byte(), ByRef pos As Integer) As String
-        Dim len As Integer = 0, shift As Integer = 0
-        Do
-            Dim b = data(pos)
-            pos += 1
-            len = len Or ((b And 127) << shift)
-            shift += 7
-            If b < 128 Then Exit Do
-        Loop
-        pos += len
-        Return Text.Encoding.UTF8.GetString(data, pos - len, len)
+        Dim rd As New PacketReader(data, data.Length, pos)
+        Dim s = Text.Encoding.UTF8.GetString(rd.ReadBytes(rd.ReadVZInt()))
+        pos = rd.CurPos
+        Return s
     End Function
 End Module
 
 ''' <summary>One zone of the server's zone list.</summary>
 Friend NotInheritable Class ZoneListEntry
     Friend Name As DomName
-    Friend Secondary As Boolean
-    Friend Suspended As Boolean
 
     Public Overrides Function ToString() As String
         Return Name.ToString(ModuleCommon.ShowNativeIDNs)

@@ -74,7 +74,10 @@ Friend Class frmMain
     Private Sub ZoneCombo_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles ZoneCombo.SelectedIndexChanged
         Dim z = CType(ZoneCombo.SelectedItem, ZoneListEntry)
         If z.Name = Program.ZoneName AndAlso ZoneSettings IsNot Nothing Then Return
-        If Not AskSave() Then Return
+        If Not AskSave() Then
+            ZoneCombo.SelectedItem = ZoneCombo.Items.Cast(Of ZoneListEntry)().First(Function(x) x.Name = Program.ZoneName)
+            Return
+        End If
         Program.ZoneName = z.Name
         LoadZone()
     End Sub
@@ -154,6 +157,7 @@ Friend Class frmMain
     End Sub
 
     Friend Sub DeleteSelected()
+        If RecordList.SelectedItems.Count = 0 Then Return
         For Each it As ListViewItem In RecordList.SelectedItems
             Records.Remove(CType(it.Tag, DnsRecord))
         Next

@@ -30,7 +30,7 @@ Public NotInheritable Class ExclusionsDialog
         For Each dn In d.Excluded.Keys
             ExcludeList.Items.Add(dn)
         Next
-        KindSelector.SetData(d.SelectedKind)
+        KindSelector.SetValue(d.SelectedKind)
     End Sub
 
     Friend Function SaveState() As DialogState
@@ -45,7 +45,7 @@ Public NotInheritable Class ExclusionsDialog
             Dim dn As DomName = li
             d.Excluded.Add(dn, Nothing)
         Next
-        d.SelectedKind = KindSelector.GetData()
+        d.SelectedKind = KindSelector.GetValue()
         Return d
     End Function
 

@@ -60,14 +60,6 @@ Public NotInheritable Class RecordSelector
         Return acl
     End Function
 
-    Friend Sub SetData(ByVal acl As IPACL)
-        SetValue(acl)
-    End Sub
-
-    Friend Function GetData() As IPACL
-        Return GetValue()
-    End Function
-
     Private Sub EditButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles EditButton.Click
         Using dlg As New Form With {.Text = ListLabel.Text, .ClientSize = New Size(320, 260), .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterParent, .MinimizeBox = False, .MaximizeBox = False}
             Dim hint As New Label With {.Text = ResolveText, .Location = New Point(8, 8), .Size = New Size(304, 30)}

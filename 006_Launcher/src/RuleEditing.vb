@@ -36,7 +36,7 @@ Friend Module RuleEditing
     ''' <summary>The rule as the tree shows it: its kind and value, plug-ins by their instance names.</summary>
     <Extension()>
     Friend Function AsStringUsingNames(ByVal rule As DnsRules.RuleBase, ByVal app As PluginListForm) As String
-        Dim kind = RuleTypeTable.RuleTypeNames.GetString(rule.Kind)
+        Dim kind = QuestionTypeNames.Names.GetString(rule.Kind)
         Dim s As String
         If TypeOf rule Is DnsRules.CompositeRule Then
             s = {"All of", "Any of", "Not all of", "None of"}(DirectCast(rule, DnsRules.CompositeRule).GetMode - 1)

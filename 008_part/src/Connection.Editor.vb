@@ -9,16 +9,10 @@ Imports WelviLix.SimpleDNS
 Partial Friend NotInheritable Class Connection
 
     Private Shared Function ReadZoneName(ByVal data As Byte(), ByRef pos As Integer) As DomName
-        Dim len = 0, shift = 0
-        Do
-            Dim b = data(pos)
-            pos += 1
-            len = len Or ((b And 127) << shift)
-            shift += 7
-            If b < 128 Then Exit Do
-        Loop
-        pos += len
-        Return DomName.Parse(Encoding.UTF8.GetString(data, pos - len, len), True)
+        Dim r As New RecordReader(data, data.Length, pos)
+        Dim name = DomName.Parse(Encoding.UTF8.GetString(r.ReadBytes(r.ReadVZInt())), True)
+        pos = r.CurPos
+        Return name
     End Function
 
     ''' <summary>The zone named at the start of data; Nothing (and a reply) when there is none.</summary>

@@ -37,14 +37,10 @@ Partial Friend NotInheritable Class Connection
     ''' <summary>A log view opens: it gets the buffered lines (when the options keep them), then every new line.</summary>
     <GuiCommand(InMsgType.ConnLog)>
     Private Sub OnConnLog(ByVal data As Byte())
-        Dim packed As New BABuilder
+        Dim bytes As Byte()
         SyncLock DiagnosticLog.LogBuffer
-            For Each l In DiagnosticLog.LogBuffer
-                packed.AppendNum(CUShort(l.Length))
-                packed.Append(l)
-            Next
+            bytes = DiagnosticLog.PackLines(DiagnosticLog.LogBuffer)
         End SyncLock
-        Dim bytes = packed.ToBytes
         If bytes.Length > 0 Then SendMessage(MsgType.LogLineMulti, bytes)
         Flag2 = True
     End Sub

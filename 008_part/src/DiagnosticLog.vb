@@ -61,17 +61,21 @@ Friend Module DiagnosticLog
                 If LogBuffer.Count > ServerHost.Settings.ActiveLogLines Then LogBuffer.RemoveRange(0, LogBuffer.Count - ServerHost.Settings.ActiveLogLines)
             End SyncLock
         End If
-        ' Several lines go as one message, each line a 2-byte length and its UTF-8 bytes.
+        Dim packed = PackLines(lines.Select(Function(l) Encoding.UTF8.GetBytes(l)))
+        For Each c In Viewers()
+            If lines.Length > 1 Then c.SendMessage(MsgType.LogLineMulti, packed) Else c.SendMessage(MsgType.LogLine, lines(0))
+        Next
+    End Sub
+
+    ''' <summary>Several lines as one message: each line a 2-byte length and its UTF-8 bytes.</summary>
+    Friend Function PackLines(ByVal lines As IEnumerable(Of Byte())) As Byte()
         Dim packed As New BABuilder
-        For Each l In lines
-            Dim b = Encoding.UTF8.GetBytes(l)
+        For Each b In lines
             packed.AppendNum(CUShort(b.Length))
             packed.Append(b)
         Next
-        For Each c In Viewers()
-            If lines.Length > 1 Then c.SendMessage(MsgType.LogLineMulti, packed.ToBytes()) Else c.SendMessage(MsgType.LogLine, lines(0))
-        Next
-    End Sub
+        Return packed.ToBytes()
+    End Function
 
     ''' <summary>A request as it arrived, in hex (the raw-packet log option).</summary>
     Friend Sub WriteRaw(ByVal flags As Byte, ByVal data As Byte(), ByVal recType As DNSRecType, ByVal recClass As DnsConstants.QueryClass, ByVal name As DomName, ByVal ip As SdnsIP)

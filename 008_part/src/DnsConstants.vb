@@ -83,15 +83,6 @@ Friend Module DnsConstants
         Return GetRCodeText(code) & " (RCODE " & CInt(code) & ")"
     End Function
 
-    ''' <summary>The header line of a reply whose RCODE is not 0.</summary>
-    Friend Function gik(ByVal code As DnsResponseCode) As String
-        Return ResponseCodeName(code)
-    End Function
-
-    Friend Function Header_FlagsBitsStr(ByVal code As Byte) As String
-        Return ResponseCodeName(CType(code, DnsResponseCode))
-    End Function
-
     Friend Function ClassName(ByVal cls As Integer) As String
         Select Case cls
             Case 1 : Return "IN"
@@ -111,11 +102,6 @@ Friend Module DnsConstants
                 Return False
         End Select
         Return t < DNSRecType.master_zone_header
-    End Function
-
-    ''' <summary>A TTL in seconds or in units ("1h30m").</summary>
-    Friend Function giu(ByVal s As String, ByRef ttl As Integer) As Boolean
-        Return DNSUtil.TryParseTTL(s, ttl)
     End Function
 
     ''' <summary>

@@ -621,7 +621,7 @@ Invalid:
             Else
                 DiagnosticLog.Write(0, "Sending reply to " & req.ClientIp.ToString() & " about " & ModuleDNSRecTypes.Name(req.QueryType) & "-record for " & req.RawQueryName.ToString(ServerHost.Settings.LogIdnNative) & ":", True)
             End If
-            If ResponseCode <> DnsConstants.DnsResponseCode.no_errors Then DiagnosticLog.Write(0, "-> Header: " & DnsConstants.gik(ResponseCode), True)
+            If ResponseCode <> DnsConstants.DnsResponseCode.no_errors Then DiagnosticLog.Write(0, "-> Header: " & DnsConstants.ResponseCodeName(ResponseCode), True)
         End If
 
         ' 11 bytes are reserved for the OPT record added after the sections: a 1-byte root name

@@ -312,7 +312,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         Return True
     End Function
 
-    Public Overrides Function TryWriteByte(ByVal value As Byte) As Boolean
+    Public Function TryWriteByte(ByVal value As Byte) As Boolean
         If position + 1 > SizeLimit Then Return False
         buffer(position) = value
         position += 1

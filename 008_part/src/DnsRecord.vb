@@ -213,10 +213,6 @@ Friend NotInheritable Class RecordSet
         Me.Items = items
     End Sub
 
-    Friend Sub New()
-        Me.New(New List(Of DnsRecord))
-    End Sub
-
     Friend Function Key() As RecordKey
         Return Items(0).GetKey()
     End Function
@@ -268,7 +264,6 @@ Friend MustInherit Class MessageBase
     Public MustOverride Function TryWriteName(ByVal name As DomName, ByVal compress As Boolean) As Boolean
     Public MustOverride Function TryWriteUInt16(ByVal value As UShort) As Boolean
     Public MustOverride Function TryWriteBytes(ByVal data As Byte()) As Boolean
-    Public MustOverride Function TryWriteByte(ByVal value As Byte) As Boolean
     Public MustOverride Function TryWriteWritable(ByVal item As IWireWritable) As Boolean
 End Class
 

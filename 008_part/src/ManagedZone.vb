@@ -159,11 +159,7 @@ Partial Friend NotInheritable Class ManagedZone
         Dim owner = qname
         If node Is Nothing AndAlso Not data.HasNamesBelow(qname) Then
             ' A wildcard at the closest existing ancestor answers in place of the name.
-            Dim encloser = qname.Parent()
-            Do While encloser.EndsWith(Name) AndAlso data.GetNode(encloser) Is Nothing AndAlso Not data.HasNamesBelow(encloser)
-                encloser = encloser.Parent()
-            Loop
-            Dim wildcard = DomName.Parse("*", False) & encloser
+            Dim wildcard = DomName.Parse("*", False) & ClosestEncloser(data, qname)
             node = data.GetNode(wildcard)
             If node Is Nothing Then
                 msg.ResponseCode = DnsConstants.DnsResponseCode.NameError
@@ -255,14 +251,7 @@ Partial Friend NotInheritable Class ManagedZone
             Case ServerConfig.SuspendedAction2.NotHere
                 Return Nothing
             Case ServerConfig.SuspendedAction2.Synth
-                Dim msg As New DnsMessage2 With {.IsAuthoritative = True}
-                Select Case q.QType
-                    Case DNSRecType.A : If s.SuspendedSynthA IsNot Nothing Then msg.AddRecordToSection(1, New ARecord(q.QName, 60, s.SuspendedSynthA), False, False, Nothing)
-                    Case DNSRecType.AAAA : If s.SuspendedSynthAaaa IsNot Nothing Then msg.AddRecordToSection(1, New AaaaRecord(q.QName, 60, s.SuspendedSynthAaaa), False, False, Nothing)
-                    Case DNSRecType.MX : If Not s.SuspendedSynthMx.IsRoot() Then msg.AddRecordToSection(1, New NameRecord(q.QName, DNSRecType.MX, 60, 10, s.SuspendedSynthMx), False, False, Nothing)
-                    Case DNSRecType.TXT : msg.AddRecordToSection(1, New ResponseRecord(q.QName, DNSRecType.TXT, 60, s.SuspendedSynthTxt), False, False, Nothing)
-                End Select
-                Return msg
+                Return Query.SynthAnswer(q.QName, q.QType, s.SuspendedSynthA, s.SuspendedSynthAaaa, s.SuspendedSynthMx, s.SuspendedSynthTxt)
             Case Else
                 Return New DnsMessage2 With {.ResponseCode = DnsConstants.DnsResponseCode.Refused}
         End Select

@@ -320,7 +320,7 @@ whitelisted:
 
 							Else
 								If CByte(pk.ResponseCode) > 0 Then
-									DiagnosticLog.Write(0, "-> Header: " & DnsConstants.Header_FlagsBitsStr(CByte(pk.ResponseCode)), True)
+									DiagnosticLog.Write(0, "-> Header: " & DnsConstants.ResponseCodeName(pk.ResponseCode), True)
 								End If
 								If ServerHost.Settings.LogRecords Then
 									For s2 = 1 To 3

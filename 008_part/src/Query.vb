@@ -16,7 +16,6 @@ Partial Friend NotInheritable Class Query
         Internal
     End Enum
 
-    Friend ReadOnly Kind As ResolutionKind
     Private ReadOnly _fromIP As SdnsIP
     Private ReadOnly _qName As DomName
     Private ReadOnly _qType As DNSRecType
@@ -33,7 +32,6 @@ Partial Friend NotInheritable Class Query
 
     Friend Sub New(ByVal kind As ResolutionKind, ByVal fromIP As SdnsIP, ByVal qName As DomName, ByVal qType As DNSRecType,
                    ByVal rd As Boolean, ByVal ra As Boolean, ByVal dnssecOk As Boolean, ByVal checkingDisabled As Boolean, ByVal parent As Query)
-        Me.Kind = kind
         _fromIP = fromIP
         _qName = qName
         _qType = qType
@@ -179,14 +177,7 @@ Partial Friend NotInheritable Class Query
                 DnsStatistics.StealthDroppedRequests += 1
                 Return Nothing
             Case ServerConfig.LameAction2.Synth
-                Dim msg As New DnsMessage2 With {.IsAuthoritative = True}
-                Select Case _qType
-                    Case DNSRecType.A : If s.LameSynthA IsNot Nothing Then msg.AddRecordToSection(1, New ARecord(_qName, 60, s.LameSynthA), False, False, Nothing)
-                    Case DNSRecType.AAAA : If s.LameSynthAaaa IsNot Nothing Then msg.AddRecordToSection(1, New AaaaRecord(_qName, 60, s.LameSynthAaaa), False, False, Nothing)
-                    Case DNSRecType.MX : If Not s.LameSynthMx.IsRoot() Then msg.AddRecordToSection(1, New NameRecord(_qName, DNSRecType.MX, 60, 10, s.LameSynthMx), False, False, Nothing)
-                    Case DNSRecType.TXT : msg.AddRecordToSection(1, New ResponseRecord(_qName, DNSRecType.TXT, 60, s.LameSynthTxt), False, False, Nothing)
-                End Select
-                Return msg
+                Return SynthAnswer(_qName, _qType, s.LameSynthA, s.LameSynthAaaa, s.LameSynthMx, s.LameSynthTxt)
             Case ServerConfig.LameAction2.ReferRoot
                 Dim msg As New DnsMessage2
                 For Each r In CacheManager.GetRootServers()
@@ -196,6 +187,18 @@ Partial Friend NotInheritable Class Query
             Case Else
                 Return New DnsMessage2 With {.ResponseCode = DnsConstants.DnsResponseCode.Refused}
         End Select
+    End Function
+
+    ''' <summary>The synthesized answer (TTL 60) for a name the server does not serve: the address, mail server or text configured.</summary>
+    Friend Shared Function SynthAnswer(ByVal name As DomName, ByVal qType As DNSRecType, ByVal a As SdnsIPv4, ByVal aaaa As SdnsIPv6, ByVal mx As DomName, ByVal txt As PascalString) As DnsMessage2
+        Dim msg As New DnsMessage2 With {.IsAuthoritative = True}
+        Select Case qType
+            Case DNSRecType.A : If a IsNot Nothing Then msg.AddRecordToSection(1, New ARecord(name, 60, a), False, False, Nothing)
+            Case DNSRecType.AAAA : If aaaa IsNot Nothing Then msg.AddRecordToSection(1, New AaaaRecord(name, 60, aaaa), False, False, Nothing)
+            Case DNSRecType.MX : If Not mx.IsRoot() Then msg.AddRecordToSection(1, New NameRecord(name, DNSRecType.MX, 60, 10, mx), False, False, Nothing)
+            Case DNSRecType.TXT : msg.AddRecordToSection(1, New ResponseRecord(name, DNSRecType.TXT, 60, txt), False, False, Nothing)
+        End Select
+        Return msg
     End Function
 
     ''' <summary>

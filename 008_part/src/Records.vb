@@ -120,10 +120,6 @@ Friend NotInheritable Class SoaRecord
         Return Serial
     End Function
 
-    Friend Function GetRefresh() As Integer
-        Return Refresh
-    End Function
-
     ''' <summary>The same SOA with another serial.</summary>
     Friend Function WithSerial(ByVal sn As SerialNumber) As SoaRecord
         Return New SoaRecord(Name, TTL, PrimaryServer, ResponsiblePerson, sn, Refresh, Retry, Expire, MinimumTTL, Comment)

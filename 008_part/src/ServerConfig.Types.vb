@@ -42,12 +42,6 @@ Partial Friend NotInheritable Class ServerConfig
         Return r
     End Function
 
-    Partial Public NotInheritable Class ForwardZone
-        Friend Shared Function ParseAddresses(ByVal items As IEnumerable(Of String)) As SortedItemList(Of SdnsIP)
-            Return ParseMasterAddresses(items)
-        End Function
-    End Class
-
 End Class
 
 Partial NotInheritable Class DnsEndpoint

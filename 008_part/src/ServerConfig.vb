@@ -1082,7 +1082,7 @@ Partial Friend NotInheritable Class ServerConfig
             opts.MapDef("Extended", Extended, False)
             opts.MapDef("Shadow", Shadow, False)
             opts.MapDef("ShadowAA", ShadowAA, False)
-            opts.MapStringArray(Of SortedItemList(Of SdnsIP))("IP", Addresses, Function(lst) lst, AddressOf ParseAddresses)
+            opts.MapStringArray(Of SortedItemList(Of SdnsIP))("IP", Addresses, Function(lst) lst, AddressOf ParseMasterAddresses)
         End Sub
     End Class
 

@@ -61,11 +61,7 @@ Friend NotInheritable Class ServerHost
     ''' CommonApplicationData\WelviLix\ and the product folder, then the instance, as the other parts compute it.
     ''' </summary>
     Friend Shared Function GetDataDirectory() As String
-        Try
-            InstanceName = IO.File.ReadAllText(IO.Path.Combine(MyShortcuts.Application.Info.DirectoryPath, "instance.txt")).Trim()
-        Catch ex As IO.IOException
-            InstanceName = ""
-        End Try
+        InstanceName = GUIConnection.InstanceID
         Dim dir = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "WelviLix", "Simple DNS Plus")
         Return If(InstanceName.Length > 0, IO.Path.Combine(dir, InstanceName), dir)
     End Function

@@ -3,7 +3,6 @@
 ''' when the wall clock is set.
 ''' </summary>
 Friend Structure Timestamp
-    Implements IComparable(Of Timestamp)
 
     Private Shared ReadOnly Clock As Stopwatch = Stopwatch.StartNew()
     Private ReadOnly Ticks As Long
@@ -22,9 +21,6 @@ Friend Structure Timestamp
     Friend Function AddSeconds(ByVal v As Double) As Timestamp
         Return Add(TimeSpan.FromSeconds(v))
     End Function
-    Friend Function AddMinutes(ByVal v As Double) As Timestamp
-        Return Add(TimeSpan.FromMinutes(v))
-    End Function
     Friend Function AddHours(ByVal v As Double) As Timestamp
         Return Add(TimeSpan.FromHours(v))
     End Function
@@ -34,10 +30,6 @@ Friend Structure Timestamp
 
     Friend Function Subtract(ByVal other As Timestamp) As TimeSpan
         Return New TimeSpan(Ticks - other.Ticks)
-    End Function
-
-    Public Function CompareTo(ByVal other As Timestamp) As Integer Implements IComparable(Of Timestamp).CompareTo
-        Return Ticks.CompareTo(other.Ticks)
     End Function
 
     Public Shared Operator <(ByVal a As Timestamp, ByVal b As Timestamp) As Boolean

@@ -259,7 +259,7 @@ Friend NotInheritable Class ZoneConfig
                 Dim i = line.IndexOf(";")
                 If i >= 0 Then line = line.Substring(0, i).Trim
                 Dim ttl As Integer
-                If DnsConstants.giu(line, ttl) Then DefaultTTL = ttl
+                If DNSUtil.TryParseTTL(line, ttl) Then DefaultTTL = ttl
             ElseIf line.Length < 2 Then
             ElseIf Not line.StartsWith(";") Then
             Else

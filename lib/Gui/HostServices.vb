@@ -75,19 +75,15 @@ Friend NotInheritable Class HostServices
             Return False
         End Try
         s.ReceiveTimeout = 3000
-        Dim hello(9) As Byte, recd As Integer
+        Dim hello(9) As Byte, gotAll As Boolean
         Try
-            While recd < 10
-                Dim n = s.Receive(hello, recd, 10 - recd, SocketFlags.None)
-                If n = 0 Then Exit While
-                recd += n
-            End While
+            gotAll = ReadFull(s, hello, 10)
         Catch ex As Exception
             s.Close()
             err = "Could not connect to service module: " & ex.Message
             Return False
         End Try
-        If recd <> 10 OrElse hello(0) <> 56 OrElse hello(1) <> 252 OrElse hello(2) <> 137 OrElse hello(3) <> 86 OrElse hello(4) <> 198 Then
+        If Not gotAll OrElse hello(0) <> 56 OrElse hello(1) <> 252 OrElse hello(2) <> 137 OrElse hello(3) <> 86 OrElse hello(4) <> 198 Then
             s.Close()
             err = "Invalid data received when trying to connect to the service module"
             Return False
@@ -123,7 +119,7 @@ Friend NotInheritable Class HostServices
     End Function
 
     ''' <summary>Sends a text (JSON) of the given kind back with ToServ.UploadFile.</summary>
-    Friend Shared Sub Upload(ByVal kind As HostMessageType.RequestKind, ByVal data As String)
+    Friend Shared Sub Upload(ByVal kind As GUIConnection.FileType, ByVal data As String)
         Send(GUIConnection.ToServ.UploadFile, ConcatPayload(CByte(kind), data))
     End Sub
 

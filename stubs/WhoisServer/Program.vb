@@ -14,7 +14,7 @@ Module Program
     Sub Main(args As String())
         Dim port As Integer = If(args.Length > 0, Integer.Parse(args(0)), 43)
         Dim dataFile As String = If(args.Length > 1, args(1), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "whois-data.txt"))
-        Dim listener As TcpListener = Start(port, dataFile)
+        Start(port, dataFile)
         Console.WriteLine("WHOIS stand-in listening on 127.0.0.1:" & port)
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub

@@ -34,6 +34,11 @@ Public Class DialogTests
         Assert.True(EditWith(dlg, r, False, Sub() dlg.DomainBox.Text = "ns2.example.net"))
         Assert.Equal(DNSRecType.NS, r.RecType)
         Assert.Equal("ns2.example.net", r.ContentText.ToString(False))
+        ' A new record keeps the type it is added as.
+        Dim ptr = CType(DnsRecords.DnsRecord.Create(Zone, DNSRecType.PTR), DnsRecordData)
+        Dim newDlg As New DomainRecordForm
+        Assert.True(EditWith(newDlg, ptr, True, Sub() newDlg.DomainBox.Text = "host.example.com"))
+        Assert.Equal(DNSRecType.PTR, ptr.RecType)
     End Sub
 
     <Fact>

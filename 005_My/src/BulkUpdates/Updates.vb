@@ -1,13 +1,15 @@
 Namespace BulkUpdates
 
 ''' <summary>Records holding address OldIP get address NewIP (A/AAAA data).</summary>
-Friend NotInheritable Class IpUpdate
+Friend Class IpUpdate
     Inherits BulkUpdate
     Friend OldIP As SdnsIP
     Friend NewIP As SdnsIP
 
+    Protected Overridable ReadOnly Property TypeName As String = "IP"
+
     Protected Overrides Sub WriteFields(ByVal json As Json.Object)
-        json.Add("Type", "IP")
+        json.Add("Type", TypeName)
         json.Add("OldIP", OldIP.ToString())
         json.Add("NewIP", NewIP.ToString())
     End Sub
@@ -20,20 +22,9 @@ End Class
 
 ''' <summary>Secondary zones whose primary server is OldIP get primary server NewIP.</summary>
 Friend NotInheritable Class PrimaryIpUpdate
-    Inherits BulkUpdate
-    Friend OldIP As SdnsIP
-    Friend NewIP As SdnsIP
+    Inherits IpUpdate
 
-    Protected Overrides Sub WriteFields(ByVal json As Json.Object)
-        json.Add("Type", "PRIMARYIP")
-        json.Add("OldIP", OldIP.ToString())
-        json.Add("NewIP", NewIP.ToString())
-    End Sub
-
-    Protected Overrides Sub ReadFields(ByVal json As Json.Object)
-        OldIP = SdnsIP.Parse(json.GetString("OldIP"))
-        NewIP = SdnsIP.Parse(json.GetString("NewIP"))
-    End Sub
+    Protected Overrides ReadOnly Property TypeName As String = "PRIMARYIP"
 End Class
 
 ''' <summary>Host name OldName becomes NewName in the data of records of the listed types.</summary>

@@ -66,7 +66,7 @@ Friend Class DnsRecord
     ''' <summary>Reads the data from il, which ends where the data ends.</summary>
     Friend Overridable Function TryReadRecord(ByVal il As PacketReader) As Boolean
         Dim b(il.Remaining - 1) As Byte
-        il.GetBytes(b, 0, b.Length)
+        il.ReadBytesTo(b, 0, b.Length)
         RawData = b
         Return True
     End Function
@@ -74,60 +74,6 @@ Friend Class DnsRecord
     ''' <summary>The data in the canonical form that signatures cover (names in lower case).</summary>
     Friend Overridable Function CanonicalData() As Byte()
         Return RawData
-    End Function
-End Class
-
-''' <summary>Reads wire data from Pos up to an end position.</summary>
-Friend NotInheritable Class PacketReader
-    Private ReadOnly buf As Byte()
-    Friend Pos As Integer
-    Private ReadOnly last As Integer
-
-    Friend Sub New(ByVal data As Byte(), ByVal start As Integer, ByVal length As Integer)
-        buf = data
-        Pos = start
-        last = start + length
-    End Sub
-
-    Friend Function Remaining() As Integer
-        Return last - Pos
-    End Function
-
-    Friend Sub Skip(ByVal count As Integer)
-        Pos += count
-    End Sub
-
-    Friend Function GetByte() As Byte
-        Pos += 1
-        Return buf(Pos - 1)
-    End Function
-
-    Friend Function GetUInt16() As UShort
-        Pos += 2
-        Return buf.GetUInt16(Pos - 2)
-    End Function
-
-    Friend Function GetInt32() As Integer
-        Pos += 4
-        Return buf.GetInt32(Pos - 4)
-    End Function
-
-    Friend Sub GetBytes(ByVal target As Byte(), ByVal offset As Integer, ByVal count As Integer)
-        Array.Copy(buf, Pos, target, offset, count)
-        Pos += count
-    End Sub
-
-    ''' <summary>An uncompressed name; compressed names are not accepted.</summary>
-    Friend Function GetName(ByRef name As DomName, ByVal preserveCase As Boolean) As Boolean
-        Dim p As Integer = Pos
-        While p < last AndAlso buf(p) <> 0
-            If buf(p) > 63 Then Return False
-            p += buf(p) + 1
-        End While
-        If p >= last Then Return False
-        name = DomName.FromBytes(buf, Pos, p + 1 - Pos)
-        Pos = p + 1
-        Return True
     End Function
 End Class
 
