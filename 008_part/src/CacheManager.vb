@@ -8,6 +8,8 @@ Imports WelviLix.SimpleDNS
 Friend Module CacheManager
 
     Private ReadOnly Sets As New Dictionary(Of RecordKey, List(Of DnsRecord))
+    ''' <summary>The records in Sets, which CacheMaxRecords limits.</summary>
+    Private RecordCount As Integer
     ''' <summary>Keyed by name and type, or by name and ANY when the name does not exist.</summary>
     Private ReadOnly NegativeAnswers As New Dictionary(Of RecordKey, NegativeEntry)
     Private RootHints As List(Of DnsRecord)
@@ -23,13 +25,14 @@ Friend Module CacheManager
 
     Friend Function RecordsCachedCount() As Integer
         SyncLock Sets
-            Return Sets.Values.Sum(Function(l) l.Count)
+            Return RecordCount
         End SyncLock
     End Function
 
     Friend Sub Clear()
         SyncLock Sets
             Sets.Clear()
+            RecordCount = 0
             NegativeAnswers.Clear()
         End SyncLock
     End Sub
@@ -43,7 +46,11 @@ Friend Module CacheManager
         SyncLock Sets
             For sect = 1 To 3
                 For Each rs In msg._sections(sect)
-                    If Sets.Count < ServerHost.Settings.CacheMaxRecords OrElse Sets.ContainsKey(rs.Key()) Then Sets(rs.Key()) = rs.ToList()
+                    Dim l = rs.ToList(), old As List(Of DnsRecord) = Nothing
+                    If Sets.TryGetValue(rs.Key(), old) OrElse RecordCount < ServerHost.Settings.CacheMaxRecords Then
+                        RecordCount += l.Count - If(old Is Nothing, 0, old.Count)
+                        Sets(rs.Key()) = l
+                    End If
                 Next
             Next
             If msg._sections(1).Any(Function(rs) rs.Key().Name = name) Then Exit Sub
@@ -67,6 +74,7 @@ Friend Module CacheManager
         If Not Sets.TryGetValue(key, l) Then Return Nothing
         If l.Any(Function(r) r.CurrentTtl() = 0) Then
             Sets.Remove(key)
+            RecordCount -= l.Count
             Return Nothing
         End If
         Return l

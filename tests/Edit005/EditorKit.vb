@@ -16,8 +16,7 @@ Friend Module EditorKit
         AddHandler t.Tick, Sub()
                                For Each f In Application.OpenForms.Cast(Of Form)().ToList()
                                    If f.GetType().Name = "MessageBoxForm" Then
-                                       texts.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                       f.Close()
+                                       MessageInto(texts)(f)
                                    ElseIf f.Modal AndAlso f.Visible AndAlso Not done.Contains(f) Then
                                        done.Add(f)
                                        ' Run from the message loop, so this timer goes on closing message boxes meanwhile.

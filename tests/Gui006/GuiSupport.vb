@@ -63,8 +63,7 @@ Friend NotInheritable Class GuiSupport
         Using t As New Timer With {.Interval = 50}
             AddHandler t.Tick, Sub()
                                    For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType.Name = "MessageBoxForm").ToList
-                                       texts.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                       f.Close()
+                                       MessageInto(texts)(f)
                                    Next
                                End Sub
             t.Start()

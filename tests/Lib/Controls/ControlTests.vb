@@ -139,15 +139,9 @@ Public Class ControlTests
 
     ' Runs Validate with a timer that closes the message box it shows (a form nested in MessageBox under Mono).
     Private Shared Function ValidateClosingMessage(box As TextBoxDomain, allowBlank As Boolean, noIP As Boolean) As Boolean
-        Using t As New Timer() With {.Interval = 100}
-            AddHandler t.Tick, Sub()
-                                   For Each f In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f.GetType().DeclaringType Is GetType(MessageBox) Then f.Close()
-                                   Next
-                               End Sub
-            t.Start()
-            Return box.Validate("Mail server", allowBlank, noIP)
-        End Using
+        Dim ok As Boolean
+        GuiSupport.Answering(Sub() ok = box.Validate("Mail server", allowBlank, noIP))
+        Return ok
     End Function
 
 End Class
