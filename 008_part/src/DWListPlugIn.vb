@@ -207,8 +207,8 @@ Friend NotInheritable Class PluginSettings
     If HasChildElement(element, "ReverseIPs") Then
       Dim reverseIPs As AccessList
       reverseIPs = AccessList.FromXML(element("ReverseIPs"))
-      ' When csk() holds, PTR queries are excluded outright. Otherwise, unless csj() holds, a
-      ' query matches if it is not PTR or it falls in the csg ranges.
+      ' When None holds, PTR queries are excluded outright. Otherwise, unless AllIn holds, a
+      ' query matches if it is not PTR or it falls in the Items ranges.
       If reverseIPs.None Then
         rule = DnsRules.CreateRule(RecordKind.RRType)
         DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR

@@ -64,7 +64,7 @@ Partial Friend NotInheritable Class DnsMessage2
         For i = 0 To sec.GetCount() - 1
             Dim rs = sec.GetRecordSet(i)
             If rs.Key().RecType = CType(65357, DNSRecType) Then
-                ' Removing the whole set clears HasPendingChange. Otherwise only dgv(0) is
+                ' Removing the whole set clears HasPendingChange. Otherwise only RemoveAt(0) is
                 ' applied, and the flag stays set.
                 If rs.Count() = 1 Then
                     sec.RemoveSetAt(i)
@@ -110,7 +110,7 @@ Partial Friend NotInheritable Class DnsMessage2
                 Next
                 If Not zone Is Nothing Then
                     Dim cname As RecordSet = Nothing
-                    ' When edk yields a further set for this name and type, that set is added to
+                    ' When TryGetSignatures yields a further set for this name and type, that set is added to
                     ' the same section. lookupZones False in that call limits this to one step.
                     If zone.ZoneData.TryGetSignatures(rec.Name, rec.RecType, cname) Then
                         AddRecordSet(sect, cname, False, True, False, Nothing)
@@ -364,7 +364,7 @@ Invalid:
                         If rec.RecType <> DNSRecType.A AndAlso rec.RecType <> DNSRecType.AAAA Then Return False
                 End Select
 
-                ' Unless feb matches the client, A and AAAA records whose address matches fea are
+                ' Unless TrustedFilter matches the client, A and AAAA records whose address matches RemoveFilter are
                 ' dropped from every section.
                 If ServerHost.Settings.ResponseFilterEnabled AndAlso (rec.RecType = DNSRecType.A Or rec.RecType = DNSRecType.AAAA) AndAlso Not ServerHost.Settings.TrustedFilter.Contains(clientAddress) Then
                     If (rec.RecType = DNSRecType.A AndAlso ServerHost.Settings.RemoveFilter.Contains(CType(rec, ARecord).Address)) OrElse
@@ -379,8 +379,8 @@ Invalid:
 
         Dim clampTtl As Func(Of Integer, Integer) =
             Function(ttl As Integer) As Integer
-                ' Each TTL is clamped to the range fef to fed before baseTtl is applied. Example:
-                ' with fef 60 and fed 86400, a TTL of 30 becomes 60 and a TTL of 100000 becomes
+                ' Each TTL is clamped to the range CacheMinTtl to CacheMaxTtl before baseTtl is applied. Example:
+                ' with CacheMinTtl 60 and CacheMaxTtl 86400, a TTL of 30 becomes 60 and a TTL of 100000 becomes
                 ' 86400. baseTtl is taken once, so all records of one reply share it.
                 If ttl < ServerHost.Settings.CacheMinTtl Then ttl = ServerHost.Settings.CacheMinTtl
                 If ttl > ServerHost.Settings.CacheMaxTtl Then ttl = ServerHost.Settings.CacheMaxTtl
@@ -466,7 +466,7 @@ Invalid:
                         If rec.RecType = DNSRecType.NULL Then
                             name = rec.Name
                             ' A NULL record carries a serial only when it has at least 4 data
-                            ' bytes, read from position 0. Bit 0 of ebm marks a suspended zone.
+                            ' bytes, read from position 0. Bit 0 of the TTL marks a suspended zone.
                             If CType(rec, NullRecord).Data.Length >= 4 Then
                                 serial = SerialNumber.FromPosition(CType(rec, NullRecord).Data, 0)
                                 suspended = (rec.TTL And 1) = 1
@@ -575,7 +575,7 @@ Invalid:
             Dim useRedirect As Boolean
             Select Case req.QueryType
                 Case DNSRecType.A
-                    ' With ffv set, a name whose first four labels form an IP address and that has
+                    ' With NxDomainExceptDnsbl set, a name whose first four labels form an IP address and that has
                     ' more labels after them is not redirected, for example 10.0.0.1.example.com.
                     useRedirect = ServerHost.Settings.NxDomainIPv4 IsNot Nothing AndAlso
                         Not (ServerHost.Settings.NxDomainExceptDnsbl AndAlso req.QueryName.SegmentCount() > 4 AndAlso req.QueryName.GetSegments(0, 4).IsIPAddress())
@@ -588,7 +588,7 @@ Invalid:
                (Not ServerHost.Settings.NxDomainOnlyWww OrElse req.QueryName.StartsWithWWW()) AndAlso
                Not ServerHost.Settings.NxDomainExceptIPs.Contains(req.ClientIp) Then
                 If ServerHost.Settings.NxDomainExceptDomains.Count > 0 Then
-                    ' Any parent name of the query, down to level 1, found in ffw turns
+                    ' Any parent name of the query, down to level 1, found in NxDomainExceptDomains turns
                     ' redirection off.
                     For Each parentName In req.QueryName.UpToLevel(1)
                         If ServerHost.Settings.NxDomainExceptDomains.ContainsKey(parentName) Then
@@ -756,7 +756,7 @@ Finished:
         Next
 
         With Me._sections(2)
-            ' Authority keeps only NSEC, NSEC3 and the RRSIG sets whose csy is NSEC or NSEC3. All
+            ' Authority keeps only NSEC, NSEC3 and the RRSIG sets whose Covers is NSEC or NSEC3. All
             ' other sets are dropped, and the other message's sets are added where absent.
             .RemoveWhere(Function(key As RecordKey) key.RecType <> DNSRecType.NSEC AndAlso key.RecType <> DNSRecType.NSEC3 AndAlso (key.RecType <> DNSRecType.RRSIG OrElse (key.Covers <> DNSRecType.NSEC AndAlso Not key.Covers = DNSRecType.NSEC3)))
         End With
