@@ -19,7 +19,7 @@ Module Module1
         ' tray tool needs neither.
         If args(0).ToLower() = "-s" Then
             Try
-                Process.Start(My.Application.Info.DirectoryPath & "\sdnsgui.exe", "-tray")
+                Process.Start(IO.Path.Combine(My.Application.Info.DirectoryPath, "sdnsgui.exe"), "-tray")
                 Return 0
             Catch ex As Exception
                 WriteError("Failed to start sdnsgui.exe: " & ex.Message)

@@ -105,6 +105,24 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
+    Public Sub StartGuiRunsTheTrayProgramBesideTheTool()
+        Dim before = Metrics.Connections.Count
+        Assert.Equal(0, Run("-s").Code)
+        ' The GUI program loads and connects (it stays at the unlicensed server's licence dialog until it is ended).
+        WaitFor(Function() Metrics.Connections.Count > before)
+        For Each p In Process.GetProcesses().Where(Function(x) IO.File.Exists("/proc/" & x.Id & "/cmdline") AndAlso IO.File.ReadAllText("/proc/" & x.Id & "/cmdline").Contains("sdnsgui.exe"))
+            p.Kill()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub StartServiceStartsNoSecondServer()
+        Dim r = Run("-ss")
+        Assert.Equal(1, r.Code)
+        Assert.Contains("is already running", r.Output)
+    End Sub
+
+    <Fact>
     Public Sub StopEndsTheServerAndItsZonesComeBackOnRestart()
         Assert.Equal(0, Run("-x").Code)
         Assert.True(ServerHost.WaitForExit(10000))
