@@ -269,7 +269,10 @@ Partial Friend NotInheritable Class ManagedZone
         Return ZoneSettings.PrimaryIP
     End Function
 
+    ''' <summary>The zone's own key (;$ZTKey), else the TSigKey of the configured master whose list it came from.</summary>
     Public Overrides Function GetMasterKey() As MasterKeyInfo
+        Dim master As ServerConfig.MasterServer = Nothing
+        If ZoneSettings.ZTKey Is Nothing AndAlso ServerHost.Settings.MasterServers.TryGetValue(ZoneSettings.PrimaryIP, master) Then Return master.TSigKey
         Return ZoneSettings.ZTKey
     End Function
 

@@ -62,4 +62,23 @@ Public Class PeerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ListedZonesAreTransferredSignedWithTheMastersKey()
+        Dim ip = SdnsIP.Parse("127.0.0.1"), k = TransferKit.Key()
+        Dim settings = ServerHost.Settings
+        settings.SlaveAddresses.Add(ip)
+        settings.UnsignedZoneTransfer = False
+        settings.ZoneTransferKeys(k.KeyName) = k
+        Try
+            ' This master takes signed transfers only: the slave signs the list and each zone listed with the master's key.
+            Using slave As New PeerServer("""DNS_Out_ServerPort"":" & Server.DnsPort & ",""DNS_MasterSlave_Masters"":[{""IP"":""127.0.0.1"",""TSigKey"":" & KeyJson() & "}]")
+                WaitFor(Function() AnswerOf(slave.Port, "www.example.com") = "192.0.2.80")
+            End Using
+        Finally
+            settings.SlaveAddresses.Remove(ip)
+            settings.UnsignedZoneTransfer = True
+            settings.ZoneTransferKeys.Remove(k.KeyName)
+        End Try
+    End Sub
+
 End Class
