@@ -64,7 +64,7 @@ Friend NotInheritable Class HostServices
     Private Shared ReadOnly sendLock As New Object, requestLock As New Object
     Private Shared replies As Concurrent.BlockingCollection(Of Byte())
 
-    ''' <summary>Connects and checks the greeting as sdnsplus does; password is given for a remote session.</summary>
+    ''' <summary>Connects and checks the greeting as sdnsplus does; password is given for a remote session, which must answer a request.</summary>
     Friend Shared Function Connect(ByVal ip As IPAddress, ByVal port As Integer, ByRef err As String, Optional ByVal password As String = Nothing) As Boolean
         Close()
         Dim s As New Socket(ip.AddressFamily, SocketType.Stream, ProtocolType.Tcp)
@@ -102,7 +102,13 @@ Friend NotInheritable Class HostServices
         sock = s
         Dim reader As New Threading.Thread(AddressOf ReadFrames) With {.IsBackground = True}
         reader.Start(s)
-        Return True
+        If cipher Is Nothing Then Return True
+        ' The server cannot read frames scrambled with a wrong password and answers none: a first request tells.
+        Dim rv As Byte() = Nothing
+        If Send(GUIConnection.ToServ.GetLocalIpInfo, Nothing) AndAlso replies.TryTake(rv, 5000) AndAlso rv IsNot Nothing Then Return True
+        Close()
+        err = "The password was not accepted, or the server did not answer"
+        Return False
     End Function
 
     ''' <summary>The remote password as the server keeps it: SHA1 of its UTF-8 bytes and a fixed suffix.</summary>

@@ -79,6 +79,18 @@ Public Class CommandLineTests
         ' A remote session on the remote management port, scrambled with the password.
         Dim err As String = Nothing
         WaitFor(Function() HostServices.Connect(Net.IPAddress.Loopback, ServerHost.Settings.RemoteManPort, err, "s3cret"))
+        ' The remote dialog: a wrong password is told apart and keeps no session, the dialog stays for another try.
+        Using dlg As New frmRemoteConnect With {.Visible = True}
+            dlg.txtHost.Text = "127.0.0.1"
+            dlg.txtPort.Text = CStr(ServerHost.Settings.RemoteManPort)
+            dlg.txtPassword.Text = "wrong"
+            Assert.Contains("The password was not accepted", GuiSupport.Answering(Sub() dlg.btnOK.PerformClick()).Single())
+            Assert.Equal(Windows.Forms.DialogResult.None, dlg.DialogResult)
+            WaitFor(Function() Not Metrics.Connections.Any(Function(c) c.UseCipher))
+            dlg.txtPassword.Text = "s3cret"
+            dlg.btnOK.PerformClick()
+            Assert.Equal(Windows.Forms.DialogResult.OK, dlg.DialogResult)
+        End Using
         Assert.Contains("Remote_Enable", HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
         HostServices.Close()
     End Sub
@@ -106,10 +118,14 @@ Public Class CommandLineTests
 
     <Fact>
     Public Sub StartGuiRunsTheTrayProgramBesideTheTool()
-        Dim before = Metrics.Connections.Count
+        Dim before = Metrics.Connections.ToArray()
         Assert.Equal(0, Run("-s").Code)
         ' The GUI program loads and connects (it stays at the unlicensed server's licence dialog until it is ended).
-        WaitFor(Function() Metrics.Connections.Count > before)
+        WaitFor(Function()
+                    SyncLock Metrics.Connections
+                        Return Metrics.Connections.Except(before).Any()
+                    End SyncLock
+                End Function)
         For Each p In Process.GetProcesses().Where(Function(x) IO.File.Exists("/proc/" & x.Id & "/cmdline") AndAlso IO.File.ReadAllText("/proc/" & x.Id & "/cmdline").Contains("sdnsgui.exe"))
             p.Kill()
         Next
