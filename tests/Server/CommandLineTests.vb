@@ -91,6 +91,7 @@ Public Class CommandLineTests
             dlg.btnOK.PerformClick()
             Assert.Equal(Windows.Forms.DialogResult.OK, dlg.DialogResult)
         End Using
+        HostServices.IsRemote = False
         Assert.Contains("Remote_Enable", HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
         HostServices.Close()
     End Sub
