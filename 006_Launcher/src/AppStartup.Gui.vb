@@ -55,13 +55,13 @@ Partial Module AppStartup
     End Sub
 
     ''' <summary>
-    ''' The session ended: after the tray icon's Exit a program without main window ends; otherwise the server stopped, which
+    ''' The session ended: after the tray icon's Exit the program ends, window included; otherwise the server stopped, which
     ''' the tray icon shows until the server answers again (tried every 5 seconds), when the icon follows it again.
     ''' </summary>
     Private Sub OnServerGone()
         ui.Post(Sub(s)
                     If trayClosing Then
-                        If MainWindow Is Nothing Then ShutdownApp()
+                        ShutdownApp()
                     ElseIf TrayControllerInstance IsNot Nothing AndAlso Not HostServices.IsRemote Then
                         TrayControllerInstance.SetIconState(1)
                         reconnectTimer.Start()
@@ -74,6 +74,7 @@ Partial Module AppStartup
         If TrayControllerInstance Is Nothing OrElse HostServices.Connect(Net.IPAddress.Loopback, HostMessageType.GetDefaultPort(), err) Then
             reconnectTimer.Stop()
             If TrayControllerInstance IsNot Nothing Then SendCommand(Commands.CommandId.TrayStarted)
+            If TrayHost IsNot Nothing Then SendCommand(Commands.CommandId.Started)
         End If
     End Sub
 

@@ -12,8 +12,6 @@ Public NotInheritable Class LoginDialog
         Select Case HostServices.Mode
             Case ConnectionMode.LoginRequired
                 StateLabel.Text = "The licence of this server is not valid."
-            Case ConnectionMode.PasswordChangeRequired
-                StateLabel.Text = "The licence of this server has expired."
             Case Else
                 StateLabel.Text = "This server is not licensed."
         End Select

@@ -28,6 +28,7 @@ Public NotInheritable Class MainForm
     End Sub
 
     Private Sub MainForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        If TrayHost IsNot Nothing Then TrayHost.ResetSession()
         MainWindow = Nothing
         If TrayControllerInstance Is Nothing Then ShutdownApp()
     End Sub

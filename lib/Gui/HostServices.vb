@@ -38,11 +38,11 @@ Friend NotInheritable Class HostMessageType
     End Enum
 End Class
 
-''' <summary>The server's licence state, byte 9 of its greeting; the first three need the licence dialog.</summary>
+''' <summary>The server's licence state, byte 9 of its greeting; these need the licence dialog: None and Invalid (8, also an expired trial).</summary>
 Friend Enum ConnectionMode As Byte
     None = 0
-    LoginRequired = 1
-    PasswordChangeRequired = 2
+    LoginRequired = 8
+    PasswordChangeRequired = 8
 End Enum
 
 ''' <summary>

@@ -21,10 +21,15 @@ Friend NotInheritable Class GuiSupport
 
     Private Shared ReadOnly Posts As New PostedWork
 
-    ''' <summary>Connects the GUI's client to the server of the fixture, with the GUI's routing of server messages.</summary>
+    ''' <summary>
+    ''' Connects the GUI's client to the server of the fixture, with the GUI's routing of server messages; what the GUI posted
+    ''' for an earlier session is dropped.
+    ''' </summary>
     Friend Shared Sub Connect(ByVal server As ServerFixture)
         Dim err As String = Nothing
         HostServices.Close()
+        While Posts.Queue.TryDequeue(Nothing)
+        End While
         Xunit.Assert.True(HostServices.Connect(IPAddress.Loopback, server.GuiPort, err), err)
         Listen()
         Launcher.AppStartup.ServerConnection = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
@@ -40,6 +45,39 @@ Friend NotInheritable Class GuiSupport
         Threading.SynchronizationContext.SetSynchronizationContext(Posts)
         Launcher.AppStartup.ListenToServer()
         Threading.SynchronizationContext.SetSynchronizationContext(previous)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the GUI's start on the connection (AppStartup.StartApplication, not in tray mode), its posts queued as Listen's;
+    ''' the routes of server messages it adds are taken back, as Listen's are there already.
+    ''' </summary>
+    Friend Shared Sub Start()
+        Dim routes = {"MessageReceivedEvent", "DisconnectedEvent"}.Select(Function(n) GetType(HostServices).GetField(n, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)).ToArray
+        Dim before = routes.Select(Function(r) r.GetValue(Nothing)).ToArray
+        Dim previous = Threading.SynchronizationContext.Current
+        Threading.SynchronizationContext.SetSynchronizationContext(Posts)
+        Try
+            GetType(Launcher.AppStartup).GetMethod("StartApplication", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {False})
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(previous)
+            For i = 0 To routes.Length - 1
+                routes(i).SetValue(Nothing, before(i))
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Waits until the GUI has posted work for its thread and drops it unrun: the end of the program (ShutdownApp's
+    ''' Application.Exit, which would close the test runner's windows and end its next modal loop), or the start's session end.
+    ''' </summary>
+    Friend Shared Sub DropPosted()
+        Dim until = Date.UtcNow.AddSeconds(10)
+        While Posts.Queue.IsEmpty AndAlso Date.UtcNow < until
+            Threading.Thread.Sleep(20)
+        End While
+        Dim work As Action = Nothing
+        While Posts.Queue.TryDequeue(work)
+        End While
     End Sub
 
     ''' <summary>Runs the GUI's message loop until the condition holds or 10 seconds pass.</summary>
