@@ -108,9 +108,11 @@ Public Class StartTests
             Dim main = Launcher.AppStartup.MainWindow
             main.LogMenuItem.PerformClick()
             Assert.NotNull(main.DockManager.FindWindow(Launcher.LogViewForm.ComponentGuid))
+            frmError.frmErrorShowing = True ' holds the program's last step (Application.Exit) until it is dropped below
             Answering(Sub() tray.mnContExit.PerformClick(), Sub(d) d.DialogResult = DialogResult.Yes)
             Assert.True(GuiSupport.WaitFor(Function() main.IsDisposed))
             Assert.True(Launcher.AppStartup.ShuttingDown)
+            frmError.frmErrorShowing = False
             GuiSupport.DropPosted()
             ' The program's end undone for the tests that follow.
             Launcher.AppStartup.TrayControllerInstance = Nothing
