@@ -206,7 +206,7 @@ Partial Class DnsRecordPage
         Me.Controls.Add(Me.RadioDefault)
         Me.Name = "ctlRootHints"
         Me.Size = New System.Drawing.Size(385, 310)
-        Me.Tag = "ctlRootHints.html"
+        Me.Tag = StringTable.GetString(-1842926852)
         Me.PanelCustom.ResumeLayout(False)
         Me.PanelCustom.PerformLayout()
         Me.ResumeLayout(False)

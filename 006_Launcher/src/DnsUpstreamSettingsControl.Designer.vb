@@ -246,7 +246,7 @@ Partial Class DnsUpstreamSettingsControl
         Me.Controls.Add(Me.EnableCheckBox)
         Me.Name = "UseThisServerProfileUserControl"
         Me.Size = New System.Drawing.Size(391, 354)
-        Me.Tag = "301"
+        Me.Tag = StringTable.kn(-1842927741)
         Me.ContentPanel.ResumeLayout(False)
         Me.ContentPanel.PerformLayout()
         Me.ResumeLayout(False)

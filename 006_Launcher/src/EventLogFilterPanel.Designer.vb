@@ -164,7 +164,7 @@ Partial Class EventLogFilterPanel
         Me.Controls.Add(Me.InfoLabel)
         Me.Name = "EventLogsControl"
         Me.Size = New System.Drawing.Size(385, 350)
-        Me.Tag = "de.dorlatec.net.f060a6ce04e24438"
+        Me.Tag = StringTable.kn(-1842923948)
         Me.SelectionMenu.ResumeLayout(False)
         Me.ResumeLayout(False)
         Me.PerformLayout()

@@ -167,7 +167,7 @@ Partial Public NotInheritable Class ListenSettingsForm
         Me.Controls.Add(Me.Ipv4Enable)
         Me.Controls.Add(Me.Ipv6Combo)
         Me.Name = "DiagTools"
-        Me.Tag = "main_diag_tools"
+        Me.Tag = StringTable.kn(-1842919242)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -103,7 +103,7 @@ Partial Class NumericOptionsPage
         Me.Controls.Add(Me.OptionCheckBox)
         Me.Controls.Add(Me.NumberTextBox)
         Me.Name = "go"
-        Me.Tag = "HELP_PG_DNS_ZONE_LOCAL_TO_LOCAL_FILE"
+        Me.Tag = StringTable.kn(-1842917841)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

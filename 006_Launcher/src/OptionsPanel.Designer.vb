@@ -124,7 +124,7 @@ Partial Class OptionsPanel
         Me.Controls.Add(Me.ShowTrayIconCheck)
         Me.Name = "fmSpacing"
         Me.Size = New System.Drawing.Size(385, 310)
-        Me.Tag = "Spacing"
+        Me.Tag = StringTable.GetString(-1842926477)
         Me.ResumeLayout(False)
         Me.PerformLayout()
 

@@ -73,9 +73,11 @@ Public NotInheritable Class PluginEditDialog
             _optionsUI.Location = panelUI.Location
             tabpageMain.Controls.Add(_optionsUI)
             ' The plug-in's panel takes the placeholder's place. If it is larger, the tab control
-            ' grows by the difference, e.g. 400 wide against 316 adds 84. If it is smaller, it is
-            ' stretched to fill the placeholder.
+            ' grows by the difference, e.g. 400 wide against 316 adds 84, and so does the table's
+            ' width (Mono sizes the table's columns without the tab control, which spans them all).
+            ' If it is smaller, it is stretched to fill the placeholder.
             If _optionsUI.Width > panelUI.Width Then
+                TableLayoutPanel1.Width += _optionsUI.Width - panelUI.Width
                 TabControlOptions.Width += _optionsUI.Width - panelUI.Width
             Else
                 _optionsUI.Width = panelUI.Width

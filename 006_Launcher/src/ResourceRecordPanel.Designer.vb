@@ -202,7 +202,7 @@ Partial Public NotInheritable Class ResourceRecordPanel
         Me.Controls.Add(Me.SecondRadio)
         Me.Name = "ResourceRecordPanel"
         Me.Size = New System.Drawing.Size(385, 310)
-        Me.Tag = "NoF1"
+        Me.Tag = StringTable.kn(-1842917072)
         Me.DetailsPanel.ResumeLayout(False)
         Me.DetailsPanel.PerformLayout()
         Me.ResumeLayout(False)

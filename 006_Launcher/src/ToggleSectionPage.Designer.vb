@@ -115,7 +115,7 @@ Partial Class ToggleSectionPage
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.Controls.Add(Me.LayoutPanel)
         Me.Name = "go"
-        Me.Tag = "HELP_PG_DNS_ZONE_ZONEIMP"
+        Me.Tag = StringTable.kn(-1842925664)
         Me.LayoutPanel.ResumeLayout(False)
         Me.LayoutPanel.PerformLayout()
         Me.ResumeLayout(False)

@@ -72,6 +72,24 @@ Public Class OptionsTests
     End Sub
 
     <Fact>
+    Public Sub EveryNodeShowsItsOwnPageAndEveryPageHasANode()
+        Using dlg As New Launcher.OptionsDialog
+            dlg.Show()
+            Dim nodes = dlg.NavigationTree.Nodes.Cast(Of TreeNode).ToList, i = 0
+            While i < nodes.Count
+                nodes.AddRange(nodes(i).Nodes.Cast(Of TreeNode))
+                i += 1
+            End While
+            Dim shown As New HashSet(Of Launcher.OptionsPanelBase)
+            For Each node In nodes
+                dlg.NavigationTree.SelectedNode = node
+                shown.Add(Assert.Single(dlg.Pages, Function(p) p.Visible))
+            Next
+            Assert.Equal(dlg.Pages.Length, shown.Count)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PagesRefuseBadInput()
         Dim msg As String = ""
         Dim ctl As Control = Nothing

@@ -46,6 +46,21 @@ Public Class PluginTests
     End Sub
 
     <Fact>
+    Public Sub ThePlugInsPageAndTheRuleTreeAreSeenWhole()
+        Using list As New Launcher.PluginListForm
+            list.Show()
+            Using dlg As New Launcher.PluginEditDialog With {._catalog = list}
+                dlg.LoadNewPlugin(list.Plugins.Single(Function(p) p.Key.Suffix = "DHCPPlugIn"))
+                dlg.Show()
+                Assert.True(dlg.tabpageMain.ClientRectangle.Contains(dlg.tabpageMain.Controls.OfType(Of Plugin.OptionsUI).Single.Bounds))
+                dlg.TabControlOptions.SelectedTab = dlg.tabpageIPFilter
+                Dim tree = dlg.domainfilterDefault.RecordTree
+                Assert.True(tree.ClientRectangle.Contains(tree.Nodes(0).Bounds))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheTrayIconShowsTheServerStopping()
         Launcher.AppStartup.MainWindow = Nothing
         Using tray As New Launcher.MainTrayControl
