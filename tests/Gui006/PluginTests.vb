@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 Imports WelviLix.SimpleDNS
 Imports Xunit
 
-''' <summary>The plug-in list and the tray icon against the server program, which loads plug-ins from bin/plugins.</summary>
+''' <summary>The plug-in list and the plug-in dialog against the server program, which loads plug-ins from bin/plugins.</summary>
 Public Class PluginTests
     Implements IDisposable
 
@@ -57,18 +57,6 @@ Public Class PluginTests
                 Dim tree = dlg.domainfilterDefault.RecordTree
                 Assert.True(tree.ClientRectangle.Contains(tree.Nodes(0).Bounds))
             End Using
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheTrayIconShowsTheServerStopping()
-        Launcher.AppStartup.MainWindow = Nothing
-        Using tray As New Launcher.MainTrayControl
-            Launcher.AppStartup.TrayControllerInstance = tray
-            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 0))
-            Assert.True(server.StopServer())
-            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 1))
-            Launcher.AppStartup.TrayControllerInstance = Nothing
         End Using
     End Sub
 

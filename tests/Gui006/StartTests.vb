@@ -68,7 +68,7 @@ Public Class StartTests
         End Using
     End Sub
 
-    ''' <summary>The active log goes on after the server's restart (tray Stop, then Start), which the tray icon reconnects.</summary>
+    ''' <summary>The tray icon shows the server stopped and, reconnected, serving again; the active log goes on after the restart.</summary>
     <Fact>
     Public Sub TheActiveLogShowsTheServersQueriesAlsoAfterARestart()
         Dim log As New Launcher.LogViewForm
@@ -84,6 +84,7 @@ Public Class StartTests
             Assert.True(ServerHost.WaitForExit(10000))
             Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 1))
             server.Restart()
+            Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 0))
             Assert.True(GuiSupport.WaitFor(Function() DiagnosticLog.Enabled))
             server.AskUdp(ServerFixture.BuildQuery("ftp.example.com", DNSRecType.A))
             Assert.True(GuiSupport.WaitFor(Function() log.LogList.Items.Cast(Of String).Any(Function(l) l.Contains("ftp.example.com"))))
