@@ -33,7 +33,7 @@ Partial Module AppStartup
 
     Friend Sub SendCommand(ByVal cmd As Commands.CommandId)
         If cmd = Commands.CommandId.TrayClosed Then trayClosing = True
-        HostServices.Send(CType(cmd, GUIConnection.ToServ), Nothing)
+        If Not HostServices.Send(CType(cmd, GUIConnection.ToServ), Nothing) AndAlso trayClosing Then ShutdownApp() ' no session to end: the Exit ends the program here
     End Sub
 
     ''' <summary>Sends a settings text (JSON) to the server, which stores and applies it.</summary>

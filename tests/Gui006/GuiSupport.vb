@@ -80,6 +80,14 @@ Friend NotInheritable Class GuiSupport
         End While
     End Sub
 
+    ''' <summary>The program's end after the tray's Exit undone for the tests that follow: its last step, held, is dropped.</summary>
+    Friend Shared Sub UndoExit()
+        frmError.frmErrorShowing = False
+        DropPosted()
+        Launcher.AppStartup.ShuttingDown = False
+        GetType(Launcher.AppStartup).GetField("trayClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+    End Sub
+
     ''' <summary>Runs the GUI's message loop until the condition holds or 10 seconds pass.</summary>
     Friend Shared Function WaitFor(ByVal condition As Func(Of Boolean)) As Boolean
         Dim until = Date.UtcNow.AddSeconds(10)

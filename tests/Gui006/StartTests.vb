@@ -68,7 +68,10 @@ Public Class StartTests
         End Using
     End Sub
 
-    ''' <summary>The tray icon shows the server stopped and, reconnected, serving again; the active log goes on after the restart.</summary>
+    ''' <summary>
+    ''' The tray icon shows the server stopped, whose Exit then ends the program, and, reconnected, serving again; the active log
+    ''' goes on after the restart.
+    ''' </summary>
     <Fact>
     Public Sub TheActiveLogShowsTheServersQueriesAlsoAfterARestart()
         Dim log As New Launcher.LogViewForm
@@ -83,6 +86,10 @@ Public Class StartTests
             HostServices.Send(GUIConnection.ToServ.StopServer, Nothing)
             Assert.True(ServerHost.WaitForExit(10000))
             Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 1))
+            frmError.frmErrorShowing = True ' holds the program's last step (Application.Exit) until it is dropped
+            Answering(Sub() tray.mnContExit.PerformClick(), Sub(d) d.DialogResult = DialogResult.Yes)
+            Assert.True(Launcher.AppStartup.ShuttingDown) ' the tray's Exit ends the program also with the server stopped
+            GuiSupport.UndoExit()
             server.Restart()
             Assert.True(GuiSupport.WaitFor(Function() tray.GetIconState = 0))
             Assert.True(GuiSupport.WaitFor(Function() DiagnosticLog.Enabled))
@@ -113,12 +120,8 @@ Public Class StartTests
             Answering(Sub() tray.mnContExit.PerformClick(), Sub(d) d.DialogResult = DialogResult.Yes)
             Assert.True(GuiSupport.WaitFor(Function() main.IsDisposed))
             Assert.True(Launcher.AppStartup.ShuttingDown)
-            frmError.frmErrorShowing = False
-            GuiSupport.DropPosted()
-            ' The program's end undone for the tests that follow.
+            GuiSupport.UndoExit()
             Launcher.AppStartup.TrayControllerInstance = Nothing
-            Launcher.AppStartup.ShuttingDown = False
-            GetType(Launcher.AppStartup).GetField("trayClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
         End Using
     End Sub
 
