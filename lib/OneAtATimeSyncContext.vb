@@ -25,7 +25,15 @@ Friend Class OneAtATimeSyncContext
         ' Posts made from inside a callback join this same queue.
         SynchronizationContext.SetSynchronizationContext(Me)
         Do
-            NextJob.Item1.Invoke(NextJob.Item2)
+            Try
+                NextJob.Item1.Invoke(NextJob.Item2)
+            Catch
+                SyncLock Q
+                    SynchronizationContext.SetSynchronizationContext(SavedContext)
+                    IsBusy = False
+                End SyncLock
+                Throw
+            End Try
             SyncLock Q
                 ' Count check and IsBusy reset share one lock, so a concurrent Post is either
                 ' queued before the check or starts its own loop; no job is stranded.
@@ -41,12 +49,17 @@ Friend Class OneAtATimeSyncContext
     End Sub
 
     Public Overrides Sub Send(d As SendOrPostCallback, state As Object)
-        Dim CrossThreadWaitHandle As New ManualResetEvent(False)
-        Post(Sub(dummy)
-                 d.Invoke(state)
-                 CrossThreadWaitHandle.Set()
-             End Sub, Nothing)
-        CrossThreadWaitHandle.WaitOne()
+        If SynchronizationContext.Current Is Me Then
+            d.Invoke(state)
+            Exit Sub
+        End If
+        Using CrossThreadWaitHandle As New ManualResetEvent(False)
+            Post(Sub(dummy)
+                     d.Invoke(state)
+                     CrossThreadWaitHandle.Set()
+                 End Sub, Nothing)
+            CrossThreadWaitHandle.WaitOne()
+        End Using
     End Sub
 
     ''' <summary>Runs the action after the jobs already waiting (the server's UI context).</summary>

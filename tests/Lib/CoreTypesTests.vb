@@ -34,6 +34,24 @@ Public Class SdnsIPTests
 
 End Class
 
+Public Class OneAtATimeSyncContextTests
+
+    <Fact>
+    Public Sub APostAfterAFailedCallbackStillRuns()
+        Dim saved = Threading.SynchronizationContext.Current
+        Try
+            Dim ctx As New OneAtATimeSyncContext
+            Assert.Throws(Of InvalidOperationException)(Sub() ctx.Post(Sub(s) Throw New InvalidOperationException("job failed"), Nothing))
+            Dim ran = False
+            ctx.Post(Sub(s) ran = True, Nothing)
+            Assert.True(ran)
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(saved)
+        End Try
+    End Sub
+
+End Class
+
 Public Class DomNameTests
 
     <Fact>
