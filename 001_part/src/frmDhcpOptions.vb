@@ -283,7 +283,7 @@ Public Class frmDhcpOptions
         End If
 
         If txtTFTP.Text.Trim.Length > 0 Then
-            If Not Net.IPAddress.TryParse(txtTFTP.Text, tmp) _
+            If Not Net.IPAddress.TryParse(txtTFTP.Text.Trim, tmp) _
                     OrElse tmp.AddressFamily <> Net.Sockets.AddressFamily.InterNetwork Then
                 TabControl1.SelectedTab = tabTFTP
                 MessageBox.Show("TFTP server IP address is invalid", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
