@@ -116,6 +116,7 @@ Public Class frmReservations
         frm.LoadGroups(Groups)
 
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub btnsRes_ClickedEdit() Handles btnsRes.ClickedEdit
@@ -130,6 +131,7 @@ Public Class frmReservations
         frm.LoadData(CType(lstRes.SelectedItems(0).Tag, dhcpReservation))
 
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub btnsRes_ClickedRemove() Handles btnsRes.ClickedRemove
