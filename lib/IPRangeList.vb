@@ -272,7 +272,7 @@ Friend Class IPACL
             If ss = "!" Then State = StateEnum.None
             Dim ipsn As IPRange = Nothing
             If IPRange.TryParse(ss, ipsn) Then
-                Items.Add(ipsn)
+                Add(ipsn)
             End If
         Loop
     End Sub

@@ -52,6 +52,18 @@ Public Class TransferTests
     End Sub
 
     <Fact>
+    Public Sub SubnetZeroAllowsTransfersFromEveryAddress()
+        Dim name = DomName.Parse("all.test", False)
+        Assert.True(ZoneApi.UpsertZoneAsync(name, ";$AllowZT 0.0.0.0/0" & vbLf &
+            "@ 3600 IN SOA ns1.all.test. hostmaster.all.test. 1 3600 600 1209600 300" & vbLf & "@ 3600 IN NS ns1.all.test." & vbLf, Nothing, -1).Result)
+        Try
+            Assert.Equal(3, Answers(Handle("192.0.2.7", ServerFixture.BuildQuery("all.test", DNSRecType.AXFR))).Count)
+        Finally
+            ZoneManager.RemoveZone(ZoneManager.Zones(name))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub IncrementalTransferSendsTheChangesSinceTheVersionHeld()
         Dim held = Zone.ZoneData.Soa
         Zone.RemoveRecordsAsync(Function(r) r.Name = DomName.Parse("www.xfr.test", False), "test").Wait()
