@@ -106,7 +106,7 @@ Friend Class BABuilder
     Public Sub AppendVZInt(v As Int64)
         Do
             Dim b As Int64 = v And 127
-            v = v >> 7
+            v = (v >> 7) And &H1FFFFFFFFFFFFFFL
             If v = 0 Then
                 Append(CType(b, Byte))
                 Exit Do
@@ -141,7 +141,7 @@ Friend Class BABuilder
 
     Public Sub EnsureCapacity(MinSize As Integer)
         If BA.Length < MinSize Then
-            Dim NewSize As Integer = BA.Length * 2
+            Dim NewSize As Integer = Math.Max(BA.Length * 2, 1)
             Do While NewSize < MinSize
                 NewSize *= 2
             Loop
