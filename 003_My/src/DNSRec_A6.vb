@@ -79,7 +79,8 @@ Public ReadOnly Property Data_PrefixName As DomName
 End Property
 
 Friend Overrides Function DataToMF() As String
-    Dim s = Data(0).ToString & " " & Data_AddrSuffix.ToString()
+    Dim s = Data(0).ToString
+    If Data(0) < 128 Then s &= " " & Data_AddrSuffix.ToString()
     If Data(0) > 0 Then
         s &= " " & Data_PrefixName.ToMFRecData()
     End If
