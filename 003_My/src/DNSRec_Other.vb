@@ -64,6 +64,7 @@ Friend Class DNSRec_NSEC3
                 Case Else : Return False
             End Select
             If p < 4 Then
+                If i >= rv.Length Then Return False
                 rv(i) = rv(i) Or (v << (3 - p))
             Else
                 rv(i) = rv(i) Or (v >> (p - 3))
