@@ -69,10 +69,11 @@ Friend Overrides Function TryParseMsgData(rdr As DNSPacketReader) As Boolean
         cnt += 1
     Loop
     Select Case Type
-        ' X25 needs exactly one string, HINFO and ISDN exactly two, and every other type at least
-        ' one.
+        ' X25 needs exactly one string, HINFO exactly two, ISDN one or two, and every other type
+        ' at least one.
         Case DNSRecType.X25 : If cnt <> 1 Then Return False
-        Case DNSRecType.HINFO, DNSRecType.ISDN : If cnt <> 2 Then Return False
+        Case DNSRecType.HINFO : If cnt <> 2 Then Return False
+        Case DNSRecType.ISDN : If cnt < 1 OrElse cnt > 2 Then Return False
         Case Else : If cnt = 0 Then Return False
     End Select
     rdr.CurPos = oldp
