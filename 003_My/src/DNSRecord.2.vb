@@ -108,6 +108,7 @@ Friend Class DNSRec_Like_SVCB
         Dim ix As Integer = 0
         Select Case key
             Case 0 'list
+                If value.Length Mod 2 <> 0 Then Return "*Invalid*"
                 Do While ix < value.Length
                     rv &= If(rv.Length > 0, sep, "") & ParamKeyName(value.GetUInt16(ix))
                     ix += 2
@@ -395,10 +396,10 @@ Friend Class NSECTypeBitMaps
                 win2 = 0
                 For b = 0 To 7
                     ' st advances through the sorted types as each one's bit is set.
-                    If st <= en AndAlso win * 256 + bm * 8 + b = CInt(sorted(st)) Then
+                    Do While st <= en AndAlso win * 256 + bm * 8 + b = CInt(sorted(st))
                         win2 = win2 Or 1 << (7 - b)
                         st += 1
-                    End If
+                    Loop
                 Next
                 bab.Append(CByte(win2))
             Next
