@@ -138,6 +138,15 @@ Friend Class IPRange
     End Function
 
     Public Function Length() As Double
+        If MaskSize = 255 Then
+            Dim fb As Byte() = Net.IPAddress.Parse(FirstIP.ToString).GetAddressBytes()
+            Dim lb As Byte() = Net.IPAddress.Parse(LastIP.ToString).GetAddressBytes()
+            Dim n As Double = 0
+            For k As Integer = 0 To fb.Length - 1
+                n = n * 256 + (CInt(lb(k)) - CInt(fb(k)))
+            Next
+            Return n + 1
+        End If
         ' For a subnet with bit size 32, a /24 gives 2^(32-24) = 256 addresses.
         Return 2 ^ (FirstIP.BitSize - MaskSize)
     End Function
