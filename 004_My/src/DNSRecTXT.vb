@@ -110,6 +110,7 @@ Friend Class DNSRec_like_TXT
                 header += 1
                 pos += Data(pos) + 1
             Loop
+            If pos >= Data.Length Then Throw New ArgumentException("Invalid data field index")
             Return DNSCharStr.FromBytes(Data, pos + 1, CInt(Data(pos))).ToString
         End If
     End Function
