@@ -39,7 +39,7 @@ Friend MustInherit Class DNSRecord
         Dim rr = DirectCast(MemberwiseClone(), DNSRecord)
         rr.Name = newName
         ' And 255 makes Revision wrap from 255 to 0 instead of overflowing the Byte conversion.
-        Revision = CByte((Revision + 1) And 255)
+        rr.Revision = CByte((rr.Revision + 1) And 255)
         Return rr
     End Function
 
