@@ -67,6 +67,8 @@ Public Class frmError
                    MsgBoxStyle.Critical, My.Application.Info.Title)
             ' The dialog stays open so the report can still be copied by hand.
             Exit Sub
+        Finally
+            wc.Dispose()
         End Try
         MsgBox("Thank you!" & vbCrLf & vbCrLf &
                "We have received the error information and will" + vbCrLf + "try to resolve this as quickly as possible.",
