@@ -95,7 +95,7 @@ Friend Class ByteWriter
     Public Sub WriteVarInt(ByVal value As Long)
         Do
             Dim low = value And 127
-            value >>= 7
+            value = (value >> 7) And &H1FFFFFFFFFFFFFFL
             If value = 0 Then
                 WriteByte(CByte(low))
                 Exit Do
@@ -133,7 +133,7 @@ Friend Class ByteWriter
     ''' </summary>
     Public Sub EnsureCapacity(ByVal required As Integer)
         If data.Length < required Then
-            Dim newCapacity = data.Length * 2
+            Dim newCapacity = Math.Max(data.Length * 2, 1)
             While newCapacity < required
                 newCapacity *= 2
             End While
