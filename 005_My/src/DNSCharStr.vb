@@ -233,10 +233,17 @@ Friend Structure DNSCharStr
     '
     Friend Function GetLenAndBytes() As Byte()
         If (Bytes Is Nothing) OrElse (Bytes.Length = 0) Then Return New Byte() {&H0}
-        ' One extra slot holds the length byte in front of the data.
-        Dim ToBA(0 To Bytes.Length) As Byte
-        ToBA(0) = CByte(Bytes.Length)
-        Array.Copy(Bytes, 0, ToBA, 1, Bytes.Length)
+        ' One extra slot per piece of up to 255 bytes holds that piece's length byte, as in
+        ' AppendToBABuilder.
+        Dim Pieces As Integer = (Bytes.Length + 254) \ 255
+        Dim ToBA(0 To Bytes.Length + Pieces - 1) As Byte
+        Dim Pos As Integer = 0
+        For Skipped As Integer = 0 To Bytes.Length - 1 Step 255
+            Dim n As Integer = Math.Min(255, Bytes.Length - Skipped)
+            ToBA(Pos) = CByte(n)
+            Array.Copy(Bytes, Skipped, ToBA, Pos + 1, n)
+            Pos += n + 1
+        Next 'Skipped
         Return ToBA
     End Function
     '
