@@ -267,10 +267,12 @@ Friend NotInheritable Class DnsKeyTools
             Dim key As DnsKeyPair
             If XmlAttributes.GetBoolAttribute(state.Element, StringTable.GetString(-1683175120), False) Then
                 If passphrase Is Nothing Then
-                    Dim context As New PassphraseDialogContext With {.State = state, .Form = New PassphraseForm}
-                    AddHandler context.Form.FormClosing, AddressOf context.OnFormClosing
-                    If context.Form.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
-                    passphrase = context.Form.textBox1.Text.Trim
+                    Using dialog As New PassphraseForm
+                        Dim context As New PassphraseDialogContext With {.State = state, .Form = dialog}
+                        AddHandler context.Form.FormClosing, AddressOf context.OnFormClosing
+                        If context.Form.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
+                        passphrase = context.Form.textBox1.Text.Trim
+                    End Using
                 End If
                 key = New DnsKeyPair(KeyFormats.Parse(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, DecryptKeyBlob(state.KeyData, passphrase))
             Else
