@@ -46,7 +46,7 @@ Partial Friend NotInheritable Class DnsRecordEditor
         Me.PreferenceLabel.Name = "Label1"
         Me.PreferenceLabel.Size = New System.Drawing.Size(62, 13)
         Me.PreferenceLabel.TabIndex = 0
-        Me.PreferenceLabel.Text = "Text string:"
+        Me.PreferenceLabel.Text = "Preference:"
         '
         'ExchangeLabel
         '
@@ -55,7 +55,7 @@ Partial Friend NotInheritable Class DnsRecordEditor
         Me.ExchangeLabel.Name = "Label3"
         Me.ExchangeLabel.Size = New System.Drawing.Size(39, 13)
         Me.ExchangeLabel.TabIndex = 1
-        Me.ExchangeLabel.Text = "Order:"
+        Me.ExchangeLabel.Text = "Exchange:"
         '
         'PreferenceBox
         '
