@@ -36,6 +36,8 @@ Public Class ValidationTests
                                                                                                                     tlsa2.txtMatch.Text = "1"
                                                                                                                     tlsa2.txtCert.Text = "0g"
                                                                                                                 End Sub).Single())
+        Dim tlsa3 As New DnsTlsaEditor.TlsaRecordDialog
+        Assert.Equal("Invalid port number", Refused(tlsa3, DNSRecType.TLSA, Sub() tlsa3.txtPort.Text = "70000").Single())
         Dim named As New IpAddressPage
         Assert.Equal("Name is not a valid domain name", Refused(named, DNSRecType.A, Sub()
                                                                                           named.txtName.Text = New String("x"c, 64) & ".example.com"

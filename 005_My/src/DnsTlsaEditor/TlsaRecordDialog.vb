@@ -64,6 +64,8 @@ PARSED:
     Protected Overrides Function ValidateInput() As Boolean
         If Not txtPort.ReadOnly Then
             If txtPort.Text.Length = 0 Then DnsApplication.Program.ShowError("Port number is required") : Return False
+            Dim port As UInt16
+            If Not UInt16.TryParse(txtPort.Text.Trim(), port) Then DnsApplication.Program.ShowError("Invalid port number") : Return False
             If ddProtocol.Text.Trim().Length = 0 Then DnsApplication.Program.ShowError("Protocol is required") : Return False
             If ddProtocol.Text.Trim().Contains(" ") Or ddProtocol.Text.Trim().Contains(".") Then DnsApplication.Program.ShowError("Invalid protocol") : Return False
             If txtServer.Text.Trim().Length = 0 Then DnsApplication.Program.ShowError("Server host name is required") : Return False
