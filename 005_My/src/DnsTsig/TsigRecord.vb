@@ -121,9 +121,11 @@ Partial Class TsigRecord
                 Return Nothing
         End Select
 
-        hmac.Key = _secret
+        Using hmac
+            hmac.Key = _secret
 
-        Return hmac.ComputeHash(data)
+            Return hmac.ComputeHash(data)
+        End Using
     End Function
 
     Friend Function GetAlgorithmName() As WelviLix.SimpleDNS.DomName
