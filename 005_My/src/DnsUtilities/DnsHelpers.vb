@@ -269,7 +269,7 @@ Module DnsHelpers
         If d.EndsWith(DomName.IP6Arpa) Then
             ' Needs between 1 and 32 nibble labels in front of the two ip6.arpa labels. Each label
             ' must be exactly one lowercase hex digit.
-            If l < 3 Or l > 33 Then Return Nothing
+            If l < 3 Or l > 34 Then Return Nothing
             Dim buf() As Byte = d.GetBytes
             Dim a As Integer = l - 2
             Dim x As Integer
