@@ -26,7 +26,7 @@ Partial Friend NotInheritable Class DomainRecordForm
             .AutoSize = False,
             .Height = 50,
             .Width = NumericUpDownPriority.Width,
-            .LinkArea = New LinkArea(189, 10)
+            .LinkArea = New LinkArea(75, 10)
         }
         AddHandler lnk.LinkClicked,
             Sub(sender_ As Object, e_ As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
