@@ -62,7 +62,7 @@ Friend NotInheritable Class IpEntryDialog
 
   Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
     If Not StartAddress.IsValid() Then
-      If RangeRadio.Checked Then
+      If Ipv4Radio.Checked Then
         Messages.ShowError("Invalid IP address")
       Else
         Messages.ShowError("Invalid IPv6 address")

@@ -62,7 +62,7 @@ Public Class ValidationTests
                                                       End Sub, Function(f) CType(dlg.AcceptButton, Button))
                 Assert.NotEqual(DialogResult.OK, dlg.DialogResult)
             End Using
-            Assert.Equal(If(c(0) = "r", "'To' ip must be larger than or equal to 'from' ip", "Invalid IPv6 address"), msgs.Single())
+            Assert.Equal(If(c(0) = "r", "'To' ip must be larger than or equal to 'from' ip", "Invalid IP address"), msgs.Single())
         Next
     End Sub
 
