@@ -321,6 +321,7 @@ Partial Public NotInheritable Class RecordOptionsForm
                 If FifthRadioButton.Checked Then FifthRadioButton.Focus()
                 If TenthRadioButton.Checked Then TenthRadioButton.Focus()
                 If NinthRadioButton.Checked Then NinthRadioButton.Focus()
+                If GetLastRadio.Checked Then GetLastRadio.Focus()
             Case StringTable.GetString(-1683164276)
                 ' Both option labels on this page depend on the record kind chosen on the previous
                 ' page.
