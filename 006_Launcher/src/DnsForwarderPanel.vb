@@ -69,10 +69,11 @@ Partial Public NotInheritable Class DnsForwarderPanel
 
     Private Sub AdvancedButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles AdvancedButton.Click
-        Dim dlg As New ExclusionsDialog()
-        dlg.LoadState(exclusionState)
-        If dlg.ShowDialog() = DialogResult.OK Then
-            exclusionState = dlg.SaveState()
-        End If
+        Using dlg As New ExclusionsDialog()
+            dlg.LoadState(exclusionState)
+            If dlg.ShowDialog() = DialogResult.OK Then
+                exclusionState = dlg.SaveState()
+            End If
+        End Using
     End Sub
 End Class
