@@ -76,7 +76,7 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
                     ErrCtrl = UserNameBox
                     Exit Sub
                 End If
-                If UserNameBox.Text.IndexOfAny("abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ01234567890-._".ToCharArray) >= 0 Then
+                If String.Concat(UserNameBox.Text.Split("abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ01234567890-._".ToCharArray)).Length > 0 Then
                     ErrText = "Not a valid FQDN"
                     ErrCtrl = UserNameBox
                     Exit Sub
@@ -204,9 +204,10 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
         TestButton.Enabled = False
     End Sub
     Private Sub TestButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TestButton.Click
-        Dim wnd As New DomainActionForm
-        wnd.SetCount(testPort)
-        wnd.SetDomain(testDomain)
-        wnd.ShowDialog()
+        Using wnd As New DomainActionForm
+            wnd.SetCount(testPort)
+            wnd.SetDomain(testDomain)
+            wnd.ShowDialog()
+        End Using
     End Sub
 End Class

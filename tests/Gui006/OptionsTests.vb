@@ -117,6 +117,16 @@ Public Class OptionsTests
             p.ServerBox.Text = "ftp://dns.example/"
             p.ValidateInput(msg, ctl)
             Assert.Equal("The URL must start with ""http://"" or ""https://""", msg)
+            msg = ""
+            p.ServerBox.Text = "https://dns.example/"
+            p.AuthModeBox.SelectedIndex = 3
+            p.BootstrapIpsCheckBox.Checked = False
+            p.UserNameBox.Text = "host1.example.com"
+            p.ValidateInput(msg, ctl)
+            Assert.Equal("", msg)
+            p.UserNameBox.Text = "host 1.example.com"
+            p.ValidateInput(msg, ctl)
+            Assert.Equal("Not a valid FQDN", msg)
         End Using
         msg = "" : ctl = Nothing
         Using p As New Launcher.ReportOptionPage
