@@ -240,7 +240,9 @@ Friend Structure DomName
     ''' Compares as many leftmost labels of this name as swDom has.
     ''' </summary>
     Friend Function StartsWith(ByVal swDom As DomName) As Boolean
-        Return GetSegments(0, swDom.SegmentCount) = swDom
+        Dim swCt As Integer = swDom.SegmentCount
+        If swCt > SegmentCount() Then Return False
+        Return GetSegments(0, swCt) = swDom
     End Function
 
     ''' <summary>
@@ -691,9 +693,8 @@ Friend Structure DomName
     ''' prefix the shorter label sorts first, and then the name with fewer bytes.
     ''' </summary>
     Friend Function CompareTo(ByVal other As DomName) As Integer Implements IComparable(Of DomName).CompareTo
-        ' Names on one array differ only in offset and are suffixes of one another. The larger
-        ' offset, with fewer labels, sorts first.
-        If OBytes Is other.OBytes Then Return (-OffSet.CompareTo(other.OffSet))
+        ' Names on one array at the same offset are the same name.
+        If OBytes Is other.OBytes AndAlso OffSet = other.OffSet Then Return 0
         Dim rp As Integer = OffSet
         Dim op As Integer = other.OffSet
         While rp < OBytes.Length AndAlso op < other.OBytes.Length
