@@ -35,6 +35,9 @@ Public NotInheritable Class DomainActionForm
             Return
         End If
         Enabled = False
+        Dim ok As Boolean
+        Dim msg As String
+        Try
 
         Dim JObj As New Json.Object
         ' The numeric ID follows the domain after a colon, so name "a.com" with ID 7 is sent as
@@ -45,12 +48,13 @@ Public NotInheritable Class DomainActionForm
 
         Dim res = AppInfo.ExecCommand(Commands.CommandId.AddAutoHKSchedule, JObj.EncodeJson(False, 0))
         Dim jres = Encoding.UTF8.GetString(res)
-        Dim msg As String
         Dim ofs = 0
         JObj = CType(Json.Parse(jres, ofs), Json.Object)
-        Dim ok = JObj.GetBool("OK")
+        ok = JObj.GetBool("OK")
         msg = JObj.GetString("Msg")
-        Enabled = True
+        Finally
+            Enabled = True
+        End Try
         ' The dialog closes only on success, so after an error the user can pick another company
         ' and retry.
         If ok Then
