@@ -76,7 +76,7 @@ Public NotInheritable Class OptionsDialog
         For I = 0 To Pages.Length - 1
             PagePanel.Controls.Add(Pages(I))
             If Pages(I).Height <= PagePanel.Height Then
-                Pages(I).Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
+                Pages(I).Dock = DockStyle.Fill
             Else
                 Pages(I).Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
             End If
