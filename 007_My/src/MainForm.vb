@@ -27,6 +27,7 @@ Public NotInheritable Class MainForm
 
   Friend Sub LoadFile(ByVal fileName As String)
     Dim f As New FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite, 4096, FileOptions.SequentialScan)
+    Try
 
     Dim len As Integer
     Dim b(1023) As Byte
@@ -145,7 +146,10 @@ Public NotInheritable Class MainForm
 
     Me.StatusMessage.Text = CStr(Me.records.Count) & " rows loaded"
 
-    Cursor = Cursors.Default
+    Finally
+      f.Close()
+      Cursor = Cursors.Default
+    End Try
   End Sub
 
 
