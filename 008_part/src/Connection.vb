@@ -145,13 +145,13 @@ Partial Friend NotInheritable Class Connection
         SendMessage(typ, System.Text.Encoding.UTF8.GetBytes(s))
     End Sub
     Friend Sub SendEmptyMessage(ByVal typ As MsgType)
-        Static Data1 As Byte() = New Byte(0 To 4) {}
+        Dim Data1 As Byte() = New Byte(0 To 4) {}
         Data1(0) = CByte(typ)
         Array.Clear(Data1, 1, 4)
         SendBytes(Data1)
     End Sub
     Friend Sub SendByteMessage(ByVal typ As MsgType, ByVal b As Byte)
-        Static Data2 As Byte() = New Byte(0 To 5) {}
+        Dim Data2 As Byte() = New Byte(0 To 5) {}
         Data2(0) = CByte(typ)
         Array.Clear(Data2, 1, 3)
         Data2(4) = 1
