@@ -178,6 +178,7 @@ Friend NotInheritable Class PluginSettings
     Dim rule As DnsRules.RuleBase
     Dim ruleGroup As DnsRules.CompositeRule
     Dim i As Integer
+    Dim neverAsk As Boolean = False
 
     AskDNSWhen = New DnsRules.CompositeRule
     AskDNSWhen.MatchAll = True
@@ -235,7 +236,7 @@ Friend NotInheritable Class PluginSettings
       ruleGroup = New DnsRules.CompositeRule
       ruleGroup.MatchAll = False
       For i = 0 To typeNames.Length - 1
-        ModuleDNSRecTypes.TryParseDNSRecType(typeNames(i), recType)
+        If Not ModuleDNSRecTypes.TryParseDNSRecType(typeNames(i).Trim(), recType) Then Continue For
         rule = DnsRules.CreateRule(RecordKind.RRType)
         DirectCast(rule, DnsRules.RecordTypeRule).RecordType = recType
         ruleGroup.SubRules.Add(rule)
@@ -260,7 +261,7 @@ Friend NotInheritable Class PluginSettings
         If ruleGroup.SubRules.Count > 0 Then
           AskDNSWhen.SubRules.Add(ruleGroup)
         Else
-          AskDNS = TriState.False
+          neverAsk = True
         End If
       End If
     End If
@@ -268,8 +269,8 @@ Friend NotInheritable Class PluginSettings
     AskDNSWhen.Flatten()
 
     ' No conditions means Always, and any condition means When. A plug-in with only Domain "."
-    ' loads as Always.
-    AskDNS = If(AskDNSWhen.SubRules.Count = 0, TriState.True, TriState.UseDefault)
+    ' loads as Always. A restricted ACL with no ranges and no Recur flag gives Never.
+    AskDNS = If(neverAsk, TriState.False, If(AskDNSWhen.SubRules.Count = 0, TriState.True, TriState.UseDefault))
   End Sub
 
   Friend Sub LoadConfigFile()

@@ -80,6 +80,12 @@ Public Class PluginConfigTests
     End Sub
 
     <Fact>
+    Public Sub OlderXmlWithAnAclOfNoAddressesNeverAsksThePlugin()
+        Dim c = PlugInCollection.Load("<config Version=""5.1.0.0""><PlugIn DisplayName=""Host"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000012"" DLL=""h.dll"" TypeName=""H"" RRTypes=""A""><ACL none=""true"" /></PlugIn></config>")
+        Assert.Equal(TriState.False, c.Instances(0).AskDNS)
+    End Sub
+
+    <Fact>
     Public Sub OlderXmlSettingsBecomeRules()
         Dim c = PlugInCollection.Load(
             "<config Version=""5.1.0.0""><PlugIn DisplayName=""Host"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000002"" DLL=""h.dll"" TypeName=""H"" Domain=""example.com"" RRTypes=""A,MX"">" &
