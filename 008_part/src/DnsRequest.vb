@@ -225,21 +225,30 @@ Friend NotInheritable Partial Class DnsRequest
                                 IsRecursionAllowed, DnssecOk, False, Nothing)
 
         Dim original As DnsRequest = Nothing
-        If Transport = Transport2.UDP AndAlso PendingRequests.TryGetValue(Me, original) Then
-            original.ActiveQuery.Touch(Timestamp.Now())
-            If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Duplicate request ignored - still working on original.", False)
-            DnsStatistics.RepeatRequests += 1
-            Return New Byte(-1)() {}
-        End If
+        SyncLock PendingRequests
+            If Transport = Transport2.UDP AndAlso PendingRequests.TryGetValue(Me, original) Then
+                original.ActiveQuery.Touch(Timestamp.Now())
+                If DiagnosticLog.Enabled Then DiagnosticLog.Write(0, "-> Duplicate request ignored - still working on original.", False)
+                DnsStatistics.RepeatRequests += 1
+                Return New Byte(-1)() {}
+            End If
+        End SyncLock
 
         Dim resolveTask As Task(Of DnsMessage2) = ActiveQuery.ResolveAsync(cancel)
         Dim reply As DnsMessage2
         If resolveTask.IsCompleted Then
             reply = resolveTask.Result
         Else
-            PendingRequests.Add(Me)
-            reply = Await resolveTask
-            PendingRequests.Remove(Me)
+            SyncLock PendingRequests
+                PendingRequests.Add(Me)
+            End SyncLock
+            Try
+                reply = Await resolveTask
+            Finally
+                SyncLock PendingRequests
+                    PendingRequests.Remove(Me)
+                End SyncLock
+            End Try
         End If
 
         Return If(reply Is Nothing, New Byte(-1)() {}, New Byte()() {reply.GetReplyBytes(Me)})

@@ -138,9 +138,14 @@ Public Class DnsRequestTests
             Dim repeats = DnsStatistics.RepeatRequests
             Assert.Empty(Handle(q).Result)
             Assert.Equal(repeats + 1, DnsStatistics.RepeatRequests)
+            ' The listeners hand requests on from pool threads, many at once.
+            Dim others(1999) As Task(Of Byte()())
+            Parallel.For(0, others.Length, Sub(i) others(i) = Handle(ServerFixture.BuildQuery("h" & i & ".pending.test", DNSRecType.A, id:=CUShort(i))))
             plugin.Answer.SetResult(New LookupResult(Of SdnsIP) With {.Value = SdnsIP.Parse("192.0.2.7"), .TTL = 60})
             Dim answer = ServerFixture.Records(ServerFixture.ParseReply(first.Result.Single()), 1).Single()
             Assert.Equal("pending.test A 192.0.2.7", answer.Text)
+            Assert.True(Task.WaitAll(others, 20000))
+            Assert.Empty(DnsRequest.PendingRequests)
         Finally
             PluginManager.Plugins.RemovePlugin(host._pluginConfig.Id)
         End Try
