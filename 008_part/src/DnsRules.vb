@@ -447,7 +447,7 @@ Friend NotInheritable Class DnsRules
             Next
             res &= ";" & If(AllDates, "A", "I")
             If Not AllDates Then
-                res &= ";" & StartDate.ToString("yyyy-MM-dd") & ";" & EndDate.ToString("yyyy-MM-dd")
+                res &= ";" & StartDate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & ";" & EndDate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture)
             End If
             Return res
         End Function
