@@ -109,7 +109,7 @@ Public NotInheritable Class DnsStatistics
     ''' </summary>
     Public Shared Sub CountRequest()
         AdvanceSecond()
-        CurrentSecondCount += 1
+        If CurrentSecondCount < UShort.MaxValue Then CurrentSecondCount += 1
     End Sub
     Friend Shared Sub SendRequestsPerSecondHistory(ByVal conn As Connection)
         ' Layout is a type byte 3, an Int32 length 120, then 60 UShort counts, 125 bytes in all.
