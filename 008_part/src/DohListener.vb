@@ -107,7 +107,15 @@ Public NotInheritable Class DohListener
                 Exit Sub
             End If
             qdns = New Byte(CInt(ctx.Request.ContentLength64) - 1) {}
-            ctx.Request.InputStream.Read(qdns, 0, CInt(ctx.Request.ContentLength64))
+            Dim total As Integer = 0
+            While total < qdns.Length
+                Dim n As Integer = Await ctx.Request.InputStream.ReadAsync(qdns, total, qdns.Length - total)
+                If n = 0 Then
+                    SendError(ctx, 400, "DNS message is incomplete")
+                    Exit Sub
+                End If
+                total += n
+            End While
         Else
             SendError(ctx, 405, "Method not allowed - GET or POST only")
             Exit Sub
@@ -131,9 +139,14 @@ Public NotInheritable Class DohListener
             If s IsNot Nothing Then
                 Dim parts As String() = s.Split(","c)
                 ' The last entry is the one added by the nearest proxy.
-                s = parts(parts.Length - 1)
-                Dim idx As Integer = s.IndexOf(":")
-                If idx > 0 Then s = s.Substring(0, idx)
+                s = parts(parts.Length - 1).Trim()
+                If s.StartsWith("[") Then
+                    Dim endIdx As Integer = s.IndexOf("]")
+                    If endIdx > 0 Then s = s.Substring(1, endIdx - 1)
+                Else
+                    Dim idx As Integer = s.IndexOf(":")
+                    If idx > 0 AndAlso idx = s.LastIndexOf(":") Then s = s.Substring(0, idx)
+                End If
                 ipa = SdnsIP.Parse(s)
             End If
         End If

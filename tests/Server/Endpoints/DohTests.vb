@@ -35,6 +35,23 @@ Public Class DohTests
     End Sub
 
     <Fact>
+    Public Sub ClientBehindAProxyMayHaveAnIpv6Address()
+        Dim ep = ServerHost.Settings.ListenEndpoints.Single(Function(e) e.Kind = DnsEndpoint.EndpointType.DoH AndAlso e.Port = Endpoints.DohPort)
+        ep.BehindProxy = True
+        Try
+            Dim req = DirectCast(Net.WebRequest.Create(Url(False) & "?dns=" & Base64Url(ServerFixture.BuildQuery("www.example.com", DNSRecType.A))), Net.HttpWebRequest)
+            req.Headers("X-Forwarded-For") = "192.0.2.1, 2001:db8::1"
+            req.Timeout = 10000
+            Using resp = req.GetResponse(), ms As New IO.MemoryStream
+                resp.GetResponseStream().CopyTo(ms)
+                Assert.Equal("192.0.2.80", Endpoints.FirstAnswer(ms.ToArray()))
+            End Using
+        Finally
+            ep.BehindProxy = False
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BadRequestsGetTheListenersErrors()
         Dim response = ServerFixture.BuildQuery("www.example.com", DNSRecType.A)
         response(2) = response(2) Or CByte(128)
