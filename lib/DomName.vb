@@ -287,8 +287,8 @@ Partial Public Structure DomName
         If wcDom.OBytes(wcDom.OffSet + 1) <> &H2A Then Return False
 
         Dim parentDom As DomName = wcDom.Parent
-        ' Any name that is the parent itself, or lies below it at any depth, matches.
-        Return other.EndsWith(parentDom)
+        ' Any name that lies strictly below the parent, at any depth, matches.
+        Return other.ByteLength > parentDom.ByteLength AndAlso other.EndsWith(parentDom)
     End Function
 
     ''' <summary>
@@ -326,6 +326,7 @@ Partial Public Structure DomName
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Function StartsWith(ByVal swDom As DomName) As Boolean
+        If swDom.SegmentCount > SegmentCount() Then Return False
         Return GetSegments(0, swDom.SegmentCount) = swDom
     End Function
 
@@ -921,10 +922,9 @@ Partial Public Structure DomName
     Friend Function CompareTo(ByVal other As DomName) As Integer Implements IComparable(Of DomName).CompareTo
         ' Orders names label by label from the leftmost label, with bytes compared unsigned and
         ' case-sensitive. CompareCanonical gives DNS hierarchy order.
-        If OBytes Is other.OBytes Then
-            ' Two views on one array are suffixes of each other, so a smaller offset means more
-            ' labels and sorts after. This matches the length rule at the end.
-            Return -CInt(OffSet).CompareTo(other.OffSet)
+        If OBytes Is other.OBytes AndAlso OffSet = other.OffSet Then
+            ' Two views on one array at the same offset are the same name.
+            Return 0
         End If
 
         Dim i As Integer
@@ -1150,6 +1150,7 @@ Partial Public Structure DomName
                 End If
                 pos += 1
 
+                If digit > (Integer.MaxValue - i) \ w Then Return False
                 i += digit * w
 
                 'k3 = 36*k-bias
@@ -1161,10 +1162,12 @@ Partial Public Structure DomName
                     w2 = k3 - z
                 End If
                 If digit < w2 Then Exit Do
+                If w > Integer.MaxValue \ (36 - w2) Then Return False
                 w *= 36 - w2
                 k3 += 36
             Loop
             z = PunyAdapt(i - oldi, b + 1, oldi = 0)
+            If i \ (b + 1) > 65535 - n Then Return False
             n += i \ (b + 1)
             ' The result is built with ChrW, so only code points up to 65535 are accepted.
             If n < 0 Or n > 65535 Then Return False
