@@ -186,23 +186,33 @@ Friend NotInheritable Class IpRange
     Public Function GetAddressCount() As Double
         ' A Double is used because IPv6 counts can reach 2^128. With a 32-bit family and prefix
         ' 24, this gives 2^8 = 256.
+        If IsUnmasked() Then
+            Dim fb As Byte() = IPAddress.Parse(First.ToString).GetAddressBytes()
+            Dim lb As Byte() = IPAddress.Parse(Last.ToString).GetAddressBytes()
+            Dim n As Double = 0
+            For i As Integer = 0 To fb.Length - 1
+                n = n * 256 + (CInt(lb(i)) - CInt(fb(i)))
+            Next
+            Return n + 1
+        End If
         Return Math.Pow(2, First.BitSize - PrefixLength)
     End Function
 
     Friend Shared Function Intersect(range1 As IpRange, range2 As IpRange) As IpRange
-        ' The result runs from the lower First to the higher Last of the two inputs. It is always
-        ' an unmasked range.
+        ' The result runs from the higher First to the lower Last of the two inputs. It is always
+        ' an unmasked range, or Nothing when the inputs do not overlap.
         Dim l, h As SdnsIP
-        If range1.First.CompareTo(range2.First) < 0 Then
+        If range1.First.CompareTo(range2.First) > 0 Then
             l = range1.First
         Else
             l = range2.First
         End If
-        If range1.Last.CompareTo(range2.Last) > 0 Then
+        If range1.Last.CompareTo(range2.Last) < 0 Then
             h = range1.Last
         Else
             h = range2.Last
         End If
+        If l.CompareTo(h) > 0 Then Return Nothing
         Return New IpRange(l, h)
     End Function
 End Class
