@@ -44,6 +44,8 @@ Partial Friend NotInheritable Class PlugInHost
 			ReportError("StartService", ex)
 			Exit Sub
 		End Try
+		' A stop during the await leaves the state at Stopped.
+		If _state <> PlugInState.Starting Then Exit Sub
 		_state = PlugInState.Started
 		DiagnosticLog.Write(LogEventType.Event_Information, "Started plug-in """ + _pluginConfig.DisplayName + """", False)
 	End Sub
@@ -403,7 +405,14 @@ Partial Friend NotInheritable Class PlugInHost
 			Exit Function
 		End If
 		If ip.IsIPv4 Then
-			lookFor = DomName.Parse(ip.GetBytes()(3).ToString, True) & revZone.ZoneName
+			' The octets below the zone's range are written in reverse order under the zone name.
+			Dim b As Byte() = ip.GetBytes()
+			Dim n As Integer = Math.Max(1, (32 - CInt(revZone.ZoneSettings.GetReverseSn().MaskSize)) \ 8)
+			Dim s As String = b(3).ToString
+			For k As Integer = 2 To 4 - n Step -1
+				s &= "." & b(k).ToString
+			Next
+			lookFor = DomName.Parse(s, True) & revZone.ZoneName
 		Else
 			' The 32 hex nibbles are written in reverse order, each followed by a dot, and placed
 			' under ip6.arpa rather than the zone name.

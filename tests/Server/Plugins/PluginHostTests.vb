@@ -103,6 +103,21 @@ Public Class PluginHostTests
     End Sub
 
     <Fact>
+    Public Sub PtrOfAPluginGoesUnderAReverseZoneOfA16Range()
+        Dim zone = DomName.Parse("51.198.in-addr.arpa", False)
+        Assert.True(ZoneApi.UpsertZoneAsync(zone, "@ 3600 IN SOA ns1.dhcp.test. hostmaster.dhcp.test. 1 3600 600 1209600 300", Nothing, -1).Result)
+        Dim p As New TestPlugin
+        Try
+            Using TestPlugin.Load((p, New PluginSettings With {.DisplayName = "ptr", .AskDNS = TriState.False}))
+                Assert.True(p.Host.UpdatePTR(SdnsIP.Parse("198.51.100.7"), DomName.Parse("pc7.dhcp.test", False), 60, "").Wait(10000))
+                Assert.Equal("NoError | 7.100.51.198.in-addr.arpa PTR pc7.dhcp.test", Answer("7.100.51.198.in-addr.arpa", DNSRecType.PTR))
+            End Using
+        Finally
+            ZoneManager.RemoveZone(ZoneManager.Zones(zone))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub HostPluginAnswersBeforeOrAfterTheZonesAndIsLogged()
         Dim p As New TestPlugin With {.Address = SdnsIP.Parse("192.0.2.7"), .Text = "hello", .Reverse = DomName.Parse("host.plugin.test", False)}
         Dim log = ServerHost.Settings.ActiveLogBuffer
