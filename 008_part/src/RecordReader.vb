@@ -18,6 +18,7 @@ Friend Module RecordReader
             Dim pos As Int32 = rr.Offset
             ' The record body is read from a slice taken at the current offset.
             r.ReadFromStream(rr.Slice(pos))
+            rr.ReadBytes(r.DataLength)
 
             ' pos now holds the length of the trailing UTF-8 text. Zero or less means Data is left
             ' unset.
