@@ -451,6 +451,14 @@ Friend Class IPRange
     End Function
 
     Public Function Length() As Double
+        If MaskSize = 255 Then
+            Dim fb = FirstIP.GetBytes(), lb = LastIP.GetBytes()
+            Dim n As Double = 0
+            For k = 0 To fb.Length - 1
+                n = n * 256 + (CInt(lb(k)) - CInt(fb(k)))
+            Next
+            Return n + 1
+        End If
         Return 2 ^ CByte(FirstIP.BitSize - MaskSize)
     End Function
 
