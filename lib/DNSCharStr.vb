@@ -210,14 +210,14 @@ Friend Structure DNSCharStr
     End Function
 
     ''' <summary>
-    ''' A blank value gives a single zero length byte. Values longer than 255 make CByte throw.
+    ''' A blank value gives a single zero length byte. Values longer than 255 bytes are split into
+    ''' length-prefixed pieces, as AppendToBABuilder writes them.
     ''' </summary>
     Friend Function GetLenAndBytes() As Byte()
         If Bytes Is Nothing OrElse Bytes.Length = 0 Then Return New Byte(0) {}
-        Dim rv(Bytes.Length) As Byte
-        rv(0) = CByte(Bytes.Length)
-        Array.Copy(Bytes, 0, rv, 1, Bytes.Length)
-        Return rv
+        Dim b As New BABuilder()
+        AppendToBABuilder(b)
+        Return b.ToBytes()
     End Function
 
     ''' <summary>
