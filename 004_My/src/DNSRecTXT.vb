@@ -71,10 +71,11 @@ Friend Class DNSRec_like_TXT
             Count += 1
         End While
         Select Case Type
-            ' Each type has its own rule: X25 takes exactly one string, HINFO and ISDN exactly
-            ' two, and all others at least one.
+            ' Each type has its own rule: X25 takes exactly one string, HINFO exactly two, ISDN
+            ' one or two (the subaddress is optional), and all others at least one.
             Case DNSRecType.X25 : If Count <> 1 Then Return False
-            Case DNSRecType.HINFO, DNSRecType.ISDN : If Count <> 2 Then Return False
+            Case DNSRecType.HINFO : If Count <> 2 Then Return False
+            Case DNSRecType.ISDN : If Count < 1 OrElse Count > 2 Then Return False
             Case Else : If Count = 0 Then Return False
         End Select
         ' The message is only validated in the loop above. The whole data is then copied raw from

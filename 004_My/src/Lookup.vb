@@ -254,7 +254,7 @@ Friend Class LookupParser
                 sb.AppendLine("    Operating system: """ & Rec.DataToString(1, OutputNative) & """")
             Case DNSRecType.ISDN
                 sb.AppendLine("    ISDN phone number and DDI: """ & Rec.DataToString(0, OutputNative) & """")
-                sb.AppendLine("    ISDN subaddress: """ & Rec.DataToString(1, OutputNative) & """")
+                If Rec.DataFieldCount > 1 Then sb.AppendLine("    ISDN subaddress: """ & Rec.DataToString(1, OutputNative) & """")
             Case DNSRecType.X25
                 sb.AppendLine("    X.25 PSDN address: """ & Rec.DataToString(0, OutputNative) & """")
             Case DNSRecType.TXT
