@@ -213,14 +213,14 @@ Friend Structure DomName
         Return ((OBytes Is Nothing OrElse OBytes.Length - OffSet = 0))
     End Function
     ''' <summary>
-    ''' Matches any name ending with the wildcard's parent, at any depth and including the parent
-    ''' itself, because EndsWith is true for equal names.
+    ''' Matches any name strictly below the wildcard's parent, at any depth.
     ''' </summary>
     Friend Shared Function WildcardMatch(ByVal wcDom As DomName, ByVal other As DomName) As Boolean
         If wcDom.OBytes.Length - wcDom.OffSet < 2 Then Return False
         If wcDom.OBytes(wcDom.OffSet) <> 1 Then Return False
         If wcDom.OBytes(wcDom.OffSet + 1) <> Asc("*") Then Return False
-        Return other.EndsWith(wcDom.Parent)
+        Dim parentDom As DomName = wcDom.Parent
+        Return other.ByteLength > parentDom.ByteLength AndAlso other.EndsWith(parentDom)
     End Function
     ''' <summary>
     ''' A match must start on a label boundary of this name: the walk skips whole labels until no
@@ -882,6 +882,7 @@ Friend Structure DomName
                     Return False
                 End If
 
+                If digit > (Integer.MaxValue - i) \ w Then Return False
                 i += (digit * w)
 
                 If k <= bias Then
@@ -893,6 +894,7 @@ Friend Structure DomName
                 End If
 
                 If digit < t Then Exit While
+                If w > Integer.MaxValue \ (36 - t) Then Return False
                 w *= (36 - t)
                 k += 36
             End While
