@@ -309,7 +309,7 @@ Friend Class IPACL
             If st = "!" Then State = StateEnum.None
             Dim item As IPRange
             If IPRange.TryParse(st, item) Then
-                Items.Add(item)
+                Add(item)
             End If
         End While
     End Sub
