@@ -65,6 +65,8 @@ Public Class frmError
         Catch
             MsgBox("Failed to submit error report automatically!" & vbCrLf & vbCrLf & "Please copy and paste the error information into" & vbCrLf & "an e-mail and send it to support@helpdesk.example", MsgBoxStyle.Critical, My.Application.Info.Title)
             Exit Sub
+        Finally
+            wb.Dispose()
         End Try
 
         MsgBox("Thank you!" & vbCrLf & vbCrLf & "We have received the error information and will" & vbCrLf & "try to resolve this as quickly as possible.", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, My.Application.Info.Title)
