@@ -193,12 +193,13 @@ Public NotInheritable Class ListenEndpointForm
     End Sub
 
     Private Sub btnViewHex_Click(sender As Object, e As EventArgs) Handles btnViewHex.Click
-        Dim f As New DomainActionForm
-        f.SetDomain(txtRecMatch.Value)
-        Dim port = 443
-        Integer.TryParse(txtDestPort.Text.Trim, port)
-        f.SetCount(port)
-        f.ShowDialog()
+        Using f As New DomainActionForm
+            f.SetDomain(txtRecMatch.Value)
+            Dim port = 443
+            Integer.TryParse(txtDestPort.Text.Trim, port)
+            f.SetCount(port)
+            f.ShowDialog()
+        End Using
     End Sub
 
     Public NotInheritable Class ComboDataSrcIP
