@@ -290,7 +290,7 @@ Invalid:
     ''' queryName changes which later records are accepted, and the final queryName is the one
     ''' passed to the cache.
     ''' </summary>
-    Friend Function ResolveAnswer(clientAddress As SdnsIP, queryName As DomName, queryType As DNSRecType, zoneName As DomName) As pk
+    Friend Function ResolveAnswer(clientAddress As SdnsIP, queryName As DomName, queryType As DNSRecType, zoneName As DomName) As ReplyKind
         Dim logEnabled As Boolean = DiagnosticLog.Enabled And ServerHost.Settings.LogOutgoing
         Dim zoneLabelCount As Integer = zoneName.SegmentCount()
         Dim baseTtl As Integer = -CInt(Timestamp.Now().Subtract(DnsRecord.Epoch).TotalSeconds)
@@ -388,7 +388,7 @@ Invalid:
             End Function
 
         If Not ParseRecords(logEnabled, acceptRecord, clampTtl) Then
-            Return pk.Discard
+            Return ReplyKind.Discard
         End If
 
         ' NXDOMAIN is kept only with an SOA and no answer. A reply that answered the chased name,
@@ -407,11 +407,11 @@ Invalid:
         ' The order decides the class. Any Answer set wins, even a lone CNAME. Next come NXDOMAIN
         ' or an accepted SOA, then a referral. An empty authoritative reply is negative, and
         ' anything else is NoData.
-        If _sections(1).GetCount() > 0 Then Return pk.Answer
-        If ResponseCode = DnsConstants.DnsResponseCode.nx_domain OrElse hasSoa Then Return pk.NegativeAnswer
-        If Not referralNames Is Nothing Then Return pk.Referral
-        If IsAuthoritative Then Return pk.NegativeAnswer
-        Return pk.NoData
+        If _sections(1).GetCount() > 0 Then Return ReplyKind.Answer
+        If ResponseCode = DnsConstants.DnsResponseCode.nx_domain OrElse hasSoa Then Return ReplyKind.NegativeAnswer
+        If Not referralNames Is Nothing Then Return ReplyKind.Referral
+        If IsAuthoritative Then Return ReplyKind.NegativeAnswer
+        Return ReplyKind.NoData
     End Function
 
     Friend Function FindSoaRecord(name As DomName) As SoaRecord

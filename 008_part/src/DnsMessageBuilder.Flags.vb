@@ -15,7 +15,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
 End Class
 
 ''' <summary>How DnsMessage2.ResolveAnswer classifies an upstream reply.</summary>
-Friend Enum pk
+Friend Enum ReplyKind
     Discard
     Answer
     NegativeAnswer

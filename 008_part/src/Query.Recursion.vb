@@ -48,7 +48,7 @@ Partial Friend NotInheritable Class Query
             Dim msg = Await AskAsync(ip, _qName, _qType, True, cancel)
             If msg Is Nothing Then Continue For
             Select Case msg.ResolveAnswer(_fromIP, _qName, _qType, DomName.Root)
-                Case pk.Answer, pk.NegativeAnswer, pk.NoData
+                Case ReplyKind.Answer, ReplyKind.NegativeAnswer, ReplyKind.NoData
                     Return ToReply(msg)
             End Select
         Next
@@ -73,9 +73,9 @@ Partial Friend NotInheritable Class Query
                 Dim msg = Await AskAsync(ip, _qName, _qType, False, cancel)
                 If msg Is Nothing Then Continue For
                 Select Case msg.ResolveAnswer(_fromIP, _qName, _qType, zone)
-                    Case pk.Answer, pk.NegativeAnswer
+                    Case ReplyKind.Answer, ReplyKind.NegativeAnswer
                         Return ToReply(msg)
-                    Case pk.Referral
+                    Case ReplyKind.Referral
                         referral = msg
                         Exit For
                 End Select
