@@ -918,8 +918,8 @@ Partial Friend NotInheritable Class ServerConfig
                     Else
                         key.Secret = SillyXORDecode(val)
                     End If
-                    key.AllowUpdate = CType(XmlAttributeHelper.GetIntAttribute(xK, "AllowUpdate", TSigUpdateKey.kr.All), TSigUpdateKey.kr)
-                    If key.AllowUpdate <> TSigUpdateKey.kr.All Then
+                    key.AllowUpdate = CType(XmlAttributeHelper.GetIntAttribute(xK, "AllowUpdate", TSigUpdateKey.UpdateScope.All), TSigUpdateKey.UpdateScope)
+                    If key.AllowUpdate <> TSigUpdateKey.UpdateScope.All Then
                         For Each dom In XmlAttributeHelper.GetChildElementsByName(xK, "Domain")
                             key.Domains.Add(DomName.Parse(dom.InnerText, True))
                         Next

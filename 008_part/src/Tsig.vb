@@ -90,21 +90,21 @@ End Class
 Friend NotInheritable Class TSigUpdateKey
     Inherits MasterKeyInfo
 
-    Friend Enum kr
+    Friend Enum UpdateScope
         All = 0
         Listed = 1
     End Enum
 
-    Friend AllowUpdate As kr = kr.All
+    Friend AllowUpdate As UpdateScope = UpdateScope.All
     Friend Domains As New List(Of DomName)
 
     Friend Function MayUpdate(ByVal zone As DomName) As Boolean
-        Return AllowUpdate = kr.All OrElse Domains.Contains(zone)
+        Return AllowUpdate = UpdateScope.All OrElse Domains.Contains(zone)
     End Function
 
     Public Overrides Sub SerializeState(ByVal opts As JsonMapX.Mapper)
         MyBase.SerializeState(opts)
-        opts.MapInt("AllowUpdate", AllowUpdate, Function(v) CInt(v), Function(i) CType(i, kr))
+        opts.MapInt("AllowUpdate", AllowUpdate, Function(v) CInt(v), Function(i) CType(i, UpdateScope))
         opts.MapStringArray("Domains", Domains, Function(l) l.Select(Function(d) d.ToString(False)),
                             Function(l) l.Select(Function(s) DomName.Parse(s, True)).ToList())
     End Sub
