@@ -108,7 +108,7 @@ Friend Module DnsConstants
     ''' The address range a reverse zone covers: "2.0.192.in-addr.arpa" gives 192.0.2.0/24 and each
     ''' nibble under "ip6.arpa" 4 bits. Nothing for other names.
     ''' </summary>
-    Friend Function giw(ByVal zone As DomName) As IpRange
+    Friend Function ReverseZoneRange(ByVal zone As DomName) As IpRange
         Dim labels = zone.ToString(False).TrimEnd("."c).ToLowerInvariant().Split("."c)
         Dim n = labels.Length
         If n >= 3 AndAlso n <= 6 AndAlso labels(n - 2) = "in-addr" AndAlso labels(n - 1) = "arpa" Then

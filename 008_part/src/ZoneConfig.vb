@@ -48,7 +48,7 @@ Friend NotInheritable Class ZoneConfig
     ''' applied.
     ''' </summary>
     Friend Sub New(ByVal name As DomName)
-        ReversePart = DnsConstants.giw(name)
+        ReversePart = DnsConstants.ReverseZoneRange(name)
         IsReverseByName = (ReversePart IsNot Nothing)
     End Sub
 
