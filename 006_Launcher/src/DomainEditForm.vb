@@ -28,9 +28,9 @@ Public NotInheritable Class DomainEditForm
             MessageBox.Show(Strings.ErrEnterMissingOrIT, Strings.EnterSOA, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
-        ' The dialog closes with OK only when azl returns True. The callback shows the duplicate
+        ' The dialog closes with OK only when TryAdd returns True. The callback shows the duplicate
         ' error when the compared names are equal.
-        If Registry.azl(DomainBox.Value, Function(ifp1 As Object, ifp2 As Object)
+        If Registry.TryAdd(DomainBox.Value, Function(ifp1 As Object, ifp2 As Object)
                                              If DirectCast(ifp1, DomName) = DirectCast(ifp2, DomName) Then
                                                  MessageBox.Show(Strings.ErrSOAAlreadyExists, Strings.EnterSOA, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                                  Return True

@@ -1,10 +1,10 @@
 Imports WelviLix.SimpleDNS
 
-''' <summary>The names a list already holds; azl adds a new one unless the check reports it equal to one of them.</summary>
+''' <summary>The names a list already holds; TryAdd adds a new one unless the check reports it equal to one of them.</summary>
 Friend NotInheritable Class DomainRegistry
     Friend ReadOnly Names As New List(Of DomName)
 
-    Friend Function azl(ByVal name As DomName, ByVal isDuplicate As Func(Of Object, Object, Boolean)) As Boolean
+    Friend Function TryAdd(ByVal name As DomName, ByVal isDuplicate As Func(Of Object, Object, Boolean)) As Boolean
         For Each n In Names
             If isDuplicate(n, name) Then Return False
         Next
