@@ -133,22 +133,22 @@ Partial Friend MustInherit Class DnsRecord
                 Dim ip As SdnsIP = Nothing
                 If Not SdnsIP.TryParse(data.NextField(), ip) OrElse ip.IsIPv4 <> (recType = DNSRecType.A) Then Return Nothing
                 If data.HasMore() Then Return Nothing
-                If ip.IsIPv4 Then Return New ARecord(name, ttl, CType(ip, SdnsIPv4), data.dla())
-                Return New AaaaRecord(name, ttl, CType(ip, SdnsIPv6), data.dla())
+                If ip.IsIPv4 Then Return New ARecord(name, ttl, CType(ip, SdnsIPv4), data.Comment())
+                Return New AaaaRecord(name, ttl, CType(ip, SdnsIPv6), data.Comment())
             Case DNSRecType.NS, DNSRecType.CNAME, DNSRecType.PTR, DNSRecType.MD, DNSRecType.MF, DNSRecType.MB,
                  DNSRecType.MG, DNSRecType.MR, DNSRecType.DNAME
                 Return DomainRecord.FromLookup(name, recType, ttl, data, origin)
             Case DNSRecType.ALIAS
                 Dim target As DomName = Nothing
-                If Not data.dlf(origin, target) Then Return Nothing
-                Return New RecordEntry(name, ttl, target, data.dla())
+                If Not data.NextDomName(origin, target) Then Return Nothing
+                Return New RecordEntry(name, ttl, target, data.Comment())
             Case DNSRecType.SOA
                 Return SoaRecord.FromText(name, ttl, data, origin)
             Case DNSRecType.MX, DNSRecType.AFSDB, DNSRecType.RT
                 Dim pref As Integer
                 Dim host As DomName = Nothing
-                If Not data.dli(pref) OrElse pref < 0 OrElse pref > 65535 OrElse Not data.dlf(origin, host) Then Return Nothing
-                Return New NameRecord(name, recType, ttl, CUShort(pref), host, data.dla())
+                If Not data.NextInteger(pref) OrElse pref < 0 OrElse pref > 65535 OrElse Not data.NextDomName(origin, host) Then Return Nothing
+                Return New NameRecord(name, recType, ttl, CUShort(pref), host, data.Comment())
             Case DNSRecType.TXT, DNSRecType.SPF
                 Return ResponseRecord.FromText(name, recType, ttl, data)
             Case DNSRecType.SRV

@@ -368,12 +368,12 @@ Friend Module DnssecText
                     b.AppendNum(CInt(Time(data.NextField())))
                     b.AppendNum(CUShort(Number(data, UShort.MaxValue)))
                     Dim signer As DomName
-                    If Not data.dlf(origin, signer) Then Return Nothing
+                    If Not data.NextDomName(origin, signer) Then Return Nothing
                     b.AppendDomName(signer)
                     b.Append(Convert.FromBase64String(Rest(data)))
                 Case DNSRecType.NSEC
                     Dim nextName As DomName
-                    If Not data.dlf(origin, nextName) Then Return Nothing
+                    If Not data.NextDomName(origin, nextName) Then Return Nothing
                     b.AppendDomName(nextName)
                     Dim types = TypeBitmap.FromText(data)
                     If types Is Nothing Then Return Nothing
@@ -402,7 +402,7 @@ Friend Module DnssecText
             Return Nothing
         End Try
         If data.HasMore() Then Return Nothing
-        Return RawDataRecord.Create(name, recType, ttl, b.ToBytes(), data.dla())
+        Return RawDataRecord.Create(name, recType, ttl, b.ToBytes(), data.Comment())
     End Function
 
     ''' <summary>The next field as a number from 0 to max; FormatException otherwise.</summary>

@@ -79,10 +79,10 @@ Friend NotInheritable Class DomainRecord
 
     Friend Shared Function FromLookup(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal lookup As RecordTools.LookupResult2, ByVal origin As DomName) As DomainRecord
         Dim dn As DomName = Nothing
-        If Not lookup.dlf(origin, dn) Then
+        If Not lookup.NextDomName(origin, dn) Then
             Return Nothing
         Else
-            Return New DomainRecord(name, recType, ttl, dn, lookup.dla())
+            Return New DomainRecord(name, recType, ttl, dn, lookup.Comment())
         End If
     End Function
 End Class

@@ -55,9 +55,9 @@ Friend NotInheritable Class MailboxRecord
 
     Friend Shared Function Parse(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal lookup As RecordTools.LookupResult2, ByVal origin As DomName) As MailboxRecord
         Dim mbox, target As DomName
-        If Not lookup.dlf(origin, mbox) Then Return Nothing
-        If Not lookup.dlf(origin, target) Then Return Nothing
-        Return New MailboxRecord(name, recType, ttl, mbox, target, lookup.dla())
+        If Not lookup.NextDomName(origin, mbox) Then Return Nothing
+        If Not lookup.NextDomName(origin, target) Then Return Nothing
+        Return New MailboxRecord(name, recType, ttl, mbox, target, lookup.Comment())
     End Function
 
     Friend Overrides Function ToMasterFileData() As String

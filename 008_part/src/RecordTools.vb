@@ -58,18 +58,18 @@ Friend Module RecordTools
         End Function
 
         ''' <summary>The next field as a domain name; relative names end in origin, "@" is origin.</summary>
-        Friend Function dlf(ByVal origin As DomName, ByRef name As DomName) As Boolean
+        Friend Function NextDomName(ByVal origin As DomName, ByRef name As DomName) As Boolean
             Dim s = NextField()
             Return s IsNot Nothing AndAlso DomName.TryParseMFString(s, origin, name)
         End Function
 
-        Friend Function dli(ByRef value As Integer) As Boolean
+        Friend Function NextInteger(ByRef value As Integer) As Boolean
             Dim s = NextField()
             Return s IsNot Nothing AndAlso Integer.TryParse(s, value)
         End Function
 
         ''' <summary>The comment after ";", or "".</summary>
-        Friend Function dla() As String
+        Friend Function Comment() As String
             Return CommentText
         End Function
     End Class
@@ -100,7 +100,7 @@ Friend Module RecordTools
             If first.StartsWith("$") Then
                 Select Case first.ToUpperInvariant()
                     Case "$ORIGIN"
-                        If Not fields.dlf(currentOrigin, currentOrigin) Then result.Errors.Add(lineNo & ": " & line)
+                        If Not fields.NextDomName(currentOrigin, currentOrigin) Then result.Errors.Add(lineNo & ": " & line)
                     Case "$TTL"
                         If Not DNSUtil.TryParseTTL(If(fields.NextField(), ""), defaultTtl) Then result.Errors.Add(lineNo & ": " & line)
                     Case Else

@@ -174,12 +174,12 @@ Friend NotInheritable Class SoaRecord
         Dim primary, responsible As DomName
         Dim serial As UInteger
         Dim t(3) As Integer
-        If Not data.dlf(origin, primary) OrElse Not data.dlf(origin, responsible) Then Return Nothing
+        If Not data.NextDomName(origin, primary) OrElse Not data.NextDomName(origin, responsible) Then Return Nothing
         If Not UInteger.TryParse(data.NextField(), serial) Then Return Nothing
         For i = 0 To 3
             If Not DNSUtil.TryParseTTL(If(data.NextField(), ""), t(i)) Then Return Nothing
         Next
-        Return New SoaRecord(name, ttl, primary, responsible, New SerialNumber(serial), t(0), t(1), t(2), t(3), data.dla())
+        Return New SoaRecord(name, ttl, primary, responsible, New SerialNumber(serial), t(0), t(1), t(2), t(3), data.Comment())
     End Function
 End Class
 
@@ -286,7 +286,7 @@ Friend NotInheritable Class ResponseRecord
             strings.Add(s)
         Loop
         If strings.Count = 0 Then Return Nothing
-        Return New ResponseRecord(name, recType, ttl, strings, data.dla())
+        Return New ResponseRecord(name, recType, ttl, strings, data.Comment())
     End Function
 End Class
 
@@ -343,14 +343,14 @@ Friend Class RawDataRecord
     ''' <summary>The generic text form: \# followed by the length and the data in hex.</summary>
     Friend Shared Function FromText(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal data As RecordTools.LookupResult2) As RawDataRecord
         Dim len As Integer
-        If data.NextField() <> "\#" OrElse Not data.dli(len) Then Return Nothing
+        If data.NextField() <> "\#" OrElse Not data.NextInteger(len) Then Return Nothing
         Dim hex As New Text.StringBuilder
         Do While data.HasMore()
             hex.Append(data.NextField())
         Loop
         Dim b As Byte() = Nothing
         If Not DNSUtil.TryParseHex(hex.ToString(), b) OrElse b.Length <> len Then Return Nothing
-        Return Create(name, recType, ttl, b, data.dla())
+        Return Create(name, recType, ttl, b, data.Comment())
     End Function
 End Class
 

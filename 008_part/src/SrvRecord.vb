@@ -64,11 +64,11 @@ NotInheritable Class SrvRecord
         Dim targ As DomName = Nothing
         Dim nn(2) As Integer
         For i = 0 To 2
-            If Not args.dli(nn(i)) Then Return Nothing
+            If Not args.NextInteger(nn(i)) Then Return Nothing
             If nn(i) < 0 OrElse nn(i) > 65535 Then Return Nothing
         Next
-        If Not args.dlf(root, targ) Then Return Nothing
-        Return New SrvRecord(owner, ttlx, nn(0), nn(1), nn(2), targ, args.dla())
+        If Not args.NextDomName(root, targ) Then Return Nothing
+        Return New SrvRecord(owner, ttlx, nn(0), nn(1), nn(2), targ, args.Comment())
     End Function
 
     Friend Overrides Function ToMasterFileData() As String
