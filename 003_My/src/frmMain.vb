@@ -114,7 +114,7 @@ Public Class frmMain
             If r.NX Then
                 ' For a negative entry, type 255 (ANY) means the whole name does not exist; any
                 ' other type means only records of that type are absent.
-                If r.Type = 255 Then
+                If r.Type = DNSRecType.ANY Then
                     i.Text = "(ANY)"
                     ' The TTL is also stored as the subitem's Tag so that ColComp can sort this
                     ' column numerically; as text, "100" would sort before "20".

@@ -371,7 +371,7 @@ Friend Class LookupParser
                     sb.AppendLine("    Matching type: " & .Data(2))
                     sb.AppendLine("    Certificate ass. data: " & .Data.SubBuf(3, -1).ToHex().ToLower)
                 End With
-            Case CType(65357, DNSRecType)
+            Case DNSRecType.ALIAS
                 Dim rr = DirectCast(Rec, DNSRec_ALIAS)
                 sb.AppendLine("    Alias for record type: " & ModuleDNSRecTypes.Name(rr.ForType))
                 sb.AppendLine("    Alias for name: " & rr.ForName.ToString(OutputNative))

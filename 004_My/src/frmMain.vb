@@ -21,9 +21,8 @@ Partial Friend Class frmMain
     Private LUServer As String
     Private ServerIP As System.Net.IPAddress
     Private bgwSoEx As Net.Sockets.SocketException
-    Private mnuItemTmp1 As ToolStripMenuItem
-    Private mnuItemTmp2 As ToolStripMenuItem
-    Private mnuItemTmp3 As ToolStripMenuItem
+    Private mnuLookupOther As ToolStripMenuItem
+    Private btnLookupOther As ToolStripMenuItem
     Private WS As System.Net.Sockets.Socket
     Private TcpStream As System.IO.Stream
     Private btnLookupMaxWidth As Integer
@@ -153,7 +152,7 @@ Partial Friend Class frmMain
         End If
     End Sub
 
-    Public Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Public Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         SetVisualStyles()
 
         Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf ValCertCallback
@@ -207,8 +206,8 @@ Partial Friend Class frmMain
                 WelviLix.SimpleDNS.DNSRecType.TXT}
             AddMenuItem(WelviLix.SimpleDNS.ModuleDNSRecTypes.Name(rt) & "-record (" & WelviLix.SimpleDNS.ModuleDNSRecTypes.LongName(rt) & ")", rt)
         Next
-        mnuItemTmp1 = CType(mnuLookup.DropDown.Items.Add("Other record type"), ToolStripMenuItem)
-        mnuItemTmp2 = CType(btnLookup.DropDown.Items.Add("Other record type"), ToolStripMenuItem)
+        mnuLookupOther = CType(mnuLookup.DropDown.Items.Add("Other record type"), ToolStripMenuItem)
+        btnLookupOther = CType(btnLookup.DropDown.Items.Add("Other record type"), ToolStripMenuItem)
 
         For Each rt As WelviLix.SimpleDNS.DNSRecType In {
                 WelviLix.SimpleDNS.DNSRecType.AFSDB,
@@ -232,7 +231,7 @@ Partial Friend Class frmMain
                 WelviLix.SimpleDNS.DNSRecType.SRV,
                 WelviLix.SimpleDNS.DNSRecType.TLSA
             }
-            AddMenuItem2(WelviLix.SimpleDNS.ModuleDNSRecTypes.Name(rt) & "-record (" & WelviLix.SimpleDNS.ModuleDNSRecTypes.LongName(rt) & ")", rt)
+            AddOtherTypeMenuItem(WelviLix.SimpleDNS.ModuleDNSRecTypes.Name(rt) & "-record (" & WelviLix.SimpleDNS.ModuleDNSRecTypes.LongName(rt) & ")", rt)
         Next
         AddMenuItem("-", CType(0, WelviLix.SimpleDNS.DNSRecType))
         AddMenuItem("Any DNS Record", WelviLix.SimpleDNS.DNSRecType.ANY)
@@ -254,13 +253,13 @@ Partial Friend Class frmMain
         AddHandler mnuItem.Click, AddressOf LookUpType_click
     End Sub
 
-    Friend Sub AddMenuItem2(ByVal txt As String, ByVal rt As WelviLix.SimpleDNS.DNSRecType)
+    Friend Sub AddOtherTypeMenuItem(ByVal txt As String, ByVal rt As WelviLix.SimpleDNS.DNSRecType)
         Dim mnuItem As ToolStripItem
-        mnuItem = mnuItemTmp1.DropDownItems.Add(txt)
+        mnuItem = mnuLookupOther.DropDownItems.Add(txt)
         mnuItem.Tag = rt
         AddHandler mnuItem.Click, AddressOf LookUpType_click
 
-        mnuItem = mnuItemTmp2.DropDownItems.Add(txt)
+        mnuItem = btnLookupOther.DropDownItems.Add(txt)
         mnuItem.Tag = rt
         AddHandler mnuItem.Click, AddressOf LookUpType_click
     End Sub
