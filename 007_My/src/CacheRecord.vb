@@ -10,8 +10,8 @@ Friend NotInheritable Class CacheRecord
     Friend IsEnabled As Boolean
     ' Visible.
     Friend IsVisible As Boolean
-    ' Title.
-    Friend Title As String
+    ' Last modified.
+    Friend LastModified As String
     ' Has rank.
     Friend HasRank As Boolean
     ' Rank.
@@ -54,7 +54,7 @@ Friend NotInheritable Class CacheRecord
             Case 0 : Return IsEnabled
             Case 1 : Return IsVisible
             Case 2 : Return Name
-            Case 3 : Return Me.Title
+            Case 3 : Return Me.LastModified
             Case 4
                 ' Columns 4 to 7 return a key only when HasRank is set, otherwise Nothing, so the
                 ' comparer must handle null keys.

@@ -27,24 +27,24 @@ Partial Class MainForm
         Dim DataGridViewCellStyle3 As System.Windows.Forms.DataGridViewCellStyle = New System.Windows.Forms.DataGridViewCellStyle()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(MainForm))
         Me.RecordGrid = New System.Windows.Forms.DataGridView()
-        Me.CheckColumnOne = New System.Windows.Forms.DataGridViewCheckBoxColumn()
-        Me.CheckColumnTwo = New System.Windows.Forms.DataGridViewCheckBoxColumn()
-        Me.TextColumnOne = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnTwo = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnThree = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnFour = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnFive = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnSix = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnSeven = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnEight = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnNine = New System.Windows.Forms.DataGridViewTextBoxColumn()
-        Me.TextColumnTen = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.HostColumn = New System.Windows.Forms.DataGridViewCheckBoxColumn()
+        Me.StrictColumn = New System.Windows.Forms.DataGridViewCheckBoxColumn()
+        Me.TypeColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.LastModifiedColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.VersionColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.SerialColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.RefreshColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.RetryColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.ExpirationColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.MinTtlColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.NameserverColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
+        Me.NameserverAddressColumn = New System.Windows.Forms.DataGridViewTextBoxColumn()
         Me.MainMenu = New System.Windows.Forms.MenuStrip()
         Me.FileMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.OpenMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MenuSeparator = New System.Windows.Forms.ToolStripSeparator()
         Me.ExitMenuItem = New System.Windows.Forms.ToolStripMenuItem()
-        Me.ViewMenu = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ZoneMenu = New System.Windows.Forms.ToolStripMenuItem()
         Me.ReloadMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.StatusBar = New System.Windows.Forms.StatusStrip()
         Me.StatusMessage = New System.Windows.Forms.ToolStripStatusLabel()
@@ -71,7 +71,7 @@ Partial Class MainForm
         DataGridViewCellStyle1.WrapMode = System.Windows.Forms.DataGridViewTriState.[True]
         Me.RecordGrid.ColumnHeadersDefaultCellStyle = DataGridViewCellStyle1
         Me.RecordGrid.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
-        Me.RecordGrid.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.CheckColumnOne, Me.CheckColumnTwo, Me.TextColumnOne, Me.TextColumnTwo, Me.TextColumnThree, Me.TextColumnFour, Me.TextColumnFive, Me.TextColumnSix, Me.TextColumnSeven, Me.TextColumnEight, Me.TextColumnNine, Me.TextColumnTen})
+        Me.RecordGrid.Columns.AddRange(New System.Windows.Forms.DataGridViewColumn() {Me.HostColumn, Me.StrictColumn, Me.TypeColumn, Me.LastModifiedColumn, Me.VersionColumn, Me.SerialColumn, Me.RefreshColumn, Me.RetryColumn, Me.ExpirationColumn, Me.MinTtlColumn, Me.NameserverColumn, Me.NameserverAddressColumn})
         DataGridViewCellStyle2.Alignment = System.Windows.Forms.DataGridViewContentAlignment.MiddleLeft
         DataGridViewCellStyle2.BackColor = System.Drawing.SystemColors.Window
         DataGridViewCellStyle2.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
@@ -99,85 +99,85 @@ Partial Class MainForm
         '
         'hostCol
         '
-        Me.CheckColumnOne.HeaderText = "Host"
-        Me.CheckColumnOne.Name = "hostCol"
-        Me.CheckColumnOne.ReadOnly = True
-        Me.CheckColumnOne.Width = 50
+        Me.HostColumn.HeaderText = "Host"
+        Me.HostColumn.Name = "hostCol"
+        Me.HostColumn.ReadOnly = True
+        Me.HostColumn.Width = 50
         '
         'strictCol
         '
-        Me.CheckColumnTwo.HeaderText = "Strict"
-        Me.CheckColumnTwo.Name = "strictCol"
-        Me.CheckColumnTwo.ReadOnly = True
-        Me.CheckColumnTwo.Width = 75
+        Me.StrictColumn.HeaderText = "Strict"
+        Me.StrictColumn.Name = "strictCol"
+        Me.StrictColumn.ReadOnly = True
+        Me.StrictColumn.Width = 75
         '
         'typeCol
         '
-        Me.TextColumnOne.HeaderText = "Type"
-        Me.TextColumnOne.Name = "typeCol"
-        Me.TextColumnOne.ReadOnly = True
-        Me.TextColumnOne.Width = 150
+        Me.TypeColumn.HeaderText = "Type"
+        Me.TypeColumn.Name = "typeCol"
+        Me.TypeColumn.ReadOnly = True
+        Me.TypeColumn.Width = 150
         '
         'lastModifyCol
         '
-        Me.TextColumnTwo.HeaderText = "Last modified"
-        Me.TextColumnTwo.Name = "lastModifyCol"
-        Me.TextColumnTwo.ReadOnly = True
-        Me.TextColumnTwo.Width = 140
+        Me.LastModifiedColumn.HeaderText = "Last modified"
+        Me.LastModifiedColumn.Name = "lastModifyCol"
+        Me.LastModifiedColumn.ReadOnly = True
+        Me.LastModifiedColumn.Width = 140
         '
         'versionCol
         '
-        Me.TextColumnThree.HeaderText = "Version"
-        Me.TextColumnThree.Name = "versionCol"
-        Me.TextColumnThree.ReadOnly = True
+        Me.VersionColumn.HeaderText = "Version"
+        Me.VersionColumn.Name = "versionCol"
+        Me.VersionColumn.ReadOnly = True
         '
         'serialCol
         '
-        Me.TextColumnFour.HeaderText = "Serial"
-        Me.TextColumnFour.Name = "serialCol"
-        Me.TextColumnFour.ReadOnly = True
+        Me.SerialColumn.HeaderText = "Serial"
+        Me.SerialColumn.Name = "serialCol"
+        Me.SerialColumn.ReadOnly = True
         '
         'refreshCol
         '
-        Me.TextColumnFive.HeaderText = "Refresh"
-        Me.TextColumnFive.Name = "refreshCol"
-        Me.TextColumnFive.ReadOnly = True
+        Me.RefreshColumn.HeaderText = "Refresh"
+        Me.RefreshColumn.Name = "refreshCol"
+        Me.RefreshColumn.ReadOnly = True
         '
         'retryCol
         '
-        Me.TextColumnSix.HeaderText = "Retry"
-        Me.TextColumnSix.Name = "retryCol"
-        Me.TextColumnSix.ReadOnly = True
+        Me.RetryColumn.HeaderText = "Retry"
+        Me.RetryColumn.Name = "retryCol"
+        Me.RetryColumn.ReadOnly = True
         '
         'expirationCol
         '
-        Me.TextColumnSeven.HeaderText = "Expiration"
-        Me.TextColumnSeven.Name = "expirationCol"
-        Me.TextColumnSeven.ReadOnly = True
+        Me.ExpirationColumn.HeaderText = "Expiration"
+        Me.ExpirationColumn.Name = "expirationCol"
+        Me.ExpirationColumn.ReadOnly = True
         '
         'minTTLCol
         '
-        Me.TextColumnEight.HeaderText = "Min-TTL"
-        Me.TextColumnEight.Name = "minTTLCol"
-        Me.TextColumnEight.ReadOnly = True
+        Me.MinTtlColumn.HeaderText = "Min-TTL"
+        Me.MinTtlColumn.Name = "minTTLCol"
+        Me.MinTtlColumn.ReadOnly = True
         '
         'nsNameCol
         '
-        Me.TextColumnNine.HeaderText = "Nameserver"
-        Me.TextColumnNine.Name = "nsNameCol"
-        Me.TextColumnNine.ReadOnly = True
-        Me.TextColumnNine.Width = 125
+        Me.NameserverColumn.HeaderText = "Nameserver"
+        Me.NameserverColumn.Name = "nsNameCol"
+        Me.NameserverColumn.ReadOnly = True
+        Me.NameserverColumn.Width = 125
         '
         'nsAddrCol
         '
-        Me.TextColumnTen.HeaderText = "Nameserver address"
-        Me.TextColumnTen.Name = "nsAddrCol"
-        Me.TextColumnTen.ReadOnly = True
-        Me.TextColumnTen.Width = 200
+        Me.NameserverAddressColumn.HeaderText = "Nameserver address"
+        Me.NameserverAddressColumn.Name = "nsAddrCol"
+        Me.NameserverAddressColumn.ReadOnly = True
+        Me.NameserverAddressColumn.Width = 200
         '
         'menuStrip1
         '
-        Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileMenu, Me.ViewMenu})
+        Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileMenu, Me.ZoneMenu})
         Me.MainMenu.Location = New System.Drawing.Point(0, 0)
         Me.MainMenu.Name = "menuStrip1"
         Me.MainMenu.Size = New System.Drawing.Size(678, 24)
@@ -211,10 +211,10 @@ Partial Class MainForm
         '
         'plToolStripMenuItem
         '
-        Me.ViewMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ReloadMenuItem})
-        Me.ViewMenu.Name = "plToolStripMenuItem"
-        Me.ViewMenu.Size = New System.Drawing.Size(44, 20)
-        Me.ViewMenu.Text = "&Zone"
+        Me.ZoneMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ReloadMenuItem})
+        Me.ZoneMenu.Name = "plToolStripMenuItem"
+        Me.ZoneMenu.Size = New System.Drawing.Size(44, 20)
+        Me.ZoneMenu.Text = "&Zone"
         '
         'reloadToolStripMenuItem
         '
@@ -281,19 +281,19 @@ Partial Class MainForm
     Friend WithEvents OpenDialog As System.Windows.Forms.OpenFileDialog
     Friend WithEvents MenuSeparator As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SaveDialog As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents ViewMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZoneMenu As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ReloadMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents StatusDetail As System.Windows.Forms.ToolStripStatusLabel
-    Friend WithEvents CheckColumnOne As System.Windows.Forms.DataGridViewCheckBoxColumn
-    Friend WithEvents CheckColumnTwo As System.Windows.Forms.DataGridViewCheckBoxColumn
-    Friend WithEvents TextColumnOne As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnTwo As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnThree As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnFour As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnFive As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnSix As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnSeven As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnEight As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnNine As System.Windows.Forms.DataGridViewTextBoxColumn
-    Friend WithEvents TextColumnTen As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents HostColumn As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents StrictColumn As System.Windows.Forms.DataGridViewCheckBoxColumn
+    Friend WithEvents TypeColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents LastModifiedColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents VersionColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents SerialColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents RefreshColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents RetryColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents ExpirationColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents MinTtlColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents NameserverColumn As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents NameserverAddressColumn As System.Windows.Forms.DataGridViewTextBoxColumn
 End Class

@@ -78,12 +78,12 @@ Public NotInheritable Class MainForm
           r = New CacheRecord()
           r.IsEnabled = b(0) <> 0
           r.IsVisible = b(1) <> 0
-          ' Four big-endian bytes of stamp; zero means no time and leaves Title as Nothing.
+          ' Four big-endian bytes of stamp; zero means no time and leaves LastModified as Nothing.
           stamp = (CLng(b(2)) << 24) + (CLng(b(3)) << 16) + (CLng(b(4)) << 8) + CLng(b(5))
           If stamp = 0 Then
-            r.Title = Nothing
+            r.LastModified = Nothing
           Else
-            r.Title = New DateTime(621355968000000000L).AddSeconds(stamp).ToString(CultureInfo.CurrentCulture)
+            r.LastModified = New DateTime(621355968000000000L).AddSeconds(stamp).ToString(CultureInfo.CurrentCulture)
           End If
           r.HasRank = b(6) <> 0
           r.Rank = Me.ReadUInt32(b, 7)
