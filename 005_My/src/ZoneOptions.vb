@@ -7,51 +7,51 @@ Imports WelviLix.SimpleDNS
 Friend NotInheritable Class ZoneOptions
     Inherits JsonModel
 
-    Friend _serial As Integer = 0
-    Friend _isSecondary As Boolean = False
+    Friend _group As Integer = 0
+    Friend _suspended As Boolean = False
     Friend _transferList As RangeSpec = New RangeSpec()
-    Friend _recordMap As Dictionary(Of DomName, ZoneEntry) = Nothing
-    Friend _origin As String = String.Empty
-    Friend _hostmaster As String = String.Empty
+    Friend _transferKeys As Dictionary(Of DomName, ZoneEntry) = Nothing
+    Friend _comments As String = String.Empty
+    Friend _account As String = String.Empty
     Friend _masterAddress As SdnsIP = Nothing
-    Friend _soaRecord As ZoneEntry = Nothing
+    Friend _transferKey As ZoneEntry = Nothing
     Friend _allowNotify As Boolean = True
     Friend _notifyAddresses As List(Of SdnsIP) = New List(Of SdnsIP)
     Friend _defaultTtl As Integer = 3600
     Friend _updateList As RangeSpec = New RangeSpec()
-    Private m_Soa As AddressSpec = Nothing
-    Private ReadOnly builtIn As Boolean
-    Friend _hasNsec3 As Boolean
-    Friend _nsec3Iterations As Integer = 15
-    Friend _nsec3Salt As Integer = 45
-    Friend _hasKeyRollover As Boolean
-    Friend _rolloverDays As Integer = 30
-    Friend _signingAlgorithm As DnsKeyTools.DnsAlgorithm = DnsKeyTools.DnsAlgorithm.RSASHA256
-    Friend _keyBits As Integer = 1024
-    Friend _zskBits As Integer = 15
-    Friend _hasSigningExtras As Boolean
-    Friend _signatureValidity As Integer = 8
-    Friend _signatureSkew As Integer = 0
-    Friend _includeText As String = Nothing
-    Friend _refreshSeconds As Integer = 180
-    Friend _retrySeconds As Integer = 45
+    Private m_ReverseRange As AddressSpec = Nothing
+    Private ReadOnly reverseByName As Boolean
+    Friend _autoSign As Boolean
+    Friend _autoSignRepeatDays As Integer = 15
+    Friend _autoSignValidDays As Integer = 45
+    Friend _genZsk As Boolean
+    Friend _genZskDays As Integer = 30
+    Friend _genZskAlgorithm As DnsKeyTools.DnsAlgorithm = DnsKeyTools.DnsAlgorithm.RSASHA256
+    Friend _genZskKeySize As Integer = 1024
+    Friend _genZskRemoveDays As Integer = 15
+    Friend _nsec3 As Boolean
+    Friend _nsec3SaltLength As Integer = 8
+    Friend _nsec3Iterations As Integer = 0
+    Friend _dnssecKeyFile As String = Nothing
+    Friend _defaultKskDays As Integer = 180
+    Friend _defaultZskDays As Integer = 45
 
     ''' <summary>
-    ''' When the domain has a built-in spec, that spec is fixed for the zone's lifetime and SetSoa
+    ''' When the domain has a built-in spec, that spec is fixed for the zone's lifetime and SetReverseRange
     ''' ignores later values.
     ''' </summary>
     Friend Sub New(ByVal domain As DomName)
-        m_Soa = DnsUtilities.DnsHelpers.ParseArpaNetwork(domain)
-        builtIn = m_Soa IsNot Nothing
+        m_ReverseRange = DnsUtilities.DnsHelpers.ParseArpaNetwork(domain)
+        reverseByName = m_ReverseRange IsNot Nothing
     End Sub
 
-    Friend Function GetSoa() As AddressSpec
-        Return m_Soa
+    Friend Function GetReverseRange() As AddressSpec
+        Return m_ReverseRange
     End Function
 
-    Friend Sub SetSoa(ByVal soa As AddressSpec)
-        If Not builtIn Then
-            m_Soa = soa
+    Friend Sub SetReverseRange(ByVal soa As AddressSpec)
+        If Not reverseByName Then
+            m_ReverseRange = soa
         End If
     End Sub
 
@@ -63,8 +63,8 @@ Friend NotInheritable Class ZoneOptions
         Return (_masterAddress IsNot Nothing)
     End Function
 
-    Public Function HasSoa() As Boolean
-        Return GetSoa() IsNot Nothing
+    Public Function HasReverseRange() As Boolean
+        Return GetReverseRange() IsNot Nothing
     End Function
 
     Friend Shared Function FromJson(ByVal domain As DomName, ByVal obj As Json.Object) As ZoneOptions
@@ -104,7 +104,7 @@ Friend NotInheritable Class ZoneOptions
             Function() jp.obj.Members.ContainsKey(StringTable.Get(-1683176870)))
         If secondary Then
             jp.Map(StringTable.Get(-1683176870), _masterAddress)
-            jp.MapDefNull(Of ZoneEntry)(StringTable.Get(-1683168268), _soaRecord)
+            jp.MapDefNull(Of ZoneEntry)(StringTable.Get(-1683168268), _transferKey)
         Else
             jp.MapDef(StringTable.Get(-1683168358), _defaultTtl, 3600)
             jp.Map(Of RangeSpec)(StringTable.Get(-1683168504), _updateList,
@@ -116,51 +116,51 @@ Friend NotInheritable Class ZoneOptions
                 Function(texts) New List(Of SdnsIP)(texts.Select(Of SdnsIP)(AddressOf SdnsIP.Parse)),
                 Function(list) list.Count = 0,
                 Function() New List(Of SdnsIP))
-            Dim soa As AddressSpec = GetSoa()
+            Dim soa As AddressSpec = GetReverseRange()
             jp.MapStringDefNull(Of AddressSpec)(StringTable.Get(-1683168490), soa,
                 Function(spec) spec.ToString(),
                 Function(text) AddressSpec.Parse(text))
-            ' This writes back through SetSoa, so a built-in SOA spec survives a load that carries
+            ' This writes back through SetReverseRange, so a built-in SOA spec survives a load that carries
             ' a different value.
-            SetSoa(soa)
-            jp.MapDef(StringTable.Get(-1683168474), _hasNsec3, False)
+            SetReverseRange(soa)
+            jp.MapDef(StringTable.Get(-1683168474), _autoSign, False)
             ' The NSEC3 values, and inside them the rollover values, are synced only when their
             ' flag is set. With the flag off, loading leaves these fields at their current values.
-            If _hasNsec3 Then
-                jp.Map(StringTable.Get(-1683168455), _nsec3Iterations)
-                jp.Map(StringTable.Get(-1683168418), _nsec3Salt)
-                jp.MapDef(StringTable.Get(-1683168410), _hasKeyRollover, False)
-                If _hasKeyRollover Then
-                    jp.Map(StringTable.Get(-1683168389), _rolloverDays)
-                    jp.MapString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _signingAlgorithm, AddressOf AlgorithmInfo.GetName, AddressOf DnsKeyTools.ParseAlgorithm)
-                    jp.Map(StringTable.Get(-1683168615), _keyBits)
-                    jp.Map(StringTable.Get(-1683168603), _zskBits)
+            If _autoSign Then
+                jp.Map(StringTable.Get(-1683168455), _autoSignRepeatDays)
+                jp.Map(StringTable.Get(-1683168418), _autoSignValidDays)
+                jp.MapDef(StringTable.Get(-1683168410), _genZsk, False)
+                If _genZsk Then
+                    jp.Map(StringTable.Get(-1683168389), _genZskDays)
+                    jp.MapString(Of DnsKeyTools.DnsAlgorithm)(StringTable.Get(-1683168632), _genZskAlgorithm, AddressOf AlgorithmInfo.GetName, AddressOf DnsKeyTools.ParseAlgorithm)
+                    jp.Map(StringTable.Get(-1683168615), _genZskKeySize)
+                    jp.Map(StringTable.Get(-1683168603), _genZskRemoveDays)
                 End If
             End If
-            jp.MapDef(StringTable.Get(-1683173542), _hasSigningExtras, False)
-            If _hasSigningExtras Then
-                jp.Map(StringTable.Get(-1683173522), _signatureValidity)
-                jp.Map(StringTable.Get(-1683173512), _signatureSkew)
+            jp.MapDef(StringTable.Get(-1683173542), _nsec3, False)
+            If _nsec3 Then
+                jp.Map(StringTable.Get(-1683173522), _nsec3SaltLength)
+                jp.Map(StringTable.Get(-1683173512), _nsec3Iterations)
             End If
-            jp.Map(StringTable.Get(-1683168564), _includeText,
+            jp.Map(StringTable.Get(-1683168564), _dnssecKeyFile,
                 Function(text) String.IsNullOrEmpty(text),
                 Function() Nothing)
-            jp.MapDef(StringTable.Get(-1683168552), _refreshSeconds, 180)
-            jp.MapDef(StringTable.Get(-1683168539), _retrySeconds, 45)
+            jp.MapDef(StringTable.Get(-1683168552), _defaultKskDays, 180)
+            jp.MapDef(StringTable.Get(-1683168539), _defaultZskDays, 45)
         End If
-        jp.MapDef(StringTable.Get(-1683168754), _serial, 0)
+        jp.MapDef(StringTable.Get(-1683168754), _group, 0)
         ' This flag is synced separately from the role chosen above. Nothing here keeps the two in
         ' step.
-        jp.MapDef(StringTable.Get(-1683168766), _isSecondary, False)
+        jp.MapDef(StringTable.Get(-1683168766), _suspended, False)
         jp.Map(Of RangeSpec)(StringTable.Get(-1683170200), _transferList,
             Function(spec) spec.None,
             Function() New RangeSpec())
-        jp.Map(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _recordMap,
+        jp.Map(Of DomName, ZoneEntry)(StringTable.Get(-1683168750), _transferKeys,
             Function(entry) entry._keyName,
             Function(map) map Is Nothing OrElse map.Count = 0,
             Function() Nothing)
-        jp.MapDef(StringTable.Get(-1683168736), _origin, String.Empty)
-        jp.MapDef(StringTable.Get(-1683168717), _hostmaster, String.Empty)
+        jp.MapDef(StringTable.Get(-1683168736), _comments, String.Empty)
+        jp.MapDef(StringTable.Get(-1683168717), _account, String.Empty)
     End Sub
 
     ''' <summary>
@@ -171,14 +171,14 @@ Friend NotInheritable Class ZoneOptions
     Friend Sub ParseZoneText(ByVal text As String)
         Dim entry As ZoneEntry
         Dim ttl As Integer
-        _soaRecord = Nothing
+        _transferKey = Nothing
         _allowNotify = True
         _notifyAddresses = New List(Of SdnsIP)
-        _includeText = Nothing
+        _dnssecKeyFile = Nothing
         _updateList = New RangeSpec()
         _transferList = New RangeSpec()
-        _recordMap = Nothing
-        _origin = String.Empty
+        _transferKeys = Nothing
+        _comments = String.Empty
         _defaultTtl = 3600
         Dim line As String, value As String
         Dim pos As Integer
@@ -217,10 +217,10 @@ Friend NotInheritable Class ZoneOptions
                                 If value.Length > 0 Then _transferList = RangeSpec.FromString(value)
                             Case StringTable.Get(-1683168681)
                                 If DnsTsig.TsigRecord.TryParseMfString(value, entry) Then
-                                    If _recordMap Is Nothing Then _recordMap = New Dictionary(Of DomName, ZoneEntry)
+                                    If _transferKeys Is Nothing Then _transferKeys = New Dictionary(Of DomName, ZoneEntry)
                                     ' Dictionary.Add throws on a second entry with the same name,
                                     ' which aborts the whole parse.
-                                    _recordMap.Add(entry._keyName, entry)
+                                    _transferKeys.Add(entry._keyName, entry)
                                 End If
                             Case StringTable.Get(-1683168668)
                                 _allowNotify = False
@@ -236,14 +236,14 @@ Friend NotInheritable Class ZoneOptions
                             Case StringTable.Get(-1683168892)
                                 If value.Length > 0 Then _updateList = RangeSpec.FromString(value)
                             Case StringTable.Get(-1683168878)
-                                If value.Length > 0 Then _includeText = value
+                                If value.Length > 0 Then _dnssecKeyFile = value
                             Case StringTable.Get(-1683168834)
-                                DnsTsig.TsigRecord.TryParseMfString(value, _soaRecord)
+                                DnsTsig.TsigRecord.TryParseMfString(value, _transferKey)
                         End Select
                     Else
                         ' Comment lines that are not directives build up the origin text, joined
                         ' by a separator.
-                        _origin &= If(_origin.Length > 0, StringTable.Get(-1683175371), String.Empty) & line
+                        _comments &= If(_comments.Length > 0, StringTable.Get(-1683175371), String.Empty) & line
                     End If
                 End If
             End If

@@ -132,7 +132,7 @@ Friend Class frmMain
 
     Friend Sub AddRecord(ByVal type As DNSRecType)
         Dim r = DnsRecord.Create(Program.ZoneName, type)
-        r.TTL = Program.DefaultSoa.SecondaryTtl
+        r.TTL = Program.DefaultSoa.RecordTtl
         If r.TTL <= 0 Then r.TTL = 3600
         Using dlg = EditorFor(type)
             If Not dlg.EditRecord(Me, r, True, False) Then Return
@@ -216,7 +216,7 @@ Friend Class frmMain
     End Sub
 
     Friend Sub EditKeys()
-        Using dlg As New DnsKeysDialog(Program.ZoneName, ZoneSettings._hasSigningExtras)
+        Using dlg As New DnsKeysDialog(Program.ZoneName, ZoneSettings._nsec3)
             dlg.ShowDialog(Me)
         End Using
     End Sub
@@ -226,11 +226,11 @@ Friend Class frmMain
         Dim signer As New ZoneSigner With {
             .ZoneName = Program.ZoneName,
             .SigningKeys = ZoneRequests.GetDnsSecKeys(Program.ZoneName),
-            .UseNsec3 = ZoneSettings._hasSigningExtras,
-            .Nsec3SaltLength = ZoneSettings._signatureValidity,
-            .Nsec3Iterations = ZoneSettings._signatureSkew,
-            .KskLifetimeDays = ZoneSettings._refreshSeconds,
-            .ZskLifetimeDays = ZoneSettings._retrySeconds}
+            .UseNsec3 = ZoneSettings._nsec3,
+            .Nsec3SaltLength = ZoneSettings._nsec3SaltLength,
+            .Nsec3Iterations = ZoneSettings._nsec3Iterations,
+            .KskLifetimeDays = ZoneSettings._defaultKskDays,
+            .ZskLifetimeDays = ZoneSettings._defaultZskDays}
         Dim err As String = Nothing
         If Not signer.TryPrepare(Records, err) Then
             Program.ShowError("The zone was not signed: " & err)
