@@ -93,7 +93,7 @@ Friend NotInheritable Class DnsKeyTools
             REVOKE = 3
         End Enum
 
-        Friend ReadOnly Format As KeyKind
+        Friend ReadOnly Kind As KeyKind
         Friend ReadOnly Algorithm As DnsAlgorithm
         Friend ReadOnly KeyTag As UInt16
         Friend Label As String
@@ -106,14 +106,14 @@ Friend NotInheritable Class DnsKeyTools
 
 
         Public Sub New(ByVal kind As KeyKind, ByVal keyAlgorithm As DnsAlgorithm, ByVal keyBlob() As Byte)
-            Format = kind
+            Me.Kind = kind
             Algorithm = keyAlgorithm
             ImportKeyBlob(keyBlob)
             KeyTag = ComputeKeyTag()
         End Sub
 
         Public Sub New(ByVal kind As KeyKind, ByVal keyAlgorithm As DnsAlgorithm, ByVal bits As Int32)
-            Format = kind
+            Me.Kind = kind
             Algorithm = keyAlgorithm
             KeySize = bits
             If AlgorithmInfo.IsDsa(keyAlgorithm) Then
@@ -127,7 +127,7 @@ Friend NotInheritable Class DnsKeyTools
         Friend Function ToJson(ByVal publicOnly As Boolean) As Json.Object
             Dim result As New Json.Object
             result.Add(StringTable.GetString(-1683174880), Me.Label)
-            result.Add(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Format))
+            result.Add(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Kind))
             result.Add(StringTable.GetString(-1683174855), Me.Created)
             result.Add(StringTable.GetString(-1683174837), AlgorithmInfo.GetName(Me.Algorithm))
             result.Add(StringTable.GetString(-1683174821), CType(Me.KeySize, Long))
@@ -205,7 +205,7 @@ Friend NotInheritable Class DnsKeyTools
             Dim publicKey() As Byte = Me.ExportPublicKey()
             Dim rdata(publicKey.Length + 3) As Byte
             rdata(0) = 1
-            rdata(1) = If(Me.Format = KeyKind.ZONE, 0, 1)
+            rdata(1) = If(Me.Kind = KeyKind.ZONE, 0, 1)
             rdata(2) = 3
             rdata(3) = CType(Me.Algorithm, Byte)
             Array.Copy(publicKey, 0, rdata, 4, publicKey.Length)
@@ -223,9 +223,9 @@ Friend NotInheritable Class DnsKeyTools
                 Case DnsAlgorithm.RSA, DnsAlgorithm.RSA_NSEC3
                     Return CType(Me.keyProvider, Security.Cryptography.RSACryptoServiceProvider).SignData(data, StringTable.GetString(-1683174952))
                 Case DnsAlgorithm.RSASHA256
-                    Return CType(Me.keyProvider, Security.Cryptography.RSACryptoServiceProvider).SignData(data, CType(StringTable.GetString(-1683174929), String))
+                    Return CType(Me.keyProvider, Security.Cryptography.RSACryptoServiceProvider).SignData(data, StringTable.GetString(-1683174929))
                 Case DnsAlgorithm.RSASHA512
-                    Return CType(Me.keyProvider, Security.Cryptography.RSACryptoServiceProvider).SignData(data, CType(StringTable.GetString(-1683174944), String))
+                    Return CType(Me.keyProvider, Security.Cryptography.RSACryptoServiceProvider).SignData(data, StringTable.GetString(-1683174944))
                 Case Else
                     Throw New Exception(StringTable.GetString(-1683174923))
             End Select
@@ -233,7 +233,7 @@ Friend NotInheritable Class DnsKeyTools
 
         Friend Sub SaveToXml(ByVal element As Xml.XmlElement)
             element.SetAttribute(StringTable.GetString(-1683174880), Me.Label)
-            element.SetAttribute(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Format))
+            element.SetAttribute(StringTable.GetString(-1683176628), KeyFormats.GetString(Me.Kind))
             XmlAttributes.SetDateTimeAttribute(element, StringTable.GetString(-1683174855), Me.Created)
             Dim savedAlgorithm = Me.Algorithm
             If Me.Algorithm = DnsAlgorithm.DSA_NSEC3 Then savedAlgorithm = DnsAlgorithm.DSA
@@ -271,7 +271,7 @@ Friend NotInheritable Class DnsKeyTools
                         Dim context As New PassphraseDialogContext With {.State = state, .Form = dialog}
                         AddHandler context.Form.FormClosing, AddressOf context.OnFormClosing
                         If context.Form.ShowDialog(owner) <> DialogResult.OK Then Return Nothing
-                        passphrase = context.Form.textBox1.Text.Trim
+                        passphrase = context.Form.PassphraseBox.Text.Trim
                     End Using
                 End If
                 key = New DnsKeyPair(KeyFormats.Parse(state.Element.GetAttribute(StringTable.GetString(-1683176628))), state.Algorithm, DecryptKeyBlob(state.KeyData, passphrase))
@@ -313,13 +313,13 @@ Friend NotInheritable Class DnsKeyTools
             Public State As KeyImportState
             Friend Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
                 If Me.Form.DialogResult <> DialogResult.OK Then Return
-                If Me.Form.textBox1.Text.Trim.Length = 0 Then
+                If Me.Form.PassphraseBox.Text.Trim.Length = 0 Then
                     e.Cancel = True
                     Return
                 End If
-                If Not DnsKeyPair.VerifyPassphrase(Me.Form.textBox1.Text.Trim, Me.State.Algorithm, Me.State.KeyData, Convert.FromBase64String(State.Element.GetAttribute(StringTable.GetString(-1683174675)))) Then
+                If Not DnsKeyPair.VerifyPassphrase(Me.Form.PassphraseBox.Text.Trim, Me.State.Algorithm, Me.State.KeyData, Convert.FromBase64String(State.Element.GetAttribute(StringTable.GetString(-1683174675)))) Then
                     MessageBox.Show(Me.Form, StringTable.GetString(-1683174659), Me.Form.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    Me.Form.textBox1.Focus()
+                    Me.Form.PassphraseBox.Focus()
                     e.Cancel = True
                 End If
             End Sub

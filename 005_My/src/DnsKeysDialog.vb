@@ -49,7 +49,7 @@ Friend NotInheritable Class DnsKeysDialog
     Friend Sub ShowKeys()
         KeyList.Items.Clear()
         For Each k In Keys
-            KeyList.Items.Add(New ListViewItem(New String() {k.KeyTag.ToString(), k.Format.ToString(), k.Algorithm.ToString(), k.KeySize.ToString(), k.Created.ToString("yyyy-MM-dd HH:mm"), k.Label}) With {.Tag = k})
+            KeyList.Items.Add(New ListViewItem(New String() {k.KeyTag.ToString(), k.Kind.ToString(), k.Algorithm.ToString(), k.KeySize.ToString(), k.Created.ToString("yyyy-MM-dd HH:mm"), k.Label}) With {.Tag = k})
         Next
     End Sub
 

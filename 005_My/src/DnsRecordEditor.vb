@@ -1,7 +1,7 @@
 Imports WelviLix.SimpleDNS
 
 Friend Class DnsRecordEditor
-    Protected Overrides Sub ApplyReadOnlyState(ByVal Value As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal [readOnly] As Boolean)
         ExchangeTextBox.Email = False
 
         Select Case EditRecsType
@@ -10,8 +10,8 @@ Friend Class DnsRecordEditor
             Case DNSRecType.AFSDB : PreferenceLabel.Text = "PSDNAddress" : ExchangeLabel.Text = "Delimited7"
         End Select
 
-        PreferenceBox.ReadOnly = Value
-        ExchangeTextBox.ReadOnly = Value
+        PreferenceBox.ReadOnly = [readOnly]
+        ExchangeTextBox.ReadOnly = [readOnly]
     End Sub
 
     Protected Overrides Sub LoadFromRecord(ByVal Data As DnsRecord)

@@ -11,7 +11,7 @@ Partial Friend NotInheritable Class DomainRecordForm
         End Function
     End Class
 
-    Protected Overrides Sub ApplyReadOnlyState(ByVal justOneType As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal [readOnly] As Boolean)
         DomainBox.Email = False
 
         PriorityLayoutPanel.RowCount = 3
@@ -38,8 +38,8 @@ Partial Friend NotInheritable Class DomainRecordForm
 
         LabelPriority.Text = ""
         LabelTitle.Text = "Content:"
-        TypeCombo.Enabled = Not justOneType
-        DomainBox.ReadOnly = justOneType
+        TypeCombo.Enabled = Not [readOnly]
+        DomainBox.ReadOnly = [readOnly]
 
         For Each tp In Messages.RecordTypes
             ' SPF, CNAME and SOA are never offered in the type list.

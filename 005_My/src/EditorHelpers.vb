@@ -52,7 +52,7 @@ End Class
 Friend NotInheritable Class PassphraseForm
     Inherits Form
 
-    Friend textBox1 As New TextBox With {.UseSystemPasswordChar = True, .Width = 260, .Location = New Point(12, 32)}
+    Friend PassphraseBox As New TextBox With {.UseSystemPasswordChar = True, .Width = 260, .Location = New Point(12, 32)}
 
     Public Sub New()
         Text = "Key file passphrase"
@@ -63,7 +63,7 @@ Friend NotInheritable Class PassphraseForm
         ClientSize = New Size(284, 100)
         Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Location = New Point(116, 66)}
         Dim cancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Location = New Point(197, 66)}
-        Controls.AddRange(New Control() {New Label With {.Text = "Passphrase:", .AutoSize = True, .Location = New Point(12, 12)}, textBox1, ok, cancel})
+        Controls.AddRange(New Control() {New Label With {.Text = "Passphrase:", .AutoSize = True, .Location = New Point(12, 12)}, PassphraseBox, ok, cancel})
         AcceptButton = ok
         CancelButton = cancel
     End Sub

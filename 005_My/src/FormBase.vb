@@ -1,6 +1,6 @@
 ''' <summary>
-''' The wizard frame: a heading (FirstLabel) above BodyPanel, which holds one page per step, and the
-''' OK and Cancel buttons below. CurrentWiz names the page shown. RecordCreated(True) marks the
+''' The wizard frame: a heading (HeadingLabel) above BodyPanel, which holds one page per step, and the
+''' OK and Cancel buttons below. CurrentWiz names the page shown. SetLastPage(True) marks the
 ''' last page: OK then finishes the wizard.
 ''' </summary>
 Public Class FormBase
@@ -8,7 +8,7 @@ Public Class FormBase
 
     Friend CurrentWiz As String = String.Empty
     Friend IsLastPage As Boolean
-    Friend FirstLabel As New Label With {.Location = New Point(12, 20), .AutoSize = True, .Font = New Font(SystemFonts.DefaultFont.FontFamily, 10, FontStyle.Bold)}
+    Friend HeadingLabel As New Label With {.Location = New Point(12, 20), .AutoSize = True, .Font = New Font(SystemFonts.DefaultFont.FontFamily, 10, FontStyle.Bold)}
     Friend BodyPanel As New Panel
     Friend WithEvents OkButton As New Button With {.Text = "Next >", .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
     Friend CancelDialogButton As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right}
@@ -19,7 +19,7 @@ Public Class FormBase
         MinimizeBox = False
         ShowInTaskbar = False
         StartPosition = FormStartPosition.CenterParent
-        Controls.AddRange(New Control() {FirstLabel, BodyPanel, OkButton, CancelDialogButton})
+        Controls.AddRange(New Control() {HeadingLabel, BodyPanel, OkButton, CancelDialogButton})
     End Sub
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
@@ -28,7 +28,7 @@ Public Class FormBase
         MyBase.OnLoad(e)
     End Sub
 
-    Protected Sub RecordCreated(ByVal lastPage As Boolean)
+    Protected Sub SetLastPage(ByVal lastPage As Boolean)
         IsLastPage = lastPage
         OkButton.Text = If(lastPage, "Finish", "Next >")
     End Sub

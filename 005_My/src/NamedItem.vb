@@ -1,6 +1,6 @@
 Friend NotInheritable Class NamedItem
     Implements IComparable(Of NamedItem)
-    Friend Rank As Integer
+    Friend ID As Integer
     Friend Name As String
     Public Function CompareTo(ByVal other As NamedItem) As Integer Implements IComparable(Of NamedItem).CompareTo
 

@@ -15,7 +15,7 @@ Friend NotInheritable Class NaptrRecord
         MyBase.New(DNSRecType.NAPTR)
     End Sub
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         ToString2 = _bytes.GetUInt16(0).ToString & _
                     StringTable.GetString(-1683175740) & _
                     _bytes.GetUInt16(2).ToString & _
@@ -34,7 +34,7 @@ Friend NotInheritable Class NaptrRecord
         If s.Length = 0 Then
             off += _bytes(off) + 1
             ToString2 &= StringTable.GetString(-1683175740) & _
-                DomName.FromBytes(_bytes, off, _bytes.Length - off).ToString(as_abs_names)
+                DomName.FromBytes(_bytes, off, _bytes.Length - off).ToString(idnAware)
         End If
     End Function
 

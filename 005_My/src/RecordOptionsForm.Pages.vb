@@ -9,18 +9,18 @@ Partial Public NotInheritable Class RecordOptionsForm
     Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         ' This fixed entry is added before the sorted items, so it always stays at index 0.
         FirstCheckedListBox.Items.Add(StringTable.GetString(-1683166119))
-        Dim items As NamedItem() = Messages.AddressItems.ToArray()
+        Dim items As NamedItem() = Messages.ZoneGroups.ToArray()
         ' Array.Sort requires NamedItem to be comparable; otherwise it throws
         ' InvalidOperationException.
         Array.Sort(items)
         FirstCheckedListBox.Items.AddRange(items)
-        FifthDomainTextBox.Value = Messages.DefaultTtl
-        SixthDomainTextBox.Value = Messages.DefaultSoa.Ttl
+        FifthDomainTextBox.Value = Messages.DefaultPrimaryServer
+        SixthDomainTextBox.Value = Messages.DefaultSoa.ResponsiblePerson
         SecondTtlControl.Value = Messages.DefaultSoa.Refresh
         ThirdTtlControl.Value = Messages.DefaultSoa.Retry
         FourthTtlControl.Value = Messages.DefaultSoa.Expire
         FifthTtlControl.Value = Messages.DefaultSoa.MinimumTtl
-        FirstTtlControl.Value = Messages.DefaultSoa.SecondaryTtl
+        FirstTtlControl.Value = Messages.DefaultSoa.RecordTtl
         Dim mrt As DNSRecType
         For Each mrt In Messages.RecordTypes
             SecondCheckedListBox.Items.Add(ModuleDNSRecTypes.Name(mrt) & StringTable.GetString(-1683166103) & ModuleDNSRecTypes.LongName(mrt) & StringTable.GetString(-1683176148))
@@ -252,45 +252,45 @@ Partial Public NotInheritable Class RecordOptionsForm
         ' Each branch copies the chosen radio button's text into the shared heading and into the
         ' heading of that kind's own panel.
         If TopRadioButton.Checked Then
-            FirstLabel.Text = TopRadioButton.Text
+            HeadingLabel.Text = TopRadioButton.Text
             EighthLabel.Text = TopRadioButton.Text
             newWiz = StringTable.GetString(-1683176637)
         ElseIf ThirdRadioButton.Checked Then
-            FirstLabel.Text = ThirdRadioButton.Text
+            HeadingLabel.Text = ThirdRadioButton.Text
             SixthLabel.Text = ThirdRadioButton.Text
             newWiz = StringTable.GetString(-1683176830)
         ElseIf FourthRadioButton.Checked Then
-            FirstLabel.Text = FourthRadioButton.Text
+            HeadingLabel.Text = FourthRadioButton.Text
             FourthLabel.Text = FourthRadioButton.Text
             newWiz = StringTable.GetString(-1683176820)
         ElseIf SecondRadioButton.Checked Then
-            FirstLabel.Text = SecondRadioButton.Text
+            HeadingLabel.Text = SecondRadioButton.Text
             SeventhLabel.Text = SecondRadioButton.Text
             newWiz = StringTable.GetString(-1683176586)
         ElseIf FifthRadioButton.Checked Then
-            FirstLabel.Text = FifthRadioButton.Text
+            HeadingLabel.Text = FifthRadioButton.Text
             SecondLabel.Text = FifthRadioButton.Text
             newWiz = StringTable.GetString(-1683176597)
         ElseIf NinthRadioButton.Checked Then
-            FirstLabel.Text = NinthRadioButton.Text
+            HeadingLabel.Text = NinthRadioButton.Text
             NinthLabel.Text = NinthRadioButton.Text
             newWiz = StringTable.GetString(-1683164288)
         ElseIf TenthRadioButton.Checked Then
-            FirstLabel.Text = TenthRadioButton.Text
+            HeadingLabel.Text = TenthRadioButton.Text
             ThirdLabel.Text = TenthRadioButton.Text
             newWiz = StringTable.GetString(-1683176607)
         ElseIf GetLastRadio.Checked Then
-            FirstLabel.Text = GetLastRadio.Text
+            HeadingLabel.Text = GetLastRadio.Text
             GetSelectionLabel.Text = GetLastRadio.Text
             newWiz = StringTable.GetString(-1683164265)
         End If
         ' Leaving the record-kind page goes to the address-item page first, but only when there
-        ' are address items; otherwise the chosen panel opens at once and RecordCreated is raised.
-        If CurrentWiz = StringTable.GetString(-1683166087) And Messages.AddressItems.Count > 0 Then
+        ' are address items; otherwise the chosen panel opens at once and SetLastPage is raised.
+        If CurrentWiz = StringTable.GetString(-1683166087) And Messages.ZoneGroups.Count > 0 Then
             CurrentWiz = StringTable.GetString(-1683164276)
         Else
             CurrentWiz = newWiz
-            RecordCreated(True)
+            SetLastPage(True)
         End If
         UpdatePanelVisibility()
     End Sub

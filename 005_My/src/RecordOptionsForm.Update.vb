@@ -2,7 +2,7 @@ Imports System.ComponentModel
 
 ''' <summary>
 ''' Drives the bulk update wizard: the first page opens on load, OK moves on with
-''' ApplyRecordSelection until the job's page (RecordCreated), where it checks the page with
+''' ApplyRecordSelection until the job's page (SetLastPage), where it checks the page with
 ''' ValidateBeforeClose and closes. GetUpdate then gives the job for ToServ.BulkUpdate.
 ''' </summary>
 Partial Public NotInheritable Class RecordOptionsForm
@@ -59,8 +59,8 @@ Partial Public NotInheritable Class RecordOptionsForm
                 u = New BulkUpdates.PrimaryIpUpdate With {.OldIP = GetRangeStartIp.Value, .NewIP = GetRangeEndIp.Value}
         End Select
         ' The first entry of the group list is group 0; the others are the server's zone groups.
-        If TwelfthRadioButton.Checked AndAlso Messages.AddressItems.Count > 0 Then
-            u.ZoneGroups = FirstCheckedListBox.CheckedIndices.Cast(Of Integer)().Select(Function(i) If(i = 0, 0, CType(FirstCheckedListBox.Items(i), NamedItem).Rank)).ToList()
+        If TwelfthRadioButton.Checked AndAlso Messages.ZoneGroups.Count > 0 Then
+            u.ZoneGroups = FirstCheckedListBox.CheckedIndices.Cast(Of Integer)().Select(Function(i) If(i = 0, 0, CType(FirstCheckedListBox.Items(i), NamedItem).ID)).ToList()
         End If
         Return u
     End Function

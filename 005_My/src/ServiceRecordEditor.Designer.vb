@@ -20,12 +20,12 @@ Partial Class ServiceRecordEditor
     <System.Diagnostics.DebuggerStepThrough()>
     Private Sub InitializeComponent()
         Me.LayoutPanel = New System.Windows.Forms.TableLayoutPanel
-        Me.PriorityBox = New WelviLix.SimpleDNS.TextBoxInt
-        Me.WeightBox = New WelviLix.SimpleDNS.TextBoxInt
-        Me.FirstNameBox = New System.Windows.Forms.TextBox
-        Me.SecondNameBox = New System.Windows.Forms.TextBox
-        Me.OptionalNameBox = New System.Windows.Forms.TextBox
-        Me.DomainBox = New WelviLix.SimpleDNS.TextBoxDomain
+        Me.OrderBox = New WelviLix.SimpleDNS.TextBoxInt
+        Me.PreferenceBox = New WelviLix.SimpleDNS.TextBoxInt
+        Me.FlagsBox = New System.Windows.Forms.TextBox
+        Me.ServicesBox = New System.Windows.Forms.TextBox
+        Me.RegexpBox = New System.Windows.Forms.TextBox
+        Me.ReplacementBox = New WelviLix.SimpleDNS.TextBoxDomain
         Dim Label1 As System.Windows.Forms.Label
         Dim Label2 As System.Windows.Forms.Label
         Dim Label3 As System.Windows.Forms.Label
@@ -113,16 +113,16 @@ Partial Class ServiceRecordEditor
         Me.LayoutPanel.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
         Me.LayoutPanel.Controls.Add(Label1, 0, 0)
         Me.LayoutPanel.Controls.Add(Label2, 1, 0)
-        Me.LayoutPanel.Controls.Add(Me.PriorityBox, 0, 1)
-        Me.LayoutPanel.Controls.Add(Me.WeightBox, 1, 1)
+        Me.LayoutPanel.Controls.Add(Me.OrderBox, 0, 1)
+        Me.LayoutPanel.Controls.Add(Me.PreferenceBox, 1, 1)
         Me.LayoutPanel.Controls.Add(Label3, 0, 2)
-        Me.LayoutPanel.Controls.Add(Me.FirstNameBox, 0, 3)
+        Me.LayoutPanel.Controls.Add(Me.FlagsBox, 0, 3)
         Me.LayoutPanel.Controls.Add(Label4, 0, 4)
-        Me.LayoutPanel.Controls.Add(Me.SecondNameBox, 0, 5)
+        Me.LayoutPanel.Controls.Add(Me.ServicesBox, 0, 5)
         Me.LayoutPanel.Controls.Add(Label5, 0, 6)
-        Me.LayoutPanel.Controls.Add(Me.OptionalNameBox, 0, 7)
+        Me.LayoutPanel.Controls.Add(Me.RegexpBox, 0, 7)
         Me.LayoutPanel.Controls.Add(Label6, 0, 8)
-        Me.LayoutPanel.Controls.Add(Me.DomainBox, 0, 9)
+        Me.LayoutPanel.Controls.Add(Me.ReplacementBox, 0, 9)
         Me.LayoutPanel.Dock = System.Windows.Forms.DockStyle.Top
         Me.LayoutPanel.Location = New System.Drawing.Point(0, 0)
         Me.LayoutPanel.Name = "TableLayoutPanel1"
@@ -141,68 +141,68 @@ Partial Class ServiceRecordEditor
         Me.LayoutPanel.Size = New System.Drawing.Size(385, 255)
         Me.LayoutPanel.TabIndex = 0
         '
-        'PriorityBox
+        'OrderBox
         '
-        Me.PriorityBox.Location = New System.Drawing.Point(13, 26)
-        Me.PriorityBox.Margin = New System.Windows.Forms.Padding(3, 3, 33, 13)
-        Me.PriorityBox.MaxLength = 5
-        Me.PriorityBox.Name = "numOrder"
-        Me.PriorityBox.Size = New System.Drawing.Size(65, 20)
-        Me.PriorityBox.TabIndex = 2
+        Me.OrderBox.Location = New System.Drawing.Point(13, 26)
+        Me.OrderBox.Margin = New System.Windows.Forms.Padding(3, 3, 33, 13)
+        Me.OrderBox.MaxLength = 5
+        Me.OrderBox.Name = "numOrder"
+        Me.OrderBox.Size = New System.Drawing.Size(65, 20)
+        Me.OrderBox.TabIndex = 2
         '
-        'WeightBox
+        'PreferenceBox
         '
-        Me.WeightBox.Location = New System.Drawing.Point(114, 26)
-        Me.WeightBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.WeightBox.MaxLength = 5
-        Me.WeightBox.Name = "numPref"
-        Me.WeightBox.Size = New System.Drawing.Size(65, 20)
-        Me.WeightBox.TabIndex = 3
+        Me.PreferenceBox.Location = New System.Drawing.Point(114, 26)
+        Me.PreferenceBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.PreferenceBox.MaxLength = 5
+        Me.PreferenceBox.Name = "numPref"
+        Me.PreferenceBox.Size = New System.Drawing.Size(65, 20)
+        Me.PreferenceBox.TabIndex = 3
         '
-        'FirstNameBox
+        'FlagsBox
         '
-        Me.FirstNameBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.LayoutPanel.SetColumnSpan(Me.FirstNameBox, 2)
-        Me.FirstNameBox.Location = New System.Drawing.Point(13, 75)
-        Me.FirstNameBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.FirstNameBox.MaxLength = 255
-        Me.FirstNameBox.Name = "ivcSvcs"
-        Me.FirstNameBox.Size = New System.Drawing.Size(359, 20)
-        Me.FirstNameBox.TabIndex = 5
+        Me.FlagsBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.LayoutPanel.SetColumnSpan(Me.FlagsBox, 2)
+        Me.FlagsBox.Location = New System.Drawing.Point(13, 75)
+        Me.FlagsBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.FlagsBox.MaxLength = 255
+        Me.FlagsBox.Name = "ivcSvcs"
+        Me.FlagsBox.Size = New System.Drawing.Size(359, 20)
+        Me.FlagsBox.TabIndex = 5
         '
-        'SecondNameBox
+        'ServicesBox
         '
-        Me.SecondNameBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.LayoutPanel.SetColumnSpan(Me.SecondNameBox, 2)
-        Me.SecondNameBox.Location = New System.Drawing.Point(13, 124)
-        Me.SecondNameBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.SecondNameBox.MaxLength = 255
-        Me.SecondNameBox.Name = "ivcRegex"
-        Me.SecondNameBox.Size = New System.Drawing.Size(359, 20)
-        Me.SecondNameBox.TabIndex = 7
+        Me.ServicesBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.LayoutPanel.SetColumnSpan(Me.ServicesBox, 2)
+        Me.ServicesBox.Location = New System.Drawing.Point(13, 124)
+        Me.ServicesBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.ServicesBox.MaxLength = 255
+        Me.ServicesBox.Name = "ivcRegex"
+        Me.ServicesBox.Size = New System.Drawing.Size(359, 20)
+        Me.ServicesBox.TabIndex = 7
         '
-        'OptionalNameBox
+        'RegexpBox
         '
-        Me.OptionalNameBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.LayoutPanel.SetColumnSpan(Me.OptionalNameBox, 2)
-        Me.OptionalNameBox.Location = New System.Drawing.Point(13, 173)
-        Me.OptionalNameBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.OptionalNameBox.MaxLength = 255
-        Me.OptionalNameBox.Name = "ivcReplace"
-        Me.OptionalNameBox.Size = New System.Drawing.Size(359, 20)
-        Me.OptionalNameBox.TabIndex = 9
+        Me.RegexpBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.LayoutPanel.SetColumnSpan(Me.RegexpBox, 2)
+        Me.RegexpBox.Location = New System.Drawing.Point(13, 173)
+        Me.RegexpBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.RegexpBox.MaxLength = 255
+        Me.RegexpBox.Name = "ivcReplace"
+        Me.RegexpBox.Size = New System.Drawing.Size(359, 20)
+        Me.RegexpBox.TabIndex = 9
         '
-        'DomainBox
+        'ReplacementBox
         '
-        Me.DomainBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.DomainBox.CharacterCasing = System.Windows.Forms.CharacterCasing.Lower
-        Me.LayoutPanel.SetColumnSpan(Me.DomainBox, 2)
-        Me.DomainBox.Email = False
-        Me.DomainBox.Location = New System.Drawing.Point(13, 222)
-        Me.DomainBox.MaxLength = 255
-        Me.DomainBox.Name = "ivcKey"
-        Me.DomainBox.Size = New System.Drawing.Size(359, 20)
-        Me.DomainBox.TabIndex = 11
+        Me.ReplacementBox.Anchor = CType((System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ReplacementBox.CharacterCasing = System.Windows.Forms.CharacterCasing.Lower
+        Me.LayoutPanel.SetColumnSpan(Me.ReplacementBox, 2)
+        Me.ReplacementBox.Email = False
+        Me.ReplacementBox.Location = New System.Drawing.Point(13, 222)
+        Me.ReplacementBox.MaxLength = 255
+        Me.ReplacementBox.Name = "ivcKey"
+        Me.ReplacementBox.Size = New System.Drawing.Size(359, 20)
+        Me.ReplacementBox.TabIndex = 11
         '
         'ServiceRecordEditor
         '
@@ -218,10 +218,10 @@ Partial Class ServiceRecordEditor
 
     End Sub
     Friend WithEvents LayoutPanel As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents PriorityBox As WelviLix.SimpleDNS.TextBoxInt
-    Friend WithEvents WeightBox As WelviLix.SimpleDNS.TextBoxInt
-    Friend WithEvents FirstNameBox As System.Windows.Forms.TextBox
-    Friend WithEvents SecondNameBox As System.Windows.Forms.TextBox
-    Friend WithEvents OptionalNameBox As System.Windows.Forms.TextBox
-    Friend WithEvents DomainBox As WelviLix.SimpleDNS.TextBoxDomain
+    Friend WithEvents OrderBox As WelviLix.SimpleDNS.TextBoxInt
+    Friend WithEvents PreferenceBox As WelviLix.SimpleDNS.TextBoxInt
+    Friend WithEvents FlagsBox As System.Windows.Forms.TextBox
+    Friend WithEvents ServicesBox As System.Windows.Forms.TextBox
+    Friend WithEvents RegexpBox As System.Windows.Forms.TextBox
+    Friend WithEvents ReplacementBox As WelviLix.SimpleDNS.TextBoxDomain
 End Class

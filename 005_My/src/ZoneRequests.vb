@@ -32,7 +32,7 @@ Friend Module ZoneRequests
         Dim pos As Integer = 0
         Dim groups = CType(Json.Parse(ReadString(reply, pos), 0), Json.Array)
         For Each g As Json.Object In groups
-            st.Groups.Add(New NamedItem With {.Rank = g.GetInt("ID"), .Name = g.GetString("Name")})
+            st.Groups.Add(New NamedItem With {.ID = g.GetInt("ID"), .Name = g.GetString("Name")})
         Next
         st.Records = DecodeRecords(reply, pos)
         Return st
@@ -154,8 +154,8 @@ Friend NotInheritable Class EditorState
     End Function
 End Class
 
-''' <summary>SOA values for the bulk update wizard's SOA page; Ttl is the responsible person.</summary>
+''' <summary>SOA values for the bulk update wizard's SOA page.</summary>
 Friend NotInheritable Class SoaDefaults
-    Friend Ttl As DomName
-    Friend Refresh, Retry, Expire, MinimumTtl, SecondaryTtl As Integer
+    Friend ResponsiblePerson As DomName
+    Friend Refresh, Retry, Expire, MinimumTtl, RecordTtl As Integer
 End Class

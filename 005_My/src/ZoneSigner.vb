@@ -4,10 +4,6 @@ Namespace DnsSigning
 
 Public NotInheritable Class ZoneSigner
 
-    ''' <summary>
-    ''' Any record of this type makes TryPrepare reject the zone.
-    ''' </summary>
-    Private Const PrivateKeyRecType As DNSRecType = CType(65357, DNSRecType)
 
     Friend ZoneName As DomName
     Friend SigningKeys As List(Of DnsKeyTools.DnsKeyPair)
@@ -41,12 +37,12 @@ Public NotInheritable Class ZoneSigner
         ' their signatures are then discarded.
         keepApexKeys = True
         For Each key In SigningKeys
-            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
+            If key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.ZONE OrElse key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
                 If key.IsRevoked = False Then
                     hasActiveKey = True
                 End If
             End If
-            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.KEY OrElse key.Format = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
+            If key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.KEY OrElse key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.REVOKE Then
                 If key.IsRevoked = False Then
                     keepApexKeys = False
                 End If
@@ -95,7 +91,7 @@ Public NotInheritable Class ZoneSigner
                     Me.apexSoa = rec.Clone
                     If Me.AutoUpdateSoa Then Me.apexSoa.SetSerial(Me.apexSoa.Serial.NextSerial)
                     AddRecord(Me.apexSoa)
-                Case PrivateKeyRecType
+                Case DNSRecType.ALIAS
                     errorMessage = "Zone contains one or more ALIAS records (DNSSEC signing does not work with ALIAS records)."
                     Return False
                 Case Else
@@ -112,7 +108,7 @@ Public NotInheritable Class ZoneSigner
             errorMessage = "There is no SOA record for apex!"
             Return False
         End If
-        ' Keeping apex keys needs at least one DNSKEY at the apex for which ccn is true.
+        ' Keeping apex keys needs at least one DNSKEY at the apex with the SEP flag (IsSecureEntryPoint).
         If keepApexKeys AndAlso Not hasApexKey Then
             errorMessage = "Keys do not include any KSK or Simple keys (or they all have the DNSKEY-only option set), and there are no existing DNSKEY-records with the Secure Entry Point (SEP) flag set."
             Return False
@@ -198,9 +194,9 @@ Public NotInheritable Class ZoneSigner
                         If key.IsRevoked = False Then
                             ' KEY keys sign only DNSKEY sets and ZONE keys sign every other
                             ' set. REVOKE keys sign all sets, and revoked keys sign nothing.
-                            If key.Format = DnsKeyTools.DnsKeyPair.KeyKind.KEY Then
+                            If key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.KEY Then
                                 If rrset.RecordType <> DNSRecType.DNSKEY Then Continue For
-                            ElseIf key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE Then
+                            ElseIf key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.ZONE Then
                                 If rrset.RecordType = DNSRecType.DNSKEY Then
                                     Continue For
                                 End If
@@ -217,15 +213,15 @@ Public NotInheritable Class ZoneSigner
                             sig.OriginalTtl = rrset.Records(0).TTL 'orig ttl
                             ' ZONE keys get ZskLifetimeDays of validity and all other keys get
                             ' KskLifetimeDays.
-                            sig.Expiration = signTime.AddDays(If(key.Format = DnsKeyTools.DnsKeyPair.KeyKind.ZONE, Me.ZskLifetimeDays, Me.KskLifetimeDays)) 'sigexp
+                            sig.Expiration = signTime.AddDays(If(key.Kind = DnsKeyTools.DnsKeyPair.KeyKind.ZONE, Me.ZskLifetimeDays, Me.KskLifetimeDays)) 'sigexp
                             ' Setting inception one hour back lets validators whose clocks run up
                             ' to an hour slow accept the signature.
                             sig.Inception = signTime.AddHours(-1) 'siginc
                             sig.KeyTag = key.KeyTag 'key tag
                             sig.SignerName = Me.ZoneName 'signername
                             sig.Comment = "Key tag " & key.Label
-                            ' The signature covers the bytes of ayx followed by the set's signable
-                            ' data, so every field above must be set before ayx is read.
+                            ' The signature covers HeaderBytes followed by the set's signable
+                            ' data, so every field above must be set before HeaderBytes is read.
                             Dim b1() As Byte = sig.HeaderBytes
                             Dim b2(b1.Length + signData.Length - 1) As Byte
                             b1.CopyTo(b2, 0)

@@ -46,11 +46,11 @@ Public Class DialogTests
         Dim r = CType(DnsRecords.DnsRecord.Create(Zone, DNSRecType.NAPTR), NaptrRecord)
         Dim dlg As New ServiceRecordEditor
         Assert.True(EditWith(dlg, r, True, Sub()
-                                                dlg.PriorityBox.Text = "100"
-                                                dlg.WeightBox.Text = "10"
-                                                dlg.FirstNameBox.Text = "U"
-                                                dlg.SecondNameBox.Text = "E2U+sip"
-                                                dlg.OptionalNameBox.Text = "!^.*$!sip:info@example.com!"
+                                                dlg.OrderBox.Text = "100"
+                                                dlg.PreferenceBox.Text = "10"
+                                                dlg.FlagsBox.Text = "U"
+                                                dlg.ServicesBox.Text = "E2U+sip"
+                                                dlg.RegexpBox.Text = "!^.*$!sip:info@example.com!"
                                             End Sub))
         Assert.Equal(100US, r.Order())
         Assert.Equal(10US, r.Preference())

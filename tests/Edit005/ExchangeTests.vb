@@ -85,7 +85,7 @@ Public Class ExchangeTests
         End Using
         IO.File.Delete(path)
         Dim keys = ZoneRequests.GetDnsSecKeys(Zone)
-        Assert.Equal(DnsKeyTools.DnsKeyPair.KeyKind.KEY, keys(0).Format)
+        Assert.Equal(DnsKeyTools.DnsKeyPair.KeyKind.KEY, keys(0).Kind)
         Assert.Equal(made.KeyTag, keys(1).KeyTag)
         Assert.Equal("old", keys(1).Label)
     End Sub

@@ -24,7 +24,7 @@ Public Class ValidationTests
         Dim mx As New DnsRecordEditor
         Assert.Single(Refused(mx, DNSRecType.MX, Sub() mx.ExchangeTextBox.Text = ""))
         Dim naptr As New ServiceRecordEditor
-        Assert.Equal("Replacement is required", Refused(naptr, DNSRecType.NAPTR, Sub() naptr.FirstNameBox.Text = "U").Single())
+        Assert.Equal("Replacement is required", Refused(naptr, DNSRecType.NAPTR, Sub() naptr.FlagsBox.Text = "U").Single())
         Dim tlsa As New DnsTlsaEditor.TlsaRecordDialog
         Assert.Equal("Port number is required", Refused(tlsa, DNSRecType.TLSA, Sub() tlsa.txtPort.Text = "").Single())
         Dim tlsa2 As New DnsTlsaEditor.TlsaRecordDialog

@@ -11,7 +11,7 @@ Friend Class TlsaRecordDialog
         tableTop.Visible = False
     End Sub
 
-    Protected Overrides Sub ApplyReadOnlyState(ByVal btn As Boolean)
+    Protected Overrides Sub ApplyReadOnlyState(ByVal [readOnly] As Boolean)
         Me.Height -= tableTop.Height
         tableTop.Visible = False
     End Sub

@@ -3,8 +3,8 @@ Imports System.Text
 
 Namespace DnsUtilities
 Module DnsHelpers
-    Private seconds() As String = {"day", "hour", "minute", "second"}
-    Private mult() As Integer = {86400, 3600, 60, 1}
+    Private unitNames() As String = {"day", "hour", "minute", "second"}
+    Private unitSeconds() As Integer = {86400, 3600, 60, 1}
 
 
     <Obsolete("Use <global>.TryParseDNSRecType")>
@@ -72,13 +72,13 @@ Module DnsHelpers
         Dim result As New StringBuilder(n & " (")
 
         first = True
-        For i As Integer = 0 To mult.Length - 1
-            n2 = n \ mult(i)
+        For i As Integer = 0 To unitSeconds.Length - 1
+            n2 = n \ unitSeconds(i)
             If n2 > 0 Then
                 If Not first Then result.Append(", ")
-                result.Append(n2 & " " & seconds(i))
+                result.Append(n2 & " " & unitNames(i))
                 If n2 > 1 Then result.Append("s"c)
-                n -= n2 * mult(i)
+                n -= n2 * unitSeconds(i)
                 first = False
             End If
         Next

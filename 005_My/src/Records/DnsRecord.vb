@@ -51,7 +51,7 @@ Friend Class DnsRecord
     End Function
 
     ''' <summary>The data as text for the record list (generic form of RFC 3597 for other types).</summary>
-    Friend Overridable Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overridable Function ToString2(ByVal idnAware As Boolean) As String
         Return "\# " & RawData.Length & If(RawData.Length > 0, " " & RawData.ToHex(), "")
     End Function
 

@@ -13,7 +13,7 @@ Friend NotInheritable Class DnskeyRecord
         Return (_bytes(1) And 1) = 1
     End Function
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         Return _bytes.GetUInt16(0) & " " & _bytes(2) & " " & _bytes(3) & " " & Convert.ToBase64String(_bytes, 4, _bytes.Length - 4) & " ; key tag " & DnsSec.CalcKeyTag(_bytes)
     End Function
 End Class
@@ -74,8 +74,8 @@ Friend NotInheritable Class RrsigRecord
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        Return ModuleDNSRecTypes.Name(TypeCovered) & " " & Algorithm & " " & Labels & " " & OriginalTtl & " " & Expiration.ToString("yyyyMMddHHmmss") & " " & Inception.ToString("yyyyMMddHHmmss") & " " & KeyTag & " " & SignerName.ToString(as_abs_names) & " " & Convert.ToBase64String(Signature)
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
+        Return ModuleDNSRecTypes.Name(TypeCovered) & " " & Algorithm & " " & Labels & " " & OriginalTtl & " " & Expiration.ToString("yyyyMMddHHmmss") & " " & Inception.ToString("yyyyMMddHHmmss") & " " & KeyTag & " " & SignerName.ToString(idnAware) & " " & Convert.ToBase64String(Signature)
     End Function
 End Class
 
@@ -101,8 +101,8 @@ Friend NotInheritable Class NsecRecord
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        Return NextName.ToString(as_abs_names) & " " & TypeBitmap.ToText(Types)
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
+        Return NextName.ToString(idnAware) & " " & TypeBitmap.ToText(Types)
     End Function
 End Class
 
@@ -161,7 +161,7 @@ Friend NotInheritable Class Nsec3Record
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         Return HashAlgorithm & " " & Flags & " " & Iterations & " " & If(Salt.Length = 0, "-", Salt.ToHexL()) & " " & ToBase32Hex(NextHash) & " " & TypeBitmap.ToText(Types)
     End Function
 End Class
@@ -191,7 +191,7 @@ Friend NotInheritable Class Nsec3ParamRecord
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         Return HashAlgorithm & " " & Flags & " " & Iterations & " " & If(Salt.Length = 0, "-", Salt.ToHexL())
     End Function
 End Class

@@ -27,7 +27,7 @@ Friend NotInheritable Class IpSettings
         Return SdnsIP.FromBytes(_bytes)
     End Function
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         Return If(_bytes.Length = 0, String.Empty, GetIP().ToString())
     End Function
 End Class
@@ -62,8 +62,8 @@ Friend NotInheritable Class DnsRecordItem
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        Return Preference & " " & HostName.ToString(as_abs_names)
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
+        Return Preference & " " & HostName.ToString(idnAware)
     End Function
 
     Friend Overrides Function CanonicalData() As Byte()
@@ -92,8 +92,8 @@ Friend NotInheritable Class DnsRecordData
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        Return ContentText.ToString(as_abs_names)
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
+        Return ContentText.ToString(idnAware)
     End Function
 
     Friend Overrides Function CanonicalData() As Byte()
@@ -119,7 +119,7 @@ Friend NotInheritable Class TlsaRecord
         End Set
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
         Return _bytes(0) & " " & _bytes(1) & " " & _bytes(2) & " " & _bytes.SubBuf(3).ToHexL()
     End Function
 End Class
@@ -195,8 +195,8 @@ Friend NotInheritable Class SoaRecord
         End Get
     End Property
 
-    Friend Overrides Function ToString2(ByVal as_abs_names As Boolean) As String
-        Return PrimaryServer.ToString(as_abs_names) & " " & ResponsiblePerson.ToEmail(as_abs_names) & " " & Serial.ToString() & " " & Times(1) & " " & Times(2) & " " & Times(3) & " " & Times(4)
+    Friend Overrides Function ToString2(ByVal idnAware As Boolean) As String
+        Return PrimaryServer.ToString(idnAware) & " " & ResponsiblePerson.ToEmail(idnAware) & " " & Serial.ToString() & " " & Times(1) & " " & Times(2) & " " & Times(3) & " " & Times(4)
     End Function
 
     Friend Overrides Function CanonicalData() As Byte()

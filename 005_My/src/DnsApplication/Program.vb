@@ -1,10 +1,4 @@
 Option Strict On
-Imports dCXRdIWjb4WwLDgsPj
-Imports FurF2jEaRFIeLYVVk3D
-Imports HUGkelb6tNqF0WLjdCy
-Imports HVXn7Lg0Ho2V4NKGvy6
-Imports L6KtXiM5mycb6OmmUCy
-Imports m2drBpf8YnX3Eiv1BQ7
 
 Namespace DnsApplication
 Module Program
@@ -16,7 +10,7 @@ Module Program
     Friend State As New EditorState
     Friend InstanceName As String = ""
 
-    Public ReadOnly RecordTypes() As WelviLix.SimpleDNS.DNSRecType = {WelviLix.SimpleDNS.DNSRecType.A, WelviLix.SimpleDNS.DNSRecType.AAAA, WelviLix.SimpleDNS.DNSRecType.AFSDB, WelviLix.SimpleDNS.DNSRecType.CAA, WelviLix.SimpleDNS.DNSRecType.CERT, WelviLix.SimpleDNS.DNSRecType.CNAME, WelviLix.SimpleDNS.DNSRecType.DNAME, WelviLix.SimpleDNS.DNSRecType.DS, WelviLix.SimpleDNS.DNSRecType.HINFO, WelviLix.SimpleDNS.DNSRecType.HTTPS, WelviLix.SimpleDNS.DNSRecType.LOC, WelviLix.SimpleDNS.DNSRecType.MX, WelviLix.SimpleDNS.DNSRecType.NAPTR, WelviLix.SimpleDNS.DNSRecType.NS, WelviLix.SimpleDNS.DNSRecType.PTR, WelviLix.SimpleDNS.DNSRecType.RP, WelviLix.SimpleDNS.DNSRecType.SOA, WelviLix.SimpleDNS.DNSRecType.SRV, WelviLix.SimpleDNS.DNSRecType.TLSA, WelviLix.SimpleDNS.DNSRecType.TXT, CType(65357, WelviLix.SimpleDNS.DNSRecType)}
+    Public ReadOnly RecordTypes() As WelviLix.SimpleDNS.DNSRecType = {WelviLix.SimpleDNS.DNSRecType.A, WelviLix.SimpleDNS.DNSRecType.AAAA, WelviLix.SimpleDNS.DNSRecType.AFSDB, WelviLix.SimpleDNS.DNSRecType.CAA, WelviLix.SimpleDNS.DNSRecType.CERT, WelviLix.SimpleDNS.DNSRecType.CNAME, WelviLix.SimpleDNS.DNSRecType.DNAME, WelviLix.SimpleDNS.DNSRecType.DS, WelviLix.SimpleDNS.DNSRecType.HINFO, WelviLix.SimpleDNS.DNSRecType.HTTPS, WelviLix.SimpleDNS.DNSRecType.LOC, WelviLix.SimpleDNS.DNSRecType.MX, WelviLix.SimpleDNS.DNSRecType.NAPTR, WelviLix.SimpleDNS.DNSRecType.NS, WelviLix.SimpleDNS.DNSRecType.PTR, WelviLix.SimpleDNS.DNSRecType.RP, WelviLix.SimpleDNS.DNSRecType.SOA, WelviLix.SimpleDNS.DNSRecType.SRV, WelviLix.SimpleDNS.DNSRecType.TLSA, WelviLix.SimpleDNS.DNSRecType.TXT, WelviLix.SimpleDNS.DNSRecType.ALIAS}
 
     Friend Hasher As New Security.Cryptography.SHA1Managed
 
@@ -69,7 +63,7 @@ Module Program
         Else
             ' The guard name includes the instance name, so each installation keeps its own single
             ' copy. The guard is disposed only after the main window has closed.
-            Using inst As New EPNFUuMZ6M1f7FtUsBn("sdnseditrecs" & If(InstanceName.Length > 0, "_" & InstanceName, ""), AddressOf OnNewInstance)
+            Using inst As New SingleInstanceGuard("sdnseditrecs" & If(InstanceName.Length > 0, "_" & InstanceName, ""), AddressOf OnNewInstance)
                 If inst.IsFirstInstance Then
                     RunMainForm()
                 End If
@@ -126,24 +120,24 @@ Module Program
     End Function
 
     ''' <summary>The zone groups (from the server) that bulk updates can be limited to.</summary>
-    Friend ReadOnly Property AddressItems As List(Of NamedItem)
+    Friend ReadOnly Property ZoneGroups As List(Of NamedItem)
         Get
             Return State.Groups
         End Get
     End Property
 
     ''' <summary>The primary name server a new zone's SOA gets (the server's zone defaults).</summary>
-    Friend ReadOnly Property DefaultTtl As WelviLix.SimpleDNS.DomName
+    Friend ReadOnly Property DefaultPrimaryServer As WelviLix.SimpleDNS.DomName
         Get
             Return State.Soa.PrimaryServer
         End Get
     End Property
 
-    ''' <summary>The other SOA values of a new zone; Ttl is its responsible person, SecondaryTtl the record TTL.</summary>
+    ''' <summary>The other SOA values of a new zone; RecordTtl is the record TTL.</summary>
     Friend ReadOnly Property DefaultSoa As SoaDefaults
         Get
             Dim soa = State.Soa
-            Return New SoaDefaults With {.Ttl = soa.ResponsiblePerson, .Refresh = soa.Times(1), .Retry = soa.Times(2), .Expire = soa.Times(3), .MinimumTtl = soa.Times(4), .SecondaryTtl = soa.TTL}
+            Return New SoaDefaults With {.ResponsiblePerson = soa.ResponsiblePerson, .Refresh = soa.Times(1), .Retry = soa.Times(2), .Expire = soa.Times(3), .MinimumTtl = soa.Times(4), .RecordTtl = soa.TTL}
         End Get
     End Property
 
