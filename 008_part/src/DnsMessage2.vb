@@ -52,7 +52,7 @@ Partial Friend NotInheritable Class DnsMessage2
 
     Friend Function FindMarkerRecord() As RecordEntry
         For Each rs In _sections(1)
-            If rs.Key().RecType = CType(65357, DNSRecType) Then Return CType(rs.First(), RecordEntry)
+            If rs.Key().RecType = DNSRecType.ALIAS Then Return CType(rs.First(), RecordEntry)
         Next
         Return Nothing
     End Function
@@ -63,7 +63,7 @@ Partial Friend NotInheritable Class DnsMessage2
         Dim sec = _sections(1)
         For i = 0 To sec.GetCount() - 1
             Dim rs = sec.GetRecordSet(i)
-            If rs.Key().RecType = CType(65357, DNSRecType) Then
+            If rs.Key().RecType = DNSRecType.ALIAS Then
                 ' Removing the whole set clears HasPendingChange. Otherwise only RemoveAt(0) is
                 ' applied, and the flag stays set.
                 If rs.Count() = 1 Then
@@ -90,7 +90,7 @@ Partial Friend NotInheritable Class DnsMessage2
         Next
         ' A record of type 65357 may only go into the Answer section, and adding it sets
         ' HasPendingChange.
-        If rec.RecType = CType(65357, DNSRecType) Then
+        If rec.RecType = DNSRecType.ALIAS Then
             If sect <> 1 Then Return False
             HasPendingChange = True
         End If
