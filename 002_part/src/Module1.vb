@@ -51,8 +51,7 @@ Module Module1
                         WriteError("<to-file> parameter is required")
                         Return 1
                     Else
-                        Dim bin = Text.Encoding.UTF8.GetBytes(args(1))
-                        Dim resp = SendCommandAndGetStringResponse(GUIConnection.ToServ.BackupDB, bin)
+                        Dim resp = SendCommandAndGetStringResponse(GUIConnection.ToServ.BackupDB, Text.Encoding.UTF8.GetBytes(args(1)))
                         If resp Is Nothing OrElse resp.Length = 0 Then
                             WriteError("Could not connect to service")
                             Return 1
@@ -65,7 +64,7 @@ Module Module1
                         If resp.StartsWith("1") Then
                             Return 0
                         Else
-                            WriteError("Unrecognized response received from service: " & resp.Substring(0))
+                            WriteError("Unrecognized response received from service: " & resp)
                             Return 1
                         End If
                     End If
@@ -77,8 +76,8 @@ Module Module1
                         SendCommand(GUIConnection.ToServ.EnableRemoteMan, Text.Encoding.UTF8.GetBytes(args(1)))
                     End If
                 Case "-z" 'updatezone
-                    Dim p_zname As String = ""
-                    Dim p_zpipIP As SdnsIP = Nothing
+                    Dim p_zfname As String = ""
+                    Dim p_zprimaryIP As SdnsIP = Nothing
                     Dim p_zgid As Integer = -1
                     Dim zname As DomName = Nothing
                     Dim gotname As Boolean = False, gotip As Boolean = False, gotgid As Boolean = False, gotfname As Boolean = False
@@ -92,13 +91,13 @@ Module Module1
                             Case "z:"
                                 If DomName.TryParse(arg.Substring(2), zname, False) Then gotname = True
                             Case "f:"
-                                p_zname = arg.Substring(2).Trim
+                                p_zfname = arg.Substring(2).Trim
                                 ' A name with no slash or backslash is treated as relative to the
                                 ' ZoneFiles folder.
-                                If p_zname.IndexOfAny({"/"c, "\"c}) < 0 Then p_zname = zoneFileDir & p_zname
+                                If p_zfname.IndexOfAny({"/"c, "\"c}) < 0 Then p_zfname = zoneFileDir & p_zfname
                                 gotfname = True
                             Case "p:"
-                                If SdnsIP.TryParse(arg.Substring(2), p_zpipIP) Then gotip = True
+                                If SdnsIP.TryParse(arg.Substring(2), p_zprimaryIP) Then gotip = True
                             Case "g:"
                                 If Integer.TryParse(arg.Substring(2), p_zgid) Then gotgid = True
                         End Select
@@ -117,13 +116,13 @@ Module Module1
                         buf.Append(0)
                     End If
                     If gotip Then
-                        If p_zpipIP.IsIPv4 Then buf.Append(4) Else buf.Append(16)
-                        buf.Append(p_zpipIP.GetBytes)
+                        If p_zprimaryIP.IsIPv4 Then buf.Append(4) Else buf.Append(16)
+                        buf.Append(p_zprimaryIP.GetBytes)
                     Else
                         buf.Append(0)
                     End If
                     ' If only p: was given, the file name is empty and contributes no bytes.
-                    buf.Append(Text.Encoding.UTF8.GetBytes(p_zname))
+                    buf.Append(Text.Encoding.UTF8.GetBytes(p_zfname))
                     SendCommand(GUIConnection.ToServ.CmdLineUpdateZoneEx, buf.ToBytes)
                 Case "-r"
                     If args.Length <> 3 Then WriteError("Invalid number of arguments (SDNSPLUS -r <zone-name> <file-name>)") : Return 1
@@ -206,33 +205,33 @@ Module Module1
 
 
     Public Sub SendCommand(cmd As GUIConnection.ToServ, data As Byte())
-        SendCommand2(cmd, data)
+        TrySendCommand(cmd, data)
     End Sub
 
-    Public Function SendCommand2(cmd As GUIConnection.ToServ, data As Byte()) As Boolean
+    Public Function TrySendCommand(cmd As GUIConnection.ToServ, data As Byte()) As Boolean
         If Not Connect() Then Return False
 
-        Dim builder As Byte()
+        Dim frame As Byte()
         If data Is Nothing Then
             ' With no payload the frame is just 5 bytes; bytes 1 to 4 stay zero, so the length
             ' field reads 0.
-            ReDim builder(4)
-            builder(0) = cmd
+            ReDim frame(4)
+            frame(0) = cmd
         Else
             ' Upper bound 4 + n gives 5 + n bytes: one command byte, a four-byte length, then the
             ' payload. For a 3-byte payload the frame is 8 bytes.
-            ReDim builder(0 To 4 + data.Length)
-            builder(0) = cmd
+            ReDim frame(0 To 4 + data.Length)
+            frame(0) = cmd
             Dim s = data.Length
-            builder.SetInt(1, s)
-            Array.Copy(data, 0, builder, 5, s)
+            frame.SetInt(1, s)
+            Array.Copy(data, 0, frame, 5, s)
         End If
-        sock.Send(builder, builder.Length, SocketFlags.None)
+        sock.Send(frame, frame.Length, SocketFlags.None)
         Return True
     End Function
 
     Public Function SendCommandAndGetStringResponse(cmd As GUIConnection.ToServ, data As Byte()) As String
-        If Not SendCommand2(cmd, data) Then Return Nothing
+        If Not TrySendCommand(cmd, data) Then Return Nothing
 
         ' The reply uses the same framing. At least 5 bytes must arrive before the length can be
         ' read, and the buffer then grows to hold header plus payload.
