@@ -24,7 +24,7 @@ Partial Class frmDhcpOptions
     Private Sub InitializeComponent()
         Me.btnOK = New System.Windows.Forms.Button()
         Me.btnCancel = New System.Windows.Forms.Button()
-        Me.TabControl1 = New System.Windows.Forms.TabControl()
+        Me.tabsOptions = New System.Windows.Forms.TabControl()
         Me.tabGeneral = New System.Windows.Forms.TabPage()
         Me.Label5 = New System.Windows.Forms.Label()
         Me.tabRoutes = New System.Windows.Forms.TabPage()
@@ -50,12 +50,12 @@ Partial Class frmDhcpOptions
         Me.Label1 = New System.Windows.Forms.Label()
         Me.lblGName = New System.Windows.Forms.Label()
         Me.txtGName = New System.Windows.Forms.TextBox()
-        Me.txtTTL = New WelviLix.SimpleDNS.ctlTTL()
+        Me.txtLeaseTime = New WelviLix.SimpleDNS.ctlTTL()
         Me.btnsRoutes = New ctlAddEditRemove()
         Me.btnsDNS = New ctlAddEditRemove()
         Me.radPerNum = New System.Windows.Forms.RadioButton()
         Me.radPerInf = New System.Windows.Forms.RadioButton()
-        Me.TabControl1.SuspendLayout
+        Me.tabsOptions.SuspendLayout
         Me.tabGeneral.SuspendLayout
         Me.tabRoutes.SuspendLayout
         Me.tabDNS.SuspendLayout
@@ -83,26 +83,26 @@ Partial Class frmDhcpOptions
         Me.btnCancel.Text = "Cancel"
         Me.btnCancel.UseVisualStyleBackColor = true
         '
-        'TabControl1
+        'tabsOptions
         '
-        Me.TabControl1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.tabsOptions.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right),System.Windows.Forms.AnchorStyles)
-        Me.TabControl1.Controls.Add(Me.tabGeneral)
-        Me.TabControl1.Controls.Add(Me.tabRoutes)
-        Me.TabControl1.Controls.Add(Me.tabDNS)
-        Me.TabControl1.Controls.Add(Me.tabTFTP)
-        Me.TabControl1.Location = New System.Drawing.Point(12, 48)
-        Me.TabControl1.Name = "TabControl1"
-        Me.TabControl1.SelectedIndex = 0
-        Me.TabControl1.Size = New System.Drawing.Size(452, 240)
-        Me.TabControl1.TabIndex = 2
+        Me.tabsOptions.Controls.Add(Me.tabGeneral)
+        Me.tabsOptions.Controls.Add(Me.tabRoutes)
+        Me.tabsOptions.Controls.Add(Me.tabDNS)
+        Me.tabsOptions.Controls.Add(Me.tabTFTP)
+        Me.tabsOptions.Location = New System.Drawing.Point(12, 48)
+        Me.tabsOptions.Name = "tabsOptions"
+        Me.tabsOptions.SelectedIndex = 0
+        Me.tabsOptions.Size = New System.Drawing.Size(452, 240)
+        Me.tabsOptions.TabIndex = 2
         '
         'tabGeneral
         '
         Me.tabGeneral.Controls.Add(Me.radPerInf)
         Me.tabGeneral.Controls.Add(Me.radPerNum)
-        Me.tabGeneral.Controls.Add(Me.txtTTL)
+        Me.tabGeneral.Controls.Add(Me.txtLeaseTime)
         Me.tabGeneral.Controls.Add(Me.Label5)
         Me.tabGeneral.Location = New System.Drawing.Point(4, 22)
         Me.tabGeneral.Name = "tabGeneral"
@@ -352,18 +352,18 @@ Partial Class frmDhcpOptions
         Me.txtGName.Size = New System.Drawing.Size(378, 20)
         Me.txtGName.TabIndex = 1
         '
-        'txtTTL
+        'txtLeaseTime
         '
-        Me.txtTTL.AutoSize = true
-        Me.txtTTL.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
-        Me.txtTTL.BackColor = System.Drawing.Color.Transparent
-        Me.txtTTL.Location = New System.Drawing.Point(110, 13)
-        Me.txtTTL.Margin = New System.Windows.Forms.Padding(3, 3, 3, 10)
-        Me.txtTTL.Name = "txtTTL"
-        Me.txtTTL.ReadOnly = false
-        Me.txtTTL.Size = New System.Drawing.Size(156, 21)
-        Me.txtTTL.TabIndex = 2
-        Me.txtTTL.Value = 10800
+        Me.txtLeaseTime.AutoSize = true
+        Me.txtLeaseTime.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
+        Me.txtLeaseTime.BackColor = System.Drawing.Color.Transparent
+        Me.txtLeaseTime.Location = New System.Drawing.Point(110, 13)
+        Me.txtLeaseTime.Margin = New System.Windows.Forms.Padding(3, 3, 3, 10)
+        Me.txtLeaseTime.Name = "txtLeaseTime"
+        Me.txtLeaseTime.ReadOnly = false
+        Me.txtLeaseTime.Size = New System.Drawing.Size(156, 21)
+        Me.txtLeaseTime.TabIndex = 2
+        Me.txtLeaseTime.Value = 10800
         '
         'btnsRoutes
         '
@@ -416,7 +416,7 @@ Partial Class frmDhcpOptions
         Me.ClientSize = New System.Drawing.Size(476, 329)
         Me.Controls.Add(Me.txtGName)
         Me.Controls.Add(Me.lblGName)
-        Me.Controls.Add(Me.TabControl1)
+        Me.Controls.Add(Me.tabsOptions)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnOK)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
@@ -426,7 +426,7 @@ Partial Class frmDhcpOptions
         Me.ShowInTaskbar = false
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "DHCP Options"
-        Me.TabControl1.ResumeLayout(false)
+        Me.tabsOptions.ResumeLayout(false)
         Me.tabGeneral.ResumeLayout(false)
         Me.tabGeneral.PerformLayout
         Me.tabRoutes.ResumeLayout(false)
@@ -441,7 +441,7 @@ Partial Class frmDhcpOptions
 End Sub
     Friend WithEvents btnOK As Button
     Friend WithEvents btnCancel As Button
-    Friend WithEvents TabControl1 As TabControl
+    Friend WithEvents tabsOptions As TabControl
     Friend WithEvents tabDNS As TabPage
     Friend WithEvents tabRoutes As TabPage
     Friend WithEvents lstDNS As ListBox
@@ -456,7 +456,7 @@ End Sub
     Friend WithEvents btnDnsDown As Button
     Friend WithEvents btnDnsUp As Button
     Friend WithEvents tabGeneral As TabPage
-    Friend WithEvents txtTTL As WelviLix.SimpleDNS.ctlTTL
+    Friend WithEvents txtLeaseTime As WelviLix.SimpleDNS.ctlTTL
     Friend WithEvents Label5 As Label
     Friend WithEvents txtGateway As TextBox
     Friend WithEvents Label4 As Label

@@ -35,15 +35,15 @@ Public Class frmDhcpOptions
     ''' amount. For example, with tabs at 48 and the name box at 12, the form loses 36 pixels.
     ''' </summary>
     Friend Sub HideGroupName()
-        Dim d As Integer = TabControl1.Top - txtGName.Top
+        Dim d As Integer = tabsOptions.Top - txtGName.Top
         lblGName.Visible = False
         txtGName.Visible = False
-        TabControl1.Top -= d
-        Dim h As Integer = TabControl1.Height
+        tabsOptions.Top -= d
+        Dim h As Integer = tabsOptions.Height
         Me.Size = New Size(Me.Width, Me.Height - d)
         ' The tab control is anchored top and bottom, so shrinking the form also shrinks it.
         ' Restoring the height keeps the tabs their original size.
-        TabControl1.Height = h
+        tabsOptions.Height = h
     End Sub
 
     Friend Sub LoadData(cfg As DhcpOptionsSet)
@@ -54,7 +54,7 @@ Public Class frmDhcpOptions
             radPerInf.Checked = True
         Else
             radPerNum.Checked = True
-            txtTTL.Value = cfg.LeaseTime
+            txtLeaseTime.Value = cfg.LeaseTime
         End If
         txtGateway.Text = If(cfg.Gateway Is Nothing, "", cfg.Gateway.ToString())
         cfg.Routes.ForEach(AddressOf AddRoute)
@@ -71,7 +71,7 @@ Public Class frmDhcpOptions
         If txtGName.Visible Then
             cfg.Name = txtGName.Text.Trim
         End If
-        cfg.LeaseTime = If(radPerInf.Checked, 0, txtTTL.Value)
+        cfg.LeaseTime = If(radPerInf.Checked, 0, txtLeaseTime.Value)
         ' The text is parsed without checking here. btnOK_Click has already rejected non-IPv4 text
         ' before returning OK.
         cfg.Gateway = If(txtGateway.Text.Trim.Length = 0, Nothing, SdnsIPv4.Parse(txtGateway.Text.Trim))
@@ -255,10 +255,10 @@ Public Class frmDhcpOptions
         End If
 
         ' The 30-second minimum only applies to a numbered lease. An infinite lease skips it.
-        If radPerNum.Checked AndAlso txtTTL.Value < 30 Then
-            TabControl1.SelectedTab = tabGeneral
+        If radPerNum.Checked AndAlso txtLeaseTime.Value < 30 Then
+            tabsOptions.SelectedTab = tabGeneral
             MessageBox.Show("Invalid lease time (minimum 30 seconds)", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            txtTTL.Focus()
+            txtLeaseTime.Focus()
             Exit Sub
         End If
 
@@ -268,14 +268,14 @@ Public Class frmDhcpOptions
             ' TryParse also accepts IPv6, so the family check limits the gateway to IPv4.
             If Not Net.IPAddress.TryParse(txtGateway.Text.Trim, tmp) _
                     OrElse tmp.AddressFamily <> Net.Sockets.AddressFamily.InterNetwork Then
-                TabControl1.SelectedTab = tabRoutes
+                tabsOptions.SelectedTab = tabRoutes
                 MessageBox.Show("Gateway IP address is invalid", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 txtGateway.Focus()
                 Exit Sub
             End If
             ip = New SdnsIPv4(tmp.GetAddressBytes)
             If Not Me.IPinSubNet(ip) Then
-                TabControl1.SelectedTab = tabRoutes
+                tabsOptions.SelectedTab = tabRoutes
                 MessageBox.Show("Gateway IP address is not a valid client address in this subnet", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 txtGateway.Focus()
                 Exit Sub
@@ -285,7 +285,7 @@ Public Class frmDhcpOptions
         If txtTFTP.Text.Trim.Length > 0 Then
             If Not Net.IPAddress.TryParse(txtTFTP.Text.Trim, tmp) _
                     OrElse tmp.AddressFamily <> Net.Sockets.AddressFamily.InterNetwork Then
-                TabControl1.SelectedTab = tabTFTP
+                tabsOptions.SelectedTab = tabTFTP
                 MessageBox.Show("TFTP server IP address is invalid", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 txtTFTP.Focus()
                 Exit Sub
@@ -298,7 +298,7 @@ Public Class frmDhcpOptions
                 ' Only printable ASCII from space to tilde is allowed. Control and non-ASCII
                 ' characters are refused.
                 If bf(i) < " "c OrElse bf(i) > "~"c Then
-                    TabControl1.SelectedTab = tabTFTP
+                    tabsOptions.SelectedTab = tabTFTP
                     MessageBox.Show("Invalid characters in boot file name (ASCII only)", "DHCP Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     txtBootFile.Focus()
                     Exit Sub
@@ -324,6 +324,6 @@ Public Class frmDhcpOptions
     ''' chosen.
     ''' </summary>
     Private Sub radPerInf_CheckedChanged(sender As Object, e As EventArgs) Handles radPerNum.CheckedChanged, radPerInf.CheckedChanged
-        txtTTL.Enabled = radPerNum.Checked
+        txtLeaseTime.Enabled = radPerNum.Checked
     End Sub
 End Class

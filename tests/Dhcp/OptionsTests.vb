@@ -29,9 +29,9 @@ Public Class DhcpOptionsTests
             Answering(Sub() page.btnOptions.PerformClick(),
                       Sub(f)
                           Dim o = CType(f, frmDhcpOptions)
-                          o.txtTTL.Value = 7200
+                          o.txtLeaseTime.Value = 7200
                           o.txtGateway.Text = "10.1.0.1"
-                          o.TabControl1.SelectedTab = o.tabDNS
+                          o.tabsOptions.SelectedTab = o.tabDNS
                           ClickStrip(o.btnsDNS, 0)
                           ClickOK(o)
                       End Sub,
@@ -60,7 +60,7 @@ Public Class DhcpOptionsTests
             os.DnsServers.Add(SdnsIPv4.Parse("192.0.2.2"))
             f.LoadData(os)
             f.Show()
-            f.TabControl1.SelectedTab = f.tabRoutes
+            f.tabsOptions.SelectedTab = f.tabRoutes
             Answering(Sub() ClickStrip(f.btnsRoutes, 0),
                       Sub(d)
                           Dim r = CType(d, frmRoute)
@@ -70,7 +70,7 @@ Public Class DhcpOptionsTests
                           ClickOK(r)
                       End Sub)
             Assert.Equal("255.255.0.0 (/16)", f.lstRoutes.Items(0).SubItems(1).Text)
-            f.TabControl1.SelectedTab = f.tabDNS
+            f.tabsOptions.SelectedTab = f.tabDNS
             f.lstDNS.SelectedIndex = 1
             f.btnDnsUp.PerformClick()
             ClickStrip(f.btnsDNS, 2)
@@ -88,7 +88,7 @@ Public Class DhcpOptionsTests
     Public Sub OptionsDialogRefusesBadSettings()
         Dim cases As New List(Of Tuple(Of Action(Of frmDhcpOptions), String)) From {
             Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtGName.Text = " ", "Group name is required"),
-            Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtTTL.Value = 29, "Invalid lease time (minimum 30 seconds)"),
+            Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtLeaseTime.Value = 29, "Invalid lease time (minimum 30 seconds)"),
             Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtGateway.Text = "::1", "Gateway IP address is invalid"),
             Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtGateway.Text = "10.0.0.1", "Gateway IP address is not a valid client address in this subnet"),
             Tuple.Create(Of Action(Of frmDhcpOptions), String)(Sub(f) f.txtTFTP.Text = "tftp", "TFTP server IP address is invalid"),
@@ -116,7 +116,7 @@ Public Class DhcpOptionsTests
             os.Routes.Add(New dhcpRoute With {.DestFirstIP = SdnsIPv4.Parse("10.0.0.0"), .MaskSize = 8, .Router = SdnsIPv4.Parse("192.168.1.9")})
             f.LoadData(os)
             f.Show()
-            f.TabControl1.SelectedTab = f.tabDNS
+            f.tabsOptions.SelectedTab = f.tabDNS
             For Each ip In {"192.0.2", "192.0.2.1"}
                 Answering(Sub() ClickStrip(f.btnsDNS, 0),
                           Sub(d)
@@ -124,7 +124,7 @@ Public Class DhcpOptionsTests
                               ClickOK(d)
                           End Sub, MessageInto(texts))
             Next
-            f.TabControl1.SelectedTab = f.tabRoutes
+            f.tabsOptions.SelectedTab = f.tabRoutes
             For Each rt In {({"10.0.0", "192.168.1.9"}), ({"10.0.0.0", "192.168.1.9"}), ({"172.16.0.0", "192.168.2.9"})}
                 Answering(Sub() ClickStrip(f.btnsRoutes, 0),
                           Sub(d)
