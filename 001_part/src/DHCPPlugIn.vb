@@ -154,7 +154,7 @@ Public Class DHCPPlugIn
     ''' asks for when free, else the first free one of the scope. Nothing when it gets none.
     ''' </summary>
     Friend Function ChooseIP(rq As dhcpRequest, ByRef res As dhcpReservation) As SdnsIPv4
-        res = Config.Reservations.Find(Function(r) If(r.ResName, rq.ClientName IsNot Nothing AndAlso
+        res = Config.Reservations.Find(Function(r) If(r.ByName, rq.ClientName IsNot Nothing AndAlso
                                                       String.Equals(r.Name, rq.ClientName, StringComparison.OrdinalIgnoreCase), r.HWAddr = rq.HWAddr))
         If res IsNot Nothing Then Return res.IPAddr
         If Not Config.DynAssign Then Return Nothing

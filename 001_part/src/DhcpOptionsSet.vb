@@ -192,11 +192,11 @@ Friend Class dhcpConfig
                                         resv.IPAddr = SdnsIPv4.Parse(na.Value)
                                     Case "Name"
                                         ' If both Name and MAC appear, the attribute read last
-                                        ' decides ResName.
-                                        resv.ResName = True
+                                        ' decides ByName.
+                                        resv.ByName = True
                                         resv.Name = na.Value
                                     Case "MAC"
-                                        resv.ResName = False
+                                        resv.ByName = False
                                         resv.HWAddr = ByteLabel.FromHex(na.Value.Replace(":", ""))
                                 End Select
                             Next
@@ -215,7 +215,7 @@ End Class
 
 Friend Class dhcpReservation
     Friend IPAddr As SdnsIPv4
-    Friend ResName As Boolean           'True=resname, False=hwaddr
+    Friend ByName As Boolean           'True=by name, False=by hardware address
     Friend HWAddr As ByteLabel
     Friend Name As String
     ''' <summary>
@@ -228,11 +228,11 @@ Friend Class dhcpReservation
 
     Friend Sub Save(ByVal toElem As Xml.XmlElement)
         toElem.SetAttribute("IP", IPAddr.ToString)
-        If ResName Then toElem.SetAttribute("Name", Name) _
+        If ByName Then toElem.SetAttribute("Name", Name) _
             Else toElem.SetAttribute("MAC", HWAddr.ToHex)
         ' A host name to supply only applies to MAC reservations. Load also discards it when the
         ' reservation is by name.
-        If Not ResName AndAlso Not String.IsNullOrEmpty(SupplyHN) Then
+        If Not ByName AndAlso Not String.IsNullOrEmpty(SupplyHN) Then
             toElem.SetAttribute("SupplyHostName", SupplyHN)
         End If
         If OptionSetID > 0 Then
@@ -252,10 +252,10 @@ Friend Class dhcpReservation
                 Case "IP"
                     dr.IPAddr = SdnsIPv4.Parse(na.Value)
                 Case "Name"
-                    dr.ResName = True
+                    dr.ByName = True
                     dr.Name = na.Value
                 Case "MAC"
-                    dr.ResName = False
+                    dr.ByName = False
                     dr.HWAddr = ByteLabel.FromHex(na.Value.Replace(":", ""))
                 Case "OptionsGroup"
                     dr.OptionSetID = Integer.Parse(na.Value)
@@ -263,7 +263,7 @@ Friend Class dhcpReservation
                     dr.SupplyHN = na.Value
             End Select
         Next
-        If dr.ResName Then dr.SupplyHN = Nothing
+        If dr.ByName Then dr.SupplyHN = Nothing
         ' A nested Options element is only looked for when no OptionsGroup ID was given. Setting
         ' -1 makes Save write it back nested.
         If dr.OptionSetID = 0 Then
@@ -403,7 +403,7 @@ Friend Class DhcpOptionsSet
         For Each n As Xml.XmlNode In fromElem.ChildNodes
             If n.NodeType = Xml.XmlNodeType.Element Then
                 elem = DirectCast(n, Xml.XmlElement)
-                Select Case DirectCast(n, Xml.XmlElement).Name
+                Select Case elem.Name
                     Case "DnsServer"
                         os.DnsServers.Add(SdnsIPv4.Parse(elem.GetAttribute("IP")))
                     Case "Route"

@@ -60,16 +60,16 @@ Public Class frmReservation
     Friend Sub LoadData(res As dhcpReservation)
         Adding = False
         txtIP.Text = res.IPAddr.ToString
-        radName.Checked = res.ResName
-        If res.ResName Then txtName.Text = res.Name Else txtMAC.Text = modDHCP.HWToString(res.HWAddr)
+        radName.Checked = res.ByName
+        If res.ByName Then txtName.Text = res.Name Else txtMAC.Text = modDHCP.HWToString(res.HWAddr)
         txtSupplyHN.Text = res.SupplyHN
         OwnOptions = res.Options
         cmbOptions.SelectedIndex = If(res.OptionSetID <= 0, If(res.OptionSetID = 0, 0, 1), 2 + Groups.FindIndex(Function(g) g.ID = res.OptionSetID))
     End Sub
 
     Friend Function SaveData() As dhcpReservation
-        Dim res As New dhcpReservation With {.IPAddr = SdnsIPv4.Parse(txtIP.Text.Trim), .ResName = radName.Checked}
-        If res.ResName Then
+        Dim res As New dhcpReservation With {.IPAddr = SdnsIPv4.Parse(txtIP.Text.Trim), .ByName = radName.Checked}
+        If res.ByName Then
             res.Name = txtName.Text.Trim
         Else
             res.HWAddr = ParseHW(txtMAC.Text)

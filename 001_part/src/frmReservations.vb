@@ -31,14 +31,14 @@ Public Class frmReservations
                 Case 1
                     ' Hardware-address reservations sort before name reservations. Within each
                     ' kind, entries compare by name or by hardware address.
-                    If res_x.ResName Then
-                        If Not res_y.ResName Then
+                    If res_x.ByName Then
+                        If Not res_y.ByName Then
                             Return 1
                         End If
 
                         Return res_x.Name.CompareTo(res_y.Name)
                     Else
-                        If res_y.ResName Then
+                        If res_y.ByName Then
                             Return -1
                         End If
 
@@ -80,13 +80,13 @@ Public Class frmReservations
 
     Friend Function AddReservation(ByVal res As dhcpReservation) As ListViewItem
         Dim lvi As New ListViewItem(res.IPAddr.ToString)
-        lvi.SubItems.Add(If(res.ResName, res.Name, modDHCP.HWToString(res.HWAddr)))
+        lvi.SubItems.Add(If(res.ByName, res.Name, modDHCP.HWToString(res.HWAddr)))
         ' A negative ID shows as "<Reservation>" and zero as "<Default>". Any positive ID must
         ' exist in Groups, or GroupName throws.
         lvi.SubItems.Add(If(res.OptionSetID < 0, "<Reservation>",
             If(res.OptionSetID = 0, "<Default>", GroupName(res.OptionSetID))))
         ' The host name column applies only to hardware-address reservations.
-        lvi.SubItems.Add(If(res.ResName, "<n/a>",
+        lvi.SubItems.Add(If(res.ByName, "<n/a>",
                             If(String.IsNullOrEmpty(res.SupplyHN), "<none>", res.SupplyHN)))
 
         ' SaveData, the sorter and the duplicate checks all read the reservation from Tag.
@@ -191,8 +191,8 @@ Public Class frmReservations
 
             ' A name reservation clashes only with another name reservation of the same name. The
             ' hardware address is not compared.
-            If res.ResName Then
-                If Not r.ResName OrElse res.Name <> r.Name Then Continue For
+            If res.ByName Then
+                If Not r.ByName OrElse res.Name <> r.Name Then Continue For
 
                 MessageBox.Show("A reservation for that name is already in the list",
                                 "DHCP Lease", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -201,7 +201,7 @@ Public Class frmReservations
 
             ' A hardware reservation clashes only with another hardware reservation with the same
             ' address. The IP address clashes with any kind.
-            If r.ResName OrElse res.HWAddr <> r.HWAddr Then Continue For
+            If r.ByName OrElse res.HWAddr <> r.HWAddr Then Continue For
 
             MessageBox.Show("A reservation for that hardware address is already in the list",
                             "DHCP Lease", MessageBoxButtons.OK, MessageBoxIcon.Error)

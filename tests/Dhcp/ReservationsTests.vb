@@ -8,7 +8,7 @@ Public Class DhcpReservationsTests
     Private Shared ReadOnly InLan As OptionsUI.IPinSubNetDG = Function(ip) ip.ToString.StartsWith("192.168.1.")
 
     Private Shared Function Res(ip As String, mac As String, Optional name As String = Nothing, Optional group As Integer = 0) As dhcpReservation
-        Return New dhcpReservation With {.IPAddr = SdnsIPv4.Parse(ip), .ResName = name IsNot Nothing, .Name = name,
+        Return New dhcpReservation With {.IPAddr = SdnsIPv4.Parse(ip), .ByName = name IsNot Nothing, .Name = name,
                                          .HWAddr = If(mac Is Nothing, Nothing, ByteLabel.FromHex(mac)), .OptionSetID = group}
     End Function
 
