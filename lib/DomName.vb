@@ -1123,7 +1123,7 @@ Partial Public Structure DomName
         End If
 
         i = 0
-        Dim z As Integer = 72
+        Dim bias As Integer = 72
         Dim n As Integer = 128
         Dim pos As Integer = 0
 
@@ -1133,8 +1133,8 @@ Partial Public Structure DomName
             Dim achr As Integer
             Dim digit As Integer
             Dim w As Integer = 1
-            Dim w2 As Integer
-            Dim k3 As Integer = 36
+            Dim t As Integer
+            Dim k As Integer = 36
             Do
                 If pos >= s.Length Then Return False
                 achr = AscW(s.Chars(pos))
@@ -1153,20 +1153,19 @@ Partial Public Structure DomName
                 If digit > (Integer.MaxValue - i) \ w Then Return False
                 i += digit * w
 
-                'k3 = 36*k-bias
-                If k3 <= z Then
-                    w2 = 1
-                ElseIf k3 >= z + 26 Then
-                    w2 = 26
+                If k <= bias Then
+                    t = 1
+                ElseIf k >= bias + 26 Then
+                    t = 26
                 Else
-                    w2 = k3 - z
+                    t = k - bias
                 End If
-                If digit < w2 Then Exit Do
-                If w > Integer.MaxValue \ (36 - w2) Then Return False
-                w *= 36 - w2
-                k3 += 36
+                If digit < t Then Exit Do
+                If w > Integer.MaxValue \ (36 - t) Then Return False
+                w *= 36 - t
+                k += 36
             Loop
-            z = PunyAdapt(i - oldi, b + 1, oldi = 0)
+            bias = PunyAdapt(i - oldi, b + 1, oldi = 0)
             If i \ (b + 1) > 65535 - n Then Return False
             n += i \ (b + 1)
             ' The result is built with ChrW, so only code points up to 65535 are accepted.

@@ -306,8 +306,8 @@ Public Class JsonMapX
     Public Class EnumMap(Of T)
         Implements IEnumerable(Of KeyValuePair(Of T, String))
 
-        Private Map1 As New Dictionary(Of T, String)
-        Private Map2 As New Dictionary(Of String, T)
+        Private TextByValue As New Dictionary(Of T, String)
+        Private ValueByText As New Dictionary(Of String, T)
 
         ''' <summary>
         ''' The reverse map is keyed in lower case, so two strings that differ only by case cannot
@@ -315,31 +315,31 @@ Public Class JsonMapX
         ''' written.
         ''' </summary>
         Public Sub Add(ByVal v As T, ByVal s As String)
-            Map1.Add(v, s)
-            Map2.Add(s.ToLower, v)
+            TextByValue.Add(v, s)
+            ValueByText.Add(s.ToLower, v)
         End Sub
 
         Public Function Parse(ByVal s As String) As T
             ' Matching ignores case because keys were lowered in Add; an unknown string throws
             ' instead of giving a default.
-            Return Map2.Item(s.ToLower)
+            Return ValueByText.Item(s.ToLower)
         End Function
 
         Public Function TryParse(ByVal s As String, ByRef rv As T) As Boolean
             ' A Nothing string returns False here instead of throwing from ToLower.
-            Return (s IsNot Nothing) AndAlso Map2.TryGetValue(s.ToLower, rv)
+            Return (s IsNot Nothing) AndAlso ValueByText.TryGetValue(s.ToLower, rv)
         End Function
 
         Public Function GetString(ByVal v As T) As String
-            Return Map1.Item(v)
+            Return TextByValue.Item(v)
         End Function
 
         Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of System.Collections.Generic.KeyValuePair(Of T, String)) Implements System.Collections.Generic.IEnumerable(Of System.Collections.Generic.KeyValuePair(Of T, String)).GetEnumerator
-            Return Map1.GetEnumerator
+            Return TextByValue.GetEnumerator
         End Function
 
         Private Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-            Return Map1.GetEnumerator
+            Return TextByValue.GetEnumerator
         End Function
     End Class
 
