@@ -25,29 +25,29 @@ Friend Structure DNSSecAlgo
     ''' </summary>
     Function DisplayString() As String
         Select Case value
-            Case 1
+            Case Algo.RSAMD5
                 Return "RSA/MD5"
-            Case 2
+            Case Algo.DH
                 Return "Diffie-Hellman"
-            Case 3
+            Case Algo.DSA
                 Return "DSA/SHA-1"
-            Case 4
+            Case Algo.ECC
                 Return "Elliptic Curve"
-            Case 5
+            Case Algo.RSASHA1
                 Return "RSA/SHA-1"
-            Case 6
+            Case Algo.DSA_NSEC3_SHA1
                 Return "NSEC3 DSA/SHA-1"
-            Case 7
+            Case Algo.RSASHA1_NSEC3_SHA1
                 Return "NSEC3 RSA/SHA-1"
-            Case 8
+            Case Algo.RSASHA256
                 Return "RSA/SHA-256"
-            Case 10
+            Case Algo.RSASHA512
                 Return "RSA/SHA-512"
-            Case 252
+            Case Algo.INDIRECT
                 Return "Indirect"
-            Case 253
+            Case Algo.PRIVATEDNS
                 Return "Private"
-            Case 254
+            Case Algo.PRIVATEOID
                 Return "Private"
             Case Else
                 Return "Unknown"
@@ -60,29 +60,29 @@ Friend Structure DNSSecAlgo
     ''' </summary>
     Overrides Function ToString() As String
         Select Case value
-            Case 1
+            Case Algo.RSAMD5
                 Return "RSAMD5"
-            Case 2
+            Case Algo.DH
                 Return "DH"
-            Case 3
+            Case Algo.DSA
                 Return "DSA"
-            Case 4
+            Case Algo.ECC
                 Return "ECC"
-            Case 5
+            Case Algo.RSASHA1
                 Return "RSASHA1"
-            Case 6
+            Case Algo.DSA_NSEC3_SHA1
                 Return "DSA-NSEC3-SHA1"
-            Case 7
+            Case Algo.RSASHA1_NSEC3_SHA1
                 Return "RSASHA1-NSEC3-SHA1"
-            Case 8
+            Case Algo.RSASHA256
                 Return "RSASHA256"
-            Case 10
+            Case Algo.RSASHA512
                 Return "RSASHA512"
-            Case 252
+            Case Algo.INDIRECT
                 Return "INDIRECT"
-            Case 253
+            Case Algo.PRIVATEDNS
                 Return "PRIVATEDNS"
-            Case 254
+            Case Algo.PRIVATEOID
                 Return "PRIVATEOID"
             Case Else
                 Return value.ToString
@@ -96,40 +96,40 @@ Friend Structure DNSSecAlgo
     Friend Shared Function TryParse(ByVal s As String, ByRef v As DNSSecAlgo) As Boolean
         Select Case s.ToUpperInvariant
             Case "RSAMD5"
-                v.value = 1
+                v.value = Algo.RSAMD5
                 Return True
             Case "DH"
-                v.value = 2
+                v.value = Algo.DH
                 Return True
             Case "DSA"
-                v.value = 3
+                v.value = Algo.DSA
                 Return True
             Case "ECC"
-                v.value = 4
+                v.value = Algo.ECC
                 Return True
             Case "RSASHA1"
-                v.value = 5
+                v.value = Algo.RSASHA1
                 Return True
             Case "DSA-NSEC3-SHA1"
-                v.value = 6
+                v.value = Algo.DSA_NSEC3_SHA1
                 Return True
             Case "RSASHA1-NSEC3-SHA1"
-                v.value = 7
+                v.value = Algo.RSASHA1_NSEC3_SHA1
                 Return True
             Case "RSASHA256"
-                v.value = 8
+                v.value = Algo.RSASHA256
                 Return True
             Case "RSASHA512"
-                v.value = 10
+                v.value = Algo.RSASHA512
                 Return True
             Case "INDIRECT"
-                v.value = 252
+                v.value = Algo.INDIRECT
                 Return True
             Case "PRIVATEDNS"
-                v.value = 253
+                v.value = Algo.PRIVATEDNS
                 Return True
             Case "PRIVATEOID"
-                v.value = 254
+                v.value = Algo.PRIVATEOID
                 Return True
             Case Else
                 ' Any other text must parse as a number from 0 to 255. Values outside that range,

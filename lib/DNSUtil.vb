@@ -27,17 +27,17 @@ Public Module DNSUtil
 
     Public Function RCodeDesc(ByVal rcode As Byte) As String
         Select Case rcode
-            Case 0 : Return "No error"
-            Case 1 : Return "Format error"
-            Case 2 : Return "Server failure"
-            Case 3 : Return "Name error (domain does not exist)"
-            Case 4 : Return "Not implemented"
-            Case 5 : Return "Refused"
-            Case 6 : Return "Name exists when it should not"
-            Case 7 : Return "RR set exists when it should not"
-            Case 8 : Return "RR set that should exist does not"
-            Case 9 : Return "Not authoritative"
-            Case 10 : Return "Name not in zone"
+            Case DNSRCode.NoError : Return "No error"
+            Case DNSRCode.FormErr : Return "Format error"
+            Case DNSRCode.ServFail : Return "Server failure"
+            Case DNSRCode.NXDomain : Return "Name error (domain does not exist)"
+            Case DNSRCode.NotImp : Return "Not implemented"
+            Case DNSRCode.Refused : Return "Refused"
+            Case DNSRCode.YXDomain : Return "Name exists when it should not"
+            Case DNSRCode.YXRRSet : Return "RR set exists when it should not"
+            Case DNSRCode.NXRRSet : Return "RR set that should exist does not"
+            Case DNSRCode.NotAuth : Return "Not authoritative"
+            Case DNSRCode.NotZone : Return "Name not in zone"
             Case Else : Return "Unknown"
         End Select
     End Function
