@@ -28,17 +28,17 @@ Friend NotInheritable Class PluginSettings
     ' When options.DeSerialize holds and the stored Interface is "Base", Info.Domain is set directly and
     ' the name table is not used.
     If options.DeSerialize AndAlso options.obj.GetString("Interface") = "Base" Then
-      Info.Domain = DomainName.Base
+      Info.Kind = DomainName.Base
     Else
-      options.MapEnum(Of DomainName)("Interface", Info.Domain, LookupKinds.KindNames)
+      options.MapEnum(Of DomainName)("Interface", Info.Kind, LookupKinds.KindNames)
     End If
-    options.Map("DLL", Info.Name)
-    options.Map("TypeName", Info.Suffix)
+    options.Map("DLL", Info.FileName)
+    options.Map("TypeName", Info.TypeName)
     options.MapDef("IPListAllowRecursion", IPListAllowRecursion, False)
     options.MapDef("IPListDNSBLWhiteList", DNSBLWhiteList, False)
     options.Map("Config", Config)
     ' AskDNS and AskDNSWhen exist only for non-Base plug-ins.
-    If Info.Domain <> DomainName.Base Then
+    If Info.Kind <> DomainName.Base Then
       options.MapEnum(Of TriState)("AskDNS", AskDNS, AskDNSNames)
       ' A Nothing rule or one without sub-rules counts as empty, and the empty value is Nothing.
       options.MapObject(Of DnsRules.CompositeRule)("AskDNSWhen", AskDNSWhen, Function(rule) rule.ToJson(), Function(json) DirectCast(DnsRules.RuleBase.FromJson(json), DnsRules.CompositeRule), Function(rule) rule Is Nothing OrElse rule.SubRules.Count = 0, Function() Nothing)
@@ -54,27 +54,27 @@ Friend NotInheritable Class PluginSettings
     Select Case pluginType
       ' A missing PIType means GetHost. An unrecognised value leaves Info.Domain unchanged.
       Case "GetHost", ""
-        Info.Domain = DomainName.GetHost
+        Info.Kind = DomainName.GetHost
       Case "GetRecord"
-        Info.Domain = DomainName.GetRecord
+        Info.Kind = DomainName.GetRecord
       Case "GetAnswer"
-        Info.Domain = DomainName.GetAnswer
+        Info.Kind = DomainName.GetAnswer
       Case "Skip"
-        Info.Domain = DomainName.Skip
+        Info.Kind = DomainName.Skip
       Case "Ignore"
-        Info.Domain = DomainName.Ignore
+        Info.Kind = DomainName.Ignore
       Case "CloneAnswer"
-        Info.Domain = DomainName.CloneAnswer
+        Info.Kind = DomainName.CloneAnswer
       Case "Base"
-        Info.Domain = DomainName.Base
+        Info.Kind = DomainName.Base
     End Select
 
     ' The ID is required, because New Guid throws on a missing or empty value. It is read before
     ' the ConfigFile branch, which names the file by Id.
     Id = New Guid(GetStringAttribute(element, "ID", ""))
 
-    Info.Name = GetStringAttribute(element, "DLL", "")
-    Info.Suffix = GetStringAttribute(element, "TypeName", "")
+    Info.FileName = GetStringAttribute(element, "DLL", "")
+    Info.TypeName = GetStringAttribute(element, "TypeName", "")
     IPListAllowRecursion = GetBoolAttribute(element, "IPListAllowRecursion", False)
     DNSBLWhiteList = GetBoolAttribute(element, "IPListDNSBLWhiteList", False)
     If HasChildElement(element, "Config") Then
@@ -92,7 +92,7 @@ Friend NotInheritable Class PluginSettings
     End If
 
     ' Base plug-ins carry no AskDNS rules, which matches SerializeState.
-    If Info.Domain <> DomainName.Base Then
+    If Info.Kind <> DomainName.Base Then
       If fileVersion < New Version(5, 2) Then
         Me.ConvertLegacyAskDNS(element)
       Else
@@ -115,15 +115,15 @@ Friend NotInheritable Class PluginSettings
 
       ' Moves the Recursion and DNSBLWhitelist flags out of the plug-in's own XML config into
       ' these settings. Config must parse as XML here.
-      If Info.Name = "DynDnsPlugIn.dll" AndAlso Info.Suffix = "DynDNSPlugIn" Then
+      If Info.FileName = "DynDnsPlugIn.dll" AndAlso Info.TypeName = "DynDNSPlugIn" Then
         Dim doc As New Xml.XmlDocument
         doc.LoadXml(Config)
         configElement = DirectCast(doc.GetElementsByTagName("config").Item(0), Xml.XmlElement)
         IPListAllowRecursion = GetBoolAttribute(configElement, "Recursion", False)
         DNSBLWhiteList = GetBoolAttribute(configElement, "DNSBLWhitelist", False)
       End If
-      If Info.Name = "SchedulerPlugIn.dll" AndAlso Info.Suffix = "SchedulerPlugIn.Scheduler" Then
-        Info.Name = "SkipPlugIn.dll" : Info.Suffix = "SkipPlugIn"
+      If Info.FileName = "SchedulerPlugIn.dll" AndAlso Info.TypeName = "SchedulerPlugIn.Scheduler" Then
+        Info.FileName = "SkipPlugIn.dll" : Info.TypeName = "SkipPlugIn"
         ' The value is pipe-separated. Field 1 becomes the Skip plug-in's Config, field 2 equal to
         ' "A" negates the group, and fields 3 onward are schedules, any one of which matches.
         ' "x|cfg|A|s1|s2" gives Config "cfg" and a negated group of two schedules. Fewer than
@@ -152,8 +152,8 @@ Friend NotInheritable Class PluginSettings
         End If
         AskDNSWhen.Flatten()
       End If
-      If Info.Name = "DWListPlugIn.dll" AndAlso Info.Suffix = "DWListPlugIn.WhiteList" Then
-        Info.Name = "SkipPlugIn.dll" : Info.Suffix = "SkipPlugIn"
+      If Info.FileName = "DWListPlugIn.dll" AndAlso Info.TypeName = "DWListPlugIn.WhiteList" Then
+        Info.FileName = "SkipPlugIn.dll" : Info.TypeName = "SkipPlugIn"
         ' Field 1 becomes Config, and fields 2 onward are domains. The earlier rule is ANDed in
         ' only when AskDNS was already When.
         fields = PipeEscaping.SplitEscapedFields(Config)
@@ -196,7 +196,7 @@ Friend NotInheritable Class PluginSettings
       rule = DnsRules.CreateRule(RecordKind.DomainOnly)
       DirectCast(rule, DnsRules.DomainRule).SetDomain(DomName.Parse("*", True) & domain)
       ruleGroup.SubRules.Add(rule)
-      If Info.Domain = DomainName.GetHost Then
+      If Info.Kind = DomainName.GetHost Then
         'add a PTR condition
         rule = DnsRules.CreateRule(RecordKind.RRType)
         DirectCast(rule, DnsRules.RecordTypeRule).RecordType = DNSRecType.PTR

@@ -88,7 +88,7 @@ Partial Friend NotInheritable Class DnsMessage2
         For i = 1 To sect - 1
             If _sections(i).ContainsSet(key) Then Return False
         Next
-        ' A record of type 65357 may only go into the Answer section, and adding it sets
+        ' An ALIAS record may only go into the Answer section, and adding it sets
         ' HasPendingChange.
         If rec.RecType = DNSRecType.ALIAS Then
             If sect <> 1 Then Return False
@@ -765,7 +765,7 @@ Finished:
         Next
         ' Additional is replaced entirely. Unlike AddRecordSet, no set is checked against the
         ' other sections.
-        Me._sections(3).Clear2()
+        Me._sections(3).Clear()
         For Each rs In other._sections(3)
             Me._sections(3).AddRecordSet(rs)
         Next
@@ -1011,7 +1011,7 @@ Finished:
         End Sub
 
         ''' <summary>Deletes all record sets and records</summary>
-        Friend Sub Clear2()
+        Friend Sub Clear()
             While GetCount() > 0
                 RemoveSetAt(0)
             End While

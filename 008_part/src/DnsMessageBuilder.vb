@@ -250,7 +250,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         Array.Copy(buffer, 0, target, offset, position)
     End Sub
 
-    Friend Sub WriteTo(ByVal sink As IPacketSink)
+    Friend Sub WriteTo(ByVal sink As BABuilder)
         sink.Append(buffer, 0, position)
     End Sub
 

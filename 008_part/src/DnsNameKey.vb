@@ -1,18 +1,18 @@
 ''' <summary>
-''' A key made of a domain, a name and a suffix.
+''' A plug-in type: its kind, its DLL file name and its type name.
 ''' </summary>
 Friend Structure DnsNameKey
-    Friend Domain As DomainName
-    Friend Name As String
-    Friend Suffix As String
+    Friend Kind As DomainName
+    Friend FileName As String
+    Friend TypeName As String
 
     ''' <summary>
-    ''' Domain takes no part in equality; Name is compared ignoring case, Suffix with the =
+    ''' Kind takes no part in equality; FileName is compared ignoring case, TypeName with the =
     ''' operator.
     ''' </summary>
     Public Overloads Shared Operator =(kp1 As DnsNameKey, kp2 As DnsNameKey) As Boolean
-        Return String.Equals(kp1.Name, kp2.Name, StringComparison.InvariantCultureIgnoreCase) _
-            AndAlso kp1.Suffix = kp2.Suffix
+        Return String.Equals(kp1.FileName, kp2.FileName, StringComparison.InvariantCultureIgnoreCase) _
+            AndAlso kp1.TypeName = kp2.TypeName
     End Operator
     Public Overloads Shared Operator <>(kp1 As DnsNameKey, kp2 As DnsNameKey) As Boolean
         Return Not (kp1 = kp2)

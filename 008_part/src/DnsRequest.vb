@@ -673,7 +673,7 @@ Friend NotInheritable Partial Class DnsRequest
             dataLength = Reader.ReadUInt16()
             endPos = Reader.CurPos + dataLength
             If Reader.Remaining() < dataLength Then Return DnsConstants.DnsResponseCode.FormatError
-            If recClass = 255 Then ' ANY
+            If recClass = DnsConstants.QueryClass.ANY Then
                 If ttl > 0 Or dataLength > 0 Then Return DnsConstants.DnsResponseCode.FormatError
                 If recType = DNSRecType.ANY Then
                     If trace Then DiagnosticLog.Write(1, "-> Prerequisite: Records (any type) must exist for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
@@ -681,14 +681,14 @@ Friend NotInheritable Partial Class DnsRequest
                     If trace Then DiagnosticLog.Write(1, "-> Prerequisite: " & ModuleDNSRecTypes.Name(recType) & "-records must exist for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
                 End If
 
-            ElseIf recClass = 254 Then ' NONE
+            ElseIf recClass = DnsConstants.QueryClass.NONE Then
                 If ttl > 0 Or dataLength > 0 Then Return DnsConstants.DnsResponseCode.FormatError
                 If recType = DNSRecType.ANY Then
                     If trace Then DiagnosticLog.Write(1, "-> Prerequisite: No records (any type) can exist for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
                 Else
                     If trace Then DiagnosticLog.Write(1, "-> Prerequisite: No " & ModuleDNSRecTypes.Name(recType) & "-records can exist for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
                 End If
-            ElseIf recClass = 1 Then ' IN
+            ElseIf recClass = DnsConstants.QueryClass.[IN] Then
                 If ttl > 0 Then Return DnsConstants.DnsResponseCode.FormatError
                 rec = DnsRecord.Create(name, recType, ttl, Reader.ReadBytes(dataLength), "")
                 If rec Is Nothing Then Return DnsConstants.DnsResponseCode.FormatError
@@ -710,7 +710,7 @@ Friend NotInheritable Partial Class DnsRequest
             dataLength = Reader.ReadUInt16()
             endPos = Reader.CurPos + dataLength
             If Reader.Remaining() < dataLength Then Return DnsConstants.DnsResponseCode.FormatError
-            If recClass <> 1 And recClass <> 254 And recClass <> 255 Then
+            If recClass <> DnsConstants.QueryClass.[IN] And recClass <> DnsConstants.QueryClass.NONE And recClass <> DnsConstants.QueryClass.ANY Then
                 If trace Then DiagnosticLog.Write(1, "-> Update: *Format Error* Class different than zone", False)
                 Return DnsConstants.DnsResponseCode.FormatError
             End If
@@ -718,7 +718,7 @@ Friend NotInheritable Partial Class DnsRequest
                 If trace Then DiagnosticLog.Write(1, "-> Update: *Error* name " & name.ToString(ServerHost.Settings.LogIdnNative) & " not in this zone", False)
                 Return DnsConstants.DnsResponseCode.NotZone
             End If
-            If recClass <> 255 Then
+            If recClass <> DnsConstants.QueryClass.ANY Then
                 If Not DnsConstants.IsValidUpdateType(recType) Then
                     If trace Then DiagnosticLog.Write(1, "-> Update: *Format Error* Invalid record type " & ModuleDNSRecTypes.Name(recType), False)
                     Return DnsConstants.DnsResponseCode.FormatError
@@ -729,21 +729,21 @@ Friend NotInheritable Partial Class DnsRequest
                     Return DnsConstants.DnsResponseCode.FormatError
                 End If
             End If
-            If (recClass = 254 Or recClass = 255) AndAlso ttl > 0 Then
+            If (recClass = DnsConstants.QueryClass.NONE Or recClass = DnsConstants.QueryClass.ANY) AndAlso ttl > 0 Then
                 DiagnosticLog.Write(1, "-> Update: *Format Error* Non-zero TTL for delete", False)
                 Return DnsConstants.DnsResponseCode.FormatError
             End If
-            If recClass = 255 And dataLength > 0 Then ' 255 = ANY
+            If recClass = DnsConstants.QueryClass.ANY And dataLength > 0 Then
                 DiagnosticLog.Write(1, "-> Update: *Format Error* Delete any contains data", False)
                 Return DnsConstants.DnsResponseCode.FormatError
             End If
 
             If trace Then
-                If recClass = 1 Then 'IN
+                If recClass = DnsConstants.QueryClass.[IN] Then
                     rec = DnsRecord.Create(name, recType, ttl, Reader.ReadBytes(dataLength), "")
                     If rec Is Nothing Then Return DnsConstants.DnsResponseCode.FormatError
                     DiagnosticLog.Write(1, "-> Update: Add " & rec.ToDisplayString(ServerHost.Settings.LogIdnNative), False)
-                ElseIf recClass = 255 Then 'ANY
+                ElseIf recClass = DnsConstants.QueryClass.ANY Then
                     If recType = DNSRecType.ANY Then
                         DiagnosticLog.Write(1, "-> Update: Delete all records for " & name.ToString(ServerHost.Settings.LogIdnNative), False)
                     Else

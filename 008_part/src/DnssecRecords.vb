@@ -158,7 +158,7 @@ Friend NotInheritable Class NSEC3rec
     End Sub
 
     Private Shared Function Build(ByVal alg As Byte, ByVal flags As Byte, ByVal iterations As Byte, ByVal salt As IWireWritable, ByVal nextHash As IWireWritable, ByVal types As TypeBitmap) As IWireWritable
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         b.Append(alg)
         b.Append(flags)
         b.AppendNum(CUShort(iterations))
@@ -318,7 +318,7 @@ Friend NotInheritable Class TypeBitmap
     End Function
 
     Friend Function ToBytes() As Byte()
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         For Each w In Types.GroupBy(Function(t) t >> 8)
             Dim bits((w.Max() And 255) \ 8) As Byte
             For Each t In w
@@ -342,7 +342,7 @@ Friend Module DnssecText
     ''' <summary>The record from the fields after its type; Nothing when they do not parse.</summary>
     Friend Function FromText(ByVal name As DomName, ByVal recType As DNSRecType, ByVal ttl As Integer, ByVal data As RecordTools.LookupResult2, ByVal origin As DomName) As DnsRecord
         If data.PeekField() = "\#" Then Return RawDataRecord.FromText(name, recType, ttl, data)
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         Try
             Select Case recType
                 Case DNSRecType.DNSKEY
@@ -444,7 +444,7 @@ Friend Module DnssecText
     Friend Function FromBase32Hex(ByVal s As String) As Byte()
         Const alphabet As String = "0123456789abcdefghijklmnopqrstuv"
         If s Is Nothing Then Return Nothing
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         Dim buffer As Integer = 0, bits As Integer = 0
         For Each c In s.ToLowerInvariant()
             Dim v = alphabet.IndexOf(c)

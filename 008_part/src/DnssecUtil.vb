@@ -254,7 +254,7 @@ Friend NotInheritable Class DnssecUtil
         ''' DSA signs with SHA-1. Algorithms that parse but are not listed here, such as RSAMD5,
         ''' throw.
         ''' </summary>
-        Friend Function SignData2(ByVal data As Byte()) As Byte()
+        Friend Function SignData(ByVal data As Byte()) As Byte()
             Select Case Algorithm
                 Case DnssecAlgorithm.Dsa, DnssecAlgorithm.DSA_NSEC3
                     ' The signature field is T, R and S (RFC 2536 3); the provider gives R and S.

@@ -65,7 +65,7 @@ Public NotInheritable Class DohListener
     End Sub
 
     Private Async Sub HandleRequest(ByVal ctx As System.Net.HttpListenerContext)
-        ctx.Response.AddHeader("Server", "Simple-DNS-Plus/" + MyShortcuts.Application.Info.Version.ToString(3))
+        ctx.Response.AddHeader("Server", "Simple-DNS-Plus/" + My.Application.Info.Version.ToString(3))
         ' With chunking off, Content-Length must be set before any body bytes are written, which
         ' SendError and the reply both do.
         ctx.Response.SendChunked = False

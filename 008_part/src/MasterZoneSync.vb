@@ -15,8 +15,8 @@ Friend NotInheritable Class MasterZoneSync
     Overrides Sub HandleReply(
                                             ByVal rslt As DnsMessage)
         ' Replies that arrive while not waiting, such as late or duplicate ones, are ignored.
-        If State = ZoneState.fzoneinfo_wait_resp Then
-            State = ZoneState.fzoneinfo_idle
+        If State = ZoneState.Transferring Then
+            State = ZoneState.Idle
             Soa = rslt.GetSoa()
             LastRefresh = DateTime.UtcNow
             ' The refresh is floored at MinSoaRefresh; e.g. Refresh 60 with a minimum of 300 waits
@@ -32,20 +32,20 @@ Friend NotInheritable Class MasterZoneSync
 
         ' Skips the first and last records; the first is read as the SOA after the loop, so an
         ' empty list fails there.
-        For ctr = 1 To rslt.Count - 2
-            Dim cto = rslt(ctr)
-            If cto.RecType = DNSRecType.end Then
+        For i = 1 To rslt.Count - 2
+            Dim rec = rslt(i)
+            If rec.RecType = DNSRecType.end Then
                 ' Records start in add mode; each end record flips between adding and removing the
                 ' zones that follow.
                 fin = Not fin
-            ElseIf cto.RecType = DNSRecType.master_zone_header Or
-                cto.RecType = DNSRecType.master_zone_section Then
+            ElseIf rec.RecType = DNSRecType.master_zone_header Or
+                rec.RecType = DNSRecType.master_zone_section Then
 
                 Dim zn As DomName
-                If cto.RecType = DNSRecType.master_zone_header Then
-                    zn = cto.Name
+                If rec.RecType = DNSRecType.master_zone_header Then
+                    zn = rec.Name
                 Else
-                    zn = CType(cto, DomainRecord).Target
+                    zn = CType(rec, DomainRecord).Target
                 End If
 
                 If fin Then
@@ -53,34 +53,34 @@ Friend NotInheritable Class MasterZoneSync
                         ' A limit of 0 means unlimited; zones past the limit are skipped without
                         ' notice.
                         If LicenseManager.GetEditionLimit() = 0 OrElse ZoneManager.Zones.Count < LicenseManager.GetEditionLimit() Then
-                            Dim zn_t As New ManagedZone(
+                            Dim zone As New ManagedZone(
                                 zn, _master.Address, 0)
                             ' Bit 1 of Flags marks the zone as disabled on the primary.
-                            zn_t.ZoneSettings.Suspended = (cto.TTL And 1) = 1
-                            ZoneManager.AddZone(zn_t, True, Nothing)
-                            ZoneManager.DispatchTransfer(zn_t)
+                            zone.ZoneSettings.Suspended = (rec.TTL And 1) = 1
+                            ZoneManager.AddZone(zone, True, Nothing)
+                            ZoneManager.DispatchTransfer(zone)
                         End If
-                    ElseIf cto.RecType = DNSRecType.master_zone_header Then
-                        With CType(cto, NullRecord)
+                    ElseIf rec.RecType = DNSRecType.master_zone_header Then
+                        With CType(rec, NullRecord)
                             ' The serial is read from the first 4 bytes of RData, so shorter data
                             ' is skipped.
                             If .Data.Length() >= 4 Then
                                 With ZoneManager.Zones(zn)
                                     ' A newer serial on the primary makes the zone check it now.
-                                    If .ZoneSettings.IsSecondary() AndAlso SerialNumber.FromPosition(CType(cto, NullRecord).Data, 0) > .GetRecordSet().GetSerial() Then .HandleNotify(Nothing)
-                                    .SetSuspended((cto.TTL And 1) = 1)
+                                    If .ZoneSettings.IsSecondary() AndAlso SerialNumber.FromPosition(CType(rec, NullRecord).Data, 0) > .GetRecordSet().GetSerial() Then .HandleNotify(Nothing)
+                                    .SetSuspended((rec.TTL And 1) = 1)
                                 End With
                             End If
                         End With
                     End If
                 Else
-                    Dim zn_t As ManagedZone
-                    If ZoneManager.Zones.TryGetValue(zn, zn_t) Then
+                    Dim zone As ManagedZone
+                    If ZoneManager.Zones.TryGetValue(zn, zone) Then
                         ' Only zones taken from this primary are removed, so zones with another or
                         ' no master stay.
-                        If (Not zn_t.ZoneSettings.PrimaryIP Is Nothing) AndAlso
-                                zn_t.ZoneSettings.PrimaryIP = _master.Address Then
-                            ZoneManager.RemoveZone(zn_t)
+                        If (Not zone.ZoneSettings.PrimaryIP Is Nothing) AndAlso
+                                zone.ZoneSettings.PrimaryIP = _master.Address Then
+                            ZoneManager.RemoveZone(zone)
                         End If
                     End If
                 End If
@@ -100,8 +100,8 @@ Friend NotInheritable Class MasterZoneSync
                                             ByVal reason As String,
                                             ByVal isfinal As Boolean)
 
-        If State = ZoneState.fzoneinfo_wait_resp Then
-            State = ZoneState.fzoneinfo_idle
+        If State = ZoneState.Transferring Then
+            State = ZoneState.Idle
             If _master.Address = addr Then
                 If isfinal Then
                     ServerHost.LogEvent(EventLogEntryType.Warning, 503, "Failed To zone transfer " & ZoneName.ToString(ServerHost.Settings.LogIdnNative) & " from " & _master.Address.ToString &
@@ -109,14 +109,14 @@ Friend NotInheritable Class MasterZoneSync
                 End If
                 ' A retry is scheduled after every failure, final or not.
                 NextCheck = DateTime.UtcNow.AddSeconds(ServerHost.Settings.ExpiredRetry)
-                ' Frees this primary's zones left waiting in got_resp so they can be scheduled
+                ' Frees this primary's zones left waiting in PendingCheck so they can be scheduled
                 ' again.
-                For Each zn_t In ZoneManager.Zones.Values
-                    With zn_t
+                For Each zone In ZoneManager.Zones.Values
+                    With zone
                         If Not .ZoneSettings.PrimaryIP Is Nothing AndAlso
                                 .ZoneSettings.PrimaryIP = _master.Address AndAlso
-                                .State = ZoneState.fzoneinfo_got_resp Then
-                            .State = ZoneState.fzoneinfo_idle
+                                .State = ZoneState.PendingCheck Then
+                            .State = ZoneState.Idle
                         End If
                     End With
                 Next

@@ -6,7 +6,7 @@ Imports WelviLix.SimpleDNS.Plugin
 Partial Friend NotInheritable Class PlugInHost
 	Implements IHost
 
-	Private _pluginDirectory As String = MyShortcuts.Application.Info.DirectoryPath + "\plugins"
+	Private _pluginDirectory As String = My.Application.Info.DirectoryPath + "\plugins"
 	Friend _pluginConfig As PluginSettings
 	Private _plugIn As IPlugInBase
 	Friend _state As PlugInState = PlugInState.Stopped
@@ -63,8 +63,8 @@ Partial Friend NotInheritable Class PlugInHost
 
 	Friend Function LoadPlugIn() As Boolean
 		Try
-			Dim asm As [Assembly] = [Assembly].LoadFrom(_pluginDirectory + "\" + _pluginConfig.Info.Name)
-			SetPlugIn(CType(asm.CreateInstance(_pluginConfig.Info.Suffix), IPlugInBase))
+			Dim asm As [Assembly] = [Assembly].LoadFrom(_pluginDirectory + "\" + _pluginConfig.Info.FileName)
+			SetPlugIn(CType(asm.CreateInstance(_pluginConfig.Info.TypeName), IPlugInBase))
 		Catch ex As Exception
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: Error creating instance: " + ex.Message, ServerHost.BuildExceptionReport(ex))
 			Return False
@@ -80,7 +80,7 @@ Partial Friend NotInheritable Class PlugInHost
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: No plug-in interface", "")
 			Return False
 		End If
-		_pluginConfig.Info.Domain = intfc
+		_pluginConfig.Info.Kind = intfc
 		' LookupAnswer and CloneAnswer plug-ins load only under an Unlimited or Trial license.
 		If (intfc = DomainName.LookupAnswer Or intfc = DomainName.CloneAnswer) AndAlso LicenseManager._licenseState <> LicenseState.Unlimited AndAlso LicenseManager._licenseState <> LicenseState.Trial Then
 			ServerHost.LogEvent(EventLogEntryType.Error, 251, "Failed to load plug-in """ & _pluginConfig.DisplayName & """: Requires ""Unlimited zones"" license.", "")

@@ -233,7 +233,7 @@ whitelisted:
 
 			If DiagnosticLog.Enabled Then logPrefix = "Plug-in """ & Plugins.GetPluginAt(pluginIndex)._pluginConfig.DisplayName & """ matched "
 
-			Select Case currentPlugin._pluginConfig.Info.Domain
+			Select Case currentPlugin._pluginConfig.Info.Kind
 				Case DomainName.LookupSkip
 					Dim x As Integer
 					Try
@@ -299,10 +299,10 @@ whitelisted:
 				Case DomainName.LookupHost, DomainName.LookupAnswer, DomainName.LookupRecord
 					Dim pk As DnsMessage2
 					Try
-						If currentPlugin._pluginConfig.Info.Domain = DomainName.LookupAnswer Then
+						If currentPlugin._pluginConfig.Info.Kind = DomainName.LookupAnswer Then
 							pk = Await currentPlugin.LookupAnswerAsync(request)
 
-						ElseIf currentPlugin._pluginConfig.Info.Domain = DomainName.LookupRecord Then
+						ElseIf currentPlugin._pluginConfig.Info.Kind = DomainName.LookupRecord Then
 							pk = Await currentPlugin.LookupRecordAsync(request)
 
 						Else

@@ -252,7 +252,7 @@ Friend NotInheritable Class ResponseRecord
         Return Strings.SequenceEqual(DirectCast(other, ResponseRecord).Strings)
     End Function
     Friend Overrides Function GetDataBytes() As Byte()
-        Dim sink As New IPacketSink
+        Dim sink As New BABuilder
         For Each s In Strings
             s.AppendToBABuilder(sink)
         Next

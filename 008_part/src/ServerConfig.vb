@@ -390,7 +390,7 @@ Partial Friend NotInheritable Class ServerConfig
 
     Friend Sub ResetDefaults()
         ServerName = DomName.Parse("unknown", False)
-        DomName.TryParse(MyShortcuts.Computer.Name, ServerName, True)
+        DomName.TryParse(My.Computer.Name, ServerName, True)
         TrayBarEnabled = True
 
         '- In -

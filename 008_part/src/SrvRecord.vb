@@ -5,16 +5,16 @@ NotInheritable Class SrvRecord
 
     Friend ReadOnly Priority, Weight, Port As UShort
     Friend ReadOnly Target As DomName
-    Friend Sub New(ByVal owner As DomName, ByVal ttlx As Integer, ByVal pri As UShort, ByVal we As UShort, ByVal po As UShort, ByVal ta As DomName, Optional ByVal comm As String = "")
-        MyBase.New(owner, DNSRecType.SRV, ttlx, comm)
-        Priority = pri
-        Weight = we
-        Port = po
-        Target = ta
+    Friend Sub New(ByVal owner As DomName, ByVal ttl As Integer, ByVal priority As UShort, ByVal weight As UShort, ByVal port As UShort, ByVal target As DomName, Optional ByVal comment As String = "")
+        MyBase.New(owner, DNSRecType.SRV, ttl, comment)
+        Me.Priority = priority
+        Me.Weight = weight
+        Me.Port = port
+        Me.Target = target
     End Sub
 
-    Friend Overrides Function CloneWith(ByVal owner As DomName, ByVal ttlx As Integer, ByVal comm As String) As DnsRecord
-        Return New SrvRecord(owner, ttlx, Priority, Weight, Port, Target, comm)
+    Friend Overrides Function CloneWith(ByVal owner As DomName, ByVal ttl As Integer, ByVal comm As String) As DnsRecord
+        Return New SrvRecord(owner, ttl, Priority, Weight, Port, Target, comm)
     End Function
 
     Friend Overrides Function ToDisplayString(ByVal Formatt As Boolean) As String
@@ -42,7 +42,7 @@ NotInheritable Class SrvRecord
         Return Target = x.Target
     End Function
 
-    Friend Shared Function ReadFrom(ByVal owner As DomName, ByVal ttlx As Integer, ByVal buf As RecordReader, ByVal comm As String) As SrvRecord
+    Friend Shared Function ReadFrom(ByVal owner As DomName, ByVal ttl As Integer, ByVal buf As RecordReader, ByVal comm As String) As SrvRecord
         If buf.Remaining() < 7 Then Return Nothing
         Dim pri(2) As UShort
         For i = 0 To 2
@@ -50,7 +50,7 @@ NotInheritable Class SrvRecord
         Next
         Dim ta As DomName = Nothing
         If Not buf.TryReadDomain(ta, False) Then Return Nothing
-        Return New SrvRecord(owner, ttlx, pri(0), pri(1), pri(2), ta, comm)
+        Return New SrvRecord(owner, ttl, pri(0), pri(1), pri(2), ta, comm)
     End Function
 
     Friend Overrides Function WriteTo(ByVal b As MessageBase) As Boolean
@@ -60,7 +60,7 @@ NotInheritable Class SrvRecord
         b.TryWriteName(Target, False)
     End Function
 
-    Friend Shared Function ParseFromText(ByVal owner As DomName, ByVal ttlx As Integer, ByVal args As RecordTools.LookupResult2, ByVal root As DomName) As SrvRecord
+    Friend Shared Function ParseFromText(ByVal owner As DomName, ByVal ttl As Integer, ByVal args As RecordTools.LookupResult2, ByVal root As DomName) As SrvRecord
         Dim targ As DomName = Nothing
         Dim nn(2) As Integer
         For i = 0 To 2
@@ -68,7 +68,7 @@ NotInheritable Class SrvRecord
             If nn(i) < 0 OrElse nn(i) > 65535 Then Return Nothing
         Next
         If Not args.NextDomName(root, targ) Then Return Nothing
-        Return New SrvRecord(owner, ttlx, nn(0), nn(1), nn(2), targ, args.Comment())
+        Return New SrvRecord(owner, ttl, nn(0), nn(1), nn(2), targ, args.Comment())
     End Function
 
     Friend Overrides Function ToMasterFileData() As String

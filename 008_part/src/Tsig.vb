@@ -188,13 +188,13 @@ Friend NotInheritable Class TsigResponseWriter
     End Function
 
     Private Function Append(ByVal msg As Byte(), ByVal keyName As DomName, ByVal algorithm As DomName, ByVal time As Long, ByVal originalId As UShort, ByVal tsigError As UShort) As Byte()
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         b.Append(msg)
         b.AppendDomName(keyName)
         b.AppendNum(CUShort(DNSRecType.TSIG))
         b.AppendNum(CUShort(255))
         b.AppendNum(0)
-        Dim rdata As New IPacketSink
+        Dim rdata As New BABuilder
         rdata.AppendDomName(algorithm)
         rdata.AppendNum(CUShort(time >> 32))
         rdata.Append(BitConverter.GetBytes(CUInt(time And UInteger.MaxValue)).Reverse().ToArray())
@@ -217,7 +217,7 @@ Friend NotInheritable Class TsigResponseWriter
     ''' </summary>
     Friend Shared Function ComputeMac(ByVal key As MasterKeyInfo, ByVal requestMac As Byte(), ByVal msg As Byte(), ByVal time As Long, ByVal fudge As UShort,
                                       ByVal tsigError As UShort, ByVal other As Byte()) As Byte()
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         If requestMac IsNot Nothing Then
             b.AppendNum(CUShort(requestMac.Length))
             b.Append(requestMac)
@@ -240,7 +240,7 @@ Friend NotInheritable Class TsigResponseWriter
 
     ''' <summary>The MAC of a later message of a transfer: the prior MAC, the message and the timers.</summary>
     Friend Shared Function ComputeTimersMac(ByVal key As MasterKeyInfo, ByVal priorMac As Byte(), ByVal msg As Byte(), ByVal time As Long, ByVal fudge As UShort) As Byte()
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         b.AppendNum(CUShort(priorMac.Length))
         b.Append(priorMac)
         b.Append(msg)

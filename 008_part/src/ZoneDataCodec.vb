@@ -7,7 +7,7 @@ Imports WelviLix.SimpleDNS
 Friend Module ZoneDataCodec
 
     Friend Function DbEncode(ByVal records As IEnumerable(Of DnsRecord)) As Byte()
-        Dim b As New IPacketSink
+        Dim b As New BABuilder
         For Each r In records
             b.AppendDomName(r.Name)
             b.AppendNum(CUShort(r.RecType))

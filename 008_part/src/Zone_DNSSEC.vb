@@ -104,7 +104,7 @@ Public NotInheritable Class ZoneSigner
         Dim i As Integer
         Dim j As Integer
         Dim sigHeader As IWireWritable
-        Dim rrSet As IPacketSink
+        Dim rrSet As BABuilder
 
         'sort by name (reversed) & split
         Dim sorted As New SortedDictionary(Of DomName, NameNode)
@@ -190,7 +190,7 @@ Public NotInheritable Class ZoneSigner
                             Dim data(sigHeader.Length + rrSet.Length - 1) As Byte
                             sigHeader.WriteTo(data, 0)
                             rrSet.CopyTo(data, sigHeader.Length)
-                            results.Add(New RRSIGrec(rs.Owner, rs.Records(0).TTL, sigHeader, New IWireWritable(key.SignData2(data)), "Key: " & key.Id))
+                            results.Add(New RRSIGrec(rs.Owner, rs.Records(0).TTL, sigHeader, New IWireWritable(key.SignData(data)), "Key: " & key.Id))
                         End If
                     Next
                 End If
@@ -289,7 +289,7 @@ Public NotInheritable Class ZoneSigner
         End If
         ' The own hash is passed as the next-hash value, and AddNsec3Chain later replaces it with
         ' the successor's.
-        Return New NSEC3rec(hashedName, ttl, CByte(hashAlgorithm), CByte(flags), CByte(Nsec3Iterations), salt, hash, bitmap, "For: " & name.ToString(False))
+        Return New NSEC3rec(hashedName, ttl, hashAlgorithm, flags, CByte(Nsec3Iterations), salt, hash, bitmap, "For: " & name.ToString(False))
     End Function
 
     Friend Function HashOwnerName(ByVal name As DomName, ByVal salt As IWireWritable) As Byte()
@@ -342,7 +342,7 @@ Public NotInheritable Class ZoneSigner
         Friend RecType As DNSRecType
         Friend Records As New List(Of DnsRecord)
 
-        Friend Function BuildRrSet() As IPacketSink
+        Friend Function BuildRrSet() As BABuilder
             Dim rdatas As List(Of Byte())
             rdatas = New List(Of Byte())(Records.Count)
             For Each rec As DnsRecord In Records
@@ -352,7 +352,7 @@ Public NotInheritable Class ZoneSigner
             rdatas.Sort(New CanonicalComparer)
             ' Every record in the set is written with the first record's TTL.
             Dim ttl As Integer = Records(0).TTL
-            Dim sink As New IPacketSink
+            Dim sink As New BABuilder
             For Each rdata As Byte() In rdatas
                 sink.AppendDomName(Owner)
                 sink.AppendNum(CUShort(RecType))

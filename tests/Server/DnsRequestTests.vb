@@ -127,7 +127,7 @@ Public Class DnsRequestTests
     Public Sub RepeatOfARequestStillWorkedOnIsDropped()
         Dim plugin As New PendingPlugin
         Dim host As New PlugInHost With {._pluginConfig = New PluginSettings With {.AskDNS = TriState.True, .DisplayName = "pending",
-                                                                                   .Info = New DnsNameKey With {.Domain = DomainName.GetHost}}}
+                                                                                   .Info = New DnsNameKey With {.Kind = DomainName.GetHost}}}
         host.SetPlugIn(plugin)
         host._state = PlugInHost.PlugInState.Ready
         PluginManager.Plugins.AddPlugin(host)

@@ -45,7 +45,7 @@ Public Class HttpApiTests
         Assert.False(ZoneManager.Zones.ContainsKey(DomName.Parse("example.org", False)))
         Assert.Equal((404, "Plug-in not found"), HttpText("GET", Api("/v1/plugin?name=dhcp")))
         ServerHost.Plugins.Instances.Add(New PluginSettings With {.DisplayName = "DHCP", .Config = "", .AskDNS = TriState.False,
-                                                              .Info = New DnsNameKey With {.Domain = DomainName.NoDNS, .Name = "DHCPPlugIn.dll", .Suffix = "DHCPPlugIn"}})
+                                                              .Info = New DnsNameKey With {.Kind = DomainName.NoDNS, .FileName = "DHCPPlugIn.dll", .TypeName = "DHCPPlugIn"}})
         Try
             Dim found = HttpText("GET", Api("/v1/plugin?name=dhcp"))
             Assert.Equal(200, found.Status)

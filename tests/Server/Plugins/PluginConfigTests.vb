@@ -34,7 +34,7 @@ Public Class PluginConfigTests
                    "{""ID"":""6f1c2a9e-1111-4c1e-9a55-000000000001"",""DisplayName"":""DHCP"",""Interface"":""NoDNS"",""DLL"":""DHCPPlugIn.dll"",""TypeName"":""DHCPPlugIn"",""Config"":""<Config />"",""AskDNS"":""Never""}],""LocalZones"":1}"
         Dim c = PlugInCollection.Load(text)
         Assert.Equal(1, c.LocalZoneCount)
-        Assert.Equal({"GetHost", "NoDNS"}, c.Instances.Select(Function(i) LookupKinds.KindNames.GetString(i.Info.Domain)))
+        Assert.Equal({"GetHost", "NoDNS"}, c.Instances.Select(Function(i) LookupKinds.KindNames.GetString(i.Info.Kind)))
         Assert.Equal(New TriState() {TriState.UseDefault, TriState.False}, c.Instances.Select(Function(i) i.AskDNS).ToArray())
         Assert.Equal(rule, Rules(c.Instances(0)))
         Assert.Null(c.Instances(1).AskDNSWhen)
@@ -69,8 +69,8 @@ Public Class PluginConfigTests
             "</AskDNSWhen></Instance><Instance DisplayName=""DHCP"" ID=""6f1c2a9e-1111-4c1e-9a55-000000000001"" DLL=""DHCPPlugIn.dll"" TypeName=""DHCPPlugIn"" PIType=""Base"" /></config>")
         Assert.Equal(0, c.LocalZoneCount)
         Dim p = c.Instances(0)
-        Assert.Equal(New DomainName() {DomainName.GetRecord, DomainName.Base}, c.Instances.Select(Function(i) i.Info.Domain).ToArray())
-        Assert.Equal(("h.dll", "H", "<a b=""1"" />", TriState.UseDefault, True), (p.Info.Name, p.Info.Suffix, p.Config, p.AskDNS, p.IPListAllowRecursion))
+        Assert.Equal(New DomainName() {DomainName.GetRecord, DomainName.Base}, c.Instances.Select(Function(i) i.Info.Kind).ToArray())
+        Assert.Equal(("h.dll", "H", "<a b=""1"" />", TriState.UseDefault, True), (p.Info.FileName, p.Info.TypeName, p.Config, p.AskDNS, p.IPListAllowRecursion))
         Assert.Equal("{""Type"":""RuleList"",""MatchAll"":false,""SubRules"":[{""Type"":""QNameIs"",""Domain"":""*.example.com""}," &
                      "{""Type"":""QNameInList"",""Domains"":[""www.test"",""*.b.test""]},{""Type"":""FromIpInList"",""Not"":true,""IPs"":[""192.0.2.1"",""192.0.2.10-192.0.2.20"",""198.51.100.0/24""]}," &
                      "{""Type"":""QTypeIs"",""RRType"":""MX""},{""Type"":""FromIpIs"",""IPAddr"":""192.0.2.1""},{""Type"":""DateTimeIs"",""Period"":""A;1111100;A""},{""Type"":""RD""}," &
@@ -108,13 +108,13 @@ Public Class PluginConfigTests
         Assert.Equal(TriState.True, c.Instances(1).AskDNS)
         ' The retired white-list plug-in becomes the skip plug-in asked for the names of its list.
         Dim skip = c.Instances(2)
-        Assert.Equal(("SkipPlugIn.dll", "SkipPlugIn", "cfg", TriState.UseDefault), (skip.Info.Name, skip.Info.Suffix, skip.Config, skip.AskDNS))
+        Assert.Equal(("SkipPlugIn.dll", "SkipPlugIn", "cfg", TriState.UseDefault), (skip.Info.FileName, skip.Info.TypeName, skip.Config, skip.AskDNS))
         Assert.Equal("1010", Decide(skip, "www.example.com", "mail.example.com", "a.test", "test"))
         ' A group left with one rule gives it up to the rule list.
         Assert.Equal("{""Type"":""RuleList"",""MatchAll"":true,""SubRules"":[{""Type"":""RD""}]}", Rules(c.Instances(3)))
         ' The retired scheduler becomes the skip plug-in asked outside its schedules ("A": the schedules are negated).
         Dim scheduled = c.Instances(4)
-        Assert.Equal(("SkipPlugIn.dll", "cfg", TriState.UseDefault), (scheduled.Info.Name, scheduled.Config, scheduled.AskDNS))
+        Assert.Equal(("SkipPlugIn.dll", "cfg", TriState.UseDefault), (scheduled.Info.FileName, scheduled.Config, scheduled.AskDNS))
         Assert.Equal("0", Decide(scheduled, "www.example.com"))
     End Sub
 

@@ -60,7 +60,7 @@ Public Class PluginHostTests
         PluginManager.StartPlugins()
         Try
             Dim host = PluginManager.Plugins.Single()
-            Assert.Equal((DomainName.NoDNS, PlugInHost.PlugInState.Ready), (host._pluginConfig.Info.Domain, host._state))
+            Assert.Equal((DomainName.NoDNS, PlugInHost.PlugInState.Ready), (host._pluginConfig.Info.Kind, host._state))
             Using client As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
                 client.Client.ReceiveTimeout = 5000
                 Dim from As IPEndPoint = Nothing

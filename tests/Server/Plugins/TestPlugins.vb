@@ -76,7 +76,7 @@ Friend MustInherit Class TestPluginBase
         For Each p In plugins
             Dim h As New PlugInHost With {._pluginConfig = p.Settings}
             h.SetPlugIn(p.Plugin)
-            p.Settings.Info.Domain = LookupKinds.ClassifyKind(p.Plugin.GetType())
+            p.Settings.Info.Kind = LookupKinds.ClassifyKind(p.Plugin.GetType())
             p.Plugin.Host = h
             h._state = PlugInHost.PlugInState.Ready
             PluginManager.Plugins.AddPlugin(h)
