@@ -24,8 +24,8 @@ Public NotInheritable Class AboutForm
             InfoLabel.Text = "No installed plug-in is selected."
             Exit Sub
         End If
-        Dim file = IO.Path.Combine(AppState.PluginsPath, info.Key.Name)
-        InfoLabel.Text = info.LoadedName & vbCrLf & vbCrLf & "File: " & info.Key.Name & vbCrLf & "Type: " & info.Key.Suffix & vbCrLf &
-            "Version: " & FileVersionInfo.GetVersionInfo(file).FileVersion & vbCrLf & "Kind: " & info.Key.Domain.ToString
+        Dim file = IO.Path.Combine(AppState.PluginsPath, info.Key.FileName)
+        InfoLabel.Text = info.LoadedName & vbCrLf & vbCrLf & "File: " & info.Key.FileName & vbCrLf & "Type: " & info.Key.TypeName & vbCrLf &
+            "Version: " & FileVersionInfo.GetVersionInfo(file).FileVersion & vbCrLf & "Kind: " & info.Key.Kind.ToString
     End Sub
 End Class

@@ -4,12 +4,12 @@ Imports WelviLix.SimpleDNS
 ''' <summary>The members of AppStartup that the forms call (as AppState / AppInfo) and that AppStartup held under no name.</summary>
 Partial Module AppStartup
 
-    ''' <summary>A TLS certificate the server can use: Value is its thumbprint, cvi its name.</summary>
+    ''' <summary>A TLS certificate the server can use: Thumbprint is its thumbprint, Name its name.</summary>
     Friend NotInheritable Class ServerEntry
-        Friend Value As String
-        Friend cvi As String
+        Friend Thumbprint As String
+        Friend Name As String
         Public Overrides Function ToString() As String
-            Return cvi
+            Return Name
         End Function
     End Class
 
@@ -18,14 +18,14 @@ Partial Module AppStartup
     Private WithEvents reconnectTimer As New Windows.Forms.Timer With {.Interval = 5000}
 
     ''' <summary>The server's TLS certificates (ToServ.GetTLSCerts: a JSON array of {Name, Thumbprint}).</summary>
-    Friend ReadOnly Property HostCo As List(Of ServerEntry)
+    Friend ReadOnly Property TlsCertificates As List(Of ServerEntry)
         Get
             Dim rv As New List(Of ServerEntry)
             Dim bin = HostServices.SendAndReceive(GUIConnection.ToServ.GetTLSCerts, Nothing)
             If bin Is Nothing Then Return rv
             Dim i = 0
             For Each o As Json.Object In CType(Json.Parse(Text.Encoding.UTF8.GetString(bin), i), Json.Array)
-                rv.Add(New ServerEntry With {.Value = o.GetString("Thumbprint"), .cvi = o.GetString("Name")})
+                rv.Add(New ServerEntry With {.Thumbprint = o.GetString("Thumbprint"), .Name = o.GetString("Name")})
             Next
             Return rv
         End Get
@@ -74,7 +74,7 @@ Partial Module AppStartup
         If TrayControllerInstance Is Nothing OrElse HostServices.Connect(Net.IPAddress.Loopback, HostMessageType.GetDefaultPort(), err) Then
             reconnectTimer.Stop()
             If TrayControllerInstance IsNot Nothing Then SendCommand(Commands.CommandId.TrayStarted)
-            If TrayHost IsNot Nothing Then SendCommand(Commands.CommandId.Started)
+            If LogView IsNot Nothing Then SendCommand(Commands.CommandId.ConnLog)
         End If
     End Sub
 
@@ -82,9 +82,9 @@ Partial Module AppStartup
         ui.Post(Sub(s)
                     Select Case code
                         Case GUIConnection.ToClient.LogLine
-                            If TrayHost IsNot Nothing Then TrayHost.AppendMessage(data)
+                            If LogView IsNot Nothing Then LogView.AppendMessage(data)
                         Case GUIConnection.ToClient.LogLineMulti
-                            If TrayHost IsNot Nothing Then TrayHost.AppendPackedMessages(data)
+                            If LogView IsNot Nothing Then LogView.AppendPackedMessages(data)
                         Case GUIConnection.ToClient.TrayState
                             If TrayControllerInstance IsNot Nothing AndAlso data.Length > 0 Then TrayControllerInstance.SetIconState(data(0))
                     End Select

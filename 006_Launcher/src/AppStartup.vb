@@ -12,11 +12,11 @@ Module AppStartup
     End Class
 
 
-    Friend ServerConnection As New ServerSettings
+    Friend ServerOptions As New ServerSettings
     Friend AllowedSubnets As List(Of ServerSettings.LocalAddress)
     Friend PluginEntries As List(Of PluginEntry)
 
-    Friend TrayHost As LogViewer.LogViewForm
+    Friend LogView As LogViewer.LogViewForm
     Friend RemoteSession As HostServices
     Friend MainWindow As LxGhZ5hwgWZFUyYdItD.MainForm
 
@@ -169,9 +169,9 @@ Module AppStartup
 
     Private Sub StartApplication(trayMode As Boolean)
         ListenToServer()
-        ServerConnection = JsonMapX.DeSerialize(Of ServerSettings)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
+        ServerOptions = JsonMapX.DeSerialize(Of ServerSettings)(MU44XiFauZnolB3t5rC.HostServices.Request(hBStTT0t7gkx1O6DlYT.HostMessageType.RequestKind.GetOptions, ""))
 
-        If trayMode AndAlso Not ServerConnection.TrayBarEnabled Then
+        If trayMode AndAlso Not ServerOptions.TrayBarEnabled Then
             MU44XiFauZnolB3t5rC.HostServices.Close()
             Exit Sub
         End If
@@ -215,7 +215,7 @@ Module AppStartup
 
 
         If Not MU44XiFauZnolB3t5rC.HostServices.IsRemote Then
-            If ServerConnection.TrayBarEnabled Then
+            If ServerOptions.TrayBarEnabled Then
                 TrayControllerInstance = New MainTrayControl
             End If
         End If
@@ -336,10 +336,10 @@ Module AppStartup
 
         For Each plugin As PluginSettings In PluginCatalogInstance.Instances
             Try
-                Dim plugFile As String = ResolvePluginFile(plugin.Info.Name)
+                Dim plugFile As String = ResolvePluginFile(plugin.Info.FileName)
                 If plugFile Is Nothing Then Continue For
                 Dim plugAsm As Reflection.Assembly = Reflection.Assembly.LoadFrom(plugFile)
-                Dim plugInstance As IPlugInBase = CType(plugAsm.CreateInstance(plugin.Info.Suffix), IPlugInBase)
+                Dim plugInstance As IPlugInBase = CType(plugAsm.CreateInstance(plugin.Info.TypeName), IPlugInBase)
                 If TypeOf plugInstance Is IViewUI Then
                     ViewPlugins.Add(plugin)
                 End If

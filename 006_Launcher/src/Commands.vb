@@ -6,14 +6,14 @@ Friend NotInheritable Class Commands
         TrayStarted = GUIConnection.ToServ.ConnTray
         TrayRemoved = GUIConnection.ToServ.DiscTray
         TrayClosed = GUIConnection.ToServ.Disconnect
-        Started = GUIConnection.ToServ.ConnLog
-        Stopped = GUIConnection.ToServ.DiscLog
-        AddAutoHKSchedule = GUIConnection.ToServ.BindSSLCert
+        ConnLog = GUIConnection.ToServ.ConnLog
+        DiscLog = GUIConnection.ToServ.DiscLog
+        BindSSLCert = GUIConnection.ToServ.BindSSLCert
     End Enum
 
     Friend Enum LogCategory As Byte
-        SetConfig = GUIConnection.FileType.MainOptions
-        General = GUIConnection.FileType.IPBlocks
-        SettingsChanged = GUIConnection.FileType.PlugInsSettings
+        MainOptions = GUIConnection.FileType.MainOptions
+        IPBlocks = GUIConnection.FileType.IPBlocks
+        PlugInsSettings = GUIConnection.FileType.PlugInsSettings
     End Enum
 End Class

@@ -38,10 +38,10 @@ Partial Class DnsClassDialog
     '
     Me.CancelButton.Location = New System.Drawing.Point(227, 85)
     '
-    'UseDefaultCheck
+    'NegateCheck
     '
-    Me.UseDefaultCheck.Location = New System.Drawing.Point(12, 91)
-    Me.UseDefaultCheck.Visible = False
+    Me.NegateCheck.Location = New System.Drawing.Point(12, 91)
+    Me.NegateCheck.Visible = False
     '
     'ClassCombo
     '

@@ -205,7 +205,7 @@ Partial Public NotInheritable Class DnsUpstreamSettingsControl
     End Sub
     Private Sub TestButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TestButton.Click
         Using wnd As New DomainActionForm
-            wnd.SetCount(testPort)
+            wnd.SetPort(testPort)
             wnd.SetDomain(testDomain)
             wnd.ShowDialog()
         End Using

@@ -24,12 +24,12 @@ Partial Class DomainActionForm
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DomainActionForm))
         Me.TargetGroup = New System.Windows.Forms.GroupBox()
-        Me.CountBox = New System.Windows.Forms.TextBox()
-        Me.CountLabel = New System.Windows.Forms.Label()
+        Me.PortBox = New System.Windows.Forms.TextBox()
+        Me.PortLabel = New System.Windows.Forms.Label()
         Me.DescriptionLabel = New System.Windows.Forms.Label()
         Me.DomainBox = New System.Windows.Forms.TextBox()
-        Me.ServerCombo = New System.Windows.Forms.ComboBox()
-        Me.ServerLabel = New System.Windows.Forms.Label()
+        Me.CertificateCombo = New System.Windows.Forms.ComboBox()
+        Me.CertificateLabel = New System.Windows.Forms.Label()
         Me.DomainLabel = New System.Windows.Forms.Label()
         Me.btnCancel = New System.Windows.Forms.Button()
         Me.btnOK = New System.Windows.Forms.Button()
@@ -41,12 +41,12 @@ Partial Class DomainActionForm
         Me.TargetGroup.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.TargetGroup.Controls.Add(Me.CountBox)
-        Me.TargetGroup.Controls.Add(Me.CountLabel)
+        Me.TargetGroup.Controls.Add(Me.PortBox)
+        Me.TargetGroup.Controls.Add(Me.PortLabel)
         Me.TargetGroup.Controls.Add(Me.DescriptionLabel)
         Me.TargetGroup.Controls.Add(Me.DomainBox)
-        Me.TargetGroup.Controls.Add(Me.ServerCombo)
-        Me.TargetGroup.Controls.Add(Me.ServerLabel)
+        Me.TargetGroup.Controls.Add(Me.CertificateCombo)
+        Me.TargetGroup.Controls.Add(Me.CertificateLabel)
         Me.TargetGroup.Controls.Add(Me.DomainLabel)
         Me.TargetGroup.Location = New System.Drawing.Point(12, 12)
         Me.TargetGroup.Name = "gbDomName"
@@ -55,24 +55,24 @@ Partial Class DomainActionForm
         Me.TargetGroup.TabStop = False
         Me.TargetGroup.Text = "HK"
         '
-        'CountBox
+        'PortBox
         '
-        Me.CountBox.Location = New System.Drawing.Point(126, 126)
-        Me.CountBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.CountBox.Name = "tbHKID"
-        Me.CountBox.ReadOnly = True
-        Me.CountBox.Size = New System.Drawing.Size(67, 20)
-        Me.CountBox.TabIndex = 6
-        Me.CountBox.TabStop = False
+        Me.PortBox.Location = New System.Drawing.Point(126, 126)
+        Me.PortBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.PortBox.Name = "tbHKID"
+        Me.PortBox.ReadOnly = True
+        Me.PortBox.Size = New System.Drawing.Size(67, 20)
+        Me.PortBox.TabIndex = 6
+        Me.PortBox.TabStop = False
         '
-        'CountLabel
+        'PortLabel
         '
-        Me.CountLabel.AutoSize = True
-        Me.CountLabel.Location = New System.Drawing.Point(16, 129)
-        Me.CountLabel.Name = "Label1"
-        Me.CountLabel.Size = New System.Drawing.Size(67, 13)
-        Me.CountLabel.TabIndex = 5
-        Me.CountLabel.Text = "HK ID"
+        Me.PortLabel.AutoSize = True
+        Me.PortLabel.Location = New System.Drawing.Point(16, 129)
+        Me.PortLabel.Name = "Label1"
+        Me.PortLabel.Size = New System.Drawing.Size(67, 13)
+        Me.PortLabel.TabIndex = 5
+        Me.PortLabel.Text = "HK ID"
         '
         'DescriptionLabel
         '
@@ -96,25 +96,25 @@ Partial Class DomainActionForm
         Me.DomainBox.TabIndex = 3
         Me.DomainBox.TabStop = False
         '
-        'ServerCombo
+        'CertificateCombo
         '
-        Me.ServerCombo.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.CertificateCombo.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ServerCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ServerCombo.FormattingEnabled = True
-        Me.ServerCombo.Location = New System.Drawing.Point(126, 162)
-        Me.ServerCombo.Name = "cbProtocol"
-        Me.ServerCombo.Size = New System.Drawing.Size(424, 21)
-        Me.ServerCombo.TabIndex = 2
+        Me.CertificateCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.CertificateCombo.FormattingEnabled = True
+        Me.CertificateCombo.Location = New System.Drawing.Point(126, 162)
+        Me.CertificateCombo.Name = "cbProtocol"
+        Me.CertificateCombo.Size = New System.Drawing.Size(424, 21)
+        Me.CertificateCombo.TabIndex = 2
         '
-        'ServerLabel
+        'CertificateLabel
         '
-        Me.ServerLabel.AutoSize = True
-        Me.ServerLabel.Location = New System.Drawing.Point(16, 165)
-        Me.ServerLabel.Name = "Label3"
-        Me.ServerLabel.Size = New System.Drawing.Size(104, 13)
-        Me.ServerLabel.TabIndex = 1
-        Me.ServerLabel.Text = "Hosting Company"
+        Me.CertificateLabel.AutoSize = True
+        Me.CertificateLabel.Location = New System.Drawing.Point(16, 165)
+        Me.CertificateLabel.Name = "Label3"
+        Me.CertificateLabel.Size = New System.Drawing.Size(104, 13)
+        Me.CertificateLabel.TabIndex = 1
+        Me.CertificateLabel.Text = "Hosting Company"
         '
         'DomainLabel
         '
@@ -170,9 +170,9 @@ Partial Class DomainActionForm
     Private WithEvents btnOK As System.Windows.Forms.Button
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
     Friend WithEvents DomainBox As System.Windows.Forms.TextBox
-    Friend WithEvents ServerCombo As System.Windows.Forms.ComboBox
-    Friend WithEvents ServerLabel As System.Windows.Forms.Label
+    Friend WithEvents CertificateCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents CertificateLabel As System.Windows.Forms.Label
     Friend WithEvents DomainLabel As System.Windows.Forms.Label
-    Friend WithEvents CountBox As System.Windows.Forms.TextBox
-    Friend WithEvents CountLabel As System.Windows.Forms.Label
+    Friend WithEvents PortBox As System.Windows.Forms.TextBox
+    Friend WithEvents PortLabel As System.Windows.Forms.Label
 End Class

@@ -5,7 +5,7 @@ Imports WelviLix.SimpleDNS.Json
 
 Public NotInheritable Class DomainActionForm
     Dim DomName As DomName
-    Dim HKID As Integer
+    Dim Port As Integer
 
     Sub New()
 
@@ -13,8 +13,8 @@ Public NotInheritable Class DomainActionForm
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
-        For Each i As AppState.ServerEntry In AppState.HostCo
-            ServerCombo.Items.Add(i)
+        For Each i As AppState.ServerEntry In AppState.TlsCertificates
+            CertificateCombo.Items.Add(i)
         Next
 
     End Sub
@@ -24,13 +24,13 @@ Public NotInheritable Class DomainActionForm
         DomainBox.Text = DN.ToString(True)
     End Sub
 
-    Friend Sub SetCount(ByVal id As Integer)
-        Me.HKID = id
-        CountBox.Text = id.ToString
+    Friend Sub SetPort(ByVal id As Integer)
+        Me.Port = id
+        PortBox.Text = id.ToString
     End Sub
 
-    Private Sub InsertDom(sender As Object, e As EventArgs) Handles btnOK.Click
-        If ServerCombo.SelectedIndex < 0 Then
+    Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
+        If CertificateCombo.SelectedIndex < 0 Then
             AppState.ShowError("Please select a Hosting Company")
             Return
         End If
@@ -40,13 +40,13 @@ Public NotInheritable Class DomainActionForm
         Try
 
         Dim JObj As New Json.Object
-        ' The numeric ID follows the domain after a colon, so name "a.com" with ID 7 is sent as
-        ' "a.com:7".
-        JObj.Add("Domain", DomName.ToString(False) & ":" & HKID)
+        ' The port follows the domain after a colon, so name "a.com" with port 443 is sent as
+        ' "a.com:443".
+        JObj.Add("Domain", DomName.ToString(False) & ":" & Port)
         ' DirectCast holds because New only adds ServerEntry items to the list.
-        JObj.Add("HostingCompany", DirectCast(ServerCombo.SelectedItem, AppState.ServerEntry).Value)
+        JObj.Add("HostingCompany", DirectCast(CertificateCombo.SelectedItem, AppState.ServerEntry).Thumbprint)
 
-        Dim res = AppInfo.ExecCommand(Commands.CommandId.AddAutoHKSchedule, JObj.EncodeJson(False, 0))
+        Dim res = AppInfo.ExecCommand(Commands.CommandId.BindSSLCert, JObj.EncodeJson(False, 0))
         Dim jres = Encoding.UTF8.GetString(res)
         Dim ofs = 0
         JObj = CType(Json.Parse(jres, ofs), Json.Object)

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Settings panel listing known event log entries with checkboxes. Ticked entries are kept.
-''' Unticked ones are stored by id in PortList as excluded.
+''' Unticked ones are stored by id in WinEventsExclude as excluded.
 ''' </summary>
 Public NotInheritable Class EventLogFilterPanel
     Inherits OptionsPanelBase
@@ -27,10 +27,10 @@ Public NotInheritable Class EventLogFilterPanel
 
         AddEntries()
 
-        Dim lOpsViewEvent As Integer
-        For lOpsViewEvent = 0 To Configuration.WinEventsExclude.Count - 1
-            ' An empty PortList leaves every entry ticked.
-            UncheckEntry(Configuration.WinEventsExclude.Item(lOpsViewEvent))
+        Dim i As Integer
+        For i = 0 To Configuration.WinEventsExclude.Count - 1
+            ' An empty WinEventsExclude leaves every entry ticked.
+            UncheckEntry(Configuration.WinEventsExclude.Item(i))
         Next
 
     End Sub
@@ -44,13 +44,13 @@ Public NotInheritable Class EventLogFilterPanel
         Configuration.WinEventsExclude = New List(Of Integer)
 
 
-        Dim lL As Boolean = False
+        Dim anyChecked As Boolean = False
         Dim litem As ListViewItem
         For Each litem In EntryListView.Items
             If litem.Checked = True Then
-                lL = True
+                anyChecked = True
             Else
-                ' Unticked ids are stored in list order. If 2 of 29 entries are unticked, PortList
+                ' Unticked ids are stored in list order. If 2 of 29 entries are unticked, WinEventsExclude
                 ' holds exactly those 2 ids.
                 Configuration.WinEventsExclude.Add(DirectCast(litem.Tag, Integer))
             End If
@@ -58,7 +58,7 @@ Public NotInheritable Class EventLogFilterPanel
 
         ' Filtering is saved as enabled only when the checkbox is ticked and at least one entry is
         ' ticked. After Clear it is saved as off, even though the excluded ids are still stored.
-        Configuration.WinEventsEnabled = lL And EnableCheckBox.Checked
+        Configuration.WinEventsEnabled = anyChecked And EnableCheckBox.Checked
     End Sub
 #End Region
 
@@ -110,24 +110,24 @@ Public NotInheritable Class EventLogFilterPanel
     ''' Adds one entry, ticked, with the id kept in Tag for saving and unchecking. For example, id
     ''' 101 shows as "Event ID 101: 101-Error-...".
     ''' </summary>
-    Public Sub AddEntry(et As EventLogEntryType, ByVal id As Integer, ofilterfrom As String)
-        Dim niconindex As Integer
+    Public Sub AddEntry(et As EventLogEntryType, ByVal id As Integer, text As String)
+        Dim imageIndex As Integer
 
         ' The Select menu handlers find severity only through ImageIndex: 0 for Information, 1 for
         ' Warning, 2 for Error. Any change here must be matched there. Other entry types keep 0
         ' and are selected along with Information.
         Select Case et
             Case EventLogEntryType.Information
-                niconindex = 0
+                imageIndex = 0
 
             Case EventLogEntryType.Warning
-                niconindex = 1
+                imageIndex = 1
 
             Case EventLogEntryType.Error
-                niconindex = 2
+                imageIndex = 2
         End Select
 
-        Dim lItem As ListViewItem = EntryListView.Items.Add("Event ID " & id & ": " & ofilterfrom, niconindex)
+        Dim lItem As ListViewItem = EntryListView.Items.Add("Event ID " & id & ": " & text, imageIndex)
         ' SaveSettings and UncheckEntry read Tag with DirectCast to Integer, so it must stay a
         ' boxed Integer id.
         lItem.Tag = id

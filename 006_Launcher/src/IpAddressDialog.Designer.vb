@@ -38,9 +38,9 @@ Partial Class IpAddressDialog
         Me.OptionsGroup.Controls.Add(Me.IpAddressInput)
         Me.OptionsGroup.Size = New System.Drawing.Size(323, 84)
         '
-        'UseDefaultCheck
+        'NegateCheck
         '
-        Me.UseDefaultCheck.Location = New System.Drawing.Point(12, 108)
+        Me.NegateCheck.Location = New System.Drawing.Point(12, 108)
         '
         'PromptLabel
         '

@@ -1,11 +1,11 @@
 Public NotInheritable Class IpAddressDialog
-    Friend Overrides Sub LoadSettings(ByVal wnd As DnsRules.RuleBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
-        ' wnd must be an IPAddressRule, or the cast throws. The Mode stored here later decides what
+    Friend Overrides Sub LoadSettings(ByVal rule As DnsRules.RuleBase, ByVal owner As PluginListForm, ByVal isNew As Boolean)
+        ' rule must be an IPAddressRule, or the cast throws. The Mode stored here later decides what
         ' CreateSettings builds.
-        Dim litem As DnsRules.IPAddressRule = CType(CObj(wnd), DnsRules.IPAddressRule)
+        Dim litem As DnsRules.IPAddressRule = CType(rule, DnsRules.IPAddressRule)
         Mode = litem.Kind
         IpAddressInput.Value = litem.Address
-        UseDefaultCheck.Checked = litem.Negated
+        NegateCheck.Checked = litem.Negated
         ' Any other kind leaves the prompt at its designer text.
         Select Case Mode
             Case RecordKind.sourceIP
@@ -21,12 +21,12 @@ Public NotInheritable Class IpAddressDialog
     ''' Mode.
     ''' </summary>
     Friend Overrides Function CreateSettings() As DnsRules.RuleBase
-        Dim litem As DnsRules.IPAddressRule = CType(CObj(DnsRules.CreateRule(Mode)), DnsRules.IPAddressRule)
+        Dim litem As DnsRules.IPAddressRule = CType(DnsRules.CreateRule(Mode), DnsRules.IPAddressRule)
         litem.Address = IpAddressInput.Value
-        litem.Negated = UseDefaultCheck.Checked
+        litem.Negated = NegateCheck.Checked
         Return litem
     End Function
-    Friend Overrides Function IsValid2() As Boolean
+    Friend Overrides Function IsValid() As Boolean
         ' A blank entry is refused without a message. Only a filled-in invalid entry shows the
         ' error.
         If IpAddressInput.IsBlank Then Return False

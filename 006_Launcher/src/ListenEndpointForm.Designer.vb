@@ -25,29 +25,29 @@ Partial Class ListenEndpointForm
         Me.btnCancel = New System.Windows.Forms.Button()
         Me.btnOK = New System.Windows.Forms.Button()
         Me.grpDNS = New System.Windows.Forms.GroupBox()
-        Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
-        Me.txtRecMatch = New WelviLix.SimpleDNS.TextBoxDomain()
-        Me.lblContains = New System.Windows.Forms.Label()
-        Me.cmbLabelType = New System.Windows.Forms.ComboBox()
-        Me.lblMatchQ = New System.Windows.Forms.Label()
-        Me.cmbQClass = New System.Windows.Forms.ComboBox()
-        Me.lblQClass = New System.Windows.Forms.Label()
-        Me.FlowLayoutPanel1 = New System.Windows.Forms.FlowLayoutPanel()
-        Me.cmbDestPort = New System.Windows.Forms.ComboBox()
-        Me.txtDestPort = New System.Windows.Forms.TextBox()
-        Me.Label1 = New System.Windows.Forms.Label()
-        Me.cbAllowTCP = New System.Windows.Forms.CheckBox()
-        Me.cbAllowUDP = New System.Windows.Forms.CheckBox()
-        Me.lblDestIP = New System.Windows.Forms.Label()
-        Me.txtSrcPort = New System.Windows.Forms.TextBox()
-        Me.lblSrcPort = New System.Windows.Forms.Label()
-        Me.cmbSrcIP = New System.Windows.Forms.ComboBox()
-        Me.Label2 = New System.Windows.Forms.Label()
-        Me.Label3 = New System.Windows.Forms.Label()
-        Me.btnViewHex = New System.Windows.Forms.Button()
+        Me.FieldsTable = New System.Windows.Forms.TableLayoutPanel()
+        Me.HostNameBox = New WelviLix.SimpleDNS.TextBoxDomain()
+        Me.KindLabel = New System.Windows.Forms.Label()
+        Me.KindCombo = New System.Windows.Forms.ComboBox()
+        Me.AddressLabel = New System.Windows.Forms.Label()
+        Me.AddressCombo = New System.Windows.Forms.ComboBox()
+        Me.PortLabel = New System.Windows.Forms.Label()
+        Me.PortPanel = New System.Windows.Forms.FlowLayoutPanel()
+        Me.PortModeCombo = New System.Windows.Forms.ComboBox()
+        Me.PortBox = New System.Windows.Forms.TextBox()
+        Me.HostNameLabel = New System.Windows.Forms.Label()
+        Me.SslCheck = New System.Windows.Forms.CheckBox()
+        Me.BehindProxyCheck = New System.Windows.Forms.CheckBox()
+        Me.SslLabel = New System.Windows.Forms.Label()
+        Me.PreviewBox = New System.Windows.Forms.TextBox()
+        Me.BehindProxyLabel = New System.Windows.Forms.Label()
+        Me.CertificateCombo = New System.Windows.Forms.ComboBox()
+        Me.PreviewLabel = New System.Windows.Forms.Label()
+        Me.CertificateLabel = New System.Windows.Forms.Label()
+        Me.BindCertificateButton = New System.Windows.Forms.Button()
         Me.grpDNS.SuspendLayout()
-        Me.TableLayoutPanel1.SuspendLayout()
-        Me.FlowLayoutPanel1.SuspendLayout()
+        Me.FieldsTable.SuspendLayout()
+        Me.PortPanel.SuspendLayout()
         Me.SuspendLayout()
         '
         'btnCancel
@@ -74,7 +74,7 @@ Partial Class ListenEndpointForm
         Me.grpDNS.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
-        Me.grpDNS.Controls.Add(Me.TableLayoutPanel1)
+        Me.grpDNS.Controls.Add(Me.FieldsTable)
         Me.grpDNS.Location = New System.Drawing.Point(12, 12)
         Me.grpDNS.Name = "grpDNS"
         Me.grpDNS.Size = New System.Drawing.Size(563, 458)
@@ -82,241 +82,241 @@ Partial Class ListenEndpointForm
         Me.grpDNS.TabStop = False
         Me.grpDNS.Text = "DNS"
         '
-        'TableLayoutPanel1
+        'FieldsTable
         '
-        Me.TableLayoutPanel1.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
+        Me.FieldsTable.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.TableLayoutPanel1.ColumnCount = 2
-        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
-        Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
-        Me.TableLayoutPanel1.Controls.Add(Me.txtRecMatch, 1, 3)
-        Me.TableLayoutPanel1.Controls.Add(Me.lblContains, 0, 0)
-        Me.TableLayoutPanel1.Controls.Add(Me.cmbLabelType, 1, 0)
-        Me.TableLayoutPanel1.Controls.Add(Me.lblMatchQ, 0, 1)
-        Me.TableLayoutPanel1.Controls.Add(Me.cmbQClass, 1, 1)
-        Me.TableLayoutPanel1.Controls.Add(Me.lblQClass, 0, 2)
-        Me.TableLayoutPanel1.Controls.Add(Me.FlowLayoutPanel1, 1, 2)
-        Me.TableLayoutPanel1.Controls.Add(Me.Label1, 0, 3)
-        Me.TableLayoutPanel1.Controls.Add(Me.cbAllowTCP, 1, 5)
-        Me.TableLayoutPanel1.Controls.Add(Me.cbAllowUDP, 1, 4)
-        Me.TableLayoutPanel1.Controls.Add(Me.lblDestIP, 0, 5)
-        Me.TableLayoutPanel1.Controls.Add(Me.txtSrcPort, 1, 6)
-        Me.TableLayoutPanel1.Controls.Add(Me.lblSrcPort, 0, 4)
-        Me.TableLayoutPanel1.Controls.Add(Me.cmbSrcIP, 1, 7)
-        Me.TableLayoutPanel1.Controls.Add(Me.Label2, 0, 6)
-        Me.TableLayoutPanel1.Controls.Add(Me.Label3, 0, 7)
-        Me.TableLayoutPanel1.Location = New System.Drawing.Point(6, 24)
-        Me.TableLayoutPanel1.Name = "TableLayoutPanel1"
-        Me.TableLayoutPanel1.RowCount = 8
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle())
-        Me.TableLayoutPanel1.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 20.0!))
-        Me.TableLayoutPanel1.Size = New System.Drawing.Size(551, 428)
-        Me.TableLayoutPanel1.TabIndex = 2
+        Me.FieldsTable.ColumnCount = 2
+        Me.FieldsTable.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 120.0!))
+        Me.FieldsTable.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100.0!))
+        Me.FieldsTable.Controls.Add(Me.HostNameBox, 1, 3)
+        Me.FieldsTable.Controls.Add(Me.KindLabel, 0, 0)
+        Me.FieldsTable.Controls.Add(Me.KindCombo, 1, 0)
+        Me.FieldsTable.Controls.Add(Me.AddressLabel, 0, 1)
+        Me.FieldsTable.Controls.Add(Me.AddressCombo, 1, 1)
+        Me.FieldsTable.Controls.Add(Me.PortLabel, 0, 2)
+        Me.FieldsTable.Controls.Add(Me.PortPanel, 1, 2)
+        Me.FieldsTable.Controls.Add(Me.HostNameLabel, 0, 3)
+        Me.FieldsTable.Controls.Add(Me.SslCheck, 1, 5)
+        Me.FieldsTable.Controls.Add(Me.BehindProxyCheck, 1, 4)
+        Me.FieldsTable.Controls.Add(Me.SslLabel, 0, 5)
+        Me.FieldsTable.Controls.Add(Me.PreviewBox, 1, 6)
+        Me.FieldsTable.Controls.Add(Me.BehindProxyLabel, 0, 4)
+        Me.FieldsTable.Controls.Add(Me.CertificateCombo, 1, 7)
+        Me.FieldsTable.Controls.Add(Me.PreviewLabel, 0, 6)
+        Me.FieldsTable.Controls.Add(Me.CertificateLabel, 0, 7)
+        Me.FieldsTable.Location = New System.Drawing.Point(6, 24)
+        Me.FieldsTable.Name = "FieldsTable"
+        Me.FieldsTable.RowCount = 8
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle())
+        Me.FieldsTable.RowStyles.Add(New System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 20.0!))
+        Me.FieldsTable.Size = New System.Drawing.Size(551, 428)
+        Me.FieldsTable.TabIndex = 2
         '
-        'txtRecMatch
+        'HostNameBox
         '
-        Me.txtRecMatch.CharacterCasing = System.Windows.Forms.CharacterCasing.Lower
-        Me.txtRecMatch.Dock = System.Windows.Forms.DockStyle.Top
-        Me.txtRecMatch.Location = New System.Drawing.Point(123, 111)
-        Me.txtRecMatch.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.txtRecMatch.MaxLength = 255
-        Me.txtRecMatch.Name = "txtRecMatch"
-        Me.txtRecMatch.Size = New System.Drawing.Size(425, 20)
-        Me.txtRecMatch.TabIndex = 8
+        Me.HostNameBox.CharacterCasing = System.Windows.Forms.CharacterCasing.Lower
+        Me.HostNameBox.Dock = System.Windows.Forms.DockStyle.Top
+        Me.HostNameBox.Location = New System.Drawing.Point(123, 111)
+        Me.HostNameBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.HostNameBox.MaxLength = 255
+        Me.HostNameBox.Name = "HostNameBox"
+        Me.HostNameBox.Size = New System.Drawing.Size(425, 20)
+        Me.HostNameBox.TabIndex = 8
         '
-        'lblContains
+        'KindLabel
         '
-        Me.lblContains.AutoSize = True
-        Me.lblContains.Location = New System.Drawing.Point(3, 5)
-        Me.lblContains.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.lblContains.Name = "lblContains"
-        Me.lblContains.Size = New System.Drawing.Size(49, 13)
-        Me.lblContains.TabIndex = 0
-        Me.lblContains.Text = "contains"
+        Me.KindLabel.AutoSize = True
+        Me.KindLabel.Location = New System.Drawing.Point(3, 5)
+        Me.KindLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.KindLabel.Name = "KindLabel"
+        Me.KindLabel.Size = New System.Drawing.Size(49, 13)
+        Me.KindLabel.TabIndex = 0
+        Me.KindLabel.Text = "contains"
         '
-        'cmbLabelType
+        'KindCombo
         '
-        Me.cmbLabelType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbLabelType.FormattingEnabled = True
-        Me.cmbLabelType.Items.AddRange(New Object() {"any", "A/AAAA records", "other records"})
-        Me.cmbLabelType.Location = New System.Drawing.Point(123, 3)
-        Me.cmbLabelType.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.cmbLabelType.Name = "cmbLabelType"
-        Me.cmbLabelType.Size = New System.Drawing.Size(161, 21)
-        Me.cmbLabelType.TabIndex = 1
+        Me.KindCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.KindCombo.FormattingEnabled = True
+        Me.KindCombo.Items.AddRange(New Object() {"any", "A/AAAA records", "other records"})
+        Me.KindCombo.Location = New System.Drawing.Point(123, 3)
+        Me.KindCombo.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.KindCombo.Name = "KindCombo"
+        Me.KindCombo.Size = New System.Drawing.Size(161, 21)
+        Me.KindCombo.TabIndex = 1
         '
-        'lblMatchQ
+        'AddressLabel
         '
-        Me.lblMatchQ.AutoSize = True
-        Me.lblMatchQ.Location = New System.Drawing.Point(3, 42)
-        Me.lblMatchQ.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.lblMatchQ.Name = "lblMatchQ"
-        Me.lblMatchQ.Size = New System.Drawing.Size(89, 13)
-        Me.lblMatchQ.TabIndex = 2
-        Me.lblMatchQ.Text = "Question type:"
+        Me.AddressLabel.AutoSize = True
+        Me.AddressLabel.Location = New System.Drawing.Point(3, 42)
+        Me.AddressLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.AddressLabel.Name = "AddressLabel"
+        Me.AddressLabel.Size = New System.Drawing.Size(89, 13)
+        Me.AddressLabel.TabIndex = 2
+        Me.AddressLabel.Text = "Question type:"
         '
-        'cmbQClass
+        'AddressCombo
         '
-        Me.cmbQClass.Dock = System.Windows.Forms.DockStyle.Top
-        Me.cmbQClass.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbQClass.FormattingEnabled = True
-        Me.cmbQClass.Location = New System.Drawing.Point(123, 40)
-        Me.cmbQClass.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.cmbQClass.Name = "cmbQClass"
-        Me.cmbQClass.Size = New System.Drawing.Size(425, 21)
-        Me.cmbQClass.TabIndex = 3
+        Me.AddressCombo.Dock = System.Windows.Forms.DockStyle.Top
+        Me.AddressCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.AddressCombo.FormattingEnabled = True
+        Me.AddressCombo.Location = New System.Drawing.Point(123, 40)
+        Me.AddressCombo.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.AddressCombo.Name = "AddressCombo"
+        Me.AddressCombo.Size = New System.Drawing.Size(425, 21)
+        Me.AddressCombo.TabIndex = 3
         '
-        'lblQClass
+        'PortLabel
         '
-        Me.lblQClass.AutoSize = True
-        Me.lblQClass.Location = New System.Drawing.Point(3, 79)
-        Me.lblQClass.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.lblQClass.Name = "lblQClass"
-        Me.lblQClass.Size = New System.Drawing.Size(67, 13)
-        Me.lblQClass.TabIndex = 4
-        Me.lblQClass.Text = "Question to:"
+        Me.PortLabel.AutoSize = True
+        Me.PortLabel.Location = New System.Drawing.Point(3, 79)
+        Me.PortLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.PortLabel.Name = "PortLabel"
+        Me.PortLabel.Size = New System.Drawing.Size(67, 13)
+        Me.PortLabel.TabIndex = 4
+        Me.PortLabel.Text = "Question to:"
         '
-        'FlowLayoutPanel1
+        'PortPanel
         '
-        Me.FlowLayoutPanel1.Controls.Add(Me.cmbDestPort)
-        Me.FlowLayoutPanel1.Controls.Add(Me.txtDestPort)
-        Me.FlowLayoutPanel1.Dock = System.Windows.Forms.DockStyle.Top
-        Me.FlowLayoutPanel1.Location = New System.Drawing.Point(120, 74)
-        Me.FlowLayoutPanel1.Margin = New System.Windows.Forms.Padding(0)
-        Me.FlowLayoutPanel1.Name = "FlowLayoutPanel1"
-        Me.FlowLayoutPanel1.Size = New System.Drawing.Size(431, 34)
-        Me.FlowLayoutPanel1.TabIndex = 5
+        Me.PortPanel.Controls.Add(Me.PortModeCombo)
+        Me.PortPanel.Controls.Add(Me.PortBox)
+        Me.PortPanel.Dock = System.Windows.Forms.DockStyle.Top
+        Me.PortPanel.Location = New System.Drawing.Point(120, 74)
+        Me.PortPanel.Margin = New System.Windows.Forms.Padding(0)
+        Me.PortPanel.Name = "PortPanel"
+        Me.PortPanel.Size = New System.Drawing.Size(431, 34)
+        Me.PortPanel.TabIndex = 5
         '
-        'cmbDestPort
+        'PortModeCombo
         '
-        Me.cmbDestPort.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbDestPort.FormattingEnabled = True
-        Me.cmbDestPort.Items.AddRange(New Object() {"default port(s)", "specific:"})
-        Me.cmbDestPort.Location = New System.Drawing.Point(3, 3)
-        Me.cmbDestPort.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.cmbDestPort.Name = "cmbDestPort"
-        Me.cmbDestPort.Size = New System.Drawing.Size(67, 21)
-        Me.cmbDestPort.TabIndex = 5
+        Me.PortModeCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.PortModeCombo.FormattingEnabled = True
+        Me.PortModeCombo.Items.AddRange(New Object() {"default port(s)", "specific:"})
+        Me.PortModeCombo.Location = New System.Drawing.Point(3, 3)
+        Me.PortModeCombo.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.PortModeCombo.Name = "PortModeCombo"
+        Me.PortModeCombo.Size = New System.Drawing.Size(67, 21)
+        Me.PortModeCombo.TabIndex = 5
         '
-        'txtDestPort
+        'PortBox
         '
-        Me.txtDestPort.Enabled = False
-        Me.txtDestPort.Location = New System.Drawing.Point(76, 3)
-        Me.txtDestPort.MaxLength = 5
-        Me.txtDestPort.Name = "txtDestPort"
-        Me.txtDestPort.Size = New System.Drawing.Size(50, 20)
-        Me.txtDestPort.TabIndex = 6
+        Me.PortBox.Enabled = False
+        Me.PortBox.Location = New System.Drawing.Point(76, 3)
+        Me.PortBox.MaxLength = 5
+        Me.PortBox.Name = "PortBox"
+        Me.PortBox.Size = New System.Drawing.Size(50, 20)
+        Me.PortBox.TabIndex = 6
         '
-        'Label1
+        'HostNameLabel
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.Location = New System.Drawing.Point(3, 113)
-        Me.Label1.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(61, 13)
-        Me.Label1.TabIndex = 7
-        Me.Label1.Text = "to domain:"
+        Me.HostNameLabel.AutoSize = True
+        Me.HostNameLabel.Location = New System.Drawing.Point(3, 113)
+        Me.HostNameLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.HostNameLabel.Name = "HostNameLabel"
+        Me.HostNameLabel.Size = New System.Drawing.Size(61, 13)
+        Me.HostNameLabel.TabIndex = 7
+        Me.HostNameLabel.Text = "to domain:"
         '
-        'cbAllowTCP
+        'SslCheck
         '
-        Me.cbAllowTCP.AutoSize = True
-        Me.cbAllowTCP.Checked = True
-        Me.cbAllowTCP.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.cbAllowTCP.Location = New System.Drawing.Point(123, 180)
-        Me.cbAllowTCP.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.cbAllowTCP.Name = "cbAllowTCP"
-        Me.cbAllowTCP.Size = New System.Drawing.Size(15, 14)
-        Me.cbAllowTCP.TabIndex = 12
-        Me.cbAllowTCP.UseVisualStyleBackColor = True
+        Me.SslCheck.AutoSize = True
+        Me.SslCheck.Checked = True
+        Me.SslCheck.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.SslCheck.Location = New System.Drawing.Point(123, 180)
+        Me.SslCheck.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.SslCheck.Name = "SslCheck"
+        Me.SslCheck.Size = New System.Drawing.Size(15, 14)
+        Me.SslCheck.TabIndex = 12
+        Me.SslCheck.UseVisualStyleBackColor = True
         '
-        'cbAllowUDP
+        'BehindProxyCheck
         '
-        Me.cbAllowUDP.AutoSize = True
-        Me.cbAllowUDP.Location = New System.Drawing.Point(123, 147)
-        Me.cbAllowUDP.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.cbAllowUDP.Name = "cbAllowUDP"
-        Me.cbAllowUDP.Size = New System.Drawing.Size(239, 17)
-        Me.cbAllowUDP.TabIndex = 10
-        Me.cbAllowUDP.Text = "any other records/requests, but only if:  over:  UDP"
-        Me.cbAllowUDP.UseVisualStyleBackColor = True
+        Me.BehindProxyCheck.AutoSize = True
+        Me.BehindProxyCheck.Location = New System.Drawing.Point(123, 147)
+        Me.BehindProxyCheck.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.BehindProxyCheck.Name = "BehindProxyCheck"
+        Me.BehindProxyCheck.Size = New System.Drawing.Size(239, 17)
+        Me.BehindProxyCheck.TabIndex = 10
+        Me.BehindProxyCheck.Text = "any other records/requests, but only if:  over:  UDP"
+        Me.BehindProxyCheck.UseVisualStyleBackColor = True
         '
-        'lblDestIP
+        'SslLabel
         '
-        Me.lblDestIP.AutoSize = True
-        Me.lblDestIP.Location = New System.Drawing.Point(3, 180)
-        Me.lblDestIP.Margin = New System.Windows.Forms.Padding(3, 3, 3, 0)
-        Me.lblDestIP.Name = "lblDestIP"
-        Me.lblDestIP.Size = New System.Drawing.Size(77, 13)
-        Me.lblDestIP.TabIndex = 11
-        Me.lblDestIP.Text = "Dest. address:"
+        Me.SslLabel.AutoSize = True
+        Me.SslLabel.Location = New System.Drawing.Point(3, 180)
+        Me.SslLabel.Margin = New System.Windows.Forms.Padding(3, 3, 3, 0)
+        Me.SslLabel.Name = "SslLabel"
+        Me.SslLabel.Size = New System.Drawing.Size(77, 13)
+        Me.SslLabel.TabIndex = 11
+        Me.SslLabel.Text = "Dest. address:"
         '
-        'txtSrcPort
+        'PreviewBox
         '
-        Me.txtSrcPort.BorderStyle = System.Windows.Forms.BorderStyle.None
-        Me.txtSrcPort.Location = New System.Drawing.Point(123, 210)
-        Me.txtSrcPort.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
-        Me.txtSrcPort.Name = "txtSrcPort"
-        Me.txtSrcPort.ReadOnly = True
-        Me.txtSrcPort.Size = New System.Drawing.Size(425, 13)
-        Me.txtSrcPort.TabIndex = 14
-        Me.txtSrcPort.Text = "(the port the client listens on isn't looked at)"
+        Me.PreviewBox.BorderStyle = System.Windows.Forms.BorderStyle.None
+        Me.PreviewBox.Location = New System.Drawing.Point(123, 210)
+        Me.PreviewBox.Margin = New System.Windows.Forms.Padding(3, 3, 3, 13)
+        Me.PreviewBox.Name = "PreviewBox"
+        Me.PreviewBox.ReadOnly = True
+        Me.PreviewBox.Size = New System.Drawing.Size(425, 13)
+        Me.PreviewBox.TabIndex = 14
+        Me.PreviewBox.Text = "(the port the client listens on isn't looked at)"
         '
-        'lblSrcPort
+        'BehindProxyLabel
         '
-        Me.lblSrcPort.AutoSize = True
-        Me.lblSrcPort.Location = New System.Drawing.Point(3, 147)
-        Me.lblSrcPort.Margin = New System.Windows.Forms.Padding(3, 3, 3, 0)
-        Me.lblSrcPort.Name = "lblSrcPort"
-        Me.lblSrcPort.Size = New System.Drawing.Size(109, 13)
-        Me.lblSrcPort.TabIndex = 9
-        Me.lblSrcPort.Text = "Source IP address:"
+        Me.BehindProxyLabel.AutoSize = True
+        Me.BehindProxyLabel.Location = New System.Drawing.Point(3, 147)
+        Me.BehindProxyLabel.Margin = New System.Windows.Forms.Padding(3, 3, 3, 0)
+        Me.BehindProxyLabel.Name = "BehindProxyLabel"
+        Me.BehindProxyLabel.Size = New System.Drawing.Size(109, 13)
+        Me.BehindProxyLabel.TabIndex = 9
+        Me.BehindProxyLabel.Text = "Source IP address:"
         '
-        'cmbSrcIP
+        'CertificateCombo
         '
-        Me.cmbSrcIP.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.cmbSrcIP.FormattingEnabled = True
-        Me.cmbSrcIP.Location = New System.Drawing.Point(123, 239)
-        Me.cmbSrcIP.Name = "cmbSrcIP"
-        Me.cmbSrcIP.Size = New System.Drawing.Size(425, 21)
-        Me.cmbSrcIP.TabIndex = 16
+        Me.CertificateCombo.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.CertificateCombo.FormattingEnabled = True
+        Me.CertificateCombo.Location = New System.Drawing.Point(123, 239)
+        Me.CertificateCombo.Name = "CertificateCombo"
+        Me.CertificateCombo.Size = New System.Drawing.Size(425, 21)
+        Me.CertificateCombo.TabIndex = 16
         '
-        'Label2
+        'PreviewLabel
         '
-        Me.Label2.AutoSize = True
-        Me.Label2.Location = New System.Drawing.Point(3, 212)
-        Me.Label2.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.Label2.Name = "Label2"
-        Me.Label2.Size = New System.Drawing.Size(63, 13)
-        Me.Label2.TabIndex = 13
-        Me.Label2.Text = "Using port:"
+        Me.PreviewLabel.AutoSize = True
+        Me.PreviewLabel.Location = New System.Drawing.Point(3, 212)
+        Me.PreviewLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.PreviewLabel.Name = "PreviewLabel"
+        Me.PreviewLabel.Size = New System.Drawing.Size(63, 13)
+        Me.PreviewLabel.TabIndex = 13
+        Me.PreviewLabel.Text = "Using port:"
         '
-        'Label3
+        'CertificateLabel
         '
-        Me.Label3.AutoSize = True
-        Me.Label3.Location = New System.Drawing.Point(3, 241)
-        Me.Label3.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
-        Me.Label3.Name = "Label3"
-        Me.Label3.Size = New System.Drawing.Size(104, 13)
-        Me.Label3.TabIndex = 15
-        Me.Label3.Text = "Source address list:"
+        Me.CertificateLabel.AutoSize = True
+        Me.CertificateLabel.Location = New System.Drawing.Point(3, 241)
+        Me.CertificateLabel.Margin = New System.Windows.Forms.Padding(3, 5, 3, 0)
+        Me.CertificateLabel.Name = "CertificateLabel"
+        Me.CertificateLabel.Size = New System.Drawing.Size(104, 13)
+        Me.CertificateLabel.TabIndex = 15
+        Me.CertificateLabel.Text = "Source address list:"
         '
-        'btnViewHex
+        'BindCertificateButton
         '
-        Me.btnViewHex.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.btnViewHex.Location = New System.Drawing.Point(12, 476)
-        Me.btnViewHex.Name = "btnViewHex"
-        Me.btnViewHex.Size = New System.Drawing.Size(129, 23)
-        Me.btnViewHex.TabIndex = 1
-        Me.btnViewHex.Text = "View full match (HEX)"
-        Me.btnViewHex.UseVisualStyleBackColor = True
+        Me.BindCertificateButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.BindCertificateButton.Location = New System.Drawing.Point(12, 476)
+        Me.BindCertificateButton.Name = "BindCertificateButton"
+        Me.BindCertificateButton.Size = New System.Drawing.Size(129, 23)
+        Me.BindCertificateButton.TabIndex = 1
+        Me.BindCertificateButton.Text = "View full match (HEX)"
+        Me.BindCertificateButton.UseVisualStyleBackColor = True
         '
         'ListenEndpointForm
         '
@@ -325,7 +325,7 @@ Partial Class ListenEndpointForm
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(587, 511)
-        Me.Controls.Add(Me.btnViewHex)
+        Me.Controls.Add(Me.BindCertificateButton)
         Me.Controls.Add(Me.grpDNS)
         Me.Controls.Add(Me.btnCancel)
         Me.Controls.Add(Me.btnOK)
@@ -338,34 +338,34 @@ Partial Class ListenEndpointForm
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "DNS"
         Me.grpDNS.ResumeLayout(False)
-        Me.TableLayoutPanel1.ResumeLayout(False)
-        Me.TableLayoutPanel1.PerformLayout()
-        Me.FlowLayoutPanel1.ResumeLayout(False)
-        Me.FlowLayoutPanel1.PerformLayout()
+        Me.FieldsTable.ResumeLayout(False)
+        Me.FieldsTable.PerformLayout()
+        Me.PortPanel.ResumeLayout(False)
+        Me.PortPanel.PerformLayout()
         Me.ResumeLayout(False)
 
     End Sub
     Private WithEvents btnCancel As System.Windows.Forms.Button
     Private WithEvents btnOK As System.Windows.Forms.Button
     Friend WithEvents grpDNS As System.Windows.Forms.GroupBox
-    Friend WithEvents cmbLabelType As System.Windows.Forms.ComboBox
-    Friend WithEvents Label1 As System.Windows.Forms.Label
-    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
-    Friend WithEvents txtRecMatch As WelviLix.SimpleDNS.TextBoxDomain
-    Friend WithEvents lblContains As System.Windows.Forms.Label
-    Friend WithEvents lblMatchQ As System.Windows.Forms.Label
-    Friend WithEvents cmbQClass As System.Windows.Forms.ComboBox
-    Friend WithEvents lblQClass As System.Windows.Forms.Label
-    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
-    Friend WithEvents cmbDestPort As System.Windows.Forms.ComboBox
-    Friend WithEvents txtDestPort As System.Windows.Forms.TextBox
-    Friend WithEvents lblSrcPort As System.Windows.Forms.Label
-    Friend WithEvents cbAllowTCP As System.Windows.Forms.CheckBox
-    Friend WithEvents cbAllowUDP As System.Windows.Forms.CheckBox
-    Friend WithEvents lblDestIP As System.Windows.Forms.Label
-    Friend WithEvents txtSrcPort As System.Windows.Forms.TextBox
-    Friend WithEvents cmbSrcIP As System.Windows.Forms.ComboBox
-    Friend WithEvents Label2 As System.Windows.Forms.Label
-    Friend WithEvents Label3 As System.Windows.Forms.Label
-    Friend WithEvents btnViewHex As System.Windows.Forms.Button
+    Friend WithEvents KindCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents HostNameLabel As System.Windows.Forms.Label
+    Friend WithEvents FieldsTable As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents HostNameBox As WelviLix.SimpleDNS.TextBoxDomain
+    Friend WithEvents KindLabel As System.Windows.Forms.Label
+    Friend WithEvents AddressLabel As System.Windows.Forms.Label
+    Friend WithEvents AddressCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents PortLabel As System.Windows.Forms.Label
+    Friend WithEvents PortPanel As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents PortModeCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents PortBox As System.Windows.Forms.TextBox
+    Friend WithEvents BehindProxyLabel As System.Windows.Forms.Label
+    Friend WithEvents SslCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents BehindProxyCheck As System.Windows.Forms.CheckBox
+    Friend WithEvents SslLabel As System.Windows.Forms.Label
+    Friend WithEvents PreviewBox As System.Windows.Forms.TextBox
+    Friend WithEvents CertificateCombo As System.Windows.Forms.ComboBox
+    Friend WithEvents PreviewLabel As System.Windows.Forms.Label
+    Friend WithEvents CertificateLabel As System.Windows.Forms.Label
+    Friend WithEvents BindCertificateButton As System.Windows.Forms.Button
 End Class

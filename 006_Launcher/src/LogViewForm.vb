@@ -1,5 +1,4 @@
 Imports System.IO
-Imports sdnscommon
 Imports System.ServiceProcess
 
 Partial Public NotInheritable Class LogViewForm
@@ -24,15 +23,15 @@ Partial Public NotInheritable Class LogViewForm
     ' start with it restored.
     pauseImage = Me.PauseLabel.Image
 
-    AppInfo.SendCommand(Commands.CommandId.Started)
+    AppInfo.SendCommand(Commands.CommandId.ConnLog)
   End Sub
 
   ''' <summary>
-  ''' Pairs with the Started command sent on Load.
+  ''' Pairs with the ConnLog command sent on Load.
   ''' </summary>
   Public Overrides Sub ResetSession()
-    AppState.TrayHost = Nothing
-    AppInfo.SendCommand(Commands.CommandId.Stopped)
+    AppState.LogView = Nothing
+    AppInfo.SendCommand(Commands.CommandId.DiscLog)
   End Sub
 
   Friend Sub AppendMessage(ByVal lineBytes() As Byte)
@@ -44,7 +43,7 @@ Partial Public NotInheritable Class LogViewForm
     Dim line As String = System.Text.Encoding.UTF8.GetString(lineBytes)
     If Me._paused Then
       'while paused, we add lines to the holding queue so we don't miss anything.
-      While holdingQueue.Count >= AppState.ServerConnection.ActiveLogLines
+      While holdingQueue.Count >= AppState.ServerOptions.ActiveLogLines
         holdingQueue.Dequeue()
       End While
       holdingQueue.Enqueue(line)
@@ -55,7 +54,7 @@ Partial Public NotInheritable Class LogViewForm
 
       'remove items from the beginning of the log limiting it to the number of lines we're to display.
       'This is necessary because list boxes don't handle large number of lines well.
-      While lb.Items.Count >= AppState.ServerConnection.ActiveLogLines
+      While lb.Items.Count >= AppState.ServerOptions.ActiveLogLines
         lb.Items.RemoveAt(0)
       End While
 
@@ -77,7 +76,7 @@ Partial Public NotInheritable Class LogViewForm
       While i < packedLines.Length
         ' Trimming before each enqueue keeps the queue at MaxLogLines at most, even when one
         ' packet holds more lines than that.
-        While holdingQueue.Count >= AppState.ServerConnection.ActiveLogLines
+        While holdingQueue.Count >= AppState.ServerOptions.ActiveLogLines
           'remove items until we get <= number of lines we want in the listbox
           holdingQueue.Dequeue()
         End While
@@ -100,7 +99,7 @@ Partial Public NotInheritable Class LogViewForm
       While i < packedLines.Length
         'remove items from the beginning of the log limiting it to the number of lines we're to display.
         'This is necessary because list boxes don't handle large number of lines well.
-        While lb.Items.Count >= AppState.ServerConnection.ActiveLogLines
+        While lb.Items.Count >= AppState.ServerOptions.ActiveLogLines
           lb.Items.RemoveAt(0)
         End While
         Dim length As Integer = BufferExtensions.GetUInt16(packedLines, i)

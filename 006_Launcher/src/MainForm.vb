@@ -20,7 +20,7 @@ Public NotInheritable Class MainForm
     ''' <summary>Shows the server under its name from the options.</summary>
     Friend Sub RefreshTree()
         ServerTree.Nodes.Clear()
-        ServerTree.Nodes.Add(ServerConnection.ServerName.ToString(ModuleCommon.ShowNativeIDNs))
+        ServerTree.Nodes.Add(ServerOptions.ServerName.ToString(ModuleCommon.ShowNativeIDNs))
     End Sub
 
     Private Sub MainForm_Resize(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Resize
@@ -28,7 +28,7 @@ Public NotInheritable Class MainForm
     End Sub
 
     Private Sub MainForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
-        If TrayHost IsNot Nothing Then TrayHost.ResetSession()
+        If LogView IsNot Nothing Then LogView.ResetSession()
         MainWindow = Nothing
         If TrayControllerInstance Is Nothing Then ShutdownApp()
     End Sub
@@ -49,16 +49,16 @@ Public NotInheritable Class MainForm
 
     ''' <summary>Docks the active log; closing its window ends the log session.</summary>
     Private Sub LogMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles LogMenuItem.Click
-        If TrayHost IsNot Nothing Then Exit Sub
-        TrayHost = New LogViewForm
-        DockManager.Open(New TD.SandDock.DockControl(LogViewForm.ComponentGuid, TrayHost, LogMenuItem.Text))
+        If LogView IsNot Nothing Then Exit Sub
+        LogView = New LogViewForm
+        DockManager.Open(New TD.SandDock.DockControl(LogViewForm.ComponentGuid, LogView, LogMenuItem.Text))
         CloseLogMenuItem.Enabled = True
     End Sub
 
     Private Sub CloseLogMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CloseLogMenuItem.Click
         Dim w = DockManager.FindWindow(LogViewForm.ComponentGuid)
         If w Is Nothing Then Exit Sub
-        TrayHost.ResetSession()
+        LogView.ResetSession()
         w.Close()
         CloseLogMenuItem.Enabled = False
     End Sub

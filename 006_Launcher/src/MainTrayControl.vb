@@ -16,7 +16,7 @@ Public NotInheritable Class MainTrayControl
         'Add any initialization after the InitializeComponent() call.
         ShowMenuItem.Font = New Font(ShowMenuItem.Font, FontStyle.Bold)
 
-        Me.SetTrayText(AppState.ServerConnection.ServerName.ToString(ShowNativeIDNs))
+        Me.SetTrayText(AppState.ServerOptions.ServerName.ToString(ShowNativeIDNs))
 
         Me.SetIconState(2)
 

@@ -106,8 +106,8 @@ Public NotInheritable Class AclOptionPage
     ''' <summary>An endpoint equal to another one in the list is refused and the dialog stays open.</summary>
     Private Sub Edit(ByVal index As Integer)
         Using dlg As New ListenEndpointForm
-            If index >= 0 Then dlg.SetMatch(CType(EndpointList.Items(index), DnsEndpoint))
-            dlg.AddNewMatch = Function(ep)
+            If index >= 0 Then dlg.SetEndpoint(CType(EndpointList.Items(index), DnsEndpoint))
+            dlg.AddNewEndpoint = Function(ep)
                                   For i = 0 To EndpointList.Items.Count - 1
                                       If i <> index AndAlso CType(EndpointList.Items(i), DnsEndpoint).CompareTo(ep) = 0 Then
                                           AppState.ShowWarning("The server already listens there: " & ep.ToString)

@@ -80,7 +80,7 @@ Public NotInheritable Class OptionsDialog
             Else
                 Pages(I).Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
             End If
-            Pages(I).LoadSettings(AppState.ServerConnection)
+            Pages(I).LoadSettings(AppState.ServerOptions)
         Next
         ' Selecting the node raises AfterSelect, which shows the matching page.
         SelectNode(LastNodeSelected, Nothing)
@@ -126,7 +126,7 @@ Public NotInheritable Class OptionsDialog
         ' This object starts as a copy of the current settings, so options that no page edits keep
         ' their values, and the pages' SaveSettings fill in the rest. The current settings are
         ' replaced only after every check below passes.
-        Dim Obj = JsonMapX.DeSerialize(Of ServerSettings)(JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection))
+        Dim Obj = JsonMapX.DeSerialize(Of ServerSettings)(JsonMapX.Serialize(Of ServerSettings)(AppState.ServerOptions))
         Dim CtrlField As Control = Nothing
 
         '   CHECK FOR ERRORS. SAVE IF NO ERROR
@@ -220,24 +220,24 @@ Public NotInheritable Class OptionsDialog
         End If
 
         'Overwrite the current config with the new settings and send it to the service
-        AppState.ServerConnection = Obj
+        AppState.ServerOptions = Obj
         ' The local copy is replaced before sending, so the tray text and tree refresh below use
         ' the new settings.
-        AppInfo.SendCommand(Commands.LogCategory.SetConfig, JsonMapX.Serialize(Of ServerSettings)(AppState.ServerConnection).EncodeJson(False, 0), String.Empty)
+        AppInfo.SendCommand(Commands.LogCategory.MainOptions, JsonMapX.Serialize(Of ServerSettings)(AppState.ServerOptions).EncodeJson(False, 0), String.Empty)
 
         If Not HostServices.IsRemote Then
             ' The tray icon is created when enabled and missing. When disabled, it is removed and
             ' the service is told.
-            If AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance Is Nothing Then
+            If AppState.ServerOptions.TrayBarEnabled AndAlso AppState.TrayControllerInstance Is Nothing Then
                 AppState.TrayControllerInstance = New MainTrayControl()
-            ElseIf Not AppState.ServerConnection.TrayBarEnabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
+            ElseIf Not AppState.ServerOptions.TrayBarEnabled AndAlso AppState.TrayControllerInstance IsNot Nothing Then
                 AppState.TrayControllerInstance.HideTrayIcon()
                 AppState.TrayControllerInstance.Dispose()
                 AppState.TrayControllerInstance = Nothing
                 AppInfo.SendCommand(Commands.CommandId.TrayRemoved)
             End If
-            If AppState.ServerConnection.TrayBarEnabled Then
-                AppState.TrayControllerInstance.SetTrayText(AppState.ServerConnection.ServerName.ToString(ShowNativeIDNs))
+            If AppState.ServerOptions.TrayBarEnabled Then
+                AppState.TrayControllerInstance.SetTrayText(AppState.ServerOptions.ServerName.ToString(ShowNativeIDNs))
             End If
         End If
 

@@ -25,7 +25,7 @@ Partial Class OptionsDialogBase
         Me.OkButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
         Me.OptionsGroup = New System.Windows.Forms.GroupBox()
-        Me.UseDefaultCheck = New System.Windows.Forms.CheckBox()
+        Me.NegateCheck = New System.Windows.Forms.CheckBox()
         Me.SuspendLayout()
         '
         'OkButton
@@ -60,16 +60,16 @@ Partial Class OptionsDialogBase
         Me.OptionsGroup.TabStop = False
         Me.OptionsGroup.Text = "GroupBox1"
         '
-        'UseDefaultCheck
+        'NegateCheck
         '
-        Me.UseDefaultCheck.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
-        Me.UseDefaultCheck.AutoSize = True
-        Me.UseDefaultCheck.Location = New System.Drawing.Point(12, 245)
-        Me.UseDefaultCheck.Name = "cbNo"
-        Me.UseDefaultCheck.Size = New System.Drawing.Size(115, 17)
-        Me.UseDefaultCheck.TabIndex = 1
-        Me.UseDefaultCheck.Text = "Not related to me"
-        Me.UseDefaultCheck.UseVisualStyleBackColor = True
+        Me.NegateCheck.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.NegateCheck.AutoSize = True
+        Me.NegateCheck.Location = New System.Drawing.Point(12, 245)
+        Me.NegateCheck.Name = "cbNo"
+        Me.NegateCheck.Size = New System.Drawing.Size(115, 17)
+        Me.NegateCheck.TabIndex = 1
+        Me.NegateCheck.Text = "Not related to me"
+        Me.NegateCheck.UseVisualStyleBackColor = True
         '
         'OptionsDialogBase
         '
@@ -78,7 +78,7 @@ Partial Class OptionsDialogBase
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         MyBase.CancelButton = Me.CancelButton
         Me.ClientSize = New System.Drawing.Size(385, 274)
-        Me.Controls.Add(Me.UseDefaultCheck)
+        Me.Controls.Add(Me.NegateCheck)
         Me.Controls.Add(Me.OptionsGroup)
         Me.Controls.Add(Me.OkButton)
         Me.Controls.Add(Me.CancelButton)
@@ -96,6 +96,6 @@ Partial Class OptionsDialogBase
     Public WithEvents OptionsGroup As System.Windows.Forms.GroupBox
     Public WithEvents OkButton As System.Windows.Forms.Button
     Public Shadows WithEvents CancelButton As System.Windows.Forms.Button
-    Public WithEvents UseDefaultCheck As System.Windows.Forms.CheckBox
+    Public WithEvents NegateCheck As System.Windows.Forms.CheckBox
 
 End Class

@@ -1,7 +1,7 @@
 Public Class OptionsDialogBase
     Friend Mode As RecordKind
 
-    Friend Overridable Sub LoadSettings(ByVal wnd As DnsRules.RuleBase, ByVal dev As PluginListForm, ByVal show_cbNo As Boolean)
+    Friend Overridable Sub LoadSettings(ByVal rule As DnsRules.RuleBase, ByVal owner As PluginListForm, ByVal isNew As Boolean)
     End Sub
     ''' <summary>
     ''' Every dialog that is shown must override this, because the base version throws.
@@ -9,7 +9,7 @@ Public Class OptionsDialogBase
     Friend Overridable Function CreateSettings() As DnsRules.RuleBase
         Throw New Exception("Should be overridden!")
     End Function
-    Friend Overridable Function IsValid2() As Boolean
+    Friend Overridable Function IsValid() As Boolean
         Return True
     End Function
     Friend Function GetOptionsGroup() As GroupBox
@@ -22,15 +22,15 @@ Public Class OptionsDialogBase
         Return CancelButton
     End Function
     ''' <summary>The box that negates the rule ("Not").</summary>
-    Friend Function GetUseDefaultCheck() As CheckBox
-        Return UseDefaultCheck
+    Friend Function GetNegateCheck() As CheckBox
+        Return NegateCheck
     End Function
     ''' <summary>
-    ''' When IsValid2 fails, the dialog stays open with no result set, so the entry can be
+    ''' When IsValid fails, the dialog stays open with no result set, so the entry can be
     ''' corrected.
     ''' </summary>
     Private Sub OkButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
-        If Not IsValid2() Then Return
+        If Not IsValid() Then Return
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

@@ -42,8 +42,8 @@ Public NotInheritable Class PluginEditDialog
 
     Private Sub LoadPlugin(ByVal isNew As Boolean)
         Me.Text = _catalog.Labels(_record.Id) & " Output Configuration"
-        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & "\" & _record.Info.Name)
-        Dim obj As Object = a.CreateInstance(_record.Info.Suffix)
+        Dim a As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & "\" & _record.Info.FileName)
+        Dim obj As Object = a.CreateInstance(_record.Info.TypeName)
         _pluginInstance = CType(obj, IPlugInBase)
 
         txtName.Text = _record.DisplayName
@@ -93,7 +93,7 @@ Public NotInheritable Class PluginEditDialog
             panelUI.Visible = False
         End If
 
-        If _record.Info.Domain = DomainName.Base Then
+        If _record.Info.Kind = DomainName.Base Then
             TabControlOptions.TabPages.Remove(tabpageIPFilter)
         Else
             ' This mapping of AskDNS to index must match CollectEntry and the order of the combo
@@ -140,7 +140,7 @@ Public NotInheritable Class PluginEditDialog
         If _optionsUI Is Nothing Then _record.Config = String.Empty Else _record.Config = _optionsUI.SaveData
 
         ' For Base plug-ins, AskDNS and AskDNSWhen keep their loaded values.
-        If _record.Info.Domain <> DomainName.Base Then
+        If _record.Info.Kind <> DomainName.Base Then
             Select Case cbActiveOnType.SelectedIndex
                 Case 0 : _record.AskDNS = TriState.True
                 Case 1 : _record.AskDNS = TriState.False

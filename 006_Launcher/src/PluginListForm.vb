@@ -46,9 +46,9 @@ Public NotInheritable Class PluginListForm
                     Dim df As New PluginInfo
                     df.Key = New DnsNameKey
                     With df.Key
-                        .Domain = tkind
-                        .Name = IO.Path.GetFileName(DLLpath)
-                        .Suffix = t.FullName
+                        .Kind = tkind
+                        .FileName = IO.Path.GetFileName(DLLpath)
+                        .TypeName = t.FullName
                     End With
 
                     Dim fb As Plugin.IPlugInBase
@@ -83,7 +83,7 @@ Public NotInheritable Class PluginListForm
             Dim nk As PluginInfo
             nk = FindPlugin(fc.Info)
             If Not nk Is Nothing Then
-                fc.Info.Domain = nk.Key.Domain
+                fc.Info.Kind = nk.Key.Kind
             End If
             ' Entries with no loaded plugin are labelled "<error>", and editing them is refused.
             Labels(fc.Id) = If(nk Is Nothing, "<error>", nk.LoadedName)
@@ -273,7 +273,7 @@ Public NotInheritable Class PluginListForm
             fl_last = CType(PluginList.Items(PluginList.Items.Count - 1),  _
                             PluginSettings)
             ' A match-kind entry in the last position is refused, and nothing is saved.
-            If fl_last.Info.Domain = DomainName.Skip Then
+            If fl_last.Info.Kind = DomainName.Skip Then
                 AppState.ShowError("No filters exist after the match filter (" _
                             & fl_last.DisplayName & "/" & Labels(fl_last.Id) & _
                             "), which restricts everything after it")
@@ -299,7 +299,7 @@ Public NotInheritable Class PluginListForm
             End If
             AppState.PluginCatalogInstance.Instances.Add(fc)
         Next i
-        AppInfo.SendCommand(Commands.LogCategory.SettingsChanged, _
+        AppInfo.SendCommand(Commands.LogCategory.PlugInsSettings, _
             JsonMapX.Serialize(Of PlugInCollection)(AppState.PluginCatalogInstance).EncodeJson(False, 0), _
             String.Empty)
         AppState.LoadViewPlugins()

@@ -39,9 +39,9 @@ Partial Public NotInheritable Class QuestionPromptPanel
         '
         Me.GetCancelButton().Location = New System.Drawing.Point(396, 115)
         '
-        'UseDefaultCheck
+        'NegateCheck
         '
-        Me.GetUseDefaultCheck().Location = New System.Drawing.Point(12, 121)
+        Me.GetNegateCheck().Location = New System.Drawing.Point(12, 121)
         '
         'PromptLabel
         '

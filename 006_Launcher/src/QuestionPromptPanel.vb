@@ -15,20 +15,20 @@ Partial Public NotInheritable Class QuestionPromptPanel
         With DirectCast(rr, DnsRules.PluginQuestionRule)
             mQuestion_ID = .PluginId
             mQuestExtn_ID = .QuestionId
-            GetUseDefaultCheck().Checked = .Negated
+            GetNegateCheck().Checked = .Negated
             Dim entry As PluginSettings = hi.FindEntry(.PluginId)
             ' The plugin assembly and type named by the entry are loaded at run time. If the type
             ' is missing, questions is Nothing and the next line throws.
             Dim questions As IQuestions = CType( _
-                System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & StringTable.kn(-1842933850) & entry.Info.Name) _
-                .CreateInstance(entry.Info.Suffix), IQuestions)
+                System.Reflection.Assembly.LoadFrom(AppState.PluginsPath & StringTable.kn(-1842933850) & entry.Info.FileName) _
+                .CreateInstance(entry.Info.TypeName), IQuestions)
             ' The stored index must be within the plugin's question list.
             PromptLabel.Text = questions.QuestionList()(mQuestExtn_ID).ValuePrompt
             ValueBox.Text = .QuestionConfig
         End With
     End Sub
 
-    Friend Overrides Function IsValid2() As Boolean
+    Friend Overrides Function IsValid() As Boolean
         ' Whitespace alone counts as empty, matching the trimmed value saved below.
         If ValueBox.Text.Trim.Length > 0 Then
             Return True
@@ -43,7 +43,7 @@ Partial Public NotInheritable Class QuestionPromptPanel
         ExtnObj.PluginId = mQuestion_ID
         ExtnObj.QuestionId = mQuestExtn_ID
         ExtnObj.QuestionConfig = ValueBox.Text.Trim
-        ExtnObj.Negated = GetUseDefaultCheck().Checked
+        ExtnObj.Negated = GetNegateCheck().Checked
         Return ExtnObj
     End Function
 

@@ -32,7 +32,7 @@ Partial Class ScheduleEditor
         Me.TimeFromLabel = New System.Windows.Forms.Label
         Me.EndTimePicker = New System.Windows.Forms.DateTimePicker
         Me.AllTimesRadio = New System.Windows.Forms.RadioButton
-        Me.AllDayRadio = New System.Windows.Forms.RadioButton
+        Me.TimeRangeRadio = New System.Windows.Forms.RadioButton
         Me.DaysTable = New System.Windows.Forms.TableLayoutPanel
         Me.DayCheckBox1 = New System.Windows.Forms.CheckBox
         Me.DayCheckBox2 = New System.Windows.Forms.CheckBox
@@ -64,9 +64,9 @@ Partial Class ScheduleEditor
         '
         Me.GetCancelButton.Location = New System.Drawing.Point(333, 262)
         '
-        'GetUseDefaultCheck
+        'GetNegateCheck
         '
-        Me.GetUseDefaultCheck.Location = New System.Drawing.Point(12, 268)
+        Me.GetNegateCheck.Location = New System.Drawing.Point(12, 268)
         '
         'DatePanel
         '
@@ -153,7 +153,7 @@ Partial Class ScheduleEditor
         Me.TimePanel.Controls.Add(Me.TimeFromLabel)
         Me.TimePanel.Controls.Add(Me.EndTimePicker)
         Me.TimePanel.Controls.Add(Me.AllTimesRadio)
-        Me.TimePanel.Controls.Add(Me.AllDayRadio)
+        Me.TimePanel.Controls.Add(Me.TimeRangeRadio)
         Me.TimePanel.Location = New System.Drawing.Point(18, 23)
         Me.TimePanel.Margin = New System.Windows.Forms.Padding(3, 0, 3, 3)
         Me.TimePanel.Name = "panel4"
@@ -215,15 +215,15 @@ Partial Class ScheduleEditor
         Me.AllTimesRadio.Text = "All "
         Me.AllTimesRadio.UseVisualStyleBackColor = True
         '
-        'AllDayRadio
+        'TimeRangeRadio
         '
-        Me.AllDayRadio.AutoSize = True
-        Me.AllDayRadio.Location = New System.Drawing.Point(0, 39)
-        Me.AllDayRadio.Name = "timeLimting"
-        Me.AllDayRadio.Size = New System.Drawing.Size(51, 17)
-        Me.AllDayRadio.TabIndex = 2
-        Me.AllDayRadio.Text = "From:"
-        Me.AllDayRadio.UseVisualStyleBackColor = True
+        Me.TimeRangeRadio.AutoSize = True
+        Me.TimeRangeRadio.Location = New System.Drawing.Point(0, 39)
+        Me.TimeRangeRadio.Name = "timeLimting"
+        Me.TimeRangeRadio.Size = New System.Drawing.Size(51, 17)
+        Me.TimeRangeRadio.TabIndex = 2
+        Me.TimeRangeRadio.Text = "From:"
+        Me.TimeRangeRadio.UseVisualStyleBackColor = True
         '
         'DaysTable
         '
@@ -380,7 +380,7 @@ Partial Class ScheduleEditor
     Friend WithEvents TimeFromLabel As System.Windows.Forms.Label
     Friend WithEvents EndTimePicker As System.Windows.Forms.DateTimePicker
     Friend WithEvents AllTimesRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents AllDayRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents TimeRangeRadio As System.Windows.Forms.RadioButton
     Friend WithEvents DaysTable As System.Windows.Forms.TableLayoutPanel
     Friend WithEvents DayCheckBox1 As System.Windows.Forms.CheckBox
     Friend WithEvents DayCheckBox2 As System.Windows.Forms.CheckBox

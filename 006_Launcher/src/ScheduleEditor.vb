@@ -11,19 +11,19 @@ Partial Public NotInheritable Class ScheduleEditor
         daysChecks = New CheckBox() {Me.DayCheckBox1, Me.DayCheckBox2, Me.DayCheckBox3, Me.DayCheckBox4, Me.DayCheckBox5, Me.DayCheckBox6, Me.DayCheckBox7}
 
     End Sub
-    Friend Overrides Sub LoadSettings(ByVal obj As DnsRules.RuleBase, ByVal proot As PluginListForm, ByVal readOnly_Renamed As Boolean)
+    Friend Overrides Sub LoadSettings(ByVal rule As DnsRules.RuleBase, ByVal owner As PluginListForm, ByVal isNew As Boolean)
 
-        If obj IsNot Nothing Then
-            ' Any obj that is not a ScheduleRule throws here; a null obj leaves the designer
+        If rule IsNot Nothing Then
+            ' Any rule that is not a ScheduleRule throws here; a null rule leaves the designer
             ' defaults in place.
-            ApplyScheduleData(CType(obj, DnsRules.ScheduleRule).Schedule)
-            GetUseDefaultCheck.Checked = obj.Negated
+            ApplyScheduleData(CType(rule, DnsRules.ScheduleRule).Schedule)
+            GetNegateCheck.Checked = rule.Negated
         End If
     End Sub
 
-    Friend Overrides Function IsValid2() As Boolean
+    Friend Overrides Function IsValid() As Boolean
 
-        If Not Me.AllDayRadio.Checked Then
+        If Not Me.TimeRangeRadio.Checked Then
             For i As Integer = 0 To 6
                 If Me.daysChecks(i).Checked = False Then
                     Exit For
@@ -38,7 +38,7 @@ Partial Public NotInheritable Class ScheduleEditor
             Next
         End If
         ' ElseIf reports only the first failing check. Equal start and end values pass.
-        If Me.AllDayRadio.Checked AndAlso Me.StartTimePicker.Value > Me.EndTimePicker.Value Then
+        If Me.TimeRangeRadio.Checked AndAlso Me.StartTimePicker.Value > Me.EndTimePicker.Value Then
             MessageBox.Show("The Beginning of clean Time is later than the end of clean Time.", "Exchange clean limit error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         ElseIf Me.DateRangeRadio.Checked AndAlso Me.StartDatePicker.Value > Me.EndDatePicker.Value Then
@@ -52,21 +52,21 @@ Partial Public NotInheritable Class ScheduleEditor
         Dim ps As DnsRules.ScheduleRule = CType(DnsRules.CreateRule(RecordKind.TimePeriod), DnsRules.ScheduleRule)
 
         ps.Schedule = Me.ReadScheduleData
-        ps.Negated = Me.GetUseDefaultCheck.Checked
+        ps.Negated = Me.GetNegateCheck.Checked
 
         Return ps
     End Function
 
-    Private Sub timeLimting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllTimesRadio.CheckedChanged, AllDayRadio.CheckedChanged
-        Me.StartTimePicker.Enabled = Me.AllDayRadio.Checked
-        Me.EndTimePicker.Enabled = Me.AllDayRadio.Checked
+    Private Sub TimeRadio_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllTimesRadio.CheckedChanged, TimeRangeRadio.CheckedChanged
+        Me.StartTimePicker.Enabled = Me.TimeRangeRadio.Checked
+        Me.EndTimePicker.Enabled = Me.TimeRangeRadio.Checked
     End Sub
 
     ''' <summary>
     ''' One handler is enough, since the two radios share a panel and unchecking one raises this
     ''' event too.
     ''' </summary>
-    Private Sub dateLimting_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllDatesRadio.CheckedChanged
+    Private Sub DateRadio_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AllDatesRadio.CheckedChanged
         Me.StartDatePicker.Enabled = Me.DateRangeRadio.Checked
         Me.EndDatePicker.Enabled = Me.DateRangeRadio.Checked
     End Sub
@@ -77,7 +77,7 @@ Partial Public NotInheritable Class ScheduleEditor
         If timeInfo.IsAllDay Then
             Me.AllTimesRadio.Checked = True
         Else
-            Me.AllDayRadio.Checked = True
+            Me.TimeRangeRadio.Checked = True
         End If
 
         ' Only the time of day is read back, so the base date does not matter; 30600 seconds shows

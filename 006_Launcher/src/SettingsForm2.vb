@@ -60,7 +60,7 @@ Public NotInheritable Class SettingsForm2
             settings.IncludeList.Items = TtlRecordsList.GetEntries
             settings.ExcludeList.Items = ResponseList.GetEntries
 
-            AppInfo.SendCommand(Commands.LogCategory.General, JsonMapX.Serialize(Of ResolverSettings)(settings).EncodeJson(True, 0), String.Empty)
+            AppInfo.SendCommand(Commands.LogCategory.IPBlocks, JsonMapX.Serialize(Of ResolverSettings)(settings).EncodeJson(True, 0), String.Empty)
             ' Only this path sets DialogResult, so a failed check leaves the dialog open.
             DialogResult = Windows.Forms.DialogResult.OK
         End If

@@ -46,11 +46,11 @@ Partial Public NotInheritable Class TtlSettingsPage
         obj.CacheReload = ExtraOptionCheckBox.Checked
     End Sub
 
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EnableCheckBox.CheckedChanged
+    Private Sub EnableCheckBox_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EnableCheckBox.CheckedChanged
         OptionsPanel.Enabled = EnableCheckBox.Checked
     End Sub
 
-    Private Sub CheckBox3_CheckedChanged() Handles NegativeTtlCheckBox.CheckedChanged
+    Private Sub NegativeTtlCheckBox_CheckedChanged() Handles NegativeTtlCheckBox.CheckedChanged
         NegativeTtlLabel.Enabled = NegativeTtlCheckBox.Checked
         NegativeTtlControl.Enabled = NegativeTtlCheckBox.Checked
     End Sub

@@ -15,12 +15,12 @@ Public Class GuiDialogTests
     Public Sub TheListenEndpointDialogRefusesABadPortAndAMissingHostName()
         Using dlg As New Launcher.ListenEndpointForm
             dlg.Show()
-            dlg.cmbDestPort.SelectedIndex = 1
-            dlg.txtDestPort.Text = "70000"
-            Dim texts = GuiSupport.Answering(Sub() Assert.False(dlg.ValidateMatch()))
-            dlg.txtDestPort.Text = "8053"
-            dlg.cmbLabelType.SelectedIndex = 1
-            texts.AddRange(GuiSupport.Answering(Sub() Assert.False(dlg.ValidateMatch())))
+            dlg.PortModeCombo.SelectedIndex = 1
+            dlg.PortBox.Text = "70000"
+            Dim texts = GuiSupport.Answering(Sub() Assert.False(dlg.ValidateEndpoint()))
+            dlg.PortBox.Text = "8053"
+            dlg.KindCombo.SelectedIndex = 1
+            texts.AddRange(GuiSupport.Answering(Sub() Assert.False(dlg.ValidateEndpoint())))
             Assert.Equal({"The dest. port must be a positive number from 1 to 65535", "To match on all records use ""domain contains empty"""}, texts)
         End Using
     End Sub
@@ -59,11 +59,11 @@ Public Class GuiDialogTests
     Public Sub TheScheduleDialogRefusesATimeWindowEndingBeforeItStarts()
         Using dlg As New Launcher.ScheduleEditor
             dlg.Show()
-            dlg.AllDayRadio.Checked = True
+            dlg.TimeRangeRadio.Checked = True
             dlg.DayCheckBox1.Checked = True
             dlg.StartTimePicker.Value = Today.AddHours(17)
             dlg.EndTimePicker.Value = Today.AddHours(9)
-            Dim texts = GuiSupport.Answering(Sub() Assert.False(dlg.IsValid2()))
+            Dim texts = GuiSupport.Answering(Sub() Assert.False(dlg.IsValid()))
             Assert.Equal({"The Beginning of clean Time is later than the end of clean Time."}, texts)
         End Using
     End Sub

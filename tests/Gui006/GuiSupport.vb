@@ -32,7 +32,7 @@ Friend NotInheritable Class GuiSupport
         End While
         Xunit.Assert.True(HostServices.Connect(IPAddress.Loopback, server.GuiPort, err), err)
         Listen()
-        Launcher.AppStartup.ServerConnection = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
+        Launcher.AppStartup.ServerOptions = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
         Launcher.AppStartup.PluginCatalogInstance = JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, ""))
         Launcher.AppStartup.LoadAllowedSubnets()
     End Sub

@@ -12,13 +12,13 @@ Public Class OptionsTests
     Public Sub New(ByVal server As ServerFixture)
         Me.server = server
         GuiSupport.Connect(server)
-        Launcher.AppStartup.ServerConnection.TrayBarEnabled = False
+        Launcher.AppStartup.ServerOptions.TrayBarEnabled = False
         Launcher.AppStartup.MainWindow = New Launcher.MainForm
     End Sub
 
     ''' <summary>The server gets its options back, as the tests found them.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Launcher.AppStartup.SendCommand(Launcher.Commands.LogCategory.SetConfig, original, "")
+        Launcher.AppStartup.SendCommand(Launcher.Commands.LogCategory.MainOptions, original, "")
         Assert.True(GuiSupport.WaitFor(Function() ServerHost.IsServing AndAlso ServerHost.Settings.ToJson().EncodeJson(False, 0) = original))
         HostServices.Close()
     End Sub
@@ -46,7 +46,7 @@ Public Class OptionsTests
 
     <Fact>
     Public Sub OptionsSavedUnchangedStayAsTheyWere()
-        Launcher.AppStartup.ServerConnection.TrayBarEnabled = ServerHost.Settings.TrayBarEnabled
+        Launcher.AppStartup.ServerOptions.TrayBarEnabled = ServerHost.Settings.TrayBarEnabled
         Using dlg As New Launcher.OptionsDialog
             dlg.Show()
             dlg.OkButton.PerformClick()
@@ -60,8 +60,8 @@ Public Class OptionsTests
 
     <Fact>
     Public Sub AListenAddressThatIsAlsoASlaveIsRefused()
-        Launcher.AppStartup.ServerConnection.ListenEndpoints.Add(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.DNS, .Address = SdnsIPv4.Loopback, .Port = 53})
-        Launcher.AppStartup.ServerConnection.SlaveAddresses.Add(SdnsIPv4.Loopback)
+        Launcher.AppStartup.ServerOptions.ListenEndpoints.Add(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.DNS, .Address = SdnsIPv4.Loopback, .Port = 53})
+        Launcher.AppStartup.ServerOptions.SlaveAddresses.Add(SdnsIPv4.Loopback)
         Using dlg As New Launcher.OptionsDialog
             dlg.Show()
             Dim texts = GuiSupport.Answering(Sub() dlg.OkButton.PerformClick())
@@ -94,7 +94,7 @@ Public Class OptionsTests
         Dim msg As String = ""
         Dim ctl As Control = Nothing
         Using p As New Launcher.TtlSettingsPage
-            p.LoadSettings(Launcher.AppStartup.ServerConnection)
+            p.LoadSettings(Launcher.AppStartup.ServerOptions)
             p.EnableCheckBox.Checked = True
             p.NegativeTtlCheckBox.Checked = True
             p.MaxTtlControl.Value = 60
@@ -104,7 +104,7 @@ Public Class OptionsTests
         End Using
         msg = "" : ctl = Nothing
         Using p As New Launcher.ListenSettingsForm
-            p.LoadSettings(Launcher.AppStartup.ServerConnection)
+            p.LoadSettings(Launcher.AppStartup.ServerOptions)
             p.Ipv4Enable.Checked = False
             p.Ipv6Enable.Checked = False
             p.ValidateInput(msg, ctl)
@@ -112,7 +112,7 @@ Public Class OptionsTests
         End Using
         msg = "" : ctl = Nothing
         Using p As New Launcher.DnsUpstreamSettingsControl
-            p.LoadSettings(Launcher.AppStartup.ServerConnection)
+            p.LoadSettings(Launcher.AppStartup.ServerOptions)
             p.EnableCheckBox.Checked = True
             p.ServerBox.Text = "ftp://dns.example/"
             p.ValidateInput(msg, ctl)
@@ -130,7 +130,7 @@ Public Class OptionsTests
         End Using
         msg = "" : ctl = Nothing
         Using p As New Launcher.ReportOptionPage
-            p.LoadSettings(Launcher.AppStartup.ServerConnection)
+            p.LoadSettings(Launcher.AppStartup.ServerOptions)
             p.Controls.OfType(Of CheckBox).Single.Checked = True
             p.Controls.OfType(Of ctlIP).Single.Text = "300.1.2.3"
             p.ValidateInput(msg, ctl)

@@ -21,12 +21,12 @@ Public Class PluginTests
     <Fact>
     Public Sub APlugInAddedInTheListIsLoadedByTheServer()
         Dim log As New Launcher.LogViewForm
-        Launcher.AppStartup.TrayHost = log
+        Launcher.AppStartup.LogView = log
         Using f As New Form, list As New Launcher.PluginListForm
             f.Controls.Add(log)
             f.Show()
             list.Show()
-            Dim info = list.Plugins.Single(Function(p) p.Key.Suffix = "DHCPPlugIn")
+            Dim info = list.Plugins.Single(Function(p) p.Key.TypeName = "DHCPPlugIn")
             list.IsAdding = True
             Using dlg As New Launcher.PluginEditDialog With {._catalog = list}
                 dlg.LoadNewPlugin(info)
@@ -50,7 +50,7 @@ Public Class PluginTests
         Using list As New Launcher.PluginListForm
             list.Show()
             Using dlg As New Launcher.PluginEditDialog With {._catalog = list}
-                dlg.LoadNewPlugin(list.Plugins.Single(Function(p) p.Key.Suffix = "DHCPPlugIn"))
+                dlg.LoadNewPlugin(list.Plugins.Single(Function(p) p.Key.TypeName = "DHCPPlugIn"))
                 dlg.Show()
                 Assert.True(dlg.tabpageMain.ClientRectangle.Contains(dlg.tabpageMain.Controls.OfType(Of Plugin.OptionsUI).Single.Bounds))
                 dlg.TabControlOptions.SelectedTab = dlg.tabpageIPFilter

@@ -27,7 +27,7 @@ Friend NotInheritable Class ServerProcess
         Dim err As String = Nothing
         GuiSupport.Listen()
         Assert.True(GuiSupport.WaitFor(Function() HostServices.Connect(IPAddress.Loopback, port, err)), err)
-        Launcher.AppStartup.ServerConnection = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
+        Launcher.AppStartup.ServerOptions = JsonMapX.DeSerialize(Of ServerConfig)(HostServices.Request(HostMessageType.RequestKind.GetOptions, ""))
         Launcher.AppStartup.PluginCatalogInstance = JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, ""))
     End Sub
 

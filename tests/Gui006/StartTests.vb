@@ -75,7 +75,7 @@ Public Class StartTests
     <Fact>
     Public Sub TheActiveLogShowsTheServersQueriesAlsoAfterARestart()
         Dim log As New Launcher.LogViewForm
-        Launcher.AppStartup.TrayHost = log
+        Launcher.AppStartup.LogView = log
         Using f As New Form, tray As New Launcher.MainTrayControl
             Launcher.AppStartup.TrayControllerInstance = tray
             f.Controls.Add(log)
