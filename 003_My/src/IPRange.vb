@@ -139,8 +139,8 @@ Friend Class IPRange
 
     Public Function Length() As Double
         If MaskSize = 255 Then
-            Dim fb As Byte() = Net.IPAddress.Parse(FirstIP.ToString).GetAddressBytes()
-            Dim lb As Byte() = Net.IPAddress.Parse(LastIP.ToString).GetAddressBytes()
+            Dim fb As Byte() = FirstIP.GetBytes()
+            Dim lb As Byte() = LastIP.GetBytes()
             Dim n As Double = 0
             For k As Integer = 0 To fb.Length - 1
                 n = n * 256 + (CInt(lb(k)) - CInt(fb(k)))

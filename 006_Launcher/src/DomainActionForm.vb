@@ -24,9 +24,9 @@ Public NotInheritable Class DomainActionForm
         DomainBox.Text = DN.ToString(True)
     End Sub
 
-    Friend Sub SetPort(ByVal id As Integer)
-        Me.Port = id
-        PortBox.Text = id.ToString
+    Friend Sub SetPort(ByVal port As Integer)
+        Me.Port = port
+        PortBox.Text = port.ToString
     End Sub
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click

@@ -236,7 +236,7 @@ Friend NotInheritable Class PluginSettings
       ruleGroup = New DnsRules.CompositeRule
       ruleGroup.MatchAll = False
       For i = 0 To typeNames.Length - 1
-        If Not ModuleDNSRecTypes.TryParseDNSRecType(typeNames(i).Trim(), recType) Then Continue For
+        If Not ModuleDNSRecTypes.TryParseDNSRecType(typeNames(i), recType) Then Continue For
         rule = DnsRules.CreateRule(RecordKind.RRType)
         DirectCast(rule, DnsRules.RecordTypeRule).RecordType = recType
         ruleGroup.SubRules.Add(rule)

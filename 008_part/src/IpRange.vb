@@ -187,8 +187,8 @@ Friend NotInheritable Class IpRange
         ' A Double is used because IPv6 counts can reach 2^128. With a 32-bit family and prefix
         ' 24, this gives 2^8 = 256.
         If IsUnmasked() Then
-            Dim fb As Byte() = IPAddress.Parse(First.ToString).GetAddressBytes()
-            Dim lb As Byte() = IPAddress.Parse(Last.ToString).GetAddressBytes()
+            Dim fb As Byte() = First.GetBytes()
+            Dim lb As Byte() = Last.GetBytes()
             Dim n As Double = 0
             For i As Integer = 0 To fb.Length - 1
                 n = n * 256 + (CInt(lb(i)) - CInt(fb(i)))
