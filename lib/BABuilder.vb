@@ -165,9 +165,10 @@ Friend Class BABuilder
     End Sub
 
     Public Function ToBytes() As Byte()
-        ' When the buffer is exactly full, the internal array itself is returned and not a copy.
+        ' When the buffer is exactly full, a copy of the whole internal array is returned, so later
+        ' writes after Clear do not change it.
         If Pos = BA.Length Then
-            Return BA
+            Return CType(BA.Clone(), Byte())
         Else
             Dim Tmp(Pos - 1) As Byte
             Array.Copy(BA, Tmp, Pos)

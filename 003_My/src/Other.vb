@@ -266,18 +266,18 @@ Friend Class DNSRec_SIG
         Dim sig_name As DomName
         Dim rest As Integer
 
-        ' Nine fixed bytes plus at least one byte of name.
-        If rdr.Remaining < 10 Then Return False
-        temp = rdr.ReadBytes(9)
+        ' The 18 fixed bytes (as in RRSIG) plus at least one byte of name.
+        If rdr.Remaining < 19 Then Return False
+        temp = rdr.ReadBytes(18)
         If Not rdr.TryReadDomain(sig_name, False) Then Return False
         rest = rdr.Remaining
         If rest < 0 Then Return False
-        ' Data holds the nine bytes, the parsed name and the remainder, with the name written from
+        ' Data holds the 18 bytes, the parsed name and the remainder, with the name written from
         ' the DomName rather than copied raw.
-        ReDim Data(9 + sig_name.Length + rest - 1)
-        Array.Copy(temp, Data, 9)
-        sig_name.CopyBytesTo(Data, 9)
-        rdr.ReadBytesTo(Data, 9 + sig_name.Length, rest)
+        ReDim Data(18 + sig_name.Length + rest - 1)
+        Array.Copy(temp, Data, 18)
+        sig_name.CopyBytesTo(Data, 18)
+        rdr.ReadBytesTo(Data, 18 + sig_name.Length, rest)
         Return True
     End Function
 End Class

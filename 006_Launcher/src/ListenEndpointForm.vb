@@ -84,9 +84,10 @@ Public NotInheritable Class ListenEndpointForm
             End If
         Next
 
+        ' Behind proxy goes first: while it is unchecked, UpdateControls sets the SSL box again.
         If match.Kind = DnsEndpoint.EndpointType.DoH Then
-            SslCheck.Checked = match.UseSsl
             BehindProxyCheck.Checked = match.BehindProxy
+            SslCheck.Checked = match.UseSsl
         End If
     End Sub
 
@@ -146,7 +147,7 @@ Public NotInheritable Class ListenEndpointForm
         End If
         PortBox.Enabled = PortModeCombo.SelectedIndex = 1
         ' In default mode the text is rewritten on every change, so it follows changes to the kind
-        ' and the TCP box.
+        ' and the SSL box.
         If (PortModeCombo.SelectedIndex = 0) Then
             PortBox.Text = defaultPort.ToString()
         End If
@@ -157,7 +158,7 @@ Public NotInheritable Class ListenEndpointForm
         SslLabel.Visible = KindCombo.SelectedIndex = DnsEndpoint.EndpointType.DoH
 
         SslCheck.Visible = SslLabel.Visible
-        ' TCP can be cleared only while UDP is checked, so at least one of the two is always
+        ' SSL can be cleared only while Behind proxy is checked, so at least one of the two is always
         ' checked.
         SslCheck.Enabled = BehindProxyCheck.Checked
         If Not BehindProxyCheck.Checked Then SslCheck.Checked = True

@@ -26,8 +26,9 @@ Public NotInheritable Class PluginListForm
                         FileIO.SearchOption.SearchTopLevelOnly, _
                         "*.dll")
         Catch ex As Exception
-            ' If the plugin folder cannot be read, the dialog opens with an empty list.
-            Return
+            ' If the plugin folder cannot be read, no plug-in is found, and the saved entries are
+            ' still listed (as "<error>").
+            dllFiles = New ReadOnlyCollection(Of String)(New String() {})
         End Try
         For Each DLLpath As String In dllFiles
             Dim dll As Assembly

@@ -219,8 +219,8 @@ Partial Friend NotInheritable Class DnsMessage2
     ''' <summary>
     ''' Delegate to filter reply sections as they are parsed.
     ''' </summary>
-    ''' <returns>True to add the record to the packet.</returns>
-    Friend Delegate Function RecordVisitor(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
+    ''' <returns>True to add the record to the packet; a record the filter puts in rec is added instead.</returns>
+    Friend Delegate Function RecordVisitor(sect As Integer, num As Integer, ByRef rec As DnsRecord) As Boolean
 
     ''' <summary>
     ''' Parses records from the packet reader and adds them to this packet.
@@ -300,7 +300,7 @@ Invalid:
         Dim referralZoneName As DomName
 
         Dim acceptRecord As RecordVisitor =
-            Function(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
+            Function(sect As Integer, num As Integer, ByRef rec As DnsRecord) As Boolean
                 ' Records outside zoneName are dropped in every section.
                 If Not rec.Name.EndsWith(zoneName) Then Return False
 
@@ -418,7 +418,7 @@ Invalid:
         Dim found As SoaRecord = Nothing
 
         Dim matchSoa As RecordVisitor =
-            Function(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
+            Function(sect As Integer, num As Integer, ByRef rec As DnsRecord) As Boolean
                 ' The filter never keeps a record, so the message is unchanged. Only the first
                 ' Answer record, an SOA with exactly this name, is found. The parse result is not
                 ' checked, so an SOA read before a malformed record is still returned.
@@ -438,7 +438,7 @@ Invalid:
         Dim records As New Generic.List(Of DnsRecord)
 
         Dim collectRecord As RecordVisitor =
-            Function(sect As Integer, num As Integer, item As DnsRecord) As Boolean
+            Function(sect As Integer, num As Integer, ByRef item As DnsRecord) As Boolean
                 If sect = 1 Then
                     records.Add(item)
                 End If
@@ -508,7 +508,7 @@ Invalid:
         Dim glueNames As New HashSet(Of DomName)
 
         Dim collectZoneAndGlue As RecordVisitor =
-            Function(sect As Integer, num As Integer, rec As DnsRecord) As Boolean
+            Function(sect As Integer, num As Integer, ByRef rec As DnsRecord) As Boolean
                 If sect = 1 AndAlso rec.RecType = DNSRecType.NS Then
                     If rec.Name.IsRoot() Then
                         If seenNames.Add(CType(rec, DomainRecord).Target) Then zones.Add(CType(rec, DomainRecord))

@@ -172,13 +172,17 @@ Partial Friend NotInheritable Class DnsMessageBuilder
         Dim ttl As Integer
         Dim startPos = position
         With record
+            ' A failed add also drops the compression table, as RestoreState does: names written
+            ' since startPos left entries that point at bytes the next record overwrites.
             If Not TryWriteName(.Name, True) Then
                 position = startPos
+                compressionTable = Nothing
                 Return False
             End If
             ' The fixed part is type (2), class (2), TTL (4) and RDLENGTH (2), 10 bytes in all.
             If position + 10 > SizeLimit Then
                 position = startPos
+                compressionTable = Nothing
                 Return False
             End If
             buffer(position) = CByte(CInt(.RecType) >> 8)
@@ -195,6 +199,7 @@ Partial Friend NotInheritable Class DnsMessageBuilder
             Dim dataStart = position
             If Not .WriteTo(Me) Then
                 position = startPos
+                compressionTable = Nothing
                 Return False
             End If
             Dim dataLength = position - dataStart

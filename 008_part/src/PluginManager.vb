@@ -14,6 +14,8 @@ Friend NotInheritable Class PluginManager
 	Friend NotInheritable Class PluginCollection
 		Implements IEnumerable(Of PlugInHost)
 		Private _list As New List(Of PlugInHost)
+		''' <summary>Instances of the initial pass (the first LocalZoneCount) that failed to load and are not in the list.</summary>
+		Friend UnloadedInitialCount As Integer
 		Public Sub AddPlugin(iplugin As PlugInHost)
 			_list.Add(iplugin)
 		End Sub
@@ -49,6 +51,8 @@ Friend NotInheritable Class PluginManager
 			currentPlugin = New PlugInHost() With {._pluginConfig = pc}
 			If currentPlugin.LoadPlugIn() Then
 				Plugins.AddPlugin(currentPlugin)
+			ElseIf ServerHost.Plugins.Instances.IndexOf(pc) < ServerHost.Plugins.LocalZoneCount Then
+				Plugins.UnloadedInitialCount += 1
 			End If
 		Next
 
@@ -209,10 +213,10 @@ whitelisted:
 		Dim cloneResult As ICloneAnswer.Result
 		Dim requestName As DomName
 
-		' The initial pass covers plug-ins 0 to cfgInitialPassCount - 1, and the later pass covers
-		' the rest, so each plug-in is asked in only one of the two passes.
-		Dim pluginIndex As Integer = If(isInitialPass, 0, ServerHost.Plugins.LocalZoneCount)
-		While pluginIndex < If(isInitialPass, ServerHost.Plugins.LocalZoneCount, Plugins.GetPluginCount())
+		' The initial pass covers the loaded plug-ins of the first LocalZoneCount instances, and the
+		' later pass covers the rest, so each plug-in is asked in only one of the two passes.
+		Dim pluginIndex As Integer = If(isInitialPass, 0, ServerHost.Plugins.LocalZoneCount - Plugins.UnloadedInitialCount)
+		While pluginIndex < If(isInitialPass, ServerHost.Plugins.LocalZoneCount - Plugins.UnloadedInitialCount, Plugins.GetPluginCount())
 			Dim currentPlugin = Plugins.GetPluginAt(pluginIndex)
 			' With AskDNS False the plug-in is skipped, with UseDefault its AskDNSWhen rule
 			' decides, and otherwise it is always asked.

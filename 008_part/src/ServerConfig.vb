@@ -977,7 +977,9 @@ Partial Friend NotInheritable Class ServerConfig
                     If SdnsIP.TryParse(x1.GetAttribute("IP"), ip) Then aa = (ip = SdnsIPv4.Any) Or (ip = SdnsIPv6.Any)
                 End If
                 Dim prt = XmlAttributeHelper.GetIntAttribute(x1, "Port", +0)
-                HttpApiPrefix = "http://" & If(aa, "*", ip.ToString()) & If(prt <> 80, ":" & prt, "")
+                ' The listener takes a prefix ending in "/". An address that does not parse keeps the
+                ' default's loopback host.
+                HttpApiPrefix = "http://" & If(aa, "*", If(ip Is Nothing, "127.0.0.1", ip.ToString())) & If(prt <> 80, ":" & prt, "") & "/"
                 HttpApiAuth = If(HttpApiPassword.Length <> 0, 1, 0)
                 HttpApiWinUser = False
                 HttpApiUserId = "admin"

@@ -26,6 +26,16 @@ Public Class GuiDialogTests
     End Sub
 
     <Fact>
+    Public Sub TheListenEndpointDialogKeepsAPlainHttpEntryBehindAProxy()
+        Using dlg As New Launcher.ListenEndpointForm
+            dlg.SetEndpoint(New DnsEndpoint With {.Kind = DnsEndpoint.EndpointType.DoH, .Port = 8080, .HostName = DomName.Parse("doh.example.com", False), .BehindProxy = True, .UseSsl = False})
+            dlg.Show()
+            Dim ep = dlg.GetEndpoint()
+            Assert.Equal((False, True), (ep.UseSsl, ep.BehindProxy))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheAddressPairDialogRefusesAnInvalidAndTheSameAddress()
         Using dlg As New Launcher.IpPairDialog
             dlg.Show()

@@ -41,6 +41,13 @@ Public Class PluginTests
             Assert.Empty(GuiSupport.Answering(Sub() list.OkButton.PerformClick()))
             Assert.True(GuiSupport.WaitFor(Function() log.LogList.Items.Cast(Of String).Any(Function(l) l.Contains("Loaded plug-in """ & info.LoadedName & "1"""))))
             Assert.Equal(info.LoadedName & "1", JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, "")).Instances.Single.DisplayName)
+            ' With the plug-in folder unreadable the saved entry is still listed, and OK keeps it.
+            Launcher.AppStartup.PluginsPath = IO.Path.Combine(server.BinDir, "missing")
+            Using again As New Launcher.PluginListForm
+                again.Show()
+                Assert.Empty(GuiSupport.Answering(Sub() again.OkButton.PerformClick()))
+            End Using
+            Assert.Equal(info.LoadedName & "1", JsonMapX.DeSerialize(Of PlugInCollection)(HostServices.Request(HostMessageType.RequestKind.GetPluginCatalog, "")).Instances.Single.DisplayName)
             log.ResetSession()
         End Using
     End Sub

@@ -52,6 +52,20 @@ Public Class OneAtATimeSyncContextTests
 
 End Class
 
+Public Class BABuilderTests
+
+    <Fact>
+    Public Sub BytesTakenStayWhenTheBuilderIsClearedAndUsedAgain()
+        Dim b As New BABuilder(2)
+        b.Append(New Byte() {1, 2})
+        Dim taken = b.ToBytes()
+        b.Clear()
+        b.Append(New Byte() {3, 4})
+        Assert.Equal(New Byte() {1, 2}, taken)
+    End Sub
+
+End Class
+
 Public Class DomNameTests
 
     <Fact>

@@ -124,6 +124,16 @@ Public Class DnsRequestTests
     End Sub
 
     <Fact>
+    Public Sub ARecordThatDoesNotFitLeavesTheNamesAfterItWhole()
+        Dim records = RecordTools.ParseZoneText("mail.example.com. 60 TXT """ & New String("x"c, 200) & """" & vbLf & "www.example.com. 60 A 192.0.2.80" & vbLf, DomName.Root, True).Records
+        Using b As New DnsMessageBuilder(1, DomName.Parse("q.test", False), DNSRecType.A) With {.SizeLimit = 100}
+            Assert.False(b.TryAddRecord(1, records(0), -1))
+            Assert.True(b.TryAddRecord(1, records(1), -1))
+            Assert.Equal({"www.example.com A 192.0.2.80"}, ServerFixture.Records(ServerFixture.ParseReply(b.ToArray()), 1).Select(Function(r) r.Text))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RepeatOfARequestStillWorkedOnIsDropped()
         Dim plugin As New PendingPlugin
         Dim host As New PlugInHost With {._pluginConfig = New PluginSettings With {.AskDNS = TriState.True, .DisplayName = "pending",

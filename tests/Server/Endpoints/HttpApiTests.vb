@@ -63,6 +63,18 @@ Public Class HttpApiTests
     End Sub
 
     <Fact>
+    Public Sub AnOlderConfigGivesAPrefixTheListenerTakes()
+        Dim x As New Xml.XmlDocument
+        x.LoadXml("<config Version=""5.2.0""><HTTPAPI Enabled=""true"" IP=""127.0.0.1"" Port=""8054"" Password=""#""><ACL all=""true"" /></HTTPAPI></config>")
+        Dim c As New ServerConfig
+        Assert.True(c.LoadFromXml(x, False))
+        Assert.Equal("http://127.0.0.1:8054/", c.HttpApiPrefix)
+        x.DocumentElement("HTTPAPI").SetAttribute("IP", "")
+        Assert.True(c.LoadFromXml(x, False))
+        Assert.Equal("http://127.0.0.1:8054/", c.HttpApiPrefix)
+    End Sub
+
+    <Fact>
     Public Sub AuthenticationAndCors()
         Dim s = ServerHost.Settings
         s.HttpApiAuth = 1

@@ -151,6 +151,24 @@ Public Class PluginHostTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub APluginThatFailsToLoadLeavesTheOthersInTheirPass()
+        Dim saved = ServerHost.Plugins
+        ServerHost.Plugins = PlugInCollection.Load("{""Instances"":[{""ID"":""" & Guid.NewGuid().ToString() & """,""DisplayName"":""gone"",""Interface"":""GetHost"",""DLL"":""Gone.dll"",""TypeName"":""Gone""," &
+                                                   """AskDNS"":""Always"",""Config"":""""}],""LocalZones"":1}")
+        PluginManager.LoadPlugins()
+        Try
+            ' The plug-in after the one that failed is asked after the zones, as its place says.
+            Using TestPlugin.Load((New TestPlugin With {.Address = SdnsIP.Parse("192.0.2.7")}, Always("host")))
+                Assert.Equal("NoError | www.example.com A 192.0.2.80", Answer("www.example.com", DNSRecType.A))
+                Assert.Equal("NoError | other.org A 192.0.2.7", Answer("other.org", DNSRecType.A))
+            End Using
+        Finally
+            ServerHost.Plugins = saved
+            PluginManager.LoadPlugins()
+        End Try
+    End Sub
+
     Private Shared Function LogText() As String
         SyncLock DiagnosticLog.LogBuffer
             Return String.Join(vbLf, DiagnosticLog.LogBuffer.Select(Function(b) Text.Encoding.UTF8.GetString(b)))

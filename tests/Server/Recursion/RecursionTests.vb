@@ -96,6 +96,21 @@ Public Class RecursionTests
     End Sub
 
     <Fact>
+    Public Sub ADnameOfAnUpstreamReplyIsFollowedByTheCnameItGives()
+        Dim reply As Byte()
+        Using b As New DnsMessageBuilder(1, DomName.Parse("www.example.org", False), DNSRecType.A)
+            For Each r In RecordTools.ParseZoneText("example.org. 600 DNAME example.net." & vbLf & "www.example.net. 600 A 192.0.2.180" & vbLf, DomName.Root, True).Records
+                Assert.True(b.TryAddRecord(1, r, -1))
+            Next
+            reply = b.ToArray()
+        End Using
+        Dim msg As DnsMessage2 = Nothing
+        Assert.True(DnsMessage2.TryParseMessage(New DNSPacketReader(reply), msg))
+        Assert.Equal(ReplyKind.Answer, msg.ResolveAnswer(SdnsIP.Parse("127.0.0.1"), DomName.Parse("www.example.org", False), DNSRecType.A, DomName.Root))
+        Assert.Equal({"example.org DNAME example.net", "www.example.org CNAME www.example.net", "www.example.net A 192.0.2.180"}, ServerFixture.Records(msg, 1).Select(Function(r) r.Text))
+    End Sub
+
+    <Fact>
     Public Sub ClientOutsideTheRecursionAclIsRefused()
         ServerHost.Settings.RecursionAcl = New IPACL
         ServerHost.Settings.RecursionAcl.Add(SdnsIP.Parse("127.0.0.2"))
